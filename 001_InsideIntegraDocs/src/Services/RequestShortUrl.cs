@@ -1,0 +1,24 @@
+using RestSharp;
+
+namespace Inside.IntegraDocs.Services
+{
+    internal class RequestShortUrl
+    {
+        private static readonly string URL = "https://shortlink.example/api/item";
+
+        public static string ObterUrlCurta(string originalUrl)
+        {
+            // The shortener's response is read as returned, whatever its status code.
+            var short_url = new RestClient(URL).Execute(ObterRequest(originalUrl));
+
+            // The body is a JSON string, so stripping quotes leaves the bare link.
+            return short_url.Content.Replace("\"", "");
+        }
+
+        private static IRestRequest ObterRequest(string originalUrl)
+        {
+            return new RestRequest(Method.POST).AddHeader("Content-Type", "application/json")
+                .AddJsonBody(new { url = originalUrl });
+        }
+    }
+}

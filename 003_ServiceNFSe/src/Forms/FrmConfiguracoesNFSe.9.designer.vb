@@ -1,0 +1,72 @@
+Namespace Forms
+Partial Class FrmConfiguracoesNFSe
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ChkExibeInstrucaoNormativaRFBInss As CheckBox
+    Friend WithEvents chkUtilizaLayoutBetha202 As CheckBox
+    Friend WithEvents chkPrefAcataEnderecoXml As CheckBox
+    Friend WithEvents ChkEnviarValorLiquidoObservacaoNota As CheckBox
+    Friend WithEvents chkUtilizaCodigoUnidadeServicoPreCadastrada As CheckBox
+    Friend WithEvents chkUtilizaSituacaoTributariaPadraoAtendeNet As CheckBox
+    Friend WithEvents chkEnviarIdentificacaoRPSnoXML As CheckBox
+    Friend WithEvents ChkExibirDuplicatasDiscriminacaoServicos As CheckBox
+    Friend WithEvents chkExibirValoresDiscriminacaoServicos As CheckBox
+    Friend WithEvents chkUtilizaAliquotaQuatroCasas As CheckBox
+    Friend WithEvents chkInformaAliquotaISSEmValorPercentual As CheckBox
+    Friend WithEvents ChkEnviaInscricaoEstadual As CheckBox
+    Friend WithEvents chkInfiscEnviaTagCobranca As CheckBox
+    Friend WithEvents ChkSempreEnviarMensagemRetencaoISS As CheckBox
+    Friend WithEvents chkEnviaCSTConfigurada As CheckBox
+    Friend WithEvents ChkEnviarValorNotaTagFatura As CheckBox
+    Friend WithEvents ChkEnviarApenasServicosAdicionais As CheckBox
+    Friend WithEvents chkEnviarTagFatura As CheckBox
+    Friend WithEvents ChkSeparaServicosAgrupados As CheckBox
+    Friend WithEvents ChkExportaServicoPrestadoIssNet As CheckBox
+    Friend WithEvents ChkRegimeISSHomologado As CheckBox
+    Friend WithEvents ChkTributarNotaLocacaoMunicipioPrestador As CheckBox
+    Friend WithEvents ChkEnviarTextoDadosRPS As CheckBox
+    Friend WithEvents ChkEnviaValorAliquotaISSConformeTelaPrincipal As CheckBox
+    Friend WithEvents ChkEnviarAliquotaISSGeracaoLote As CheckBox
+    Friend WithEvents ChkEnviarAliquotaIssComoPadrao As CheckBox
+    Friend WithEvents ChkEnviarIE As CheckBox
+    Friend WithEvents ChkUtilizaRpsPrefeituraParaCancelamento As CheckBox
+    Friend WithEvents ChkEnviarServicoDescricaoItemNota As CheckBox
+    Friend WithEvents gbxSerieAutorizada As System.Windows.Forms.GroupBox
+    Friend WithEvents TxtSerieAutorizada As System.Windows.Forms.TextBox
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents gbxIdEntidade As System.Windows.Forms.GroupBox
+    Friend WithEvents TxtIdEntidade As System.Windows.Forms.TextBox
+    Friend WithEvents LblIdEntidade As System.Windows.Forms.Label
+    Friend WithEvents GbxRegApTribSN As System.Windows.Forms.GroupBox
+    Friend WithEvents lblRegApTribSN As System.Windows.Forms.Label
+    Friend WithEvents CbxRegApTribSN As System.Windows.Forms.ComboBox
+    Friend WithEvents GbxDataAdesaoSN As System.Windows.Forms.GroupBox
+    Friend WithEvents dtpDataAdesaoSimplesNacional As System.Windows.Forms.DateTimePicker
+    Friend WithEvents lblDataAdesaoSimplesNacional As System.Windows.Forms.Label
+    Friend WithEvents GbxAliquotaSN As System.Windows.Forms.GroupBox
+    Friend WithEvents txtAliquotaSimplesNacional As System.Windows.Forms.NumericUpDown
+    Friend WithEvents lblAliquotaSimplesNacional As System.Windows.Forms.Label
+    Friend WithEvents GbxReceitaBruta As System.Windows.Forms.GroupBox
+    Friend WithEvents txtReceitaBrutaPrefeitura As NumericUpDown
+    Friend WithEvents Label1 As Label
+    Friend WithEvents GbxAnexo As System.Windows.Forms.GroupBox
+    Friend WithEvents txtAnexoPrefeitura As System.Windows.Forms.TextBox
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents GbxDataInicioAtividade As System.Windows.Forms.GroupBox
+    Friend WithEvents dtDataInicioAtividadesPrefeitura As System.Windows.Forms.DateTimePicker
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents GbxTokenAcesso As System.Windows.Forms.GroupBox
+    Friend WithEvents TxtD2tiTokenEmissaoNFSe As System.Windows.Forms.TextBox
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents GbxChaveAutenticacao As System.Windows.Forms.GroupBox
+    Friend WithEvents txtChaveAutenticacao As System.Windows.Forms.TextBox
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents GbxCnpjRemetente As System.Windows.Forms.GroupBox
+    Friend WithEvents TxtCnpjRemetenteDsf As System.Windows.Forms.MaskedTextBox
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents GbxModeloDoc As System.Windows.Forms.GroupBox
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents CbxModeloDocumentoExportaIssNet As System.Windows.Forms.ComboBox
+    Friend WithEvents GbxTipoEnquadramento As System.Windows.Forms.GroupBox
+End Class
+End Namespace

@@ -1,0 +1,72 @@
+Namespace Forms
+Partial Class FrmConfiguracoesNFSe
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ChkUtilizarDataEmissaoRpsAtual As CheckBox
+    Friend WithEvents gbxReciboLocacao As GroupBox
+    Friend WithEvents ChkAlterarNomenclaturaParaNotaCobranca As CheckBox
+    Friend WithEvents TxtDescricaoReciboLocacao As TextBox
+    Friend WithEvents Label8 As Label
+    Friend WithEvents cbxLayoutEnvio As ComboBox
+    Friend WithEvents lblLayoutEnvio As Label
+    Friend WithEvents chkImprimirNumeroRpsRecibo As CheckBox
+    Friend WithEvents chkUsaNumeroReciboService As CheckBox
+    Friend WithEvents txtQtdeConsultas As TextBox
+    Friend WithEvents Diversos As GroupBox
+    Friend WithEvents NumericListaRpsGeradosMaisDeXDias As NumericUpDown
+    Friend WithEvents Label16 As Label
+    Friend WithEvents CbxNomenclaturaDosArquivos As ComboBox
+    Friend WithEvents LblNomenclaturaDosArquivos As Label
+    Friend WithEvents CbxFormaEnvioNumeroEndereco As ComboBox
+    Friend WithEvents LblFormaEnvioNumeroEndereco As Label
+    Friend WithEvents ChkVisualizarNfseUrlAutenticidade As CheckBox
+    Friend WithEvents NumericIntervaloDataInicialFinal As NumericUpDown
+    Friend WithEvents LblIntervaloDataInicialFinal As Label
+    Friend WithEvents ChkValidarArquivoXmlAntesTransmissao As CheckBox
+    Friend WithEvents CbxFormaEnvioTagEmail As ComboBox
+    Friend WithEvents LblFormaEnvioTagEmail As Label
+    Friend WithEvents ChkSolicitarLiberacaoExclusaoLote As CheckBox
+    Friend WithEvents chkConciliaLote As CheckBox
+    Friend WithEvents chkExibirNfseNavegador As CheckBox
+    Friend WithEvents chkUtilizaQuantidadeServicosAdicionaisCliente As CheckBox
+    Friend WithEvents lbQtdeConsultas As Label
+    Friend WithEvents GroupBox2 As GroupBox
+    Friend WithEvents BtnOlhoMagicoProxy As Button
+    Friend WithEvents txtProxy As TextBox
+    Friend WithEvents Label28 As Label
+    Friend WithEvents txtSenhaProxy As TextBox
+    Friend WithEvents Label13 As Label
+    Friend WithEvents Label7 As Label
+    Friend WithEvents Label14 As Label
+    Friend WithEvents txtDominio As TextBox
+    Friend WithEvents txtUsuarioProxy As TextBox
+    Friend WithEvents Label20 As Label
+    Friend WithEvents txtPorta As TextBox
+    Friend WithEvents GroupBox8 As GroupBox
+    Friend WithEvents chkNaoEnviarServicosZeradosXml As CheckBox
+    Friend WithEvents chkAliquotaISSZerada As CheckBox
+    Friend WithEvents chkPermiteBaseIssZerada As CheckBox
+    Friend WithEvents GroupBox7 As GroupBox
+    Friend WithEvents ChkNaoUtilizarApiDeOlhoNoImposto As CheckBox
+    Friend WithEvents ChkEnviarFormaPagamento As CheckBox
+    Friend WithEvents ChkDetalharRetencaoISSTextoNota As CheckBox
+    Friend WithEvents chkUtilizaCampoTextoNotaFiscalServicosAdicionais As CheckBox
+    Friend WithEvents chkQuebrarLinhasDiscriminacaoServicos As CheckBox
+    Friend WithEvents chkExibeVencimentoNota As CheckBox
+    Friend WithEvents chkSepararServicos As CheckBox
+    Friend WithEvents chkTransparenciaDetalhada As CheckBox
+    Friend WithEvents chkDetalhaServicosAdicionais As CheckBox
+    Friend WithEvents chkZerarBaseIss As CheckBox
+    Friend WithEvents FlpEspecificoPrestadora As FlowLayoutPanel
+    Friend WithEvents ChkSempreEnviarValorIss As CheckBox
+    Friend WithEvents chkUtilizaDataMovimentoParaEmissao As CheckBox
+    Friend WithEvents chkVoltarNumeracaoLoteNaExclusao As CheckBox
+    Friend WithEvents chkSomenteEnviarLoteQuandoNaoHouverPendencias As CheckBox
+    Friend WithEvents ChkUsaCodCompletoLc116 As CheckBox
+    Friend WithEvents ChkEnviarAliquotaIssNoXml As CheckBox
+    Friend WithEvents chkEnviarInscricaoMunicipal As CheckBox
+    Friend WithEvents chkDadosGeraisLocalPrestacao As CheckBox
+    Friend WithEvents ChkMonitoramentoPrestadoNoEnderecoPrestador As CheckBox
+    Friend WithEvents chkDadosGeraisTomador As CheckBox
+End Class
+End Namespace

@@ -1,0 +1,4 @@
+Partial Class LayoutBoletoEnvelope
+    Inherits DevExpress.XtraReports.UI.XtraReport
+
+End Class

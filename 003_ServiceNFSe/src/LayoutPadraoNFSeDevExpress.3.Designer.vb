@@ -1,0 +1,57 @@
+Partial Class LayoutPadraoNFSeDevExpress
+    Inherits DevExpress.XtraReports.UI.XtraReport
+
+    Friend WithEvents panel23 As DevExpress.XtraReports.UI.XRPanel
+    Friend WithEvents richText7 As DevExpress.XtraReports.UI.XRRichText
+    Friend WithEvents richText9 As DevExpress.XtraReports.UI.XRRichText
+    Friend WithEvents panel29 As DevExpress.XtraReports.UI.XRPanel
+    Friend WithEvents XrLabel14 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents XrLabel17 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents XrLabel16 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents XrLabel13 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents label41 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents XrLabel18 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents XrLabel19 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents XrLabel5 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents XrLabel15 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents label42 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents panel8 As DevExpress.XtraReports.UI.XRPanel
+    Friend WithEvents panel4 As DevExpress.XtraReports.UI.XRPanel
+    Friend WithEvents label8 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents panel3 As DevExpress.XtraReports.UI.XRPanel
+    Friend WithEvents label6 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents label7 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents panel2 As DevExpress.XtraReports.UI.XRPanel
+    Friend WithEvents label5 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents label4 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents TopMargin As DevExpress.XtraReports.UI.TopMarginBand
+    Friend WithEvents BottomMargin As DevExpress.XtraReports.UI.BottomMarginBand
+    Friend WithEvents ReportHeader As DevExpress.XtraReports.UI.ReportHeaderBand
+    Friend WithEvents objectDataSource1 As DevExpress.DataAccess.ObjectBinding.ObjectDataSource
+    Friend WithEvents XrLabel23 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents XrLabel1 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents NfseWSService1 As ServiceNFSe.BHISSDIGITAL_BeloHorizonte_H.NfseWSService
+    Friend WithEvents panel24 As DevExpress.XtraReports.UI.XRPanel
+    Friend WithEvents label61 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents NfseService1 As ServiceNFSe.SIMPLISS_Araras_P.NfseService
+    Friend WithEvents ObjectDataSource2 As DevExpress.DataAccess.ObjectBinding.ObjectDataSource
+    Friend WithEvents XrLabel2 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents XrLabel4 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents XrLabel3 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents XrLabel6 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents XrPanel1 As DevExpress.XtraReports.UI.XRPanel
+    Friend WithEvents XrLabel20 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents XrLabel22 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents XrLabel12 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents XrLabel7 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents label45 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents label78 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents label83 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents label79 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents label77 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents label80 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents label81 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents label76 As DevExpress.XtraReports.UI.XRLabel
+    Friend WithEvents XrLine1 As DevExpress.XtraReports.UI.XRLine
+    Friend WithEvents XrLine2 As DevExpress.XtraReports.UI.XRLine
+End Class

@@ -1,0 +1,138 @@
+Imports System
+Imports System.ComponentModel
+Imports System.Diagnostics
+Imports System.Web.Services
+Imports System.Web.Services.Protocols
+Imports System.Xml.Serialization
+
+Namespace TECNOS_Veranopolis_ConsultarLoteRpsP
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.7.3190.0"),  _
+     System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.DesignerCategoryAttribute("code"),  _
+     System.Web.Services.WebServiceBindingAttribute(Name:="ConsultaLoteRPSSoap", [Namespace]:="http://tempuri.org/")>  _
+    Public Class ConsultaLoteRPS
+        Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
+        
+        Private mConsultaLoteRPSOperationCompleted As System.Threading.SendOrPostCallback
+        
+        Private useDefaultCredentialsSetExplicitly As Boolean
+        
+        Public Sub New()
+            MyBase.New
+            Me.Url = My.MySettings.Default.ServiceNFSe_TECNOS_Veranopolis_ConsultarLoteRpsP_ConsultaLoteRPS
+            If (Me.IsLocalFileSystemWebService(Me.Url) = true) Then
+                Me.UseDefaultCredentials = true
+                ' The flag stays false so that changing Url to a non-local address later turns
+                ' these credentials off.
+                Me.useDefaultCredentialsSetExplicitly = false
+            Else
+                Me.useDefaultCredentialsSetExplicitly = true
+            End If
+        End Sub
+        
+        ''' <summary>
+        ''' This property hides the base Url instead of overriding it, so a caller using a
+        ''' base-class reference bypasses this credential logic.
+        ''' </summary>
+        Public Shadows Property Url() As String
+            Get
+                Return MyBase.Url
+            End Get
+            Set
+                ' Default credentials are cleared only when they were enabled automatically for a
+                ' localhost address and the new address is not local. A value the caller set stays
+                ' untouched.
+                If (((Me.IsLocalFileSystemWebService(MyBase.Url) = true)  _
+                            AndAlso (Me.useDefaultCredentialsSetExplicitly = false))  _
+                            AndAlso (Me.IsLocalFileSystemWebService(value) = false)) Then
+                    MyBase.UseDefaultCredentials = false
+                End If
+                MyBase.Url = value
+            End Set
+        End Property
+        
+        Public Shadows Property UseDefaultCredentials() As Boolean
+            Get
+                Return MyBase.UseDefaultCredentials
+            End Get
+            Set
+                MyBase.UseDefaultCredentials = value
+                ' Recording an explicit choice keeps later Url changes from replacing it.
+                Me.useDefaultCredentialsSetExplicitly = true
+            End Set
+        End Property
+        
+        Public Event mConsultaLoteRPSCompleted As mConsultaLoteRPSCompletedEventHandler
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/mConsultaLoteRPS", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function mConsultaLoteRPS(ByVal remessa As String, ByVal cabecalho As String) As String
+            ' The operation name and the order of the arguments must match the wrapped request
+            ' elements. results(0) is the returned string.
+            Dim results() As Object = Me.Invoke("mConsultaLoteRPS", New Object() {remessa, cabecalho})
+            Return CType(results(0),String)
+        End Function
+        
+        Public Overloads Sub mConsultaLoteRPSAsync(ByVal remessa As String, ByVal cabecalho As String)
+            Me.mConsultaLoteRPSAsync(remessa, cabecalho, Nothing)
+        End Sub
+        
+        Public Overloads Sub mConsultaLoteRPSAsync(ByVal remessa As String, ByVal cabecalho As String, ByVal userState As Object)
+            ' The callback delegate is built on first use and shared by all later asynchronous
+            ' calls.
+            If (Me.mConsultaLoteRPSOperationCompleted Is Nothing) Then
+                Me.mConsultaLoteRPSOperationCompleted = AddressOf Me.OnmConsultaLoteRPSOperationCompleted
+            End If
+            Me.InvokeAsync("mConsultaLoteRPS", New Object() {remessa, cabecalho}, Me.mConsultaLoteRPSOperationCompleted, userState)
+        End Sub
+        
+        Private Sub OnmConsultaLoteRPSOperationCompleted(ByVal arg As Object)
+            ' If nobody subscribed, the completed result is discarded.
+            If (Not (Me.mConsultaLoteRPSCompletedEvent) Is Nothing) Then
+                Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
+                RaiseEvent mConsultaLoteRPSCompleted(Me, New mConsultaLoteRPSCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
+            End If
+        End Sub
+        
+        Public Shadows Sub CancelAsync(ByVal userState As Object)
+            MyBase.CancelAsync(userState)
+        End Sub
+        
+        Private Function IsLocalFileSystemWebService(ByVal url As String) As Boolean
+            If ((url Is Nothing)  _
+                        OrElse (url Is String.Empty)) Then
+                Return false
+            End If
+            ' A relative or malformed address makes the Uri constructor throw, so the configured
+            ' address must be an absolute URI.
+            Dim wsUri As System.Uri = New System.Uri(url)
+            If ((wsUri.Port >= 1024)  _
+                        AndAlso (String.Compare(wsUri.Host, "localHost", System.StringComparison.OrdinalIgnoreCase) = 0)) Then
+                Return true
+            End If
+            Return false
+        End Function
+    End Class
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.7.3190.0"),  _
+     System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.DesignerCategoryAttribute("code")>  _
+    Public Class mConsultaLoteRPSCompletedEventArgs
+        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        
+        Private results() As Object
+        
+        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+            MyBase.New(exception, cancelled, userState)
+            Me.results = results
+        End Sub
+        
+        Public ReadOnly Property Result() As String
+            Get
+                ' Throws the stored error, or a cancellation exception, before any result is read.
+                Me.RaiseExceptionIfNecessary
+                Return CType(Me.results(0),String)
+            End Get
+        End Property
+    End Class
+End Namespace

@@ -1,0 +1,6 @@
+namespace Inside.Service.Arquivos.Domain.Dtos.Requests
+{
+    public class CriptografarPdfRequest
+    {
+    }
+}

@@ -215,24 +215,42 @@ namespace DevExpress.XtraReports.UI
 
         /// <summary>Member <paramref name="name"/> of a row: a property or field of an object, a column of
         /// a DataRow/DataRowView, a key of a dictionary; of a list, that of its first item.</summary>
-        internal static object Member(object row, string name)
+        internal static object Member(object row, string name) => TryMember(row, name, out var value) ? value : null;
+
+        /// <summary>Whether the row has that member (its value may still be Nothing).</summary>
+        internal static bool TryMember(object row, string name, out object value)
         {
-            if (row == null || row is string) return null;
+            value = null;
+            if (row == null || row is string) return false;
             if (row is DataRowView view) row = view.Row;
             if (row is DataRow dr)
-                return dr.Table.Columns.Contains(name) && !dr.IsNull(name) ? dr[name] : null;
-            if (row is IDictionary dict) return dict.Contains(name) ? dict[name] : null;
+            {
+                if (!dr.Table.Columns.Contains(name)) return false;
+                value = Clean(dr[name]);
+                return true;
+            }
+            if (row is IDictionary dict)
+            {
+                if (!dict.Contains(name)) return false;
+                value = Clean(dict[name]);
+                return true;
+            }
             if (row is IEnumerable list)
             {
-                foreach (var first in list) return Member(first, name);
-                return null;
+                foreach (var first in list) return TryMember(first, name, out value);
+                return false;
             }
             const BindingFlags flags = BindingFlags.Public | BindingFlags.Instance | BindingFlags.IgnoreCase;
             foreach (var p in row.GetType().GetProperties(flags))
                 if (p.GetIndexParameters().Length == 0 && string.Equals(p.Name, name, StringComparison.OrdinalIgnoreCase))
-                    return Clean(p.GetValue(row, null));
+                {
+                    value = Clean(p.GetValue(row, null));
+                    return true;
+                }
             var f = row.GetType().GetField(name, flags);
-            return f == null ? null : Clean(f.GetValue(row));
+            if (f == null) return false;
+            value = Clean(f.GetValue(row));
+            return true;
         }
 
         static object Clean(object v) => v is DBNull ? null : v;

@@ -32,7 +32,7 @@ namespace DevExpress.XtraReports.UI
         readonly List<List<PrintItem>> pages = new List<List<PrintItem>>();
         int depth;
         /// <summary>Field names in brackets inside a control's text ("[Nota.NumeroRPS]") are replaced by
-        /// their values, as in a mail merge.</summary>
+        /// their values, as in a mail merge; brackets that name no field of the row stay as they are.</summary>
         static readonly Regex MergeFields = new Regex(@"\[([^\[\]]+)\]");
 
         public ReportBuilder(XtraReport report)
@@ -114,7 +114,7 @@ namespace DevExpress.XtraReports.UI
                 else if (b.PropertyName == "ImageSource") item.Image = Value(b.Expression, row);
             }
             if (!string.IsNullOrEmpty(item.Text) && item.Text.IndexOf('[') >= 0 && !(c is XRRichText))
-                item.Text = MergeFields.Replace(item.Text, m => Format(Field(m.Groups[1].Value, row), c.TextFormatString));
+                item.Text = MergeFields.Replace(item.Text, m => Known(m.Groups[1].Value, row) ? Format(Field(m.Groups[1].Value, row), c.TextFormatString) : m.Value);
             page.Add(item);
             foreach (var child in c.Controls) Place(page, child, item.Bounds.X, item.Bounds.Y, row);
         }
@@ -137,6 +137,13 @@ namespace DevExpress.XtraReports.UI
             else value = Expression.Member(row, parts[0]);
             for (int n = 1; n < parts.Length; n++) value = Expression.Member(value, parts[n]);
             return value;
+        }
+
+        /// <summary>Whether the first part of a field path names a calculated field or a member of the row.</summary>
+        bool Known(string path, object row)
+        {
+            string name = path.Split('.')[0];
+            return report.CalculatedFields.Any(f => string.Equals(f.Name, name, StringComparison.OrdinalIgnoreCase)) || Expression.TryMember(row, name, out _);
         }
 
         static string Format(object value, string format)

@@ -57,7 +57,7 @@ Namespace PORTALFACIL_Uba_P
         ''' </summary>
         Public Sub New()
             MyBase.New
-            Me.Url = My.MySettings.Default.ServiceNFSe_PORTALFACIL_Uba_H_NfseWSService
+            Me.Url = My.MySettings.Default.ServiceNFSe_PORTALFACIL_Uba_P_NfseWSService
             If (Me.IsLocalFileSystemWebService(Me.Url) = true) Then
                 ' A local endpoint authenticates as the current Windows user. The flag stays False
                 ' so that a later move to a remote Url can undo this.

@@ -134,4 +134,7 @@ Namespace TECNOS_Ivoti_CancelamentoNfseH
             End Get
         End Property
     End Class
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.7.3190.0")>  _
+    Public Delegate Sub mCancelamentoNFSeCompletedEventHandler(ByVal sender As Object, ByVal e As mCancelamentoNFSeCompletedEventArgs)
 End Namespace

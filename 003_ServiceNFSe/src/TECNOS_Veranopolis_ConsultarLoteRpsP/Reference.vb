@@ -135,4 +135,7 @@ Namespace TECNOS_Veranopolis_ConsultarLoteRpsP
             End Get
         End Property
     End Class
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.7.3190.0")>  _
+    Public Delegate Sub mConsultaLoteRPSCompletedEventHandler(ByVal sender As Object, ByVal e As mConsultaLoteRPSCompletedEventArgs)
 End Namespace

@@ -94,7 +94,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class CancelarNfseRequest
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public CancelarNfse As ServiceNFSe.EL_Barreiras_H.CancelarNfse
 
         Public Sub New()
@@ -117,7 +118,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class CancelarNfseResponse1
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public CancelarNfseResponse As Object
 
         Public Sub New()
@@ -181,7 +183,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class ConsultarLoteRpsRequest
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public ConsultarLoteRps As ServiceNFSe.EL_Barreiras_H.ConsultarLoteRps
 
         Public Sub New()
@@ -204,7 +207,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class ConsultarLoteRpsResponse1
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public ConsultarLoteRpsResponse As Object
 
         Public Sub New()
@@ -268,7 +272,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class SubstituirNfseRequest
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public SubstituirNfse As ServiceNFSe.EL_Barreiras_H.SubstituirNfse
 
         Public Sub New()
@@ -291,7 +296,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class SubstituirNfseResponse1
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public SubstituirNfseResponse As Object
 
         Public Sub New()
@@ -355,7 +361,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class GerarNfseRequest
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public GerarNfse As ServiceNFSe.EL_Barreiras_H.GerarNfse
 
         Public Sub New()
@@ -378,7 +385,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class GerarNfseResponse1
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public GerarNfseResponse As Object
 
         Public Sub New()
@@ -442,7 +450,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class ConsultarNfseServicoPrestadoRequest
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public ConsultarNfseServicoPrestado As ServiceNFSe.EL_Barreiras_H.ConsultarNfseServicoPrestado
 
         Public Sub New()
@@ -465,7 +474,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class ConsultarNfseServicoPrestadoResponse1
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public ConsultarNfseServicoPrestadoResponse As Object
 
         Public Sub New()
@@ -529,7 +539,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class ConsultarNfseServicoTomadoRequest
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public ConsultarNfseServicoTomado As ServiceNFSe.EL_Barreiras_H.ConsultarNfseServicoTomado
 
         Public Sub New()
@@ -552,7 +563,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class ConsultarNfseServicoTomadoResponse1
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public ConsultarNfseServicoTomadoResponse As Object
 
         Public Sub New()
@@ -616,7 +628,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class ConsultarNfsePorFaixaRequest
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public ConsultarNfsePorFaixa As ServiceNFSe.EL_Barreiras_H.ConsultarNfsePorFaixa
 
         Public Sub New()
@@ -639,7 +652,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class ConsultarNfsePorFaixaResponse1
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public ConsultarNfsePorFaixaResponse As Object
 
         Public Sub New()
@@ -703,7 +717,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class ConsultarNfsePorRpsRequest
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public ConsultarNfsePorRps As ServiceNFSe.EL_Barreiras_H.ConsultarNfsePorRps
 
         Public Sub New()
@@ -726,7 +741,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class ConsultarNfsePorRpsResponse1
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public ConsultarNfsePorRpsResponse As Object
 
         Public Sub New()
@@ -790,7 +806,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class RecepcionarLoteRpsRequest
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public RecepcionarLoteRps As ServiceNFSe.EL_Barreiras_H.RecepcionarLoteRps
 
         Public Sub New()
@@ -813,7 +830,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class RecepcionarLoteRpsResponse1
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public RecepcionarLoteRpsResponse As Object
 
         Public Sub New()
@@ -877,7 +895,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class RecepcionarLoteRpsSincronoRequest
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public RecepcionarLoteRpsSincrono As ServiceNFSe.EL_Barreiras_H.RecepcionarLoteRpsSincrono
 
         Public Sub New()
@@ -900,7 +919,8 @@ Namespace EL_Barreiras_H
      System.ServiceModel.MessageContractAttribute(IsWrapped:=false)>  _
     Partial Public Class RecepcionarLoteRpsSincronoResponse1
 
-        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0)>  _
+        <System.ServiceModel.MessageBodyMemberAttribute([Namespace]:="http://nfse.abrasf.org.br", Order:=0),  _
+         System.Xml.Serialization.XmlElementAttribute([Namespace]:="http://nfse.abrasf.org.br")>  _
         Public RecepcionarLoteRpsSincronoResponse As Object
 
         Public Sub New()

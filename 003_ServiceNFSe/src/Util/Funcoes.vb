@@ -19,7 +19,7 @@ Partial Module Funcoes
 
     Public ELOTECH_pathEmpresa, ELOTECH_pathEnviado, ELOTECH_pathLogs
 
-    Public strConn1 As SqlConnection
+    Public strConn1 As New SqlConnection
 
     Function VerificaPaths(dadosEmpresa As Empresa) As Boolean
 

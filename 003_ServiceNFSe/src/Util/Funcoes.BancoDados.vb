@@ -301,5 +301,36 @@ Partial Module Funcoes
         Return $"Valor aproximado dos tributos: Federal {parte(ibpt.AliquotaNacional)}, Estadual {parte(ibpt.AliquotaEstadual)}, Municipal {parte(ibpt.AliquotaMunicipal)} - Lei N. 12.741/2012 - Fonte IBPT"
     End Function
 
+    ''' <summary>
+    ''' True when the unit configures how the OS number is found (entity 131).
+    ''' </summary>
+    Public Function UtilizaBuscaNumeroOS() As Boolean
+        Using cmd As New SqlCommand("SELECT COUNT(1) FROM DadosEntidades WHERE CodEntidade = 131 AND Unidade = @Unidade", strConn1)
+            cmd.Parameters.AddWithValue("@Unidade", Val(dadosEmpresa?.Unidade))
+            Return CInt(cmd.ExecuteScalar()) > 0
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Number of the service order invoiced by the service invoice (OSs.NFServiços/SérieServiços) of
+    ''' the current company; "0" when none.
+    ''' </summary>
+    Public Function BuscaNumeroOs(numeroNota As String, serie As String) As String
+        Using cmd As New SqlCommand("SELECT TOP 1 Ordem FROM OSs WHERE NFServiços = @Numero AND SérieServiços = @Serie AND Empresa = @Empresa ORDER BY Ordem DESC", strConn1)
+            cmd.Parameters.AddWithValue("@Numero", Val(numeroNota))
+            cmd.Parameters.AddWithValue("@Serie", If(serie, String.Empty))
+            cmd.Parameters.AddWithValue("@Empresa", vCODEMPRESA)
+            Return NZ(cmd.ExecuteScalar(), "0").ToString
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' True when the item must be left out of the note: a zero value while the company does not send
+    ''' zeroed services (NaoEnviarServicosZeradosXml).
+    ''' </summary>
+    Public Function ValidaItem(valorTotal As Decimal) As Boolean
+        Return valorTotal = 0 AndAlso dadosConfigurador IsNot Nothing AndAlso dadosConfigurador.NaoEnviarServicosZeradosXml
+    End Function
+
 End Module
 End Namespace

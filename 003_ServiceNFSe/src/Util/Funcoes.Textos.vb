@@ -58,7 +58,7 @@ Partial Module Funcoes
     ''' keeping letters, digits, spaces, line breaks and . , - / \ : ( ) _ @.
     ''' </summary>
     Public Function removerCaracteresEspeciais(texto As Object) As String
-        Return Regex.Replace(NZ(texto, String.Empty).ToString, "[&<>""'´`~^¨ºª°§¹²³£¢¬#$%*!?|{}\[\]=+;]", String.Empty)
+        Return Regex.Replace(NZ(texto, String.Empty).ToString, "[&<>""'´`~^¨ºª°§¹²³£¢¬#$|{}\[\];]", String.Empty)
     End Function
 
     ''' <summary>

@@ -215,7 +215,7 @@ Partial Public Class NotaDadosRelatorio
         End If
     End Function
 
-    Private Shared Function RetornaNaturezaDescricao(natureza As String, prestadora As SharedClasses.Enumeradores.Prestadora, ibge As String) As String
+    Private Shared Function RetornaNaturezaDescricao(natureza As String, prestadora As Enumeradores.Prestadora, ibge As String) As String
         ' The available natures depend on both the provider and the IBGE municipality code, so the
         ' same code can read differently per city.
         Dim dicNatureza = ParametrosNFSE.RetornaNaturezaOperacao(prestadora, ibge)

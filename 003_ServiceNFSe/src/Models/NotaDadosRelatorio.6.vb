@@ -5,19 +5,6 @@ Imports ServiceNFSe.Util.Funcoes
 Namespace Models
 Partial Public Class NotaDadosRelatorio
 
-    Public Property Operacao As String
-    Public Property PercentualISS As Decimal
-    Public Property ValorISS As Decimal
-    Public Property DeduzISS As Boolean
-    Public Property DiscriminacaoServicos As String
-    Public Property ListaItensServicosAdicionais As List(Of ItemServicosAdicionais)
-    Public Property ObservacoesServico As String
-    Public Property DataVencimento As String
-
-    Public Property ListaItensOS As System.Collections.Generic.List(Of ItemOS)
-
-    Public Property ValorLiquido As Double
-
     ''' <summary>
     ''' Builds the invoice's service text in a fixed order: items, due date, tax notice, withheld
     ''' ISS, then the optional remarks. Remarks are added only when requested, and only after the

@@ -4,6 +4,7 @@ Imports System.Globalization
 Imports System.Xml
 Imports ServiceNFSe.AIDFGoverna
 Imports ServiceNFSe.Util
+Imports ServiceNFSe.Forms
 
 Namespace Models
 Partial Public Class NotaDados

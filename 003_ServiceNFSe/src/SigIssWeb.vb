@@ -1,5 +1,6 @@
 Imports ServiceNFSe.Util
 
+Namespace Integracoes
 Public Class SigIssWeb
     Public Shared Function GerarXml(ByVal listaNotas As List(Of Models.NotaDados)) As String
         ' Val drops leading zeros from the stored values. For example, lot "005", invoices 1 to
@@ -176,3 +177,4 @@ Public Class SigIssWeb
     End Function
 
 End Class
+End Namespace

@@ -4,7 +4,7 @@ Imports System.Xml
 Imports EASendMail40
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
-Imports ServiceNFSe.Integracoes.Models.Aspec
+Imports ServiceNFSe.Models.Aspec
 Imports ServiceNFSe.Util
 Imports System.IO
 Imports System.Windows.Forms

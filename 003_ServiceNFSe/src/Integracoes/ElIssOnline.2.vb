@@ -1,5 +1,6 @@
 Imports System.Security.Cryptography.X509Certificates
 Imports System.Xml
+Imports ServiceNFSe.Util
 
 Namespace Integracoes
 Partial Public Class ElIssOnline

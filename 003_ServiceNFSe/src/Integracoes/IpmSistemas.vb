@@ -397,7 +397,7 @@ Public Class IpmSistemas
             ' comment span lines. A comment with no whitespace after it is left in place, because
             ' \s+ needs at least one character.
             Dim regEx As String = "(<!--.*?--\>\s+)"
-            retornoWs = Funcoes.CodificarText_Em_ISO88591(Regex.Replace(retornoWs, regEx, String.Empty, RegexOptions.Singleline))
+            retornoWs = Funcoes.CodificarText_Em_ISO88591(RegularExpressions.Regex.Replace(retornoWs, regEx, String.Empty, RegexOptions.Singleline))
             ' Every "&" is dropped so a bare ampersand cannot make LoadXml fail; text in the reply
             ' loses its ampersands as well.
             retornoWs = retornoWs.Replace("&", "")

@@ -261,7 +261,7 @@ Public Class PortalFacilWs
     ''' Sends one signed file and saves the portal's reply in the responses folder. It returns True
     ''' when a reply was stored.
     ''' </summary>
-    Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, pathArquivoAssinado As String, certificado As Security.Cryptography.X509Certificates.X509Certificate2) As Boolean
+    Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, pathArquivoAssinado As String, certificado As System.Security.Cryptography.X509Certificates.X509Certificate2) As Boolean
         Dim retornoWs As String = String.Empty
         ' The reply is saved under the signed file's name in the responses folder.
         Dim pathResposta As String = PATH_Respostas & IO.Path.GetFileName(pathArquivoAssinado)

@@ -1,6 +1,7 @@
 Imports ServiceNFSe.Models
 Imports System.IO
 Imports ServiceNFSe.Util
+Imports ServiceNFSe.Forms
 Imports System.Globalization
 Namespace Integracoes
 Public Class PrefeituraModerna

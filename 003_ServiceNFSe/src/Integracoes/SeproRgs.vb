@@ -14,7 +14,7 @@ Public Class SeproRgs
     Private Shared Sub MontarXml(listaNotas As List(Of NotaDados), path As String)
         ' The "2.02" layout version here must agree with versaoDados in the SOAP header built in
         ' TransmitirServicos.
-        PadraoAbrasf.GerarXmlEnvioLoteRpsV200(listaNotas, CInt(Util.Funcoes.vNUMEROLOTE), path, False, NamespaceURI, "2.02")
+        PadraoAbrasf.GerarXmlEnvioLoteRpsV200(listaNotas, CInt(Util.Funcoes.vNUMEROLOTE), path, False, NamespaceURI, "2.02", True)
         InsereTagToken(path, "LoteRps")
     End Sub
 

@@ -3,6 +3,7 @@ Imports System.Globalization
 Imports System.IO
 Imports ServiceNFSe.Util.Enumeradores
 Imports ServiceNFSe.Util
+Imports ServiceNFSe.Forms
 Imports ServiceNFSe.Util.MontagemXml
 Imports ServiceNFSe.Models
 Imports System.Xml

@@ -32,14 +32,19 @@ Partial Module Funcoes
     End Function
 
     ''' <summary>
-    ''' Serializa o objeto com XmlSerializer e devolve o texto XML (UTF-8, com declaração).
+    ''' Serializa o objeto com XmlSerializer (com os prefixos de namespaces, quando dados) e
+    ''' devolve o texto XML (UTF-8, com declaração).
     ''' </summary>
-    Public Function transformarObject_em_stringXML(ByVal objeto As Object) As String
+    Public Function transformarObject_em_stringXML(ByVal objeto As Object, Optional ByVal namespaces As XmlSerializerNamespaces = Nothing) As String
         If objeto Is Nothing Then Return String.Empty
         Dim serializador As New XmlSerializer(objeto.GetType)
         Using ms As New MemoryStream
             Using escritor As XmlWriter = XmlWriter.Create(ms, New XmlWriterSettings With {.Encoding = New UTF8Encoding(False)})
-                serializador.Serialize(escritor, objeto)
+                If namespaces Is Nothing Then
+                    serializador.Serialize(escritor, objeto)
+                Else
+                    serializador.Serialize(escritor, objeto, namespaces)
+                End If
             End Using
             Return Encoding.UTF8.GetString(ms.ToArray)
         End Using

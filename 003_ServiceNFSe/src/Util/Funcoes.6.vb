@@ -25,7 +25,12 @@ Partial Module Funcoes
     ' Pastas da empresa/prestadora (terminam com "\"), preenchidas por CriaInstanciaEstruturaPastas,
     ' e o nome do schema de envio do provedor.
     Public PATH_EnviosLoteRps As String = String.Empty
-    Public PATH_Respostas As String = String.Empty
+    Private _PATH_Respostas As String = String.Empty
+    Public ReadOnly Property PATH_Respostas As String
+        Get
+            Return _PATH_Respostas
+        End Get
+    End Property
     Public PATH_Consultas As String = String.Empty
     Public PATH_Cancelamentos As String = String.Empty
     Public PATH_Substituicao As String = String.Empty
@@ -49,7 +54,7 @@ Partial Module Funcoes
 
         PATH_LocalSistema = pastaEmpresa
         PATH_EnviosLoteRps = pastaEmpresa & "EnviosLoteRps\"
-        PATH_Respostas = pastaEmpresa & "Respostas\"
+        _PATH_Respostas = pastaEmpresa & "Respostas\"
         PATH_Consultas = pastaEmpresa & "Consultas\"
         PATH_Cancelamentos = pastaEmpresa & "Cancelamentos\"
         PATH_Substituicao = pastaEmpresa & "Substituicao\"
@@ -91,7 +96,7 @@ Partial Module Funcoes
         Select Case servico
             Case Enumeradores.Servicos.EnviarLoteRps, Enumeradores.Servicos.EnviarLoteRpsSincrono, Enumeradores.Servicos.GerarNfse
                 pasta = PATH_EnviosLoteRps
-                nome = $"{servico}_L{lote}_RPS{Val(notaInicial)}a{Val(notaFinal)}_{serie}_E{empresa}"
+                nome = $"{servico}{lote}_Ri{Val(notaInicial).ToString.PadLeft(10, "0"c)}_Rf{Val(notaFinal).ToString.PadLeft(10, "0"c)}_{serie}_E{empresa}"
             Case Enumeradores.Servicos.SubstituirNfse
                 pasta = PATH_Substituicao
                 nome = $"{servico}_RPS{Val(notaInicial)}por{Val(notaFinal)}_{serie}_E{empresa}"
@@ -103,7 +108,7 @@ Partial Module Funcoes
                 nome = $"ConsultarSituacaoLote{lote}_E{empresa}"
             Case Enumeradores.Servicos.ConsultarLoteRps
                 pasta = PATH_Consultas
-                nome = $"ConsultarLoteRps_L{lote}_E{empresa}"
+                nome = $"ConsultarLoteRps_L{lote}_D{Date.Now:ddMMyyyy}_E{empresa}"
             Case Enumeradores.Servicos.ConsultarNfsePorRps
                 pasta = PATH_Consultas
                 nome = $"ConsultarNfseRps_L{lote}_RPS_{Val(notaInicial).ToString.PadLeft(10, "0"c)}_{serie}_E{empresa}"

@@ -1,4 +1,4 @@
-Namespace Forms.Models.BuscarArquivosBucket
+Namespace Models.BuscarArquivosBucket
 Public Class Base
     ''' <summary>
     ''' Stays Nothing until assigned; no empty list is created.

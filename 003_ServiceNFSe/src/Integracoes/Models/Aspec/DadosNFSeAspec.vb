@@ -1,4 +1,4 @@
-Namespace Integracoes.Models.Aspec
+Namespace Models.Aspec
 ''' <summary>
 ''' Json.NET fills each property from the reply key of the same name. A missing key stays Nothing.
 ''' </summary>

@@ -1,4 +1,4 @@
-Namespace Integracoes.Models.Bauhaus
+Namespace Models.Bauhaus
 ''' <summary>
 ''' Json.NET fills DadosNfse and Message from reply keys of the same name.
 ''' </summary>

@@ -1,4 +1,4 @@
-Namespace Integracoes.Models.Bauhaus
+Namespace Models.Bauhaus
 
     ''' <summary>
     ''' Every field, dates and numbers included, is held as a string, so this class never parses or

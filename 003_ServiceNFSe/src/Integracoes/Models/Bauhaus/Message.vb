@@ -1,7 +1,7 @@
 Imports System.Collections.Generic
 Imports System.Web.Script.Serialization
 
-Namespace Integracoes.Models.Bauhaus
+Namespace Models.Bauhaus
 
     ''' <summary>
     ''' <para>Descri??o: retorno padr?o com mensagem de erro de servi?o.</para> 

@@ -1,4 +1,4 @@
-Namespace Integracoes.Models.PadraoNFSeNacional
+Namespace Models.PadraoNFSeNacional
 ''' <summary>
 ''' Reply model: a reply can carry an erros list, a single erro, or both. Properties left absent
 ''' stay Nothing.

@@ -242,7 +242,7 @@ Public Class WebGoverno
                     dtRespostas.Rows.Add(dr)
 
                 Next
-                If servico <> Enumeradores.Servicos.CancelarNfse Then Util.Funcoes.UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, Date.Now, Util.Funcoes.vPROTOCOLO, "Processado com Erro", MsgConcatenada, False)
+                If servico <> Enumeradores.Servicos.CancelarNfse Then Sollemex.UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, Date.Now, Util.Funcoes.vPROTOCOLO, "Processado com Erro", MsgConcatenada, False)
                 Return dtRespostas
             End If
 
@@ -276,7 +276,7 @@ Public Class WebGoverno
                     dr("DataRecebimento") = dtEnvioLoteRPSresposta
                     dtRespostas.Rows.Add(dr)
 
-                    Util.Funcoes.UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, dtEnvioLoteRPSresposta, Util.Funcoes.vPROTOCOLO, "Enviado", "", False)
+                    Sollemex.UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, dtEnvioLoteRPSresposta, Util.Funcoes.vPROTOCOLO, "Enviado", "", False)
                     Return dtRespostas
 
                 Case Enumeradores.Servicos.ConsultarLoteRps,
@@ -347,8 +347,8 @@ Public Class WebGoverno
                         Next
 
                         If dtRespostas.Rows.Count > 0 Then
-                            Util.Funcoes.UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, Date.Now, Util.Funcoes.vPROTOCOLO, "NFS-e Gerada", "", False)
-                            Util.Funcoes.UPDATE_RPS(dtRespostas)
+                            Sollemex.UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, Date.Now, Util.Funcoes.vPROTOCOLO, "NFS-e Gerada", "", False)
+                            Sollemex.UPDATE_RPS(dtRespostas)
                             Dim numeroChamadoOS As String = String.Empty
                             If Util.Funcoes.VerificaRPSgeradaOS(dr("Número RPS"), Util.Funcoes.vSERIE, numeroChamadoOS) Then
                                 Util.Funcoes.RegistraEventoEmissaoNFSeOS(dr("NFS-e"), Util.Funcoes.vSERIE, dr("Número RPS"), numeroChamadoOS)
@@ -368,7 +368,7 @@ Public Class WebGoverno
                         dr("Situação") = dtSituacao
                         dtRespostas.Rows.Add(dr)
 
-                        Util.Funcoes.UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, Date.Now, Util.Funcoes.vPROTOCOLO, dtSituacao, "", False)
+                        Sollemex.UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, Date.Now, Util.Funcoes.vPROTOCOLO, dtSituacao, "", False)
 
                     End If
                     Return dtRespostas

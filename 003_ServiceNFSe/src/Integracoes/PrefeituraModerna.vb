@@ -210,7 +210,7 @@ Public Class PrefeituraModerna
             nota.DiscriminacaoServico &= " @@ " & nota.ObservacoesServico & If((FrmPrincipal.chkVencimentoNota.Checked And nota.DataVencimento <> String.Empty), " Vencimento: " & nota.DataVencimento & " ", " ")
         End If
 
-        Return removerCaracteresEspeciais(nota.DiscriminacaoServico).RemoveAcentos()
+        Return RemoveAcentos(removerCaracteresEspeciais(nota.DiscriminacaoServico))
     End Function
 
 End Class

@@ -324,12 +324,7 @@ Partial Module Funcoes
     End Sub
 
     Private Sub GravarLogRequisicao(ByVal servico As Enumeradores.Servicos, ByVal url As String, ByVal mensagem As String)
-        Try
-            Dim pasta As String = If(String.IsNullOrWhiteSpace(vPastaLOG), Application.StartupPath & "\Log", vPastaLOG)
-            If Not Directory.Exists(pasta) Then Directory.CreateDirectory(pasta)
-            File.AppendAllText(pasta & "\Requisicoes.log", $"{Date.Now:dd/MM/yyyy HH:mm:ss} {servico} {url} {mensagem}{vbCrLf}")
-        Catch
-        End Try
+        gravarLogErrosProcessos($"{servico} {url} {mensagem}", "RequisicaoWebService")
     End Sub
 
     ''' <summary>

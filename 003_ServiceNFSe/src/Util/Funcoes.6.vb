@@ -49,7 +49,7 @@ Partial Module Funcoes
     ''' </summary>
     Public Sub CriaInstanciaEstruturaPastas(ByVal prestadora As Enumeradores.Prestadora, ByVal codEmpresa As Integer, ByVal xsdEnvio As String, ByVal xsdCabecalho As String, Optional ByVal exibirMensagem As Boolean = False)
         Dim pastaBase As String = If(String.IsNullOrWhiteSpace(vPastaXMLs), Application.StartupPath & "\", vPastaXMLs)
-        If Not pastaBase.EndsWith("\") Then pastaBase &= "\"
+        If Not pastaBase.EndsWith("\") AndAlso Not pastaBase.EndsWith("/") Then pastaBase &= "\"
         Dim pastaEmpresa As String = pastaBase & prestadora.ToString & "\" & codEmpresa & "\"
 
         PATH_LocalSistema = pastaEmpresa
@@ -384,7 +384,8 @@ Partial Module Funcoes
                 comando.ExecuteNonQuery()
             End Using
         Catch ex As Exception
-            MsgBox(GetExceptionInfo(ex, "RegistraEventoEmissaoNFSeOS"), vbInformation, "Atenção")
+            ' A NFS-e já está gravada; a falha do registro na OS fica só no log.
+            gravarLogErrosProcessos(ex.Message, "RegistraEventoEmissaoNFSeOS")
         End Try
     End Sub
 

@@ -1,4 +1,4 @@
-Namespace Integracoes.Models.PadraoNFSeNacional
+Namespace Models.PadraoNFSeNacional
 ''' <summary>
 ''' One item of the reply's "erros" list. Parametros is kept as it comes (text or a JSON array).
 ''' </summary>

@@ -41,7 +41,7 @@ class Session : ISink
     {
         try
         {
-            net = client.GetStream();
+            client.NoDelay = true; net = client.GetStream();
             while (Tds.ReadMessage(net) is { } msg)
             {
                 w = new W(); lastDone = -1;

@@ -69,14 +69,14 @@ public static class Tds
 
     public static void WriteMessage(Stream s, byte type, byte[] data, int packetSize, int spid)
     {
-        int max = packetSize - 8, off = 0; byte id = 1;
+        int max = packetSize - 8, off = 0; byte id = 1; var all = new MemoryStream();
         do
         {
             int n = Math.Min(max, data.Length - off);
             var h = new byte[] { type, (byte)(off + n >= data.Length ? 1 : 0), (byte)((n + 8) >> 8), (byte)(n + 8), (byte)(spid >> 8), (byte)spid, id++, 0 };
-            s.Write(h); s.Write(data, off, n); off += n;
+            all.Write(h); all.Write(data, off, n); off += n;
         } while (off < data.Length);
-        s.Flush();
+        s.Write(all.ToArray()); s.Flush();
     }
 
     public static void Done(W w, byte token, int status, int curCmd, long count) { w.B(token); w.U16(status); w.U16(curCmd); w.I64(count); }

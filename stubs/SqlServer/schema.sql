@@ -474,7 +474,8 @@ CREATE TABLE [OSProblemas] (
     [Problema] int,
     [DataInicial] datetime,
     [DataFinal] datetime,
-    [Pendência] bit
+    [Pendência] bit,
+    [Origem] char(1)
 );
 CREATE TABLE [OSEntregas] (
     [CodProduto] int,

@@ -327,6 +327,7 @@ public static class Conv
     {
         if (v == null || v is DBNull) return null;
         var inv = CultureInfo.InvariantCulture;
+        if (v is string e && e.Trim().Length == 0 && k is 'i' or 'b' or 'f' or 't' or 'D' or 'T') v = 0L;   // '' converts to 0 / 1900-01-01
         switch (k)
         {
             case 'i':

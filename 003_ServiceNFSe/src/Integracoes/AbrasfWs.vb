@@ -3,6 +3,7 @@ Imports System.Security.Cryptography.X509Certificates
 Imports System.Text
 Imports System.Xml
 Imports ServiceNFSe.Models
+Imports ServiceNFSe.Util
 Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
@@ -34,6 +35,26 @@ Namespace Integracoes
         Protected EnviaMotivoCancelamento As Boolean
 
         Protected Shared ReadOnly Provedor As New T()
+
+        Protected Overridable Function Sincrono() As Boolean
+            Return EnvioSincrono
+        End Function
+
+        ''' <summary>Layout flags: whether the configured URL names one of these texts.</summary>
+        Protected Shared Function UrlContem(ParamArray textos() As String) As Boolean
+            If dadosConfigurador Is Nothing OrElse dadosConfigurador.UrlWebService Is Nothing Then Return False
+            Return textos.Any(Function(x) dadosConfigurador.UrlWebService.ToLower().Contains(x.ToLower()))
+        End Function
+
+        ''' <summary>
+        ''' The NFS-e's page: the authenticity URL with {CNPJ}, {IM}, {NFSE} and {CV} filled; with no
+        ''' mark, the number and code follow as query parameters.
+        ''' </summary>
+        Protected Shared Function MontarUrlNfse(url As String, cnpj As String, numeroNfse As String, codigoVerificacao As String) As String
+            If String.IsNullOrWhiteSpace(url) Then Return String.Empty
+            If Not url.Contains("{") Then Return $"{url}{If(url.Contains("?"), "&", "?")}numero={numeroNfse}&codigo={codigoVerificacao}"
+            Return url.Replace("{CNPJ}", cnpj).Replace("{IM}", dadosEmpresa.IM).Replace("{NFSE}", numeroNfse).Replace("{CV}", codigoVerificacao)
+        End Function
 
         ''' <summary>The version in use now; a provider whose version follows the company overrides it.</summary>
         Protected Overridable Function VersaoAtual() As String
@@ -94,9 +115,9 @@ Namespace Integracoes
             If LayoutV100 Then
                 PadraoAbrasf.GerarXmlEnvioLoteRpsV100(listaNotas, path)
             ElseIf VersaoAtual() = "2.04" Then
-                PadraoAbrasf.GerarXmlEnvioLoteRpsV204(listaNotas, vNUMEROLOTE, path, EnvioSincrono, NamespaceXml, ItemListaServicoComPonto, False, New UTF8Encoding(False), True, removerAliquotaIss:=Not informarAliquotaIss)
+                PadraoAbrasf.GerarXmlEnvioLoteRpsV204(listaNotas, vNUMEROLOTE, path, Sincrono(), NamespaceXml, ItemListaServicoComPonto, False, New UTF8Encoding(False), True, removerAliquotaIss:=Not informarAliquotaIss)
             Else
-                PadraoAbrasf.GerarXmlEnvioLoteRpsV200(listaNotas, vNUMEROLOTE, path, EnvioSincrono, NamespaceXml, VersaoAtual(), ItemListaServicoComPonto, False, New UTF8Encoding(False), True, removerAliquotaIss:=Not informarAliquotaIss)
+                PadraoAbrasf.GerarXmlEnvioLoteRpsV200(listaNotas, vNUMEROLOTE, path, Sincrono(), NamespaceXml, VersaoAtual(), ItemListaServicoComPonto, False, New UTF8Encoding(False), True, removerAliquotaIss:=Not informarAliquotaIss)
             End If
         End Sub
 
@@ -224,7 +245,7 @@ Namespace Integracoes
             If servico = Enumeradores.Servicos.GerarNfse Then Return "GerarNfse"
             If LayoutV100 Then Return PadraoAbrasf.ObtemNomeMetodoWebServiceV100(servico)
             If servico = Enumeradores.Servicos.ConsultarNfse Then Return "ConsultarNfseServicoPrestado"
-            If servico = Enumeradores.Servicos.EnviarLoteRps AndAlso EnvioSincrono Then Return "RecepcionarLoteRpsSincrono"
+            If servico = Enumeradores.Servicos.EnviarLoteRps AndAlso Sincrono() Then Return "RecepcionarLoteRpsSincrono"
             Return PadraoAbrasf.ObtemNomeMetodoWebServiceV200(servico)
         End Function
 
@@ -279,6 +300,10 @@ Namespace Integracoes
         Public Shared Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional serieRps As String = "", Optional numeroNfse As String = "", Optional outro As String = "") As DataTable
             If Provedor.LayoutV100 Then Return PadraoAbrasf.ProcessarRespostaV100(servico, arquivoResposta, numeroRps, serieRps, numeroNfse)
             Return PadraoAbrasf.ProcessarRespostasV200(servico, arquivoResposta, numeroRps, serieRps, numeroNfse)
+        End Function
+
+        Public Shared Function ProcessarResposta(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional serieRps As String = "", Optional numeroNfse As String = "") As DataTable
+            Return ProcessarRespostas(servico, arquivoResposta, numeroRps, serieRps, numeroNfse)
         End Function
 
 #End Region

@@ -1,3 +1,4 @@
+Imports ServiceNFSe.Util
 Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes

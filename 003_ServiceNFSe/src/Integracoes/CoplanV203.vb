@@ -1,0 +1,15 @@
+Imports ServiceNFSe.Models
+Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
+
+Namespace Integracoes
+    ''' <summary>Coplan on ABRASF 2.03: synchronous lot, NFS-e range query and substitution.</summary>
+    Public Class CoplanV203
+        Inherits AbrasfWs(Of CoplanV203)
+
+        Public Sub New()
+            Versao = "2.03"
+            EnvioSincrono = True
+        End Sub
+    End Class
+End Namespace

@@ -1,0 +1,30 @@
+Imports ServiceNFSe.Models
+Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
+
+Namespace Integracoes
+    ''' <summary>DSF on ABRASF: 2.03 (synchronous lot, substitution), or 1.00 where the configured URL names it.</summary>
+    Public Class DsfAbrasf
+        Inherits AbrasfWs(Of DsfAbrasf)
+
+        Public Sub New()
+            EnvioSincrono = True
+        End Sub
+
+        Public Shared Function UtilizaVersao100() As Boolean
+            Return UrlContem("v1", "1.00", "abrasf10")
+        End Function
+
+        Protected Overrides Function VersaoAtual() As String
+            Return If(UtilizaVersao100(), "1.00", "2.03")
+        End Function
+
+        Public Shared Shadows Function ConsultarLoteRps(codEmpresa As Integer, numeroLote As String, protocolo As String, serie As String) As String
+            Return AbrasfWs(Of DsfAbrasf).ConsultarLoteRps(codEmpresa, protocolo, numeroLote)
+        End Function
+
+        Public Shared Function TransmitirServico(servico As Enumeradores.Servicos, pathArquivoAssinado As String, certificado As Security.Cryptography.X509Certificates.X509Certificate2) As Boolean
+            Return TransmitirServicos(servico, pathArquivoAssinado, certificado)
+        End Function
+    End Class
+End Namespace

@@ -1,0 +1,14 @@
+Imports ServiceNFSe.Models
+Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
+
+Namespace Integracoes
+    ''' <summary>e-ISS NF-e: ABRASF 2.02; only the cancellation is used (code 1, error in the issue).</summary>
+    Public Class EIssNfe
+        Inherits AbrasfWs(Of EIssNfe)
+
+        Public Shared Shadows Function CancelarNfse(codEmpresa As Integer, numeroNfse As String) As String
+            Return AbrasfWs(Of EIssNfe).CancelarNfse(codEmpresa, numeroNfse, "1")
+        End Function
+    End Class
+End Namespace

@@ -1,0 +1,26 @@
+Imports ServiceNFSe.Models
+Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
+
+Namespace Integracoes
+    ''' <summary>e-Receita: ABRASF 2.02, synchronous lot, substitution.</summary>
+    Public Class EReceita
+        Inherits AbrasfWs(Of EReceita)
+
+        Public Sub New()
+            EnvioSincrono = True
+        End Sub
+
+        Public Shared Shadows Function ConsultarLoteRps(codEmpresa As Integer, numeroLote As String, serie As String, protocolo As String) As String
+            Return AbrasfWs(Of EReceita).ConsultarLoteRps(codEmpresa, protocolo, numeroLote)
+        End Function
+
+        Public Shared Shadows Function ConsultarNfsePorRps(codEmpresa As Integer, numeroLote As String, serie As String, numeroRps As String) As String
+            Return AbrasfWs(Of EReceita).ConsultarNfsePorRps(codEmpresa, numeroRps, serie, numeroLote)
+        End Function
+
+        Public Shared Shadows Function SubstituirNfse(listaNotas As List(Of NotaDados), codEmpresa As Integer, serie As String, numeroNfse As String, rpsSubstituto As String, codigoCancelamento As String) As String
+            Return AbrasfWs(Of EReceita).SubstituirNfse(listaNotas, numeroNfse, codigoCancelamento, String.Empty, rpsSubstituto, serie, codEmpresa)
+        End Function
+    End Class
+End Namespace

@@ -1,0 +1,42 @@
+Imports ServiceNFSe.Models
+Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
+
+Namespace Integracoes
+    ''' <summary>Elotech's web service: ABRASF 2.03 (synchronous lot, substitution) where the configured URL names 2.03; 1.00 otherwise.</summary>
+    Public Class ElotechWs
+        Inherits AbrasfWs(Of ElotechWs)
+
+        Public Sub New()
+            EnvioSincrono = True
+        End Sub
+
+        Public Shared Function UtilizaLayout203() As Boolean
+            Return UrlContem("2.03", "203", "v2")
+        End Function
+
+        Public Shared Function PermiteSubstituicao() As Boolean
+            Return UtilizaLayout203()
+        End Function
+
+        Protected Overrides Function VersaoAtual() As String
+            Return If(UtilizaLayout203(), "2.03", "1.00")
+        End Function
+
+        Public Shared Shadows Function ConsultarLoteRps(codEmpresa As Integer, numeroLote As String) As String
+            Return AbrasfWs(Of ElotechWs).ConsultarLoteRps(codEmpresa, vPROTOCOLO, numeroLote)
+        End Function
+
+        Public Shared Shadows Function CancelarNfse(cpfCnpjPrestador As String, numeroNfse As String, codigoCancelamento As String) As String
+            Return AbrasfWs(Of ElotechWs).CancelarNfse(vCODEMPRESA, numeroNfse, codigoCancelamento)
+        End Function
+
+        Public Shared Shadows Function ConsultarNfse(codEmpresa As Integer, dataInicial As String, dataFinal As String, serie As String, cpfCnpjPrestador As String, numeroNfse As String) As String
+            Return AbrasfWs(Of ElotechWs).ConsultarNfse(codEmpresa, dataInicial, dataFinal, cpfCnpjPrestador, numeroNfse)
+        End Function
+
+        Public Shared Shadows Function SubstituirNfse(listaNotas As List(Of NotaDados), rpsSubstituido As String, numeroNfse As String, rpsSubstituto As String, codigoCancelamento As String) As String
+            Return AbrasfWs(Of ElotechWs).SubstituirNfse(listaNotas, numeroNfse, codigoCancelamento, rpsSubstituido, rpsSubstituto, vSERIE, vCODEMPRESA)
+        End Function
+    End Class
+End Namespace

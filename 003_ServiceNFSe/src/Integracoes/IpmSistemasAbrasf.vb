@@ -1,0 +1,19 @@
+Imports ServiceNFSe.Models
+Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
+
+Namespace Integracoes
+    ''' <summary>IPM Sistemas on ABRASF 2.04 (synchronous lot); the IPM file service is IpmSistemas.</summary>
+    Public Class IpmSistemasAbrasf
+        Inherits AbrasfWs(Of IpmSistemasAbrasf)
+
+        Public Sub New()
+            Versao = "2.04"
+            EnvioSincrono = True
+        End Sub
+
+        Public Shared Function ConsultarNfseFaixaEnvio(codEmpresa As Integer, numeroNfse As String) As String
+            Return ConsultarNfseFaixa(codEmpresa, numeroNfse)
+        End Function
+    End Class
+End Namespace

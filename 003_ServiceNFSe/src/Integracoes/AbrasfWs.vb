@@ -244,7 +244,6 @@ Namespace Integracoes
         Protected Overridable Function NomeOperacao(servico As Enumeradores.Servicos) As String
             If servico = Enumeradores.Servicos.GerarNfse Then Return "GerarNfse"
             If LayoutV100 Then Return PadraoAbrasf.ObtemNomeMetodoWebServiceV100(servico)
-            If servico = Enumeradores.Servicos.ConsultarNfse Then Return "ConsultarNfseServicoPrestado"
             If servico = Enumeradores.Servicos.EnviarLoteRps AndAlso Sincrono() Then Return "RecepcionarLoteRpsSincrono"
             Return PadraoAbrasf.ObtemNomeMetodoWebServiceV200(servico)
         End Function
@@ -262,6 +261,8 @@ Namespace Integracoes
             Try
                 Dim xmlEnvio As New XmlDocument
                 xmlEnvio.Load(pathArquivoAssinado)
+                ' The period query goes to its own operation; a range query sent as ConsultarNfse keeps ConsultarNfsePorFaixa.
+                If xmlEnvio.DocumentElement.LocalName = "ConsultarNfseServicoPrestadoEnvio" Then operacao = "ConsultarNfseServicoPrestado"
                 Dim corpo As String = String.Format(Provedor.CorpoSoap, operacao, Provedor.NamespaceServico, Provedor.Cabecalho(), xmlEnvio.DocumentElement.OuterXml)
                 Dim envelope As String = $"<soapenv:Envelope xmlns:soapenv=""http://schemas.xmlsoap.org/soap/envelope/""><soapenv:Body>{corpo}</soapenv:Body></soapenv:Envelope>"
 

@@ -26,5 +26,10 @@ Namespace Integracoes
         Public Shared Function TransmitirServico(servico As Enumeradores.Servicos, pathArquivoAssinado As String, certificado As Security.Cryptography.X509Certificates.X509Certificate2) As Boolean
             Return TransmitirServicos(servico, pathArquivoAssinado, certificado)
         End Function
+
+        ''' <summary>Its callers pass the lot's globals again; the lot is the same.</summary>
+        Public Shared Shadows Function GerarXml(listaNotas As List(Of NotaDados), codEmpresa As Integer, numeroLote As String, serie As String, notaInicial As String, notaFinal As String) As String
+            Return AbrasfWs(Of DsfAbrasf).GerarXml(listaNotas)
+        End Function
     End Class
 End Namespace

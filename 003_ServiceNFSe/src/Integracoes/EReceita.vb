@@ -22,5 +22,10 @@ Namespace Integracoes
         Public Shared Shadows Function SubstituirNfse(listaNotas As List(Of NotaDados), codEmpresa As Integer, serie As String, numeroNfse As String, rpsSubstituto As String, codigoCancelamento As String) As String
             Return AbrasfWs(Of EReceita).SubstituirNfse(listaNotas, numeroNfse, codigoCancelamento, String.Empty, rpsSubstituto, serie, codEmpresa)
         End Function
+
+        ''' <summary>Its callers pass the lot's globals again; the lot is the same.</summary>
+        Public Shared Shadows Function GerarXml(listaNotas As List(Of NotaDados), numeroLote As String, notaInicial As String, notaFinal As String, serie As String, codEmpresa As Integer) As String
+            Return AbrasfWs(Of EReceita).GerarXml(listaNotas)
+        End Function
     End Class
 End Namespace

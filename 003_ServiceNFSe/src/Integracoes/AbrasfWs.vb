@@ -263,10 +263,10 @@ Namespace Integracoes
                 xmlEnvio.Load(pathArquivoAssinado)
                 ' The period query goes to its own operation; a range query sent as ConsultarNfse keeps ConsultarNfsePorFaixa.
                 If xmlEnvio.DocumentElement.LocalName = "ConsultarNfseServicoPrestadoEnvio" Then operacao = "ConsultarNfseServicoPrestado"
-                Dim corpo As String = String.Format(Provedor.CorpoSoap, operacao, Provedor.NamespaceServico, Provedor.Cabecalho(), xmlEnvio.DocumentElement.OuterXml)
+                Dim corpo As String = String.Format(Provedor.Corpo(), operacao, Provedor.NamespaceServico, Provedor.Cabecalho(), xmlEnvio.DocumentElement.OuterXml)
                 Dim envelope As String = $"<soapenv:Envelope xmlns:soapenv=""http://schemas.xmlsoap.org/soap/envelope/""><soapenv:Body>{corpo}</soapenv:Body></soapenv:Envelope>"
 
-                If Not RequisicaoWebServiceRestSharp(servico, String.Format(Provedor.AcaoSoap, operacao), dadosConfigurador.UrlWebService.Replace("?wsdl", String.Empty), envelope, resposta, certificado, True, Nothing, True, False, False, False, Nothing, "") Then
+                If Not RequisicaoWebServiceRestSharp(servico, String.Format(Provedor.Acao(), operacao), dadosConfigurador.UrlWebService.Replace("?wsdl", String.Empty), envelope, resposta, certificado, True, Nothing, True, False, False, False, Nothing, "") Then
                     Throw New Exception("Falha ao realizar requisição.")
                 End If
                 If String.IsNullOrWhiteSpace(resposta) Then
@@ -284,6 +284,14 @@ Namespace Integracoes
                 Return False
             End Try
             Return True
+        End Function
+
+        Protected Overridable Function Corpo() As String
+            Return CorpoSoap
+        End Function
+
+        Protected Overridable Function Acao() As String
+            Return AcaoSoap
         End Function
 
         Protected Overridable Function Cabecalho() As String

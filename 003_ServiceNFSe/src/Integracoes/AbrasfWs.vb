@@ -255,35 +255,13 @@ Namespace Integracoes
         ''' elements.
         ''' </summary>
         Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, pathArquivoAssinado As String, Optional certificado As X509Certificate2 = Nothing, Optional vMensagem As Boolean = True) As Boolean
-            Dim resposta As String = String.Empty
-            Dim pathRetorno As String = PATH_Respostas & Path.GetFileName(pathArquivoAssinado)
             Dim operacao As String = Provedor.NomeOperacao(servico)
-            Try
-                Dim xmlEnvio As New XmlDocument
-                xmlEnvio.Load(pathArquivoAssinado)
-                ' The period query goes to its own operation; a range query sent as ConsultarNfse keeps ConsultarNfsePorFaixa.
-                If xmlEnvio.DocumentElement.LocalName = "ConsultarNfseServicoPrestadoEnvio" Then operacao = "ConsultarNfseServicoPrestado"
-                Dim corpo As String = String.Format(Provedor.Corpo(), operacao, Provedor.NamespaceServico, Provedor.Cabecalho(), xmlEnvio.DocumentElement.OuterXml)
-                Dim envelope As String = $"<soapenv:Envelope xmlns:soapenv=""http://schemas.xmlsoap.org/soap/envelope/""><soapenv:Body>{corpo}</soapenv:Body></soapenv:Envelope>"
-
-                If Not RequisicaoWebServiceRestSharp(servico, String.Format(Provedor.Acao(), operacao), dadosConfigurador.UrlWebService.Replace("?wsdl", String.Empty), envelope, resposta, certificado, True, Nothing, True, False, False, False, Nothing, "") Then
-                    Throw New Exception("Falha ao realizar requisição.")
-                End If
-                If String.IsNullOrWhiteSpace(resposta) Then
-                    If vMensagem Then MsgBox($"Não houve resposta do Web Service, possíveis problemas:{vbCrLf}- Bloqueio por Proxy ou Firewall;{vbCrLf}- Problemas com a conexão;{vbCrLf}- Problemas com o Web Service;", vbCritical + vbOKOnly, "Informação")
-                    Return False
-                End If
-                SalvarResposta(resposta, pathRetorno)
-            Catch ex As Exception
-                If Not String.IsNullOrWhiteSpace(resposta) Then
-                    GravarRetornoWsXmlPadrao(servico, resposta, pathRetorno, "MensagemRetorno", "Mensagem", "ListaMensagemRetorno")
-                    Return True
-                End If
-                finalizarSqlTransaction()
-                If vMensagem Then MsgBox(GetExceptionInfo(ex, $"TransmitirServicos {GetType(T).Name}. Serviço: {CInt(servico)}"), vbCritical + vbOKOnly, "Erro")
-                Return False
-            End Try
-            Return True
+            Return RespostaNfse.EnviarSoap(servico, pathArquivoAssinado, certificado, vMensagem,
+                                           Function(xmlEnvio)
+                                               ' The period query goes to its own operation; a range query sent as ConsultarNfse keeps ConsultarNfsePorFaixa.
+                                               If xmlEnvio.DocumentElement.LocalName = "ConsultarNfseServicoPrestadoEnvio" Then operacao = "ConsultarNfseServicoPrestado"
+                                               Return String.Format(Provedor.Corpo(), operacao, Provedor.NamespaceServico, Provedor.Cabecalho(), xmlEnvio.DocumentElement.OuterXml)
+                                           End Function, Function() String.Format(Provedor.Acao(), operacao))
         End Function
 
         Protected Overridable Function Corpo() As String
@@ -298,13 +276,6 @@ Namespace Integracoes
             Return PadraoAbrasf.RetornarCabecalho(VersaoAtual())
         End Function
 
-        Friend Shared Sub SalvarResposta(resposta As String, pathRetorno As String)
-            Dim xmlRetorno As New XmlDocument
-            xmlRetorno.LoadXml(resposta)
-            Dim texto As String = xmlRetorno.DocumentElement.InnerText.Trim()
-            If texto.StartsWith("<") Then xmlRetorno.LoadXml(texto)
-            xmlRetorno.Save(pathRetorno)
-        End Sub
 
         Public Shared Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional serieRps As String = "", Optional numeroNfse As String = "", Optional outro As String = "") As DataTable
             If Provedor.LayoutV100 Then Return PadraoAbrasf.ProcessarRespostaV100(servico, arquivoResposta, numeroRps, serieRps, numeroNfse)

@@ -34,18 +34,12 @@ Namespace Integracoes
         ''' <summary>Writes a DSF request: its root, the Cabecalho (CodCidade, CPFCNPJRemetente, then campos) and an optional Lote.</summary>
         Private Shared Function Gerar(servico As Enumeradores.Servicos, raiz As String, numeroLote As String, notaI As String, serie As String, extra As String,
                                       campos As String(,), Optional lote As Action(Of XmlWriter) = Nothing) As String
-            Dim path As String = RetornaPathPorServico(servico, False, numeroLote, notaI, 0, serie, vCODEMPRESA, extra, False)
-            Try
-                Using writer As New XmlTextWriter(path, New Text.UTF8Encoding(False))
-                    writer.Formatting = Formatting.Indented
-                    writer.WriteStartDocument()
+            Return RespostaNfse.GerarRequisicao(servico, numeroLote, notaI, serie, extra,
+                Sub(writer)
                     writer.WriteStartElement("ns1", raiz, NamespaceLote)
                     writer.WriteStartElement("Cabecalho")
-                    writer.WriteElementString("CodCidade", dadosEmpresa.CodigoSiafi)
-                    writer.WriteElementString("CPFCNPJRemetente", RetornaCnpjRemetente())
-                    For i = 0 To campos.GetUpperBound(0)
-                        writer.WriteElementString(campos(i, 0), campos(i, 1))
-                    Next
+                    RespostaNfse.EscreverCampos(writer, {{"CodCidade", dadosEmpresa.CodigoSiafi}, {"CPFCNPJRemetente", RetornaCnpjRemetente()}})
+                    RespostaNfse.EscreverCampos(writer, campos)
                     writer.WriteElementString("Versao", "1")
                     writer.WriteEndElement()
                     If lote IsNot Nothing Then
@@ -55,12 +49,7 @@ Namespace Integracoes
                         writer.WriteEndElement()
                     End If
                     writer.WriteEndElement()
-                End Using
-            Catch ex As Exception
-                MsgBox(GetExceptionInfo(ex, servico.ToString() & " DSF"), vbCritical + vbOKOnly, "Erro")
-                Return String.Empty
-            End Try
-            Return path
+                End Sub)
         End Function
 
         Public Shared Function ConsultarLoteRps(codEmpresa As Integer, numeroLote As String, protocolo As String) As String

@@ -14,23 +14,14 @@ Namespace Integracoes
 
         ''' <summary>Writes an Infisc request: root (versao 1.0), the company's CNPJ, then campos.</summary>
         Private Shared Function Gerar(servico As Enumeradores.Servicos, raiz As String, numeroLote As String, notaI As String, extra As String, campos As String(,)) As String
-            Dim path As String = RetornaPathPorServico(servico, False, numeroLote, notaI, 0, vSERIE, vCODEMPRESA, extra, False)
-            Try
-                Using writer As New XmlTextWriter(path, New Text.UTF8Encoding(False))
-                    writer.WriteStartDocument()
+            Return RespostaNfse.GerarRequisicao(servico, numeroLote, notaI, vSERIE, extra,
+                Sub(writer)
                     writer.WriteStartElement(raiz)
                     writer.WriteAttributeString("versao", "1.0")
                     writer.WriteElementString("CNPJ", dadosEmpresa.CNPJ)
-                    For i = 0 To campos.GetUpperBound(0)
-                        writer.WriteElementString(campos(i, 0), campos(i, 1))
-                    Next
+                    RespostaNfse.EscreverCampos(writer, campos)
                     writer.WriteEndElement()
-                End Using
-            Catch ex As Exception
-                MsgBox(GetExceptionInfo(ex, servico.ToString() & " Infisc"), vbCritical + vbOKOnly, "Erro")
-                Return String.Empty
-            End Try
-            Return path
+                End Sub)
         End Function
 
         Public Shared Function PedidoStatusLote(numeroLote As String, codEmpresa As Integer) As String

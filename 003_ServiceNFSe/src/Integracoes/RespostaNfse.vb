@@ -121,5 +121,32 @@ Namespace Integracoes
             End Try
             Return True
         End Function
+
+        ''' <summary>
+        ''' Writes a request of a family outside ABRASF with escrever (the document's content, UTF-8
+        ''' without BOM) at the path RetornaPathPorServico names; "" after showing the error.
+        ''' </summary>
+        Public Shared Function GerarRequisicao(servico As Enumeradores.Servicos, numeroLote As String, notaI As String, serie As String, extra As String, escrever As Action(Of XmlWriter)) As String
+            Dim path As String = RetornaPathPorServico(servico, False, numeroLote, notaI, 0, serie, vCODEMPRESA, extra, False)
+            Try
+                Using writer As New XmlTextWriter(path, New Text.UTF8Encoding(False))
+                    writer.Formatting = Formatting.Indented
+                    writer.WriteStartDocument()
+                    escrever(writer)
+                    writer.WriteEndDocument()
+                End Using
+            Catch ex As Exception
+                MsgBox(GetExceptionInfo(ex, servico.ToString()), vbCritical + vbOKOnly, "Erro")
+                Return String.Empty
+            End Try
+            Return path
+        End Function
+
+        ''' <summary>Writes each pair of campos (name, value) as an element.</summary>
+        Public Shared Sub EscreverCampos(writer As XmlWriter, campos As String(,))
+            For i = 0 To campos.GetUpperBound(0)
+                writer.WriteElementString(campos(i, 0), campos(i, 1))
+            Next
+        End Sub
     End Class
 End Namespace

@@ -257,7 +257,9 @@ Namespace Integracoes
         Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, pathArquivoAssinado As String, Optional certificado As X509Certificate2 = Nothing, Optional vMensagem As Boolean = True) As Boolean
             Dim operacao As String = Provedor.NomeOperacao(servico)
             Return RespostaNfse.EnviarSoap(servico, pathArquivoAssinado, certificado, vMensagem,
-                                           Function(xmlEnvio)
+                                           Function(texto)
+                                               Dim xmlEnvio As New XmlDocument
+                                               xmlEnvio.LoadXml(texto)
                                                ' The period query goes to its own operation; a range query sent as ConsultarNfse keeps ConsultarNfsePorFaixa.
                                                If xmlEnvio.DocumentElement.LocalName = "ConsultarNfseServicoPrestadoEnvio" Then operacao = "ConsultarNfseServicoPrestado"
                                                Return String.Format(Provedor.Corpo(), operacao, Provedor.NamespaceServico, Provedor.Cabecalho(), xmlEnvio.DocumentElement.OuterXml)

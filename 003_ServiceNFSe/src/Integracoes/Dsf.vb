@@ -102,7 +102,7 @@ Namespace Integracoes
         Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, pathArquivoAssinado As String, Optional certificado As X509Certificate2 = Nothing) As Boolean
             Dim operacao As String = NomeOperacao(servico)
             Return RespostaNfse.EnviarSoap(servico, pathArquivoAssinado, certificado, True,
-                                           Function(x) $"<proc:{operacao} xmlns:proc=""http://proces.wsnfe2.dsfnet.com.br""><mensagemXml><![CDATA[{x.OuterXml}]]></mensagemXml></proc:{operacao}>",
+                                           Function(x) $"<proc:{operacao} xmlns:proc=""http://proces.wsnfe2.dsfnet.com.br""><mensagemXml><![CDATA[{x}]]></mensagemXml></proc:{operacao}>",
                                            Function() String.Empty)
         End Function
 

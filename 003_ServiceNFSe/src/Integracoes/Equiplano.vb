@@ -131,7 +131,7 @@ Namespace Integracoes
         Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, pathArquivoAssinado As String, certificado As X509Certificate2) As Boolean
             Dim operacao As String = "es" & If(servico = Enumeradores.Servicos.ConsultarSituacao, "ConsultarSituacaoLoteRps", PadraoAbrasf.ObtemNomeMetodoWebServiceV100(servico))
             Return RespostaNfse.EnviarSoap(servico, pathArquivoAssinado, certificado, True,
-                                           Function(x) $"<ser:{operacao} xmlns:ser=""http://services.enfsws.es""><ser:nrVersaoXml>1</ser:nrVersaoXml><ser:xml><![CDATA[{x.OuterXml}]]></ser:xml></ser:{operacao}>",
+                                           Function(x) $"<ser:{operacao} xmlns:ser=""http://services.enfsws.es""><ser:nrVersaoXml>1</ser:nrVersaoXml><ser:xml><![CDATA[{x}]]></ser:xml></ser:{operacao}>",
                                            Function() "urn:" & operacao)
         End Function
 

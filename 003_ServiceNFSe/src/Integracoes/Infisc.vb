@@ -42,7 +42,7 @@ Namespace Integracoes
                                      If(servico = Enumeradores.Servicos.ConsultarNfsePorRps, "obterLoteNotaEletronica",
                                      If(servico = Enumeradores.Servicos.CancelarNfse, "cancelarNotaEletronica", "enviarLoteNotas")))
             Return RespostaNfse.EnviarSoap(servico, pathArquivoAssinado, certificado, True,
-                                           Function(x) $"<ns:{operacao} xmlns:ns=""http://ws.pc.gif.com.br/""><xml><![CDATA[{x.OuterXml}]]></xml></ns:{operacao}>",
+                                           Function(x) $"<ns:{operacao} xmlns:ns=""http://ws.pc.gif.com.br/""><xml><![CDATA[{x}]]></xml></ns:{operacao}>",
                                            Function() String.Empty)
         End Function
 

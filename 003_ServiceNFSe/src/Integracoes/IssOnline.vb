@@ -74,7 +74,7 @@ Namespace Integracoes
         Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, pathArquivoAssinado As String, Optional certificado As X509Certificate2 = Nothing) As Boolean
             Dim operacao As String = If(servico = Enumeradores.Servicos.CancelarNfse, "2", If(servico = Enumeradores.Servicos.ConsultarNfsePorRps, "3", If(servico = Enumeradores.Servicos.ConsultarLoteRps, "4", "1")))
             Return RespostaNfse.EnviarSoap(servico, pathArquivoAssinado, certificado, True,
-                                           Function(x) $"<Nfse.Execute xmlns=""nfse""><Operacao>{operacao}</Operacao><Usuario>{SecurityElement(dadosConfigurador.Usuario)}</Usuario><Senha>{SecurityElement(dadosConfigurador.Senha)}</Senha><Webxml><![CDATA[{x.OuterXml}]]></Webxml></Nfse.Execute>",
+                                           Function(x) $"<Nfse.Execute xmlns=""nfse""><Operacao>{operacao}</Operacao><Usuario>{SecurityElement(dadosConfigurador.Usuario)}</Usuario><Senha>{SecurityElement(dadosConfigurador.Senha)}</Senha><Webxml><![CDATA[{x}]]></Webxml></Nfse.Execute>",
                                            Function() "nfseaction/ANFSE.Execute")
         End Function
 

@@ -84,19 +84,17 @@ Namespace Integracoes
         End Function
 
         ''' <summary>
-        ''' Sends the signed request, wrapped by corpo in a SOAP 1.1 envelope, to the configured URL
+        ''' Sends the signed request (its text), wrapped by corpo in a SOAP 1.1 envelope, to the configured URL
         ''' (SOAPAction from acao, read after corpo) and saves the reply under PATH_Respostas with
         ''' the request's name. A reply whose document comes back escaped in a string element is
         ''' saved unescaped, so the readers find its elements.
         ''' </summary>
         Public Shared Function EnviarSoap(servico As Enumeradores.Servicos, pathArquivoAssinado As String, certificado As X509Certificate2, vMensagem As Boolean,
-                                          corpo As Func(Of XmlDocument, String), acao As Func(Of String)) As Boolean
+                                          corpo As Func(Of String, String), acao As Func(Of String)) As Boolean
             Dim resposta As String = String.Empty
             Dim pathRetorno As String = PATH_Respostas & Path.GetFileName(pathArquivoAssinado)
             Try
-                Dim xmlEnvio As New XmlDocument
-                xmlEnvio.Load(pathArquivoAssinado)
-                Dim envelope As String = $"<soapenv:Envelope xmlns:soapenv=""http://schemas.xmlsoap.org/soap/envelope/""><soapenv:Body>{corpo(xmlEnvio)}</soapenv:Body></soapenv:Envelope>"
+                Dim envelope As String = $"<soapenv:Envelope xmlns:soapenv=""http://schemas.xmlsoap.org/soap/envelope/""><soapenv:Body>{corpo(File.ReadAllText(pathArquivoAssinado).Trim())}</soapenv:Body></soapenv:Envelope>"
 
                 If Not RequisicaoWebServiceRestSharp(servico, acao(), dadosConfigurador.UrlWebService.Replace("?wsdl", String.Empty), envelope, resposta, certificado, True, Nothing, True, False, False, False, Nothing, "") Then
                     Throw New Exception("Falha ao realizar requisição.")

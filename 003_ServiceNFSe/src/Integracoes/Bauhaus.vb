@@ -1,0 +1,88 @@
+Imports System.IO
+Imports System.Net
+Imports System.Security.Cryptography.X509Certificates
+Imports Newtonsoft.Json
+Imports RestSharp
+Imports ServiceNFSe.Integracoes.Models.Bauhaus
+Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
+
+Namespace Integracoes
+    ''' <summary>
+    ''' Bauhaus' REST service (JSON, the settings' user and password as basic authentication):
+    ''' one note at a time. The request files hold the JSON the operation sends; the reply is
+    ''' saved as it comes and read into DadosNFSeBauhaus. A cancellation is made by substituting
+    ''' the note with another one the user picks (CancelarSubstituirNfse).
+    ''' </summary>
+    Public Class Bauhaus
+
+        Private Shared Function Gerar(servico As Enumeradores.Servicos, notaI As String, extra As String, dados As Object) As String
+            Dim path As String = RetornaPathPorServico(servico, False, vNUMEROLOTE, notaI, 0, vSERIE, vCODEMPRESA, extra, False)
+            File.WriteAllText(path, JsonConvert.SerializeObject(dados))
+            Return path
+        End Function
+
+        Public Shared Function ConsultarNfsePorRps(numeroRps As String) As String
+            Return Gerar(Enumeradores.Servicos.ConsultarNfsePorRps, numeroRps, "", New With {.NumeroRps = numeroRps, .SerieRps = vSERIE})
+        End Function
+
+        Public Shared Function ConsultarNfse(inscricaoMunicipal As String, numeroNfse As String) As String
+            Return Gerar(Enumeradores.Servicos.ConsultarNfse, 0, numeroNfse, New With {.InscricaoMunicipal = inscricaoMunicipal, .NumeroNfse = numeroNfse})
+        End Function
+
+        ''' <summary>servico is the service the picker chose (cancel or substitute), as its number's text.</summary>
+        Public Shared Function CancelarSubstituirNfse(numeroNfse As String, motivo As String, servico As String, numeroNfseSubstituta As String) As String
+            Return Gerar(CType(Val(servico), Enumeradores.Servicos), 0, numeroNfse, New With {.NumeroNfse = numeroNfse, .Motivo = motivo, .NumeroNfseSubstituta = numeroNfseSubstituta})
+        End Function
+
+        ''' <summary>
+        ''' GET nfse/rps/{RPS}?serie= (by RPS; numero is the RPS, serie its series), GET nfse/{NFS-e}
+        ''' (query; numero is the NFS-e) or POST nfse/{NFS-e}/cancelamento|substituicao with the
+        ''' request's JSON.
+        ''' </summary>
+        Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, pathArquivo As String, certificado As X509Certificate2, serie As String, numero As String) As Boolean
+            Dim dados As String = File.ReadAllText(pathArquivo)
+            Dim pedido = JsonConvert.DeserializeObject(Of Dictionary(Of String, String))(dados)
+            Dim recurso As String
+            Select Case servico
+                Case Enumeradores.Servicos.ConsultarNfsePorRps : recurso = $"nfse/rps/{numero}?serie={serie}"
+                Case Enumeradores.Servicos.ConsultarNfse : recurso = $"nfse/{pedido("NumeroNfse")}?inscricaoMunicipal={pedido("InscricaoMunicipal")}"
+                Case Else : recurso = $"nfse/{pedido("NumeroNfse")}/{If(servico = Enumeradores.Servicos.SubstituirNfse, "substituicao", "cancelamento")}"
+            End Select
+            Try
+                Dim client As New RestClient(dadosConfigurador.UrlWebService.TrimEnd("/"c) & "/" & recurso)
+                If certificado IsNot Nothing Then client.ClientCertificates = New X509CertificateCollection From {certificado}
+                client.Authenticator = New Authenticators.HttpBasicAuthenticator(dadosConfigurador.Usuario, dadosConfigurador.Senha)
+                Dim consulta As Boolean = servico = Enumeradores.Servicos.ConsultarNfsePorRps OrElse servico = Enumeradores.Servicos.ConsultarNfse
+                Dim request As New RestRequest(If(consulta, Method.GET, Method.POST))
+                If Not consulta Then request.AddParameter("application/json", dados, ParameterType.RequestBody)
+                Dim response As IRestResponse = client.Execute(request)
+                If String.IsNullOrWhiteSpace(response.Content) Then Throw New Exception(If(response.ErrorMessage, "Não houve resposta do Web Service."))
+                File.WriteAllText(PATH_Respostas & Path.GetFileName(pathArquivo), response.Content)
+                Return True
+            Catch ex As Exception
+                MsgBox(GetExceptionInfo(ex, "TransmitirServicos Bauhaus"), MsgBoxStyle.Information, "Atenção")
+                Return False
+            End Try
+        End Function
+
+        ''' <summary>Message of kind Error/Fatal is the error; DadosNfse the note (cancelled when it has DataCancelamento).</summary>
+        Public Shared Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional serieRps As String = "", Optional numeroNfse As String = "") As DataTable
+            Dim resposta As New RespostaNfse
+            Try
+                Dim dados As DadosNFSeBauhaus = JsonConvert.DeserializeObject(Of DadosNFSeBauhaus)(File.ReadAllText(arquivoResposta))
+                If dados.Message IsNot Nothing AndAlso {"Error", "Fatal"}.Contains(dados.Message.Kind) Then
+                    resposta.Erros.Add({dados.Message.Code, $"{dados.Message.axf} {dados.Message.Detail} {String.Join(" ", If(dados.Message.DetailError, New List(Of String)))}".Trim()})
+                ElseIf dados.DadosNfse IsNot Nothing Then
+                    Dim nota As DadosNfse = dados.DadosNfse
+                    resposta.Cancelada = Not String.IsNullOrWhiteSpace(nota.DataCancelamento)
+                    resposta.Notas.Add({nota.NumeroNfse, nota.CodigoValidacao, If(String.IsNullOrWhiteSpace(nota.Numero), numeroRps, nota.Numero), serieRps, nota.DataEmissao, nota.LinkNfse})
+                    resposta.Situacao = nota.SituacaoNfse
+                End If
+            Catch ex As Exception
+                MsgBox(GetExceptionInfo(ex, "ProcessarRespostas Bauhaus. Serviço: " & CInt(servico)), MsgBoxStyle.Information, "Atenção")
+            End Try
+            Return resposta.Tabela(servico, arquivoResposta, numeroRps, numeroNfse)
+        End Function
+    End Class
+End Namespace

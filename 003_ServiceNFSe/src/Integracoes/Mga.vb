@@ -1,0 +1,30 @@
+Imports ServiceNFSe.Models
+Imports ServiceNFSe.Util
+
+Namespace Integracoes
+    ''' <summary>MGA: ABRASF 2.03, synchronous batch; the lot query uses the protocol of the current lot.</summary>
+    Public Class Mga
+        Inherits ProvedorAbrasf(Of Mga)
+        Implements IPerfilAbrasf
+
+        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
+            Return New AbrasfWs("2.03", True)
+        End Function
+
+        Public Shared Shadows Function ConsultarLoteRps(numeroLote As String, codEmpresa As Integer) As String
+            Return Ws().ConsultarLote(Funcoes.vPROTOCOLO)
+        End Function
+
+        Public Shared Shadows Function ConsultarNfsePorRps(codEmpresa As Integer, numeroLote As String, numeroRps As String, serie As String) As String
+            Return Ws().ConsultarPorRps(numeroRps, serie)
+        End Function
+
+        Public Shared Overloads Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, codigoVerificacao As String, codigoCancelamento As String) As String
+            Return Ws().Cancelar(numeroNfse, codigoCancelamento)
+        End Function
+
+        Public Shared Shadows Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, numeroRps As String, numeroNfse As String) As DataTable
+            Return Ws().Processar(servico, arquivoResposta, numeroRps, "", numeroNfse)
+        End Function
+    End Class
+End Namespace

@@ -1,0 +1,29 @@
+Imports ServiceNFSe.Models
+Imports ServiceNFSe.Util
+
+Namespace Integracoes
+    ''' <summary>Primax: ABRASF 2.04, synchronous batch, no client certificate. The cancellation is asked for by RPS, with a free-text reason; the NFS-e number comes from the RPS row.</summary>
+    Public Class Primax
+        Inherits ProvedorAbrasf(Of Primax)
+        Implements IPerfilAbrasf
+
+        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
+            Return New AbrasfWs("2.04", True)
+        End Function
+
+        Public Shared Shadows Function CancelarNfse(numeroRps As String, codEmpresa As Integer, motivoCancelamento As String) As String
+            Dim numeroNfse As String
+            Using comm As New SqlClient.SqlCommand("SELECT TOP 1 NumeroNFSe FROM RPS WHERE NumeroRPS=@NumeroRps AND CodEmpresa=@CodEmpresa ORDER BY DataEmissaoNFSe DESC", Funcoes.strConn1)
+                comm.Parameters.AddWithValue("@NumeroRps", numeroRps)
+                comm.Parameters.AddWithValue("@CodEmpresa", codEmpresa)
+                numeroNfse = Convert.ToString(comm.ExecuteScalar())
+            End Using
+            Dim path = Ws().Cancelar(numeroNfse, "1")
+            Dim doc As New Xml.XmlDocument
+            doc.Load(path)
+            doc.GetElementsByTagName("InfPedidoCancelamento")(0).AppendChild(doc.CreateElement("MotivoCancelamento", doc.DocumentElement.NamespaceURI)).InnerText = Left(motivoCancelamento, 255)
+            doc.Save(path)
+            Return path
+        End Function
+    End Class
+End Namespace

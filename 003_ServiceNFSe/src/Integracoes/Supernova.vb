@@ -1,0 +1,33 @@
+Imports ServiceNFSe.Models
+Imports ServiceNFSe.Util
+
+Namespace Integracoes
+    ''' <summary>Supernova: ABRASF 2.02, asynchronous batch and substitution; the NFS-e is named with the municipality of the service.</summary>
+    Public Class Supernova
+        Inherits ProvedorAbrasf(Of Supernova)
+        Implements IPerfilAbrasf
+
+        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
+            Return New AbrasfWs("2.02")
+        End Function
+
+        Public Shared Shadows Function ConsultarLoteRps(numeroLote As String, protocolo As String, codEmpresa As Integer) As String
+            Return Ws().ConsultarLote(protocolo)
+        End Function
+
+        Public Shared Overloads Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, codigoCancelamento As String, codigoIbge As String) As String
+            Dim path = Ws().Cancelar(numeroNfse, codigoCancelamento)
+            If Not String.IsNullOrWhiteSpace(codigoIbge) Then
+                Dim doc As New Xml.XmlDocument
+                doc.Load(path)
+                doc.GetElementsByTagName("CodigoMunicipio")(0).InnerText = codigoIbge
+                doc.Save(path)
+            End If
+            Return path
+        End Function
+
+        Public Shared Function SubstituirNfse(notas As List(Of NotaDados), rpsSubstituido As String, nfseSubstituida As String, numeroRps As String, codigoCancelamento As String, codigoIbge As String) As String
+            Return Ws().Substituir(notas, rpsSubstituido, nfseSubstituida, codigoCancelamento, codigoIbge)
+        End Function
+    End Class
+End Namespace

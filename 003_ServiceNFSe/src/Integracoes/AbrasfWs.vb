@@ -132,9 +132,19 @@ Namespace Integracoes
             Return path
         End Function
 
-        Public Function Cancelar(numeroNfse As String, codigoCancelamento As String) As String
+        ''' <summary>
+        ''' With codigoMunicipio the NFS-e is named with that municipality (the service's) instead of
+        ''' the company's; a motivo goes in MotivoCancelamento (cut to 255 characters).
+        ''' </summary>
+        Public Function Cancelar(numeroNfse As String, codigoCancelamento As String, Optional codigoMunicipio As String = "", Optional motivo As String = "") As String
             Dim path = Funcoes.RetornaPathPorServico(Enumeradores.Servicos.CancelarNfse, False, "", "", "", "", Funcoes.vCODEMPRESA, numeroNfse, False)
             If V1 Then PadraoAbrasf.GerarXmlCancelamentoNfseV100(path, numeroNfse, codigoCancelamento) Else PadraoAbrasf.GerarXmlCancelamentoNfseV200(path, numeroNfse, codigoCancelamento, NamespaceXml)
+            If String.IsNullOrWhiteSpace(codigoMunicipio) AndAlso String.IsNullOrWhiteSpace(motivo) Then Return path
+            Dim doc As New XmlDocument
+            doc.Load(path)
+            If Not String.IsNullOrWhiteSpace(codigoMunicipio) Then doc.GetElementsByTagName("CodigoMunicipio")(0).InnerText = codigoMunicipio
+            If Not String.IsNullOrWhiteSpace(motivo) Then doc.GetElementsByTagName("InfPedidoCancelamento")(0).AppendChild(doc.CreateElement("MotivoCancelamento", doc.DocumentElement.NamespaceURI)).InnerText = Left(motivo, 255)
+            doc.Save(path)
             Return path
         End Function
 

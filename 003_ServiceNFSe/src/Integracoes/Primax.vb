@@ -18,12 +18,7 @@ Namespace Integracoes
                 comm.Parameters.AddWithValue("@CodEmpresa", codEmpresa)
                 numeroNfse = Convert.ToString(comm.ExecuteScalar())
             End Using
-            Dim path = Ws().Cancelar(numeroNfse, "1")
-            Dim doc As New Xml.XmlDocument
-            doc.Load(path)
-            doc.GetElementsByTagName("InfPedidoCancelamento")(0).AppendChild(doc.CreateElement("MotivoCancelamento", doc.DocumentElement.NamespaceURI)).InnerText = Left(motivoCancelamento, 255)
-            doc.Save(path)
-            Return path
+            Return Ws().Cancelar(numeroNfse, "1", "", motivoCancelamento)
         End Function
     End Class
 End Namespace

@@ -16,14 +16,7 @@ Namespace Integracoes
         End Function
 
         Public Shared Overloads Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, codigoCancelamento As String, codigoIbge As String) As String
-            Dim path = Ws().Cancelar(numeroNfse, codigoCancelamento)
-            If Not String.IsNullOrWhiteSpace(codigoIbge) Then
-                Dim doc As New Xml.XmlDocument
-                doc.Load(path)
-                doc.GetElementsByTagName("CodigoMunicipio")(0).InnerText = codigoIbge
-                doc.Save(path)
-            End If
-            Return path
+            Return Ws().Cancelar(numeroNfse, codigoCancelamento, codigoIbge)
         End Function
 
         Public Shared Function SubstituirNfse(notas As List(Of NotaDados), rpsSubstituido As String, nfseSubstituida As String, numeroRps As String, codigoCancelamento As String, codigoIbge As String) As String

@@ -2,21 +2,13 @@ Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
 
 Namespace Integracoes
-    ''' <summary>
-    ''' Tecnos: ABRASF 2.01 over one asmx per operation (EnvioLoteRPSSincrono.asmx,
-    ''' ConsultaLoteRPS.asmx, ... in the folder of URLWebService), each taking remessa and
-    ''' cabecalho; synchronous batch and substitution.
-    ''' </summary>
+    ''' <summary>Tecnos: ABRASF 2.01 over one asmx per operation (EnvioLoteRPSSincrono.asmx, ConsultaLoteRPS.asmx, ..., in the folder of URLWebService), each taking remessa and cabecalho; synchronous batch and substitution.</summary>
     Public Class Tecnos
         Inherits ProvedorAbrasf(Of Tecnos)
         Implements IPerfilAbrasf
 
         Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Dim url = Funcoes.dadosConfigurador.UrlWebService
-            Return New AbrasfWs("2.01", True, "http://tempuri.org/", "http://tempuri.org/m{0}") With {
-                .Corpo = "<m{0} xmlns=""{1}""><remessa><![CDATA[{3}]]></remessa><cabecalho><![CDATA[{2}]]></cabecalho></m{0}>",
-                .Metodo = AddressOf Metodo,
-                .Url = Function(servico) url.Substring(0, url.LastIndexOf("/") + 1) & Metodo(servico) & ".asmx"}
+            Return New AbrasfWs("2.01", True, "http://tempuri.org/", "http://tempuri.org/m{0}") With {.Corpo = "<m{0} xmlns=""{1}""><remessa><![CDATA[{3}]]></remessa><cabecalho><![CDATA[{2}]]></cabecalho></m{0}>", .Metodo = AddressOf Metodo, .Url = Function(s) Funcoes.dadosConfigurador.UrlWebService.Substring(0, Funcoes.dadosConfigurador.UrlWebService.LastIndexOf("/") + 1) & Metodo(s) & ".asmx"}
         End Function
 
         Private Shared Function Metodo(servico As Enumeradores.Servicos) As String

@@ -1,0 +1,27 @@
+Imports ServiceNFSe.Models
+Imports ServiceNFSe.Util
+
+Namespace Integracoes
+    ''' <summary>SigISS web service: cancellation (with a free-text reason) and query by RPS in ABRASF 2.03, no client certificate.</summary>
+    Public Class SigIssWebWs
+        Inherits ProvedorAbrasf(Of SigIssWebWs)
+        Implements IPerfilAbrasf
+
+        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
+            Return New AbrasfWs("2.03", True)
+        End Function
+
+        ''' <summary>tipoDocumento is the kind of document cancelled; only NFE (an NFS-e) is cancelled here.</summary>
+        Public Shared Shadows Function CancelarNfse(numeroNfse As String, tipoDocumento As String, motivo As String) As String
+            Return Ws().Cancelar(numeroNfse, "1", "", motivo)
+        End Function
+
+        Public Shared Shadows Function ConsultarNfsePorRps(numeroRps As String, serie As String, numeroLote As String) As String
+            Return Ws().ConsultarPorRps(numeroRps, serie)
+        End Function
+
+        Public Shared Shadows Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, numeroRps As String, numeroNfse As String) As DataTable
+            Return Ws().Processar(servico, arquivoResposta, numeroRps, "", numeroNfse)
+        End Function
+    End Class
+End Namespace

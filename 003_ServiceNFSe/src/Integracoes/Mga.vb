@@ -2,14 +2,11 @@ Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
 
 Namespace Integracoes
-    ''' <summary>MGA: ABRASF 2.03, synchronous batch; the lot query uses the protocol of the current lot.</summary>
+    ''' <summary>
+    ''' MGA: ABRASF 2.03, synchronous batch; the lot query uses the protocol of the current lot.
+    ''' </summary>
     Public Class Mga
-        Inherits ProvedorAbrasf(Of Mga)
-        Implements IPerfilAbrasf
-
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return New AbrasfWs("2.03", True)
-        End Function
+        Inherits ProvedorAbrasf(Of AbrasfV203Sincrono)
 
         Public Shared Shadows Function ConsultarLoteRps(numeroLote As String, codEmpresa As Integer) As String
             Return Ws().ConsultarLote(Funcoes.vPROTOCOLO)

@@ -4,12 +4,7 @@ Imports ServiceNFSe.Util
 Namespace Integracoes
     ''' <summary>Modernização Pública: ABRASF 2.02, synchronous batch.</summary>
     Public Class ModernizacaoPublica
-        Inherits ProvedorAbrasf(Of ModernizacaoPublica)
-        Implements IPerfilAbrasf
-
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return New AbrasfWs("2.02", True)
-        End Function
+        Inherits ProvedorAbrasf(Of AbrasfV202Sincrono)
 
         Public Shared Function CancelarNfseEnvio(codEmpresa As Integer, numeroNfse As String, codigoCancelamento As String) As String
             Return Ws().Cancelar(numeroNfse, codigoCancelamento)

@@ -4,12 +4,7 @@ Imports ServiceNFSe.Util
 Namespace Integracoes
     ''' <summary>Obaratec: ABRASF 2.04, synchronous batch.</summary>
     Public Class Obaratec
-        Inherits ProvedorAbrasf(Of Obaratec)
-        Implements IPerfilAbrasf
-
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return New AbrasfWs("2.04", True)
-        End Function
+        Inherits ProvedorAbrasf(Of AbrasfV204Sincrono)
 
         Public Shared Overloads Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, codigoCancelamento As String, serie As String) As String
             Return Ws().Cancelar(numeroNfse, codigoCancelamento)

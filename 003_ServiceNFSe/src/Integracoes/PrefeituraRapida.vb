@@ -2,16 +2,14 @@ Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
 
 Namespace Integracoes
-    ''' <summary>Prefeitura Rápida: ABRASF 2.03, synchronous batch, no client certificate. The transmit call gets the file alone, so the service is read from the request's root element.</summary>
+    ''' <summary>
+    ''' Prefeitura Rápida: ABRASF 2.03, synchronous batch, no client certificate. The transmit call
+    ''' gets the file alone, so the service is read from the request's root element.
+    ''' </summary>
     Public Class PrefeituraRapida
-        Inherits ProvedorAbrasf(Of PrefeituraRapida)
-        Implements IPerfilAbrasf
+        Inherits ProvedorAbrasf(Of AbrasfV203Sincrono)
 
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return New AbrasfWs("2.03", True)
-        End Function
-
-        Public Shared Overloads Function CancelarNfse(numeroNfse As String, codigoCancelamento As String) As String
+        Public Shared Shadows Function CancelarNfse(numeroNfse As String, codigoCancelamento As String) As String
             Return Ws().Cancelar(numeroNfse, codigoCancelamento)
         End Function
 

@@ -2,14 +2,12 @@ Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
 
 Namespace Integracoes
-    ''' <summary>Primax: ABRASF 2.04, synchronous batch, no client certificate. The cancellation is asked for by RPS, with a free-text reason; the NFS-e number comes from the RPS row.</summary>
+    ''' <summary>
+    ''' Primax: ABRASF 2.04, synchronous batch, no client certificate. The cancellation is asked for
+    ''' by RPS, with a free-text reason; the NFS-e number comes from the RPS row.
+    ''' </summary>
     Public Class Primax
-        Inherits ProvedorAbrasf(Of Primax)
-        Implements IPerfilAbrasf
-
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return New AbrasfWs("2.04", True)
-        End Function
+        Inherits ProvedorAbrasf(Of AbrasfV204Sincrono)
 
         Public Shared Shadows Function CancelarNfse(numeroRps As String, codEmpresa As Integer, motivoCancelamento As String) As String
             Dim numeroNfse As String

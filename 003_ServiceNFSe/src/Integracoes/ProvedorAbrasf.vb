@@ -3,21 +3,16 @@ Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
 
 Namespace Integracoes
-    ''' <summary>The ABRASF profile (AbrasfWs) a provider class speaks.</summary>
-    Public Interface IPerfilAbrasf
-        Function Perfil() As AbrasfWs
-    End Interface
-
     ''' <summary>
     ''' The members the dispatch in FrmPrincipal calls on a plain ABRASF provider, in the argument
-    ''' order most of them share. A provider class inherits it with itself as T (Public Class X :
-    ''' Inherits ProvedorAbrasf(Of X)) and gives its profile; a member whose arguments come in
-    ''' another order is declared again (Shadows) in the provider class.
+    ''' order most of them share. A provider class inherits it with the profile it speaks as T
+    ''' (Public Class X : Inherits ProvedorAbrasf(Of AbrasfV204Sincrono)); a member whose arguments
+    ''' come in another order is declared again (Shadows) in the provider class.
     ''' </summary>
-    Public Class ProvedorAbrasf(Of T As {IPerfilAbrasf, New})
+    Public Class ProvedorAbrasf(Of T As {AbrasfWs, New})
 
         Protected Shared Function Ws() As AbrasfWs
-            Return New T().Perfil()
+            Return New T()
         End Function
 
         Public Shared Function GerarXml(notas As List(Of NotaDados)) As String
@@ -44,6 +39,11 @@ Namespace Integracoes
             Return Ws().Cancelar(numeroNfse, codigoCancelamento)
         End Function
 
+        ''' <summary>No reason is asked for: code 1 (error in the issue) is sent.</summary>
+        Public Shared Function CancelarNfse(numeroNfse As String, codEmpresa As Integer) As String
+            Return Ws().Cancelar(numeroNfse, "1")
+        End Function
+
         Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, path As String, Optional certificado As X509Certificate2 = Nothing, Optional exibirMensagem As Boolean = True) As Boolean
             Return Ws().Transmitir(servico, path, certificado, exibirMensagem)
         End Function
@@ -52,5 +52,69 @@ Namespace Integracoes
             Return Ws().Processar(servico, arquivoResposta, numeroRps, serieRps, numeroNfse)
         End Function
 
+    End Class
+
+    ''' <summary>ABRASF 1.00, asynchronous batch.</summary>
+    Public Class AbrasfV100
+        Inherits AbrasfWs
+        Public Sub New()
+            MyBase.New("1.00")
+        End Sub
+    End Class
+
+    ''' <summary>ABRASF 2.00, synchronous batch.</summary>
+    Public Class AbrasfV200Sincrono
+        Inherits AbrasfWs
+        Public Sub New()
+            MyBase.New("2.00", True)
+        End Sub
+    End Class
+
+    ''' <summary>ABRASF 2.01, asynchronous batch.</summary>
+    Public Class AbrasfV201
+        Inherits AbrasfWs
+        Public Sub New()
+            MyBase.New("2.01")
+        End Sub
+    End Class
+
+    ''' <summary>ABRASF 2.02, asynchronous batch.</summary>
+    Public Class AbrasfV202
+        Inherits AbrasfWs
+        Public Sub New()
+            MyBase.New("2.02")
+        End Sub
+    End Class
+
+    ''' <summary>ABRASF 2.02, synchronous batch.</summary>
+    Public Class AbrasfV202Sincrono
+        Inherits AbrasfWs
+        Public Sub New()
+            MyBase.New("2.02", True)
+        End Sub
+    End Class
+
+    ''' <summary>ABRASF 2.03, asynchronous batch.</summary>
+    Public Class AbrasfV203
+        Inherits AbrasfWs
+        Public Sub New()
+            MyBase.New("2.03")
+        End Sub
+    End Class
+
+    ''' <summary>ABRASF 2.03, synchronous batch.</summary>
+    Public Class AbrasfV203Sincrono
+        Inherits AbrasfWs
+        Public Sub New()
+            MyBase.New("2.03", True)
+        End Sub
+    End Class
+
+    ''' <summary>ABRASF 2.04, synchronous batch.</summary>
+    Public Class AbrasfV204Sincrono
+        Inherits AbrasfWs
+        Public Sub New()
+            MyBase.New("2.04", True)
+        End Sub
     End Class
 End Namespace

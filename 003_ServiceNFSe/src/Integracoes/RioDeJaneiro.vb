@@ -2,18 +2,20 @@ Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
 
 Namespace Integracoes
-    ''' <summary>Rio de Janeiro (Nota Carioca): ABRASF 1.00 under the city's SOAP namespace, asynchronous batch.</summary>
+    ''' <summary>
+    ''' Rio de Janeiro (Nota Carioca): ABRASF 1.00 under the city's SOAP namespace, asynchronous
+    ''' batch.
+    ''' </summary>
     Public Class RioDeJaneiro
-        Inherits ProvedorAbrasf(Of RioDeJaneiro)
-        Implements IPerfilAbrasf
+        Inherits ProvedorAbrasf(Of PerfilRioDeJaneiro)
+    End Class
 
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return New AbrasfWs("1.00", False, "http://notacarioca.rio.gov.br/", "http://notacarioca.rio.gov.br/{0}")
-        End Function
+    ''' <summary>The profile of RioDeJaneiro.</summary>
+    Public Class PerfilRioDeJaneiro
+        Inherits AbrasfWs
 
-        ''' <summary>No reason is asked for: code 1 (error in the issue) is sent.</summary>
-        Public Shared Shadows Function CancelarNfse(numeroNfse As String, codEmpresa As Integer) As String
-            Return Ws().Cancelar(numeroNfse, "1")
-        End Function
+        Public Sub New()
+            MyBase.New("1.00", False, "http://notacarioca.rio.gov.br/", "http://notacarioca.rio.gov.br/{0}")
+        End Sub
     End Class
 End Namespace

@@ -4,12 +4,7 @@ Imports ServiceNFSe.Util
 Namespace Integracoes
     ''' <summary>Saatri: ABRASF 2.01, one GerarNfse per RPS, no client certificate.</summary>
     Public Class Saatri
-        Inherits ProvedorAbrasf(Of Saatri)
-        Implements IPerfilAbrasf
-
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return New AbrasfWs("2.01")
-        End Function
+        Inherits ProvedorAbrasf(Of AbrasfV201)
 
         Public Shared Shadows Function GerarXml(notas As List(Of NotaDados)) As String
             Return Ws().GerarNfse(notas)

@@ -4,12 +4,7 @@ Imports ServiceNFSe.Util
 Namespace Integracoes
     ''' <summary>Salvador: ABRASF 1.00, asynchronous batch with situation query.</summary>
     Public Class Salvador
-        Inherits ProvedorAbrasf(Of Salvador)
-        Implements IPerfilAbrasf
-
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return New AbrasfWs("1.00")
-        End Function
+        Inherits ProvedorAbrasf(Of AbrasfV100)
 
         Public Shared Shadows Function ConsultarSituacaoLoteRps(codEmpresa As Integer, numeroLote As String, protocolo As String) As String
             Return Ws().ConsultarSituacao(protocolo)

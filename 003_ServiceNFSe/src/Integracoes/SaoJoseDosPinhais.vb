@@ -2,14 +2,12 @@ Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
 
 Namespace Integracoes
-    ''' <summary>São José dos Pinhais: ABRASF 1.00, asynchronous batch; a substitution is a batch whose RPS names the one it replaces.</summary>
+    ''' <summary>
+    ''' São José dos Pinhais: ABRASF 1.00, asynchronous batch; a substitution is a batch whose RPS
+    ''' names the one it replaces.
+    ''' </summary>
     Public Class SaoJoseDosPinhais
-        Inherits ProvedorAbrasf(Of SaoJoseDosPinhais)
-        Implements IPerfilAbrasf
-
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return New AbrasfWs("1.00")
-        End Function
+        Inherits ProvedorAbrasf(Of AbrasfV100)
 
         Public Shared Shadows Function GerarXml(notas As List(Of NotaDados), Optional rpsSubstituido As String = "", Optional numeroRps As String = "") As String
             Return Ws().GerarLote(notas, rpsSubstituido, numeroRps)

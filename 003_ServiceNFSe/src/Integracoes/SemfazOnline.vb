@@ -4,12 +4,7 @@ Imports ServiceNFSe.Util
 Namespace Integracoes
     ''' <summary>Semfaz Online: ABRASF 2.00, synchronous batch.</summary>
     Public Class SemfazOnline
-        Inherits ProvedorAbrasf(Of SemfazOnline)
-        Implements IPerfilAbrasf
-
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return New AbrasfWs("2.00", True)
-        End Function
+        Inherits ProvedorAbrasf(Of AbrasfV200Sincrono)
 
         Public Shared Shadows Function ConsultarLoteRps(codEmpresa As Integer, numeroLote As String, protocolo As String) As String
             Return Ws().ConsultarLote(protocolo)

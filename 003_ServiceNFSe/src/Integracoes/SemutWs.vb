@@ -2,14 +2,12 @@ Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
 
 Namespace Integracoes
-    ''' <summary>Semut web service: ABRASF 1.00, asynchronous batch with situation query. The batch is the one the file-only Semut writes.</summary>
+    ''' <summary>
+    ''' Semut web service: ABRASF 1.00, asynchronous batch with situation query. The batch is the
+    ''' one the file-only Semut writes.
+    ''' </summary>
     Public Class SemutWs
-        Inherits ProvedorAbrasf(Of SemutWs)
-        Implements IPerfilAbrasf
-
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return New AbrasfWs("1.00")
-        End Function
+        Inherits ProvedorAbrasf(Of AbrasfV100)
 
         Public Shared Shadows Function GerarXml(notas As List(Of NotaDados)) As String
             Return Semut.GerarXml(notas)

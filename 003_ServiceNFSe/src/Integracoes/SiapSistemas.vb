@@ -4,12 +4,7 @@ Imports ServiceNFSe.Util
 Namespace Integracoes
     ''' <summary>Siap Sistemas: ABRASF 2.03, synchronous batch.</summary>
     Public Class SiapSistemas
-        Inherits ProvedorAbrasf(Of SiapSistemas)
-        Implements IPerfilAbrasf
-
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return New AbrasfWs("2.03", True)
-        End Function
+        Inherits ProvedorAbrasf(Of AbrasfV203Sincrono)
 
         Public Shared Shadows Function ConsultarLoteRps(numeroLote As String, protocolo As String, codEmpresa As Integer) As String
             Return Ws().ConsultarLote(protocolo)

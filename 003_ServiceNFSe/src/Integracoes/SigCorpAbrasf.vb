@@ -2,14 +2,12 @@ Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
 
 Namespace Integracoes
-    ''' <summary>SIGCORP in its ABRASF layout: 2.03, or 2.04 when the company's layout version (ParametrosNFSe.VersaoLayout) says so; synchronous batch.</summary>
+    ''' <summary>
+    ''' SIGCORP in its ABRASF layout: 2.03, or 2.04 when the company's layout version
+    ''' (ParametrosNFSe.VersaoLayout) says so; synchronous batch.
+    ''' </summary>
     Public Class SigCorpAbrasf
-        Inherits ProvedorAbrasf(Of SigCorpAbrasf)
-        Implements IPerfilAbrasf
-
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return New AbrasfWs(If(UtilizaLayout204(), "2.04", "2.03"), True)
-        End Function
+        Inherits ProvedorAbrasf(Of PerfilSigCorpAbrasf)
 
         Public Shared Function UtilizaLayout204() As Boolean
             Return Funcoes.dadosConfigurador.VersaoLayout = "2.04"
@@ -34,5 +32,14 @@ Namespace Integracoes
         Public Shared Function ProcessarResposta(servico As Enumeradores.Servicos, arquivoResposta As String, numeroRps As String, serieRps As String, numeroNfse As String) As DataTable
             Return Ws().Processar(servico, arquivoResposta, numeroRps, serieRps, numeroNfse)
         End Function
+    End Class
+
+    ''' <summary>The profile of SigCorpAbrasf.</summary>
+    Public Class PerfilSigCorpAbrasf
+        Inherits AbrasfWs
+
+        Public Sub New()
+            MyBase.New(If(SigCorpAbrasf.UtilizaLayout204(), "2.04", "2.03"), True)
+        End Sub
     End Class
 End Namespace

@@ -2,14 +2,12 @@ Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
 
 Namespace Integracoes
-    ''' <summary>SigISS web service: cancellation (with a free-text reason) and query by RPS in ABRASF 2.03, no client certificate.</summary>
+    ''' <summary>
+    ''' SigISS web service: cancellation (with a free-text reason) and query by RPS in ABRASF 2.03,
+    ''' no client certificate.
+    ''' </summary>
     Public Class SigIssWebWs
-        Inherits ProvedorAbrasf(Of SigIssWebWs)
-        Implements IPerfilAbrasf
-
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return New AbrasfWs("2.03", True)
-        End Function
+        Inherits ProvedorAbrasf(Of AbrasfV203Sincrono)
 
         ''' <summary>tipoDocumento is the kind of document cancelled; only NFE (an NFS-e) is cancelled here.</summary>
         Public Shared Shadows Function CancelarNfse(numeroNfse As String, tipoDocumento As String, motivo As String) As String

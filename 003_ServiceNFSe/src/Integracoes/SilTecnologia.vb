@@ -3,14 +3,13 @@ Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
 
 Namespace Integracoes
-    ''' <summary>SIL Tecnologia: ABRASF 1.00, or 2.03 (synchronous batch) when the company's layout version (ParametrosNFSe.VersaoLayout) is 2.03. The transmit call hands back the reply's error messages.</summary>
+    ''' <summary>
+    ''' SIL Tecnologia: ABRASF 1.00, or 2.03 (synchronous batch) when the company's layout version
+    ''' (ParametrosNFSe.VersaoLayout) is 2.03. The transmit call hands back the reply's error
+    ''' messages.
+    ''' </summary>
     Public Class SilTecnologia
-        Inherits ProvedorAbrasf(Of SilTecnologia)
-        Implements IPerfilAbrasf
-
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return If(UtilizaVersao203(), New AbrasfWs("2.03", True), New AbrasfWs("1.00"))
-        End Function
+        Inherits ProvedorAbrasf(Of PerfilSilTecnologia)
 
         Public Shared Function UtilizaVersao203() As Boolean
             Return Funcoes.dadosConfigurador.VersaoLayout = "2.03"
@@ -31,5 +30,14 @@ Namespace Integracoes
         Public Shared Shadows Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, mensagem As String, serieRps As String, numeroNfse As String, numeroRps As String) As DataTable
             Return Ws().Processar(servico, arquivoResposta, numeroRps, serieRps, numeroNfse)
         End Function
+    End Class
+
+    ''' <summary>The profile of SilTecnologia.</summary>
+    Public Class PerfilSilTecnologia
+        Inherits AbrasfWs
+
+        Public Sub New()
+            MyBase.New(If(SilTecnologia.UtilizaVersao203(), "2.03", "1.00"), SilTecnologia.UtilizaVersao203())
+        End Sub
     End Class
 End Namespace

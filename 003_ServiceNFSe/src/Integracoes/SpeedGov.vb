@@ -4,12 +4,7 @@ Imports ServiceNFSe.Util
 Namespace Integracoes
     ''' <summary>SpeedGov: ABRASF 1.00, asynchronous batch with situation query.</summary>
     Public Class SpeedGov
-        Inherits ProvedorAbrasf(Of SpeedGov)
-        Implements IPerfilAbrasf
-
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return New AbrasfWs("1.00")
-        End Function
+        Inherits ProvedorAbrasf(Of AbrasfV100)
 
         Public Shared Shadows Function ConsultarLoteRps(numeroLote As String, protocolo As String, codEmpresa As Integer) As String
             Return Ws().ConsultarLote(protocolo)

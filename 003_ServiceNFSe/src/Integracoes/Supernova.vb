@@ -2,14 +2,12 @@ Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
 
 Namespace Integracoes
-    ''' <summary>Supernova: ABRASF 2.02, asynchronous batch and substitution; the NFS-e is named with the municipality of the service.</summary>
+    ''' <summary>
+    ''' Supernova: ABRASF 2.02, asynchronous batch and substitution; the NFS-e is named with the
+    ''' municipality of the service.
+    ''' </summary>
     Public Class Supernova
-        Inherits ProvedorAbrasf(Of Supernova)
-        Implements IPerfilAbrasf
-
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return New AbrasfWs("2.02")
-        End Function
+        Inherits ProvedorAbrasf(Of AbrasfV202)
 
         Public Shared Shadows Function ConsultarLoteRps(numeroLote As String, protocolo As String, codEmpresa As Integer) As String
             Return Ws().ConsultarLote(protocolo)

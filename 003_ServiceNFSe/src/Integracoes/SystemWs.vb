@@ -2,14 +2,12 @@ Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
 
 Namespace Integracoes
-    ''' <summary>System: ABRASF 2.02, synchronous batch and substitution. The send reply is read as a synchronous one, whatever service the caller names.</summary>
+    ''' <summary>
+    ''' System: ABRASF 2.02, synchronous batch and substitution. The send reply is read as a
+    ''' synchronous one, whatever service the caller names.
+    ''' </summary>
     Public Class SystemWs
-        Inherits ProvedorAbrasf(Of SystemWs)
-        Implements IPerfilAbrasf
-
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return New AbrasfWs("2.02", True)
-        End Function
+        Inherits ProvedorAbrasf(Of AbrasfV202Sincrono)
 
         Public Shared Shadows Function ConsultarNfse(codEmpresa As Integer, numeroNfse As String) As String
             Return Ws().ConsultarNfse(numeroNfse)

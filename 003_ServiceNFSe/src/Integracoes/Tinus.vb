@@ -2,14 +2,12 @@ Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
 
 Namespace Integracoes
-    ''' <summary>Tinus: ABRASF 1.00, asynchronous batch with situation query; the same batch file serves the file-only TINUS_XML, and a substitution is a batch whose RPS names the one it replaces.</summary>
+    ''' <summary>
+    ''' Tinus: ABRASF 1.00, asynchronous batch with situation query; the same batch file serves the
+    ''' file-only TINUS_XML, and a substitution is a batch whose RPS names the one it replaces.
+    ''' </summary>
     Public Class Tinus
-        Inherits ProvedorAbrasf(Of Tinus)
-        Implements IPerfilAbrasf
-
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return New AbrasfWs("1.00")
-        End Function
+        Inherits ProvedorAbrasf(Of AbrasfV100)
 
         Public Shared Shadows Function GerarXml(notas As List(Of NotaDados), somenteArquivo As Boolean, rpsSubstituido As String, numeroRps As String) As String
             Return Ws().GerarLote(notas, rpsSubstituido, numeroRps)

@@ -2,14 +2,12 @@ Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
 
 Namespace Integracoes
-    ''' <summary>WebISS: ABRASF 1.00 with situation query, or 2.02 (synchronous batch, substitution) when the company's layout version (ParametrosNFSe.VersaoLayout) is 2.02.</summary>
+    ''' <summary>
+    ''' WebISS: ABRASF 1.00 with situation query, or 2.02 (synchronous batch, substitution) when the
+    ''' company's layout version (ParametrosNFSe.VersaoLayout) is 2.02.
+    ''' </summary>
     Public Class WebIssWs
-        Inherits ProvedorAbrasf(Of WebIssWs)
-        Implements IPerfilAbrasf
-
-        Public Function Perfil() As AbrasfWs Implements IPerfilAbrasf.Perfil
-            Return If(UtilizaLayoutV202(), New AbrasfWs("2.02", True), New AbrasfWs("1.00"))
-        End Function
+        Inherits ProvedorAbrasf(Of PerfilWebIssWs)
 
         Public Shared Function UtilizaLayoutV202() As Boolean
             Return Funcoes.dadosConfigurador.VersaoLayout = "2.02"
@@ -34,5 +32,14 @@ Namespace Integracoes
         Public Shared Function SubstituirNfse202(notas As List(Of NotaDados), rpsSubstituido As String, nfseSubstituida As String, numeroRps As String, codigoCancelamento As String) As String
             Return Ws().Substituir(notas, rpsSubstituido, nfseSubstituida, codigoCancelamento)
         End Function
+    End Class
+
+    ''' <summary>The profile of WebIssWs.</summary>
+    Public Class PerfilWebIssWs
+        Inherits AbrasfWs
+
+        Public Sub New()
+            MyBase.New(If(WebIssWs.UtilizaLayoutV202(), "2.02", "1.00"), WebIssWs.UtilizaLayoutV202())
+        End Sub
     End Class
 End Namespace

@@ -48,6 +48,16 @@ Namespace Integracoes
             End Get
         End Property
 
+        ''' <summary>
+        ''' The service as this profile carries it out: a batch is sent the way the profile sends
+        ''' batches, whichever of the two the caller names, and a 1.00 substitution is a batch.
+        ''' </summary>
+        Private Function ServicoDoPerfil(servico As Enumeradores.Servicos) As Enumeradores.Servicos
+            If servico = Enumeradores.Servicos.EnviarLoteRps OrElse servico = Enumeradores.Servicos.EnviarLoteRpsSincrono OrElse
+               (V1 AndAlso servico = Enumeradores.Servicos.SubstituirNfse) Then Return ServicoEnvio
+            Return servico
+        End Function
+
 #Region " Requests "
 
         ''' <summary>
@@ -208,6 +218,7 @@ Namespace Integracoes
         ''' escaped text is saved as the document it holds. Returns False when nothing came back.
         ''' </summary>
         Public Function Transmitir(servico As Enumeradores.Servicos, path As String, certificado As X509Certificate2, Optional exibirMensagem As Boolean = True) As Boolean
+            servico = ServicoDoPerfil(servico)
             Dim resposta As String = String.Empty
             Dim pathRetorno = Funcoes.PATH_Respostas & IO.Path.GetFileName(path)
             Funcoes.PATHTEMP_Resposta = pathRetorno
@@ -253,6 +264,7 @@ Namespace Integracoes
         End Sub
 
         Public Function Processar(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional serieRps As String = "", Optional numeroNfse As String = "") As DataTable
+            servico = ServicoDoPerfil(servico)
             If V1 Then Return PadraoAbrasf.ProcessarRespostaV100(servico, arquivoResposta, numeroRps, serieRps, numeroNfse)
             Return PadraoAbrasf.ProcessarRespostasV200(servico, arquivoResposta, numeroRps, serieRps, numeroNfse)
         End Function

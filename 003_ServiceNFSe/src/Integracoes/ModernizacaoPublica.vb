@@ -1,13 +1,15 @@
 Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>Modernização Pública: ABRASF 2.02, synchronous batch.</summary>
     Public Class ModernizacaoPublica
-        Inherits ProvedorAbrasf(Of AbrasfV202Sincrono)
+        Inherits AbrasfWs(Of ModernizacaoPublica)
 
-        Public Shared Function CancelarNfseEnvio(codEmpresa As Integer, numeroNfse As String, codigoCancelamento As String) As String
-            Return Ws().Cancelar(numeroNfse, codigoCancelamento)
-        End Function
+        Public Sub New()
+            Versao = "2.02"
+            EnvioSincrono = True
+        End Sub
     End Class
 End Namespace

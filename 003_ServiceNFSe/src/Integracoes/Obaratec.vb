@@ -1,18 +1,20 @@
 Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>Obaratec: ABRASF 2.04, synchronous batch.</summary>
     Public Class Obaratec
-        Inherits ProvedorAbrasf(Of AbrasfV204Sincrono)
+        Inherits AbrasfWs(Of Obaratec)
 
-        Public Shared Overloads Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, codigoCancelamento As String, serie As String) As String
-            Return Ws().Cancelar(numeroNfse, codigoCancelamento)
-        End Function
+        Public Sub New()
+            Versao = "2.04"
+            EnvioSincrono = True
+        End Sub
 
         ''' <summary>The cancellation passes the NFS-e number first and the RPS second.</summary>
-        Public Shared Function ProcessarResposta(servico As Enumeradores.Servicos, arquivoResposta As String, numeroNfse As String, numeroRps As String) As DataTable
-            Return Ws().Processar(servico, arquivoResposta, numeroRps, "", numeroNfse)
+        Public Shared Shadows Function ProcessarResposta(servico As Enumeradores.Servicos, arquivoResposta As String, numeroNfse As String, numeroRps As String) As DataTable
+            Return AbrasfWs(Of Obaratec).ProcessarRespostas(servico, arquivoResposta, numeroRps, "", numeroNfse)
         End Function
     End Class
 End Namespace

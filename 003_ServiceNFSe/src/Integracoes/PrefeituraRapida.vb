@@ -1,5 +1,6 @@
 Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>
@@ -7,20 +8,25 @@ Namespace Integracoes
     ''' gets the file alone, so the service is read from the request's root element.
     ''' </summary>
     Public Class PrefeituraRapida
-        Inherits ProvedorAbrasf(Of AbrasfV203Sincrono)
+        Inherits AbrasfWs(Of PrefeituraRapida)
+
+        Public Sub New()
+            Versao = "2.03"
+            EnvioSincrono = True
+        End Sub
 
         Public Shared Shadows Function CancelarNfse(numeroNfse As String, codigoCancelamento As String) As String
-            Return Ws().Cancelar(numeroNfse, codigoCancelamento)
+            Return AbrasfWs(Of PrefeituraRapida).CancelarNfse(vCODEMPRESA, numeroNfse, codigoCancelamento)
         End Function
 
         Public Shared Function TransmitirServico(path As String) As Boolean
-            Dim doc As New Xml.XmlDocument
-            doc.Load(path)
-            Return Ws().Transmitir(If(doc.DocumentElement.LocalName = "CancelarNfseEnvio", Enumeradores.Servicos.CancelarNfse, Ws().ServicoEnvio), path, Nothing)
+            Dim xml As New Xml.XmlDocument
+            xml.Load(path)
+            Return TransmitirServicos(If(xml.DocumentElement.LocalName = "CancelarNfseEnvio", Enumeradores.Servicos.CancelarNfse, Enumeradores.Servicos.EnviarLoteRpsSincrono), path)
         End Function
 
-        Public Shared Function ProcessarResposta(servico As Enumeradores.Servicos, arquivoResposta As String, numeroRps As String, numeroNfse As String) As DataTable
-            Return Ws().Processar(servico, arquivoResposta, numeroRps, "", numeroNfse)
+        Public Shared Shadows Function ProcessarResposta(servico As Enumeradores.Servicos, arquivoResposta As String, numeroRps As String, numeroNfse As String) As DataTable
+            Return AbrasfWs(Of PrefeituraRapida).ProcessarRespostas(servico, arquivoResposta, numeroRps, "", numeroNfse)
         End Function
     End Class
 End Namespace

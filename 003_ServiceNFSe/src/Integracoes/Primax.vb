@@ -1,5 +1,6 @@
 Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>
@@ -7,16 +8,21 @@ Namespace Integracoes
     ''' by RPS, with a free-text reason; the NFS-e number comes from the RPS row.
     ''' </summary>
     Public Class Primax
-        Inherits ProvedorAbrasf(Of AbrasfV204Sincrono)
+        Inherits AbrasfWs(Of Primax)
+
+        Public Sub New()
+            Versao = "2.04"
+            EnvioSincrono = True
+        End Sub
 
         Public Shared Shadows Function CancelarNfse(numeroRps As String, codEmpresa As Integer, motivoCancelamento As String) As String
             Dim numeroNfse As String
-            Using comm As New SqlClient.SqlCommand("SELECT TOP 1 NumeroNFSe FROM RPS WHERE NumeroRPS=@NumeroRps AND CodEmpresa=@CodEmpresa ORDER BY DataEmissaoNFSe DESC", Funcoes.strConn1)
+            Using comm As New SqlClient.SqlCommand("SELECT TOP 1 NumeroNFSe FROM RPS WHERE NumeroRPS=@NumeroRps AND CodEmpresa=@CodEmpresa ORDER BY DataEmissaoNFSe DESC", strConn1)
                 comm.Parameters.AddWithValue("@NumeroRps", numeroRps)
                 comm.Parameters.AddWithValue("@CodEmpresa", codEmpresa)
                 numeroNfse = Convert.ToString(comm.ExecuteScalar())
             End Using
-            Return Ws().Cancelar(numeroNfse, "1", "", motivoCancelamento)
+            Return CancelamentoAbrasf.Ajustar(AbrasfWs(Of Primax).CancelarNfse(codEmpresa, numeroNfse, "1"), "", motivoCancelamento)
         End Function
     End Class
 End Namespace

@@ -1,21 +1,28 @@
 Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>
     ''' Rio de Janeiro (Nota Carioca): ABRASF 1.00 under the city's SOAP namespace, asynchronous
-    ''' batch.
+    ''' batch with situation query.
     ''' </summary>
     Public Class RioDeJaneiro
-        Inherits ProvedorAbrasf(Of PerfilRioDeJaneiro)
-    End Class
-
-    ''' <summary>The profile of RioDeJaneiro.</summary>
-    Public Class PerfilRioDeJaneiro
-        Inherits AbrasfWs
+        Inherits AbrasfWs(Of RioDeJaneiro)
 
         Public Sub New()
-            MyBase.New("1.00", False, "http://notacarioca.rio.gov.br/", "http://notacarioca.rio.gov.br/{0}")
+            Versao = "1.00"
+            NamespaceServico = "http://notacarioca.rio.gov.br/"
+            AcaoSoap = "http://notacarioca.rio.gov.br/{0}"
         End Sub
+
+        Public Shared Shadows Function ConsultarSituacaoLoteRps(codEmpresa As Integer, protocolo As String, numeroLote As String) As String
+            Return AbrasfWs(Of RioDeJaneiro).ConsultarSituacaoLoteRps(codEmpresa, numeroLote, protocolo)
+        End Function
+
+        ''' <summary>No reason is asked for: code 1 (error in the issue) is sent.</summary>
+        Public Shared Shadows Function CancelarNfse(numeroNfse As String, codEmpresa As Integer) As String
+            Return AbrasfWs(Of RioDeJaneiro).CancelarNfse(codEmpresa, numeroNfse, "1")
+        End Function
     End Class
 End Namespace

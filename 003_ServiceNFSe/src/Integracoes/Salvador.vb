@@ -1,13 +1,14 @@
 Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>Salvador: ABRASF 1.00, asynchronous batch with situation query.</summary>
     Public Class Salvador
-        Inherits ProvedorAbrasf(Of AbrasfV100)
+        Inherits AbrasfWs(Of Salvador)
 
-        Public Shared Shadows Function ConsultarSituacaoLoteRps(codEmpresa As Integer, numeroLote As String, protocolo As String) As String
-            Return Ws().ConsultarSituacao(protocolo)
-        End Function
+        Public Sub New()
+            Versao = "1.00"
+        End Sub
     End Class
 End Namespace

@@ -1,5 +1,6 @@
 Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>
@@ -7,14 +8,10 @@ Namespace Integracoes
     ''' names the one it replaces.
     ''' </summary>
     Public Class SaoJoseDosPinhais
-        Inherits ProvedorAbrasf(Of AbrasfV100)
+        Inherits AbrasfWs(Of SaoJoseDosPinhais)
 
-        Public Shared Shadows Function GerarXml(notas As List(Of NotaDados), Optional rpsSubstituido As String = "", Optional numeroRps As String = "") As String
-            Return Ws().GerarLote(notas, rpsSubstituido, numeroRps)
-        End Function
-
-        Public Shared Shadows Function ConsultarSituacaoLoteRps(codEmpresa As Integer, protocolo As String, numeroLote As String, Optional exibirMensagem As Boolean = True) As String
-            Return Ws().ConsultarSituacao(protocolo)
-        End Function
+        Public Sub New()
+            Versao = "1.00"
+        End Sub
     End Class
 End Namespace

@@ -17,10 +17,6 @@ Namespace Integracoes
     Public Class SaoPauloWs
         Private Const NamespaceNfe As String = "http://www.prefeitura.sp.gov.br/nfe"
 
-        Private Shared ReadOnly Ws As New AbrasfWs("1", False, NamespaceNfe, NamespaceNfe & "/ws/{0}") With {
-            .Corpo = "<{0}Request xmlns=""{1}""><VersaoSchema>1</VersaoSchema><MensagemXML><![CDATA[{3}]]></MensagemXML></{0}Request>",
-            .Metodo = AddressOf Metodo}
-
         Private Shared Function Metodo(servico As Enumeradores.Servicos) As String
             Select Case servico
                 Case Enumeradores.Servicos.ConsultarLoteRps : Return "ConsultaLote"
@@ -192,13 +188,15 @@ Namespace Integracoes
 
 #Region " Transmissão e retorno "
 
-        Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, path As String, certificado As X509Certificate2) As Boolean
-            Return Ws.Transmitir(servico, path, certificado)
-        End Function
-
-        Private Shared Function Texto(no As XmlNode, nome As String) As String
-            Dim achado = no.SelectSingleNode(".//*[local-name()='" & nome & "']")
-            Return If(achado Is Nothing, String.Empty, achado.InnerText)
+        ''' <summary>
+        ''' Sends the request as MensagemXML (schema version 1) to the operation of the service; the
+        ''' reply (RetornoXML) is saved under PATH_Respostas, where PATHTEMP_Resposta points.
+        ''' </summary>
+        Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, path As String, certificado As X509Certificate2, Optional vMensagem As Boolean = True) As Boolean
+            PATHTEMP_Resposta = PATH_Respostas & IO.Path.GetFileName(path)
+            Return RespostaNfse.EnviarSoap(servico, path, certificado, vMensagem,
+                                           Function(xml) $"<{Metodo(servico)}Request xmlns=""{NamespaceNfe}""><VersaoSchema>1</VersaoSchema><MensagemXML><![CDATA[{xml.DocumentElement.OuterXml}]]></MensagemXML></{Metodo(servico)}Request>",
+                                           Function() $"{NamespaceNfe}/ws/{Metodo(servico)}")
         End Function
 
         ''' <summary>
@@ -213,17 +211,17 @@ Namespace Integracoes
                 ChaveRps(Campo(doc.DocumentElement, "Detalhe"), nota.SerieRps, nota.NumeroRps)
             Next
             Dim path = Salvar(doc, Funcoes.RetornaPathPorServico(Enumeradores.Servicos.ConsultarNfsePorRps, False, Funcoes.vNUMEROLOTE, Funcoes.vNOTAi, Funcoes.vNOTAf, Funcoes.vSERIE, Funcoes.vCODEMPRESA, "", False))
-            If Not Ws.Transmitir(Enumeradores.Servicos.ConsultarNfsePorRps, path, certificado, False) Then Return existentes
+            If Not TransmitirServicos(Enumeradores.Servicos.ConsultarNfsePorRps, path, certificado, False) Then Return existentes
             Dim retorno As New XmlDocument
             retorno.Load(Funcoes.PATHTEMP_Resposta)
-            For Each nfe As XmlNode In retorno.SelectNodes("//*[local-name()='NFe']")
+            For Each nfe As XmlNode In RespostaNfse.Elementos(retorno, "NFe")
                 Dim emissao As Date = Date.Now
-                Date.TryParse(Texto(nfe, "DataEmissaoNFe"), emissao)
+                Date.TryParse(RespostaNfse.Campo(nfe, "DataEmissaoNFe"), emissao)
                 existentes.Add(New DadosNFSe With {
-                    .NumeroRps = Val(Texto(nfe, "NumeroRPS")), .SerieRps = Texto(nfe, "SerieRPS"), .NumeroLote = Val(Funcoes.vNUMEROLOTE),
-                    .NumeroNFSe = Texto(nfe, "NumeroNFe"), .CodigoVerificacao = Texto(nfe, "CodigoVerificacao"),
-                    .DataEmissaoNFSe = emissao, .Competencia = emissao.ToString("MM-yyyy"), .IssRetido = Texto(nfe, "ISSRetido") = "true",
-                    .ValorIss = Val(Texto(nfe, "ValorISS")), .UrlNFSe = Url(Texto(nfe, "NumeroNFe"), Texto(nfe, "CodigoVerificacao")), .PathXmlNfse = Funcoes.PATHTEMP_Resposta})
+                    .NumeroRps = Val(RespostaNfse.Campo(nfe, "NumeroRPS")), .SerieRps = RespostaNfse.Campo(nfe, "SerieRPS"), .NumeroLote = Val(Funcoes.vNUMEROLOTE),
+                    .NumeroNFSe = RespostaNfse.Campo(nfe, "NumeroNFe"), .CodigoVerificacao = RespostaNfse.Campo(nfe, "CodigoVerificacao"),
+                    .DataEmissaoNFSe = emissao, .Competencia = emissao.ToString("MM-yyyy"), .IssRetido = RespostaNfse.Campo(nfe, "ISSRetido") = "true",
+                    .ValorIss = Val(RespostaNfse.Campo(nfe, "ValorISS")), .UrlNFSe = Url(RespostaNfse.Campo(nfe, "NumeroNFe"), RespostaNfse.Campo(nfe, "CodigoVerificacao")), .PathXmlNfse = Funcoes.PATHTEMP_Resposta})
             Next
             Return existentes
         End Function
@@ -242,13 +240,13 @@ Namespace Integracoes
             Try
                 Dim retorno As New XmlDocument
                 retorno.Load(arquivoResposta)
-                Dim erros = retorno.SelectNodes("//*[local-name()='Erro']")
+                Dim erros = RespostaNfse.Elementos(retorno, "Erro")
                 If erros.Count > 0 Then
                     For Each coluna In {"NumeroLote", "Situacao", "Codigo", "Mensagem"}
                         tabela.Columns.Add(coluna)
                     Next
                     For Each erro As XmlNode In erros
-                        tabela.Rows.Add(Funcoes.vNUMEROLOTE, "Processado com Erro", Texto(erro, "Codigo"), Texto(erro, "Descricao"))
+                        tabela.Rows.Add(Funcoes.vNUMEROLOTE, "Processado com Erro", RespostaNfse.Campo(erro, "Codigo"), RespostaNfse.Campo(erro, "Descricao"))
                     Next
                     If servico <> Enumeradores.Servicos.CancelarNfse Then Funcoes.UPDATE_EnviosLoteRps(Funcoes.vNUMEROLOTE, Date.Now, Funcoes.vPROTOCOLO, "Processado com Erro", String.Join("; ", tabela.Rows.Cast(Of DataRow).Select(Function(r) r("Mensagem"))), False)
                     Return tabela
@@ -270,12 +268,12 @@ Namespace Integracoes
                 Next
                 For Each nota As XmlNode In notas
                     Dim emissao As Date = Date.Now
-                    Date.TryParse(Texto(nota, "DataEmissaoNFe"), emissao)
-                    Dim numero = Texto(nota, "NumeroNFe")
-                    Dim codigo = Texto(nota, "CodigoVerificacao")
-                    Dim serie = If(String.IsNullOrWhiteSpace(Texto(nota, "SerieRPS")), Funcoes.vSERIE, Texto(nota, "SerieRPS"))
-                    tabela.Rows.Add(Funcoes.vNUMEROLOTE, "NFS-e Gerada", numero, codigo, serie, Texto(nota, "NumeroRPS"), emissao, Texto(nota, "ValorISS"), Url(numero, codigo))
-                    Funcoes.UPDATE_RPS(numero, codigo, Url(numero, codigo), emissao, emissao.ToString("MM-yyyy"), Texto(nota, "NumeroRPS"), serie)
+                    Date.TryParse(RespostaNfse.Campo(nota, "DataEmissaoNFe"), emissao)
+                    Dim numero = RespostaNfse.Campo(nota, "NumeroNFe")
+                    Dim codigo = RespostaNfse.Campo(nota, "CodigoVerificacao")
+                    Dim serie = If(String.IsNullOrWhiteSpace(RespostaNfse.Campo(nota, "SerieRPS")), Funcoes.vSERIE, RespostaNfse.Campo(nota, "SerieRPS"))
+                    tabela.Rows.Add(Funcoes.vNUMEROLOTE, "NFS-e Gerada", numero, codigo, serie, RespostaNfse.Campo(nota, "NumeroRPS"), emissao, RespostaNfse.Campo(nota, "ValorISS"), Url(numero, codigo))
+                    Funcoes.UPDATE_RPS(numero, codigo, Url(numero, codigo), emissao, emissao.ToString("MM-yyyy"), RespostaNfse.Campo(nota, "NumeroRPS"), serie)
                 Next
                 Funcoes.UPDATE_EnviosLoteRps(Funcoes.vNUMEROLOTE, Date.Now, Funcoes.vPROTOCOLO, "NFS-e Gerada", String.Empty, servico <> Enumeradores.Servicos.EnviarLoteRps)
             Catch ex As Exception

@@ -1,20 +1,29 @@
 Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>
-    ''' Semut web service: ABRASF 1.00, asynchronous batch with situation query. The batch is the
+    ''' Semut web service: ABRASF 1.00, asynchronous batch with situation query; the batch is the
     ''' one the file-only Semut writes.
     ''' </summary>
     Public Class SemutWs
-        Inherits ProvedorAbrasf(Of AbrasfV100)
+        Inherits AbrasfWs(Of SemutWs)
 
-        Public Shared Shadows Function GerarXml(notas As List(Of NotaDados)) As String
-            Return Semut.GerarXml(notas)
+        Public Sub New()
+            Versao = "1.00"
+        End Sub
+
+        Public Shared Shadows Function GerarXml(listaNotas As List(Of NotaDados)) As String
+            Return Semut.GerarXml(listaNotas)
         End Function
 
-        Public Shared Overloads Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, codigoCancelamento As String, codigoIbge As String) As String
-            Return Ws().Cancelar(numeroNfse, codigoCancelamento, codigoIbge)
+        Public Shared Shadows Function ConsultarSituacaoLoteRps(codEmpresa As Integer, protocolo As String, numeroLote As String) As String
+            Return AbrasfWs(Of SemutWs).ConsultarSituacaoLoteRps(codEmpresa, numeroLote, protocolo)
+        End Function
+
+        Public Shared Shadows Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, codigoCancelamento As String, codigoIbge As String) As String
+            Return CancelamentoAbrasf.Ajustar(AbrasfWs(Of SemutWs).CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento), codigoIbge, "")
         End Function
     End Class
 End Namespace

@@ -1,5 +1,6 @@
 Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>
@@ -7,19 +8,24 @@ Namespace Integracoes
     ''' no client certificate.
     ''' </summary>
     Public Class SigIssWebWs
-        Inherits ProvedorAbrasf(Of AbrasfV203Sincrono)
+        Inherits AbrasfWs(Of SigIssWebWs)
+
+        Public Sub New()
+            Versao = "2.03"
+            EnvioSincrono = True
+        End Sub
 
         ''' <summary>tipoDocumento is the kind of document cancelled; only NFE (an NFS-e) is cancelled here.</summary>
         Public Shared Shadows Function CancelarNfse(numeroNfse As String, tipoDocumento As String, motivo As String) As String
-            Return Ws().Cancelar(numeroNfse, "1", "", motivo)
+            Return CancelamentoAbrasf.Ajustar(AbrasfWs(Of SigIssWebWs).CancelarNfse(vCODEMPRESA, numeroNfse, "1"), "", motivo)
         End Function
 
         Public Shared Shadows Function ConsultarNfsePorRps(numeroRps As String, serie As String, numeroLote As String) As String
-            Return Ws().ConsultarPorRps(numeroRps, serie)
+            Return AbrasfWs(Of SigIssWebWs).ConsultarNfsePorRps(vCODEMPRESA, numeroRps, serie, numeroLote)
         End Function
 
         Public Shared Shadows Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, numeroRps As String, numeroNfse As String) As DataTable
-            Return Ws().Processar(servico, arquivoResposta, numeroRps, "", numeroNfse)
+            Return AbrasfWs(Of SigIssWebWs).ProcessarRespostas(servico, arquivoResposta, numeroRps, "", numeroNfse)
         End Function
     End Class
 End Namespace

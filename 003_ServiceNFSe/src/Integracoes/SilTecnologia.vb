@@ -1,43 +1,48 @@
 Imports System.Security.Cryptography.X509Certificates
 Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>
-    ''' SIL Tecnologia: ABRASF 1.00, or 2.03 (synchronous batch) when the company's layout version
-    ''' (ParametrosNFSe.VersaoLayout) is 2.03. The transmit call hands back the reply's error
-    ''' messages.
+    ''' SIL Tecnologia: ABRASF 1.00, or 2.03 with a synchronous batch when the company's layout
+    ''' version says so. The transmit call hands back the reply's error messages.
     ''' </summary>
     Public Class SilTecnologia
-        Inherits ProvedorAbrasf(Of PerfilSilTecnologia)
+        Inherits AbrasfWs(Of SilTecnologia)
 
+        Public Sub New()
+
+        End Sub
+
+        ''' <summary>Layout 2.03 when the company's layout version (ParametrosNFSe.VersaoLayout) says so.</summary>
         Public Shared Function UtilizaVersao203() As Boolean
-            Return Funcoes.dadosConfigurador.VersaoLayout = "2.03"
+            Return dadosConfigurador IsNot Nothing AndAlso dadosConfigurador.VersaoLayout = "2.03"
+        End Function
+
+        Protected Overrides Function VersaoAtual() As String
+            Return If(UtilizaVersao203(), "2.03", "1.00")
+        End Function
+
+        Protected Overrides Function Sincrono() As Boolean
+            Return UtilizaVersao203()
         End Function
 
         ''' <summary>mensagem receives the reply's Mensagem texts, or why nothing came back.</summary>
         Public Shared Shadows Function TransmitirServicos(servico As Enumeradores.Servicos, path As String, certificado As X509Certificate2, ByRef mensagem As String, protocolo As String, numeroLote As String) As Boolean
-            If Not Ws().Transmitir(servico, path, certificado, False) Then
+            If Not AbrasfWs(Of SilTecnologia).TransmitirServicos(servico, path, certificado, False) Then
                 mensagem = "Não houve resposta do web service."
                 Return False
             End If
-            Dim doc As New Xml.XmlDocument
-            doc.Load(Funcoes.PATHTEMP_Resposta)
-            mensagem = String.Join("; ", doc.GetElementsByTagName("Mensagem").Cast(Of Xml.XmlNode).Select(Function(x) x.InnerText))
+            Dim xml As New Xml.XmlDocument
+            xml.Load(PATH_Respostas & IO.Path.GetFileName(path))
+            mensagem = String.Join("; ", RespostaNfse.Elementos(xml, "Mensagem").Cast(Of Xml.XmlNode).Select(Function(x) x.InnerText))
             Return True
         End Function
 
         Public Shared Shadows Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, mensagem As String, serieRps As String, numeroNfse As String, numeroRps As String) As DataTable
-            Return Ws().Processar(servico, arquivoResposta, numeroRps, serieRps, numeroNfse)
+            If servico = Enumeradores.Servicos.EnviarLoteRps AndAlso UtilizaVersao203() Then servico = Enumeradores.Servicos.EnviarLoteRpsSincrono
+            Return AbrasfWs(Of SilTecnologia).ProcessarRespostas(servico, arquivoResposta, numeroRps, serieRps, numeroNfse)
         End Function
-    End Class
-
-    ''' <summary>The profile of SilTecnologia.</summary>
-    Public Class PerfilSilTecnologia
-        Inherits AbrasfWs
-
-        Public Sub New()
-            MyBase.New(If(SilTecnologia.UtilizaVersao203(), "2.03", "1.00"), SilTecnologia.UtilizaVersao203())
-        End Sub
     End Class
 End Namespace

@@ -1,38 +1,39 @@
 Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>
-    ''' SimplISS: ABRASF 1.00 with situation query, or 2.03 when the company's layout version
-    ''' (ParametrosNFSe.VersaoLayout) is 2.03; asynchronous batch.
+    ''' SimplISS: ABRASF 1.00 with situation query, or 2.03 when the company's layout version says
+    ''' so; asynchronous batch.
     ''' </summary>
     Public Class SimplIss
-        Inherits ProvedorAbrasf(Of PerfilSimplIss)
+        Inherits AbrasfWs(Of SimplIss)
 
+        Public Sub New()
+
+        End Sub
+
+        ''' <summary>Layout 2.03 when the company's layout version (ParametrosNFSe.VersaoLayout) says so.</summary>
         Public Shared Function UtilizaLayoutV203() As Boolean
-            Return Funcoes.dadosConfigurador.VersaoLayout = "2.03"
+            Return dadosConfigurador IsNot Nothing AndAlso dadosConfigurador.VersaoLayout = "2.03"
+        End Function
+
+        Protected Overrides Function VersaoAtual() As String
+            Return If(UtilizaLayoutV203(), "2.03", "1.00")
         End Function
 
         Public Shared Shadows Function ConsultarLoteRps(codEmpresa As Integer, numeroLote As String, protocolo As String) As String
-            Return Ws().ConsultarLote(protocolo)
+            Return AbrasfWs(Of SimplIss).ConsultarLoteRps(codEmpresa, protocolo, numeroLote)
         End Function
 
-        Public Shared Shadows Function ConsultarSituacaoLoteRps(codEmpresa As Integer, numeroLote As String, protocolo As String) As String
-            Return Ws().ConsultarSituacao(protocolo)
+        Public Shared Shadows Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, codigoCancelamento As String) As String
+            Return AbrasfWs(Of SimplIss).CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento)
         End Function
 
         ''' <summary>The cancellation passes the RPS series before the RPS number.</summary>
         Public Shared Shadows Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, serieRps As String, numeroRps As String, numeroNfse As String) As DataTable
-            Return Ws().Processar(servico, arquivoResposta, numeroRps, serieRps, numeroNfse)
+            Return AbrasfWs(Of SimplIss).ProcessarRespostas(servico, arquivoResposta, numeroRps, serieRps, numeroNfse)
         End Function
-    End Class
-
-    ''' <summary>The profile of SimplIss.</summary>
-    Public Class PerfilSimplIss
-        Inherits AbrasfWs
-
-        Public Sub New()
-            MyBase.New(If(SimplIss.UtilizaLayoutV203(), "2.03", "1.00"))
-        End Sub
     End Class
 End Namespace

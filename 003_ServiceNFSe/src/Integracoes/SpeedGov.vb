@@ -1,21 +1,22 @@
 Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>SpeedGov: ABRASF 1.00, asynchronous batch with situation query.</summary>
     Public Class SpeedGov
-        Inherits ProvedorAbrasf(Of AbrasfV100)
+        Inherits AbrasfWs(Of SpeedGov)
+
+        Public Sub New()
+            Versao = "1.00"
+        End Sub
 
         Public Shared Shadows Function ConsultarLoteRps(numeroLote As String, protocolo As String, codEmpresa As Integer) As String
-            Return Ws().ConsultarLote(protocolo)
+            Return AbrasfWs(Of SpeedGov).ConsultarLoteRps(codEmpresa, protocolo, numeroLote)
         End Function
 
-        Public Shared Shadows Function ConsultarSituacaoLoteRps(codEmpresa As Integer, numeroLote As String, protocolo As String) As String
-            Return Ws().ConsultarSituacao(protocolo)
-        End Function
-
-        Public Shared Shadows Function ConsultarNfse(codEmpresa As Integer, dataInicial As String, dataFinal As String, cnpjPrestador As String, numeroLote As String, serie As String, numeroNfse As String) As String
-            Return Ws().ConsultarNfse(numeroNfse, dataInicial, dataFinal)
+        Public Shared Shadows Function ConsultarNfse(codEmpresa As Integer, dataInicial As String, dataFinal As String, cpfCnpjPrestador As String, numeroLote As String, serie As String, numeroNfse As String) As String
+            Return AbrasfWs(Of SpeedGov).ConsultarNfse(codEmpresa, dataInicial, dataFinal, cpfCnpjPrestador, numeroNfse)
         End Function
     End Class
 End Namespace

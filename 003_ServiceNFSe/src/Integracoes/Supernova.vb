@@ -1,5 +1,6 @@
 Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>
@@ -7,18 +8,22 @@ Namespace Integracoes
     ''' municipality of the service.
     ''' </summary>
     Public Class Supernova
-        Inherits ProvedorAbrasf(Of AbrasfV202)
+        Inherits AbrasfWs(Of Supernova)
+
+        Public Sub New()
+            Versao = "2.02"
+        End Sub
 
         Public Shared Shadows Function ConsultarLoteRps(numeroLote As String, protocolo As String, codEmpresa As Integer) As String
-            Return Ws().ConsultarLote(protocolo)
+            Return AbrasfWs(Of Supernova).ConsultarLoteRps(codEmpresa, protocolo, numeroLote)
         End Function
 
-        Public Shared Overloads Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, codigoCancelamento As String, codigoIbge As String) As String
-            Return Ws().Cancelar(numeroNfse, codigoCancelamento, codigoIbge)
+        Public Shared Shadows Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, codigoCancelamento As String, codigoIbge As String) As String
+            Return CancelamentoAbrasf.Ajustar(AbrasfWs(Of Supernova).CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento), codigoIbge, "")
         End Function
 
-        Public Shared Function SubstituirNfse(notas As List(Of NotaDados), rpsSubstituido As String, nfseSubstituida As String, numeroRps As String, codigoCancelamento As String, codigoIbge As String) As String
-            Return Ws().Substituir(notas, rpsSubstituido, nfseSubstituida, codigoCancelamento, codigoIbge)
+        Public Shared Shadows Function SubstituirNfse(listaNotas As List(Of NotaDados), rpsSubstituido As String, numeroNfse As String, rpsSubstituto As String, codigoCancelamento As String, codigoIbge As String) As String
+            Return CancelamentoAbrasf.Ajustar(AbrasfWs(Of Supernova).SubstituirNfse(listaNotas, numeroNfse, codigoCancelamento, rpsSubstituido, rpsSubstituto, vSERIE, vCODEMPRESA), codigoIbge, "")
         End Function
     End Class
 End Namespace

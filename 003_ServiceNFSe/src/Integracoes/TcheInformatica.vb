@@ -1,13 +1,15 @@
 Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>Tchê Informática: ABRASF 2.04, synchronous batch.</summary>
     Public Class TcheInformatica
-        Inherits ProvedorAbrasf(Of AbrasfV204Sincrono)
+        Inherits AbrasfWs(Of TcheInformatica)
 
-        Public Shared Shadows Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, numeroRps As String, serieRps As String, numeroNfse As String, chaveAcesso As String) As DataTable
-            Return Ws().Processar(servico, arquivoResposta, numeroRps, serieRps, numeroNfse)
-        End Function
+        Public Sub New()
+            Versao = "2.04"
+            EnvioSincrono = True
+        End Sub
     End Class
 End Namespace

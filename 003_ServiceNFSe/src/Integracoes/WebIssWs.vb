@@ -1,16 +1,22 @@
 Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>
-    ''' WebISS: ABRASF 1.00 with situation query, or 2.02 (synchronous batch, substitution) when the
-    ''' company's layout version (ParametrosNFSe.VersaoLayout) is 2.02.
+    ''' WebISS: ABRASF 1.00 with situation query, or 2.02 with a synchronous batch and substitution
+    ''' when the company's layout version says so.
     ''' </summary>
     Public Class WebIssWs
-        Inherits ProvedorAbrasf(Of PerfilWebIssWs)
+        Inherits AbrasfWs(Of WebIssWs)
 
+        Public Sub New()
+
+        End Sub
+
+        ''' <summary>Layout 2.02 when the company's layout version (ParametrosNFSe.VersaoLayout) says so.</summary>
         Public Shared Function UtilizaLayoutV202() As Boolean
-            Return Funcoes.dadosConfigurador.VersaoLayout = "2.02"
+            Return dadosConfigurador IsNot Nothing AndAlso dadosConfigurador.VersaoLayout = "2.02"
         End Function
 
         ''' <summary>
@@ -18,28 +24,19 @@ Namespace Integracoes
         ''' service: the city hall cancels on request, and the program substitutes instead (code 4).
         ''' </summary>
         Public Shared Function UtilizaCancelamentoAdministrativo() As Boolean
-            Return UtilizaLayoutV202() AndAlso Not Funcoes.dadosConfigurador.AssinarXmlCancelamento
+            Return UtilizaLayoutV202() AndAlso Not dadosConfigurador.AssinarXmlCancelamento
         End Function
 
-        Public Shared Shadows Function GerarXml(notas As List(Of NotaDados), Optional rpsSubstituido As String = "", Optional numeroRps As String = "") As String
-            Return Ws().GerarLote(notas, rpsSubstituido, numeroRps)
+        Protected Overrides Function VersaoAtual() As String
+            Return If(UtilizaLayoutV202(), "2.02", "1.00")
         End Function
 
-        Public Shared Shadows Function ConsultarSituacaoLoteRps(codEmpresa As Integer, numeroLote As String, protocolo As String) As String
-            Return Ws().ConsultarSituacao(protocolo)
+        Protected Overrides Function Sincrono() As Boolean
+            Return UtilizaLayoutV202()
         End Function
 
-        Public Shared Function SubstituirNfse202(notas As List(Of NotaDados), rpsSubstituido As String, nfseSubstituida As String, numeroRps As String, codigoCancelamento As String) As String
-            Return Ws().Substituir(notas, rpsSubstituido, nfseSubstituida, codigoCancelamento)
+        Public Shared Function SubstituirNfse202(listaNotas As List(Of NotaDados), rpsSubstituido As String, numeroNfse As String, rpsSubstituto As String, codigoCancelamento As String) As String
+            Return SubstituirNfse(listaNotas, numeroNfse, codigoCancelamento, rpsSubstituido, rpsSubstituto, vSERIE, vCODEMPRESA)
         End Function
-    End Class
-
-    ''' <summary>The profile of WebIssWs.</summary>
-    Public Class PerfilWebIssWs
-        Inherits AbrasfWs
-
-        Public Sub New()
-            MyBase.New(If(WebIssWs.UtilizaLayoutV202(), "2.02", "1.00"), WebIssWs.UtilizaLayoutV202())
-        End Sub
     End Class
 End Namespace

@@ -7,27 +7,22 @@ Namespace Integracoes
     ''' MGA: ABRASF 2.03, synchronous batch; the lot query uses the protocol of the current lot.
     ''' </summary>
     Public Class Mga
-        Inherits AbrasfWs(Of Mga)
-
-        Public Sub New()
-            Versao = "2.03"
-            EnvioSincrono = True
-        End Sub
+        Inherits AbrasfV203Sincrono
 
         Public Shared Shadows Function ConsultarLoteRps(numeroLote As String, codEmpresa As Integer) As String
-            Return AbrasfWs(Of Mga).ConsultarLoteRps(codEmpresa, vPROTOCOLO, numeroLote)
+            Return AbrasfV203Sincrono.ConsultarLoteRps(codEmpresa, vPROTOCOLO, numeroLote)
         End Function
 
         Public Shared Shadows Function ConsultarNfsePorRps(codEmpresa As Integer, numeroLote As String, numeroRps As String, serie As String) As String
-            Return AbrasfWs(Of Mga).ConsultarNfsePorRps(codEmpresa, numeroRps, serie, numeroLote)
+            Return AbrasfV203Sincrono.ConsultarNfsePorRps(codEmpresa, numeroRps, serie, numeroLote)
         End Function
 
         Public Shared Shadows Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, codigoVerificacao As String, codigoCancelamento As String) As String
-            Return AbrasfWs(Of Mga).CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento)
+            Return AbrasfV203Sincrono.CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento)
         End Function
 
         Public Shared Shadows Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, numeroRps As String, numeroNfse As String) As DataTable
-            Return AbrasfWs(Of Mga).ProcessarRespostas(servico, arquivoResposta, numeroRps, "", numeroNfse)
+            Return AbrasfV203Sincrono.ProcessarRespostas(servico, arquivoResposta, numeroRps, "", numeroNfse)
         End Function
     End Class
 End Namespace

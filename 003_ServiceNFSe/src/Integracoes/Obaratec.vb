@@ -5,16 +5,11 @@ Imports ServiceNFSe.Util.Funcoes
 Namespace Integracoes
     ''' <summary>Obaratec: ABRASF 2.04, synchronous batch.</summary>
     Public Class Obaratec
-        Inherits AbrasfWs(Of Obaratec)
-
-        Public Sub New()
-            Versao = "2.04"
-            EnvioSincrono = True
-        End Sub
+        Inherits AbrasfV204Sincrono
 
         ''' <summary>The cancellation passes the NFS-e number first and the RPS second.</summary>
         Public Shared Shadows Function ProcessarResposta(servico As Enumeradores.Servicos, arquivoResposta As String, numeroNfse As String, numeroRps As String) As DataTable
-            Return AbrasfWs(Of Obaratec).ProcessarRespostas(servico, arquivoResposta, numeroRps, "", numeroNfse)
+            Return AbrasfV204Sincrono.ProcessarRespostas(servico, arquivoResposta, numeroRps, "", numeroNfse)
         End Function
     End Class
 End Namespace

@@ -8,15 +8,10 @@ Namespace Integracoes
     ''' gets the file alone, so the service is read from the request's root element.
     ''' </summary>
     Public Class PrefeituraRapida
-        Inherits AbrasfWs(Of PrefeituraRapida)
-
-        Public Sub New()
-            Versao = "2.03"
-            EnvioSincrono = True
-        End Sub
+        Inherits AbrasfV203Sincrono
 
         Public Shared Shadows Function CancelarNfse(numeroNfse As String, codigoCancelamento As String) As String
-            Return AbrasfWs(Of PrefeituraRapida).CancelarNfse(vCODEMPRESA, numeroNfse, codigoCancelamento)
+            Return AbrasfV203Sincrono.CancelarNfse(vCODEMPRESA, numeroNfse, codigoCancelamento)
         End Function
 
         Public Shared Function TransmitirServico(path As String) As Boolean
@@ -26,7 +21,7 @@ Namespace Integracoes
         End Function
 
         Public Shared Shadows Function ProcessarResposta(servico As Enumeradores.Servicos, arquivoResposta As String, numeroRps As String, numeroNfse As String) As DataTable
-            Return AbrasfWs(Of PrefeituraRapida).ProcessarRespostas(servico, arquivoResposta, numeroRps, "", numeroNfse)
+            Return AbrasfV203Sincrono.ProcessarRespostas(servico, arquivoResposta, numeroRps, "", numeroNfse)
         End Function
     End Class
 End Namespace

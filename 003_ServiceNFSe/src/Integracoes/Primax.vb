@@ -8,12 +8,7 @@ Namespace Integracoes
     ''' by RPS, with a free-text reason; the NFS-e number comes from the RPS row.
     ''' </summary>
     Public Class Primax
-        Inherits AbrasfWs(Of Primax)
-
-        Public Sub New()
-            Versao = "2.04"
-            EnvioSincrono = True
-        End Sub
+        Inherits AbrasfV204Sincrono
 
         Public Shared Shadows Function CancelarNfse(numeroRps As String, codEmpresa As Integer, motivoCancelamento As String) As String
             Dim numeroNfse As String
@@ -22,7 +17,7 @@ Namespace Integracoes
                 comm.Parameters.AddWithValue("@CodEmpresa", codEmpresa)
                 numeroNfse = Convert.ToString(comm.ExecuteScalar())
             End Using
-            Return CancelamentoAbrasf.Ajustar(AbrasfWs(Of Primax).CancelarNfse(codEmpresa, numeroNfse, "1"), "", motivoCancelamento)
+            Return CancelamentoAbrasf.Ajustar(AbrasfV204Sincrono.CancelarNfse(codEmpresa, numeroNfse, "1"), "", motivoCancelamento)
         End Function
     End Class
 End Namespace

@@ -8,22 +8,18 @@ Namespace Integracoes
     ''' one the file-only Semut writes.
     ''' </summary>
     Public Class SemutWs
-        Inherits AbrasfWs(Of SemutWs)
-
-        Public Sub New()
-            Versao = "1.00"
-        End Sub
+        Inherits AbrasfV100
 
         Public Shared Shadows Function GerarXml(listaNotas As List(Of NotaDados)) As String
             Return Semut.GerarXml(listaNotas)
         End Function
 
         Public Shared Shadows Function ConsultarSituacaoLoteRps(codEmpresa As Integer, protocolo As String, numeroLote As String) As String
-            Return AbrasfWs(Of SemutWs).ConsultarSituacaoLoteRps(codEmpresa, numeroLote, protocolo)
+            Return AbrasfV100.ConsultarSituacaoLoteRps(codEmpresa, numeroLote, protocolo)
         End Function
 
         Public Shared Shadows Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, codigoCancelamento As String, codigoIbge As String) As String
-            Return CancelamentoAbrasf.Ajustar(AbrasfWs(Of SemutWs).CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento), codigoIbge, "")
+            Return CancelamentoAbrasf.Ajustar(AbrasfV100.CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento), codigoIbge, "")
         End Function
     End Class
 End Namespace

@@ -8,24 +8,19 @@ Namespace Integracoes
     ''' no client certificate.
     ''' </summary>
     Public Class SigIssWebWs
-        Inherits AbrasfWs(Of SigIssWebWs)
-
-        Public Sub New()
-            Versao = "2.03"
-            EnvioSincrono = True
-        End Sub
+        Inherits AbrasfV203Sincrono
 
         ''' <summary>tipoDocumento is the kind of document cancelled; only NFE (an NFS-e) is cancelled here.</summary>
         Public Shared Shadows Function CancelarNfse(numeroNfse As String, tipoDocumento As String, motivo As String) As String
-            Return CancelamentoAbrasf.Ajustar(AbrasfWs(Of SigIssWebWs).CancelarNfse(vCODEMPRESA, numeroNfse, "1"), "", motivo)
+            Return CancelamentoAbrasf.Ajustar(AbrasfV203Sincrono.CancelarNfse(vCODEMPRESA, numeroNfse, "1"), "", motivo)
         End Function
 
         Public Shared Shadows Function ConsultarNfsePorRps(numeroRps As String, serie As String, numeroLote As String) As String
-            Return AbrasfWs(Of SigIssWebWs).ConsultarNfsePorRps(vCODEMPRESA, numeroRps, serie, numeroLote)
+            Return AbrasfV203Sincrono.ConsultarNfsePorRps(vCODEMPRESA, numeroRps, serie, numeroLote)
         End Function
 
         Public Shared Shadows Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, numeroRps As String, numeroNfse As String) As DataTable
-            Return AbrasfWs(Of SigIssWebWs).ProcessarRespostas(servico, arquivoResposta, numeroRps, "", numeroNfse)
+            Return AbrasfV203Sincrono.ProcessarRespostas(servico, arquivoResposta, numeroRps, "", numeroNfse)
         End Function
     End Class
 End Namespace

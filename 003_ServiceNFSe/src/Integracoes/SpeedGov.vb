@@ -5,18 +5,14 @@ Imports ServiceNFSe.Util.Funcoes
 Namespace Integracoes
     ''' <summary>SpeedGov: ABRASF 1.00, asynchronous batch with situation query.</summary>
     Public Class SpeedGov
-        Inherits AbrasfWs(Of SpeedGov)
-
-        Public Sub New()
-            Versao = "1.00"
-        End Sub
+        Inherits AbrasfV100
 
         Public Shared Shadows Function ConsultarLoteRps(numeroLote As String, protocolo As String, codEmpresa As Integer) As String
-            Return AbrasfWs(Of SpeedGov).ConsultarLoteRps(codEmpresa, protocolo, numeroLote)
+            Return AbrasfV100.ConsultarLoteRps(codEmpresa, protocolo, numeroLote)
         End Function
 
         Public Shared Shadows Function ConsultarNfse(codEmpresa As Integer, dataInicial As String, dataFinal As String, cpfCnpjPrestador As String, numeroLote As String, serie As String, numeroNfse As String) As String
-            Return AbrasfWs(Of SpeedGov).ConsultarNfse(codEmpresa, dataInicial, dataFinal, cpfCnpjPrestador, numeroNfse)
+            Return AbrasfV100.ConsultarNfse(codEmpresa, dataInicial, dataFinal, cpfCnpjPrestador, numeroNfse)
         End Function
     End Class
 End Namespace

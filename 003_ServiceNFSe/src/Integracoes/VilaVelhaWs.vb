@@ -5,14 +5,10 @@ Imports ServiceNFSe.Util.Funcoes
 Namespace Integracoes
     ''' <summary>Vila Velha: ABRASF 2.03, asynchronous batch.</summary>
     Public Class VilaVelhaWs
-        Inherits AbrasfWs(Of VilaVelhaWs)
-
-        Public Sub New()
-            Versao = "2.03"
-        End Sub
+        Inherits AbrasfV203
 
         Public Shared Shadows Function ConsultarLoteRps(numeroLote As String, protocolo As String, codEmpresa As Integer) As String
-            Return AbrasfWs(Of VilaVelhaWs).ConsultarLoteRps(codEmpresa, protocolo, numeroLote)
+            Return AbrasfV203.ConsultarLoteRps(codEmpresa, protocolo, numeroLote)
         End Function
     End Class
 End Namespace

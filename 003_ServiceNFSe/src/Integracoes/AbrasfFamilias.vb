@@ -1,0 +1,63 @@
+Namespace Integracoes
+    ''' <summary>
+    ''' The plain ABRASF profiles several providers share unchanged: a provider that differs from
+    ''' one only in the argument order of some calls inherits it and redeclares (Shadows) those.
+    ''' This one: ABRASF 1.00, asynchronous batch with situation query.
+    ''' </summary>
+    Public Class AbrasfV100
+        Inherits AbrasfWs(Of AbrasfV100)
+
+        Public Sub New()
+            Versao = "1.00"
+        End Sub
+    End Class
+
+    ''' <summary>ABRASF 2.00, synchronous batch.</summary>
+    Public Class AbrasfV200Sincrono
+        Inherits AbrasfWs(Of AbrasfV200Sincrono)
+
+        Public Sub New()
+            Versao = "2.00"
+            EnvioSincrono = True
+        End Sub
+    End Class
+
+    ''' <summary>ABRASF 2.02, synchronous batch.</summary>
+    Public Class AbrasfV202Sincrono
+        Inherits AbrasfWs(Of AbrasfV202Sincrono)
+
+        Public Sub New()
+            Versao = "2.02"
+            EnvioSincrono = True
+        End Sub
+    End Class
+
+    ''' <summary>ABRASF 2.03, asynchronous batch.</summary>
+    Public Class AbrasfV203
+        Inherits AbrasfWs(Of AbrasfV203)
+
+        Public Sub New()
+            Versao = "2.03"
+        End Sub
+    End Class
+
+    ''' <summary>ABRASF 2.03, synchronous batch.</summary>
+    Public Class AbrasfV203Sincrono
+        Inherits AbrasfWs(Of AbrasfV203Sincrono)
+
+        Public Sub New()
+            Versao = "2.03"
+            EnvioSincrono = True
+        End Sub
+    End Class
+
+    ''' <summary>ABRASF 2.04, synchronous batch.</summary>
+    Public Class AbrasfV204Sincrono
+        Inherits AbrasfWs(Of AbrasfV204Sincrono)
+
+        Public Sub New()
+            Versao = "2.04"
+            EnvioSincrono = True
+        End Sub
+    End Class
+End Namespace

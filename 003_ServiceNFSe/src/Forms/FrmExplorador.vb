@@ -1,4 +1,4 @@
-Imports ServiceNFSe.Forms.Models.BuscarArquivosBucket
+Imports ServiceNFSe.Models.BuscarArquivosBucket
 
 Namespace Forms
 ''' <summary>

@@ -26,7 +26,6 @@ Imports iTextSharp.text.html
 Imports ServiceNFSe.Util
 
 Imports System.Security.Cryptography.Pkcs
-Imports System.Text.Encoding
 Imports System.Drawing.Imaging
 Imports System.Net.Security
 Imports Ionic.Zip
@@ -152,7 +151,7 @@ Namespace Relatorios
                             End If
                         ElseIf dadosConfigurador.LogoEmpresa IsNot Nothing Then
                             Dim logo2D As Image = Nothing
-                            logo2D = Image.GetInstance(dadosConfigurador.LogoEmpresa, System.Drawing.Imaging.ImageFormat.Png)
+                            logo2D = Image.GetInstance(ImagemNoFormato(dadosConfigurador.LogoEmpresa, System.Drawing.Imaging.ImageFormat.Png))
                             logo2D.ScaleAbsoluteWidth(80)
                             logo2D.ScaleAbsoluteHeight(60)
                             logo2D.SetAbsolutePosition(10, 760)

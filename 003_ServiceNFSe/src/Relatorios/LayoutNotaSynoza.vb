@@ -62,7 +62,7 @@ Namespace Relatorios
             If Funcoes.dadosEmpresa.Cidade = "PORTO ALEGRE" Then
                 ' The logo is re-encoded in the format given here, and the scale percentage
                 ' differs per city. Alignment 1 centres it.
-                tlogo = Image.GetInstance(Funcoes.dadosConfigurador.LogoPrefeitura, ImageFormat.Png)
+                tlogo = Image.GetInstance(ImagemNoFormato(Funcoes.dadosConfigurador.LogoPrefeitura, ImageFormat.Png))
                 tlogo.ScalePercent(30)
                 tlogo.Alignment = 1
                 ' vbLf puts the secretariat on a second line under the city name.
@@ -70,49 +70,49 @@ Namespace Relatorios
                 paragrafo.Add(New Phrase("SECRETARIA DA FAZENDA", tinyFont))
                 paragrafo.Alignment = 1
             ElseIf Funcoes.dadosEmpresa.Cidade = "CANOAS" Then
-                tlogo = Image.GetInstance(Funcoes.dadosConfigurador.LogoPrefeitura, ImageFormat.Png)
+                tlogo = Image.GetInstance(ImagemNoFormato(Funcoes.dadosConfigurador.LogoPrefeitura, ImageFormat.Png))
                 tlogo.ScalePercent(30)
                 tlogo.Alignment = 1
                 paragrafo.Add(New Phrase("PREFEITURA DE CANOAS" & vbLf, tinyFont))
                 paragrafo.Add(New Phrase("SECRETARIA DA FAZENDA", tinyFont))
                 paragrafo.Alignment = 1
             ElseIf Funcoes.dadosEmpresa.Cidade = "CAXIAS DO SUL" Then
-                tlogo = Image.GetInstance(Funcoes.dadosConfigurador.LogoPrefeitura, ImageFormat.Jpeg)
+                tlogo = Image.GetInstance(ImagemNoFormato(Funcoes.dadosConfigurador.LogoPrefeitura, ImageFormat.Jpeg))
                 tlogo.ScalePercent(19)
                 tlogo.Alignment = 1
                 paragrafo.Add(New Phrase("PREFEITURA DE CAXIAS DO SUL" & vbLf, tinyFont))
                 paragrafo.Add(New Phrase("SECRETARIA DA FAZENDA", tinyFont))
                 paragrafo.Alignment = 1
             ElseIf Funcoes.dadosEmpresa.Cidade = "XANGRI-LA" Then
-                tlogo = Image.GetInstance(Funcoes.dadosConfigurador.LogoPrefeitura, ImageFormat.Jpeg)
+                tlogo = Image.GetInstance(ImagemNoFormato(Funcoes.dadosConfigurador.LogoPrefeitura, ImageFormat.Jpeg))
                 tlogo.ScalePercent(65)
                 tlogo.Alignment = 1
                 paragrafo.Add(New Phrase("PREFEITURA DE XANGRI-LA" & vbLf, tinyFont))
                 paragrafo.Add(New Phrase("SECRETARIA DA FAZENDA", tinyFont))
                 paragrafo.Alignment = 1
             ElseIf Funcoes.dadosEmpresa.Cidade = "ITAJAI" Then
-                tlogo = Image.GetInstance(Funcoes.dadosConfigurador.LogoPrefeitura, ImageFormat.Png)
+                tlogo = Image.GetInstance(ImagemNoFormato(Funcoes.dadosConfigurador.LogoPrefeitura, ImageFormat.Png))
                 tlogo.ScalePercent(28)
                 tlogo.Alignment = 1
                 paragrafo.Add(New Phrase("PREFEITURA DE ITAJAÍ" & vbLf, tinyFont))
                 paragrafo.Add(New Phrase("SECRETARIA DA FAZENDA", tinyFont))
                 paragrafo.Alignment = 1
             ElseIf Funcoes.dadosEmpresa.Cidade = "NOVO HAMBURGO" Then
-                tlogo = Image.GetInstance(Funcoes.dadosConfigurador.LogoPrefeitura, ImageFormat.Jpeg)
+                tlogo = Image.GetInstance(ImagemNoFormato(Funcoes.dadosConfigurador.LogoPrefeitura, ImageFormat.Jpeg))
                 tlogo.ScalePercent(31)
                 tlogo.Alignment = 1
                 paragrafo.Add(New Phrase("PREFEITURA DE NOVO HAMBURGO" & vbLf, tinyFont))
                 paragrafo.Add(New Phrase("SECRETARIA DA FAZENDA", tinyFont))
                 paragrafo.Alignment = 1
             ElseIf Funcoes.dadosEmpresa.Cidade = "PAROBE" Then
-                tlogo = Image.GetInstance(Funcoes.dadosConfigurador.LogoPrefeitura, ImageFormat.Jpeg)
+                tlogo = Image.GetInstance(ImagemNoFormato(Funcoes.dadosConfigurador.LogoPrefeitura, ImageFormat.Jpeg))
                 tlogo.ScalePercent(47)
                 tlogo.Alignment = 1
                 paragrafo.Add(New Phrase("PREFEITURA DE PAROBE" & vbLf, tinyFont))
                 paragrafo.Add(New Phrase("SECRETARIA DA FAZENDA", tinyFont))
                 paragrafo.Alignment = 1
             ElseIf Funcoes.RemoveAcentos(Funcoes.dadosEmpresa.Cidade) = "GRAVATAI" Then
-                tlogo = Image.GetInstance(Funcoes.dadosConfigurador.LogoPrefeitura, ImageFormat.Jpeg)
+                tlogo = Image.GetInstance(ImagemNoFormato(Funcoes.dadosConfigurador.LogoPrefeitura, ImageFormat.Jpeg))
                 tlogo.ScalePercent(47)
                 tlogo.Alignment = 1
                 paragrafo.Add(New Phrase("PREFEITURA DE GRAVATAÍ" & vbLf, tinyFont))
@@ -243,7 +243,7 @@ Namespace Relatorios
             ' and 8) or (692 and 24). Neither And nor Or short-circuits, so every comparison runs.
             ' Val yields a Double, so a code such as "04" also matches 4.
             If Funcoes.dadosEmpresa.Unidade = "634" And Val(Funcoes.vCODEMPRESA) = 4 Or Funcoes.dadosEmpresa.Unidade = "691" And Val(Funcoes.vCODEMPRESA) = 8 Or Funcoes.dadosEmpresa.Unidade = "692" And Val(Funcoes.vCODEMPRESA) = 24 Then
-                tlogo = Image.GetInstance(Funcoes.dadosConfigurador.LogoEmpresa, ImageFormat.Jpeg)
+                tlogo = Image.GetInstance(ImagemNoFormato(Funcoes.dadosConfigurador.LogoEmpresa, ImageFormat.Jpeg))
                 tlogo.ScalePercent(7.5F)
                 tlogo.Alignment = 1
                 cell0 = New PdfPCell()
@@ -252,7 +252,7 @@ Namespace Relatorios
                 cell0.AddElement(tlogo)
                 table0.AddCell(cell0)
             ElseIf Funcoes.dadosEmpresa.Unidade = "634" Or Funcoes.dadosEmpresa.Unidade = "691" Or Funcoes.dadosEmpresa.Unidade = "692" Or Funcoes.dadosEmpresa.Unidade = "693" Or Funcoes.dadosEmpresa.Unidade = "694" Or Funcoes.dadosEmpresa.Unidade = "755" Then
-                tlogo = Image.GetInstance(Funcoes.dadosConfigurador.LogoEmpresa, ImageFormat.Jpeg)
+                tlogo = Image.GetInstance(ImagemNoFormato(Funcoes.dadosConfigurador.LogoEmpresa, ImageFormat.Jpeg))
                 tlogo.ScalePercent(11)
                 tlogo.Alignment = 1
                 cell0 = New PdfPCell()
@@ -261,7 +261,7 @@ Namespace Relatorios
                 cell0.AddElement(tlogo)
                 table0.AddCell(cell0)
             Else
-                tlogo = Image.GetInstance(Funcoes.dadosConfigurador.LogoEmpresa, ImageFormat.Jpeg)
+                tlogo = Image.GetInstance(ImagemNoFormato(Funcoes.dadosConfigurador.LogoEmpresa, ImageFormat.Jpeg))
                 tlogo.ScalePercent(19)
                 tlogo.Alignment = 1
                 cell0 = New PdfPCell()
@@ -275,7 +275,7 @@ Namespace Relatorios
             cell0.BorderWidth = 1
             cell0.Colspan = 9
             cell0.PaddingBottom = 8
-            paragrafo = New Paragraph(New Phrase("PRESTADOR DE SERVIÇOS", New Font(Font.FontFamily.HELVETICA, 9, Font.BOLD, BaseColor.BLACK)))
+            paragrafo = New Paragraph(New Phrase("PRESTADOR DE SERVIÇOS", New Font(Font.HELVETICA, 9, Font.BOLD, BaseColor.BLACK)))
             paragrafo.Alignment = 1
             paragrafo.SetLeading(0.5F, 1)
             cell0.AddElement(paragrafo)
@@ -324,7 +324,7 @@ Namespace Relatorios
             cell0.BorderWidth = 1
             cell0.Colspan = 12
             cell0.PaddingBottom = 8
-            paragrafo = New Paragraph(New Phrase("TOMADOR DE SERVIÇOS", New Font(Font.FontFamily.HELVETICA, 9, Font.BOLD, BaseColor.BLACK)))
+            paragrafo = New Paragraph(New Phrase("TOMADOR DE SERVIÇOS", New Font(Font.HELVETICA, 9, Font.BOLD, BaseColor.BLACK)))
             paragrafo.Alignment = 1
             paragrafo.SetLeading(0.5F, 1)
             cell0.AddElement(paragrafo)
@@ -368,7 +368,7 @@ Namespace Relatorios
             ' This reserves 200 points for the description even when the text is short.
             cell0.MinimumHeight = 200
             cell0.Colspan = 12
-            paragrafo = New Paragraph(New Phrase("DISCRIMINAÇÃO DOS SERVIÇOS", New Font(Font.FontFamily.HELVETICA, 9, Font.BOLD, BaseColor.BLACK)))
+            paragrafo = New Paragraph(New Phrase("DISCRIMINAÇÃO DOS SERVIÇOS", New Font(Font.HELVETICA, 9, Font.BOLD, BaseColor.BLACK)))
             paragrafo.Alignment = 1
             paragrafo.SetLeading(0.5F, 1)
             cell0.AddElement(paragrafo)
@@ -402,7 +402,7 @@ Namespace Relatorios
             cell0 = New PdfPCell()
             cell0.BorderWidth = 1
             cell0.Colspan = 12
-            paragrafo = New Paragraph(New Phrase("TRIBUTOS FEDERAIS", New Font(Font.FontFamily.HELVETICA, 9, Font.BOLD, BaseColor.BLACK)))
+            paragrafo = New Paragraph(New Phrase("TRIBUTOS FEDERAIS", New Font(Font.HELVETICA, 9, Font.BOLD, BaseColor.BLACK)))
             paragrafo.Alignment = 1
             paragrafo.SetLeading(0.5F, 1)
             cell0.AddElement(paragrafo)
@@ -818,7 +818,7 @@ Namespace Relatorios
             cell0.Colspan = 12
             cell0.PaddingBottom = 5
             ' Here the currency symbol is kept.
-            paragrafo = New Paragraph(New Phrase("VALOR TOTAL DA NOTA = " + ValorTotalNota.ToString("C"), New Font(Font.FontFamily.HELVETICA, 9, Font.BOLD, BaseColor.BLACK)))
+            paragrafo = New Paragraph(New Phrase("VALOR TOTAL DA NOTA = " + ValorTotalNota.ToString("C"), New Font(Font.HELVETICA, 9, Font.BOLD, BaseColor.BLACK)))
             paragrafo.Alignment = 1
             paragrafo.SetLeading(0.5F, 1)
             cell0.AddElement(paragrafo)
@@ -827,7 +827,7 @@ Namespace Relatorios
             cell0.BorderWidth = 1
             cell0.Colspan = 12
             cell0.MinimumHeight = 50
-            paragrafo = New Paragraph(New Phrase("OUTRAS INFORMAÇÕES", New Font(Font.FontFamily.HELVETICA, 9, Font.BOLD, BaseColor.BLACK)))
+            paragrafo = New Paragraph(New Phrase("OUTRAS INFORMAÇÕES", New Font(Font.HELVETICA, 9, Font.BOLD, BaseColor.BLACK)))
             paragrafo.Alignment = 1
             paragrafo.SetLeading(0.5F, 1)
             cell0.AddElement(paragrafo)

@@ -1,19 +1,6 @@
-Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
-
 Namespace Integracoes
-    ''' <summary>Thema: ABRASF 1.00, asynchronous batch with situation query.</summary>
+    ''' <summary>Thema: the ABRASF 1.00 service Resende speaks, with the same calls.</summary>
     Public Class Thema
-        Inherits AbrasfV100
-
-        Public Shared Shadows Function ConsultarSituacaoLoteRps(codEmpresa As Integer, protocolo As String, numeroLote As String) As String
-            Return AbrasfV100.ConsultarSituacaoLoteRps(codEmpresa, numeroLote, protocolo)
-        End Function
-
-        ''' <summary>No reason is asked for: code 1 (error in the issue) is sent.</summary>
-        Public Shared Shadows Function CancelarNfse(numeroNfse As String, codEmpresa As Integer) As String
-            Return AbrasfV100.CancelarNfse(codEmpresa, numeroNfse, "1")
-        End Function
+        Inherits Resende
     End Class
 End Namespace

@@ -1,3 +1,5 @@
+Imports ServiceNFSe.Util
+
 Namespace Integracoes
     ''' <summary>
     ''' The plain ABRASF profiles several providers share unchanged: a provider that differs from
@@ -10,6 +12,12 @@ Namespace Integracoes
         Public Sub New()
             Versao = "1.00"
         End Sub
+
+        ''' <summary>A 1.00 substitution is a batch (RecepcionarLoteRps), so its reply is read as one.</summary>
+        Public Shared Shadows Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional serieRps As String = "", Optional numeroNfse As String = "") As DataTable
+            If servico = Enumeradores.Servicos.SubstituirNfse Then servico = Enumeradores.Servicos.EnviarLoteRps
+            Return AbrasfWs(Of AbrasfV100).ProcessarRespostas(servico, arquivoResposta, numeroRps, serieRps, numeroNfse)
+        End Function
     End Class
 
     ''' <summary>ABRASF 2.00, synchronous batch.</summary>

@@ -11,10 +11,6 @@ Namespace Integracoes
     Public Class SilTecnologia
         Inherits AbrasfWs(Of SilTecnologia)
 
-        Public Sub New()
-
-        End Sub
-
         ''' <summary>Layout 2.03 when the company's layout version (ParametrosNFSe.VersaoLayout) says so.</summary>
         Public Shared Function UtilizaVersao203() As Boolean
             Return dadosConfigurador IsNot Nothing AndAlso dadosConfigurador.VersaoLayout = "2.03"

@@ -10,10 +10,6 @@ Namespace Integracoes
     Public Class SimplIss
         Inherits AbrasfWs(Of SimplIss)
 
-        Public Sub New()
-
-        End Sub
-
         ''' <summary>Layout 2.03 when the company's layout version (ParametrosNFSe.VersaoLayout) says so.</summary>
         Public Shared Function UtilizaLayoutV203() As Boolean
             Return dadosConfigurador IsNot Nothing AndAlso dadosConfigurador.VersaoLayout = "2.03"

@@ -10,10 +10,6 @@ Namespace Integracoes
     Public Class WebIssWs
         Inherits AbrasfWs(Of WebIssWs)
 
-        Public Sub New()
-
-        End Sub
-
         ''' <summary>Layout 2.02 when the company's layout version (ParametrosNFSe.VersaoLayout) says so.</summary>
         Public Shared Function UtilizaLayoutV202() As Boolean
             Return dadosConfigurador IsNot Nothing AndAlso dadosConfigurador.VersaoLayout = "2.02"

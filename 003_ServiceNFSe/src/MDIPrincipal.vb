@@ -15,6 +15,7 @@ Public Class MDIPrincipal
     Public Sub New()
         Text = "Service NFS-e"
         IsMdiContainer = True
+        Size = New Size(1024, 700)
         WindowState = FormWindowState.Maximized
         MainMenuStrip = MenuPrincipal
         Controls.Add(MenuPrincipal)

@@ -10,7 +10,7 @@ Partial Public Class FrmVincularNFSeRPS
     ''' Only the first grid row is linked. The lot number and the next send code are taken before
     ''' the link is attempted, but the lot number is saved only after a successful link.
     ''' </summary>
-    Private Sub btnVincularNotaFiscal_Click(sender As Object, e As EventArgs)
+    Private Sub btnVincularNotaFiscal_Click(sender As Object, e As EventArgs) Handles btnVincularNotaFiscal.Click
         If Me.gridVinculaRPS.Rows.Count > 0 Then
             Dim numeroLote As Integer = UltimoNumeroLoteDisponivel(vCODEMPRESA)
             ' NZ turns an empty table's MAX into 0, so the first send code is 1. Otherwise it is
@@ -97,7 +97,7 @@ Partial Public Class FrmVincularNFSeRPS
     End Function
 
 
-    Private Sub BtnCancelar_Click(sender As Object, e As EventArgs)
+    Private Sub BtnCancelar_Click(sender As Object, e As EventArgs) Handles BtnCancelar.Click
         InicializarForm()
         HabilitarCampos(False)
     End Sub

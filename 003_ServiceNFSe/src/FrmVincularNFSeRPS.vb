@@ -22,7 +22,7 @@ Partial Public Class FrmVincularNFSeRPS
     Friend WithEvents StsBarraStatus As StatusStrip
     Friend WithEvents TsLblInformacoes As System.Windows.Forms.ToolStripStatusLabel
 
-    Private Sub FrmVincularNFSeRPS_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub FrmVincularNFSeRPS_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         ' Enter moves focus like Tab. Setting Handled stops the keystroke from being processed
         ' further.
         If e.KeyChar = Convert.ToChar(13) Then
@@ -31,7 +31,7 @@ Partial Public Class FrmVincularNFSeRPS
         End If
     End Sub
 
-    Private Sub FrmVincularNFSeRPS_Load(sender As Object, e As EventArgs)
+    Private Sub FrmVincularNFSeRPS_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         TsLblInformacoes.Text = Funcoes.RetornaInformacaoBarraStatus
         StsBarraStatus.Refresh()
         Funcoes.carregarEmpresas(Me.cbxEmpresas, Funcoes.vNOMEUsuario)
@@ -68,7 +68,7 @@ Partial Public Class FrmVincularNFSeRPS
         cbxEmpresas.SelectedIndex = -1
     End Sub
 
-    Private Sub cbxEmpresas_SelectedValueChanged(sender As Object, e As EventArgs)
+    Private Sub cbxEmpresas_SelectedValueChanged(sender As Object, e As EventArgs) Handles cbxEmpresas.SelectedValueChanged
 
         Try
             If cbxEmpresas.SelectedIndex >= 0 Then
@@ -131,7 +131,7 @@ Partial Public Class FrmVincularNFSeRPS
     ''' current environment. Only when all three pass is the XML group unlocked and the note group
     ''' locked, so the note cannot change afterwards.
     ''' </summary>
-    Private Sub btnVerificarNotaFiscal_Click(sender As Object, e As EventArgs)
+    Private Sub btnVerificarNotaFiscal_Click(sender As Object, e As EventArgs) Handles btnVerificarNotaFiscal.Click
         ' Val returns 0 for an empty or non-numeric entry, so those count as missing.
         If Val(txtNumeroNotaFiscal.Text) = 0 Then
             MsgBox("Informe o número da nota fiscal", MsgBoxStyle.Information, "Atenção")
@@ -198,7 +198,7 @@ Partial Public Class FrmVincularNFSeRPS
 
     End Sub
 
-    Private Sub btnPesquisarXML_Click(sender As Object, e As EventArgs)
+    Private Sub btnPesquisarXML_Click(sender As Object, e As EventArgs) Handles btnPesquisarXML.Click
         ' Declared outside the Try so that Finally can close a reader left open by the early Exit
         ' Sub at the note lookup or by an exception.
         Dim reader As SqlDataReader = Nothing

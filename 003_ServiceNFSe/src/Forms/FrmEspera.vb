@@ -24,7 +24,8 @@ Public Class FrmEspera
         frm.lbMensagem.Text = mensagem
         If owner IsNot Nothing Then
             frm.StartPosition = FormStartPosition.Manual
-            frm.Location = New Point(owner.Left + (owner.Width - frm.Width) \ 2, owner.Top + (owner.Height - frm.Height) \ 2)
+            Dim area As Rectangle = owner.RectangleToScreen(owner.ClientRectangle)
+            frm.Location = New Point(area.Left + (area.Width - frm.Width) \ 2, area.Top + (area.Height - frm.Height) \ 2)
         End If
         frm.Show(owner)
         frm.Refresh()

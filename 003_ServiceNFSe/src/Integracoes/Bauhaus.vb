@@ -68,21 +68,18 @@ Namespace Integracoes
 
         ''' <summary>Message of kind Error/Fatal is the error; DadosNfse the note (cancelled when it has DataCancelamento).</summary>
         Public Shared Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional serieRps As String = "", Optional numeroNfse As String = "") As DataTable
-            Dim resposta As New RespostaNfse
-            Try
-                Dim dados As DadosNFSeBauhaus = JsonConvert.DeserializeObject(Of DadosNFSeBauhaus)(File.ReadAllText(arquivoResposta))
-                If dados.Message IsNot Nothing AndAlso {"Error", "Fatal"}.Contains(dados.Message.Kind) Then
-                    resposta.Erros.Add({dados.Message.Code, $"{dados.Message.axf} {dados.Message.Detail} {String.Join(" ", If(dados.Message.DetailError, New List(Of String)))}".Trim()})
-                ElseIf dados.DadosNfse IsNot Nothing Then
-                    Dim nota As DadosNfse = dados.DadosNfse
-                    resposta.Cancelada = Not String.IsNullOrWhiteSpace(nota.DataCancelamento)
-                    resposta.Notas.Add({nota.NumeroNfse, nota.CodigoValidacao, If(String.IsNullOrWhiteSpace(nota.Numero), numeroRps, nota.Numero), serieRps, nota.DataEmissao, nota.LinkNfse})
-                    resposta.Situacao = nota.SituacaoNfse
-                End If
-            Catch ex As Exception
-                MsgBox(GetExceptionInfo(ex, "ProcessarRespostas Bauhaus. Serviço: " & CInt(servico)), MsgBoxStyle.Information, "Atenção")
-            End Try
-            Return resposta.Tabela(servico, arquivoResposta, numeroRps, numeroNfse)
+            Return RespostaNfse.Ler(servico, arquivoResposta, numeroRps, numeroNfse,
+                Sub(xml, resposta)
+                    Dim dados As DadosNFSeBauhaus = JsonConvert.DeserializeObject(Of DadosNFSeBauhaus)(resposta.Texto)
+                    If dados.Message IsNot Nothing AndAlso {"Error", "Fatal"}.Contains(dados.Message.Kind) Then
+                        resposta.Erros.Add({dados.Message.Code, $"{dados.Message.axf} {dados.Message.Detail} {String.Join(" ", If(dados.Message.DetailError, New List(Of String)))}".Trim()})
+                    ElseIf dados.DadosNfse IsNot Nothing Then
+                        Dim nota As DadosNfse = dados.DadosNfse
+                        resposta.Cancelada = Not String.IsNullOrWhiteSpace(nota.DataCancelamento)
+                        resposta.Notas.Add({nota.NumeroNfse, nota.CodigoValidacao, If(String.IsNullOrWhiteSpace(nota.Numero), numeroRps, nota.Numero), serieRps, nota.DataEmissao, nota.LinkNfse})
+                        resposta.Situacao = nota.SituacaoNfse
+                    End If
+                End Sub)
         End Function
     End Class
 End Namespace

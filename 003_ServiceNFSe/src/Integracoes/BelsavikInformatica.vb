@@ -44,21 +44,16 @@ Namespace Integracoes
 
         ''' <summary>The reply's JSON (inside the SOAP result): status "ok"/true is the cancellation, otherwise its message is the error.</summary>
         Public Shared Function ProcessarResposta(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional mes As String = "", Optional numeroNfse As String = "") As DataTable
-            Dim resposta As New RespostaNfse
-            Try
-                Dim xml As New Xml.XmlDocument
-                xml.Load(arquivoResposta)
-                Dim retorno As JObject = JObject.Parse(xml.DocumentElement.InnerText.Trim())
-                Dim status As String = If(retorno("status"), retorno("sucesso"))?.ToString().ToLower()
-                If status = "ok" OrElse status = "true" OrElse status = "1" Then
-                    resposta.Cancelada = True
-                Else
-                    resposta.Erros.Add({status, If(retorno("mensagem"), retorno("message"))?.ToString()})
-                End If
-            Catch ex As Exception
-                MsgBox(GetExceptionInfo(ex, "ProcessarResposta Belsavik. Serviço: " & CInt(servico)), MsgBoxStyle.Information, "Atenção")
-            End Try
-            Return resposta.Tabela(servico, arquivoResposta, numeroRps, numeroNfse)
+            Return RespostaNfse.Ler(servico, arquivoResposta, numeroRps, numeroNfse,
+                Sub(xml, resposta)
+                    Dim retorno As JObject = JObject.Parse(xml.DocumentElement.InnerText.Trim())
+                    Dim status As String = If(retorno("status"), retorno("sucesso"))?.ToString().ToLower()
+                    If status = "ok" OrElse status = "true" OrElse status = "1" Then
+                        resposta.Cancelada = True
+                    Else
+                        resposta.Erros.Add({status, If(retorno("mensagem"), retorno("message"))?.ToString()})
+                    End If
+                End Sub)
         End Function
     End Class
 End Namespace

@@ -111,24 +111,19 @@ Namespace Integracoes
         ''' ConsultaNFSe/Nota, NotasCanceladas, or the Cabecalho's NumeroLote of a lot received.
         ''' </summary>
         Public Shared Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional serieRps As String = "", Optional numeroNfse As String = "") As DataTable
-            Dim resposta As New RespostaNfse
-            Try
-                Dim xml As New XmlDocument
-                xml.Load(arquivoResposta)
-                For Each e As XmlNode In RespostaNfse.Elementos(xml, "Erro")
-                    resposta.Erros.Add({RespostaNfse.Campo(e, "Codigo"), RespostaNfse.Campo(e, "Descricao")})
-                Next
-                For Each n As XmlNode In RespostaNfse.Elementos(xml, "ChaveNFSeRPS").Cast(Of XmlNode).Concat(RespostaNfse.Elementos(xml, "ConsultaNFSe").Cast(Of XmlNode))
-                    resposta.Notas.Add({RespostaNfse.Campo(n, "NumeroNFe", "NumeroNota"), RespostaNfse.Campo(n, "CodigoVerificacao"), RespostaNfse.Campo(n, "NumeroRPS"),
-                                        RespostaNfse.Campo(n, "SerieRPS", "SeriePrestacao"), RespostaNfse.Campo(n, "DataEmissaoNFe", "DataEmissaoRPS"), String.Empty})
-                Next
-                resposta.Cancelada = RespostaNfse.Elementos(xml, "NotasCanceladas").Count > 0 AndAlso RespostaNfse.Campo(xml.DocumentElement, "Sucesso") = "true"
-                If servico = Enumeradores.Servicos.EnviarLoteRps Then resposta.Protocolo = RespostaNfse.Campo(xml.DocumentElement, "NumeroLote")
-                resposta.Situacao = RespostaNfse.Campo(xml.DocumentElement, "SituacaoLoteRPS", "Sucesso")
-            Catch ex As Exception
-                MsgBox(GetExceptionInfo(ex, "ProcessarRespostas DSF. Serviço: " & CInt(servico)), MsgBoxStyle.Information, "Atenção")
-            End Try
-            Return resposta.Tabela(servico, arquivoResposta, numeroRps, numeroNfse)
+            Return RespostaNfse.Ler(servico, arquivoResposta, numeroRps, numeroNfse,
+                Sub(xml, resposta)
+                    For Each e As XmlNode In RespostaNfse.Elementos(xml, "Erro")
+                        resposta.Erros.Add({RespostaNfse.Campo(e, "Codigo"), RespostaNfse.Campo(e, "Descricao")})
+                    Next
+                    For Each n As XmlNode In RespostaNfse.Elementos(xml, "ChaveNFSeRPS").Cast(Of XmlNode).Concat(RespostaNfse.Elementos(xml, "ConsultaNFSe").Cast(Of XmlNode))
+                        resposta.Notas.Add({RespostaNfse.Campo(n, "NumeroNFe", "NumeroNota"), RespostaNfse.Campo(n, "CodigoVerificacao"), RespostaNfse.Campo(n, "NumeroRPS"),
+                                            RespostaNfse.Campo(n, "SerieRPS", "SeriePrestacao"), RespostaNfse.Campo(n, "DataEmissaoNFe", "DataEmissaoRPS"), String.Empty})
+                    Next
+                    resposta.Cancelada = RespostaNfse.Elementos(xml, "NotasCanceladas").Count > 0 AndAlso RespostaNfse.Campo(xml.DocumentElement, "Sucesso") = "true"
+                    If servico = Enumeradores.Servicos.EnviarLoteRps Then resposta.Protocolo = RespostaNfse.Campo(xml.DocumentElement, "NumeroLote")
+                    resposta.Situacao = RespostaNfse.Campo(xml.DocumentElement, "SituacaoLoteRPS", "Sucesso")
+                End Sub)
         End Function
     End Class
 End Namespace

@@ -140,24 +140,19 @@ Namespace Integracoes
         ''' cancellation's dtCancelamento, a received lot's nrProtocolo, or the lot's stLote.
         ''' </summary>
         Public Shared Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional numeroNfse As String = "") As DataTable
-            Dim resposta As New RespostaNfse
-            Try
-                Dim xml As New XmlDocument
-                xml.Load(arquivoResposta)
-                For Each e As XmlNode In RespostaNfse.Elementos(xml, "erro")
-                    resposta.Erros.Add({RespostaNfse.Campo(e, "cdMensagem"), RespostaNfse.Campo(e, "dsMensagem") & " " & RespostaNfse.Campo(e, "dsCorrecao")})
-                Next
-                For Each n As XmlNode In RespostaNfse.Elementos(xml, "nfse")
-                    resposta.Notas.Add({RespostaNfse.Campo(n, "nrNfse"), RespostaNfse.Campo(n, "cdAutenticacao"), RespostaNfse.Campo(n, "nrRps"), String.Empty,
-                                        RespostaNfse.Campo(n, "dtEmissaoNfs"), String.Empty})
-                Next
-                resposta.Cancelada = RespostaNfse.Elementos(xml, "dtCancelamento").Count > 0
-                resposta.Protocolo = RespostaNfse.Campo(xml.DocumentElement, "nrProtocolo")
-                resposta.Situacao = RespostaNfse.Campo(xml.DocumentElement, "stLote", "dsSituacao")
-            Catch ex As Exception
-                MsgBox(GetExceptionInfo(ex, "ProcessarRespostas Equiplano. Serviço: " & CInt(servico)), MsgBoxStyle.Information, "Atenção")
-            End Try
-            Return resposta.Tabela(servico, arquivoResposta, numeroRps, numeroNfse)
+            Return RespostaNfse.Ler(servico, arquivoResposta, numeroRps, numeroNfse,
+                Sub(xml, resposta)
+                    For Each e As XmlNode In RespostaNfse.Elementos(xml, "erro")
+                        resposta.Erros.Add({RespostaNfse.Campo(e, "cdMensagem"), RespostaNfse.Campo(e, "dsMensagem") & " " & RespostaNfse.Campo(e, "dsCorrecao")})
+                    Next
+                    For Each n As XmlNode In RespostaNfse.Elementos(xml, "nfse")
+                        resposta.Notas.Add({RespostaNfse.Campo(n, "nrNfse"), RespostaNfse.Campo(n, "cdAutenticacao"), RespostaNfse.Campo(n, "nrRps"), String.Empty,
+                                            RespostaNfse.Campo(n, "dtEmissaoNfs"), String.Empty})
+                    Next
+                    resposta.Cancelada = RespostaNfse.Elementos(xml, "dtCancelamento").Count > 0
+                    resposta.Protocolo = RespostaNfse.Campo(xml.DocumentElement, "nrProtocolo")
+                    resposta.Situacao = RespostaNfse.Campo(xml.DocumentElement, "stLote", "dsSituacao")
+                End Sub)
         End Function
     End Class
 End Namespace

@@ -85,24 +85,19 @@ Namespace Integracoes
         ''' confirmation. numeroRps is the first RPS of the lot (or the cancelled note's series).
         ''' </summary>
         Public Shared Function ProcessarResposta(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "") As DataTable
-            Dim resposta As New RespostaNfse
-            Try
-                Dim xml As New XmlDocument
-                xml.Load(arquivoResposta)
-                For Each e As XmlNode In RespostaNfse.Elementos(xml, "des_erro")
-                    resposta.Erros.Add({RespostaNfse.Campo(e.ParentNode, "cod_erro"), e.InnerText.Trim()})
-                Next
-                For Each n As XmlNode In RespostaNfse.Elementos(xml, "num_nota")
-                    Dim nota As XmlNode = n.ParentNode
-                    resposta.Notas.Add({n.InnerText.Trim(), RespostaNfse.Campo(nota, "cod_verificacao"), RpsDoNumeroPref(RespostaNfse.Campo(nota, "num_rps"), numeroRps), String.Empty,
-                                        RespostaNfse.Campo(nota, "dat_emissao"), RespostaNfse.Campo(nota, "link_nota")})
-                Next
-                resposta.Cancelada = servico = Enumeradores.Servicos.CancelarNfse AndAlso resposta.Erros.Count = 0
-                resposta.Situacao = RespostaNfse.Campo(xml.DocumentElement, "des_situacao")
-            Catch ex As Exception
-                MsgBox(GetExceptionInfo(ex, "ProcessarResposta Governa. Serviço: " & CInt(servico)), MsgBoxStyle.Information, "Atenção")
-            End Try
-            Return resposta.Tabela(servico, arquivoResposta, numeroRps)
+            Return RespostaNfse.Ler(servico, arquivoResposta, numeroRps, "",
+                Sub(xml, resposta)
+                    For Each e As XmlNode In RespostaNfse.Elementos(xml, "des_erro")
+                        resposta.Erros.Add({RespostaNfse.Campo(e.ParentNode, "cod_erro"), e.InnerText.Trim()})
+                    Next
+                    For Each n As XmlNode In RespostaNfse.Elementos(xml, "num_nota")
+                        Dim nota As XmlNode = n.ParentNode
+                        resposta.Notas.Add({n.InnerText.Trim(), RespostaNfse.Campo(nota, "cod_verificacao"), RpsDoNumeroPref(RespostaNfse.Campo(nota, "num_rps"), numeroRps), String.Empty,
+                                            RespostaNfse.Campo(nota, "dat_emissao"), RespostaNfse.Campo(nota, "link_nota")})
+                    Next
+                    resposta.Cancelada = servico = Enumeradores.Servicos.CancelarNfse AndAlso resposta.Erros.Count = 0
+                    resposta.Situacao = RespostaNfse.Campo(xml.DocumentElement, "des_situacao")
+                End Sub)
         End Function
     End Class
 End Namespace

@@ -52,27 +52,22 @@ Namespace Integracoes
         ''' NFS-e come as NFS-e elements; a received lot gives its cLote.
         ''' </summary>
         Public Shared Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional serieRps As String = "", Optional numeroNfse As String = "") As DataTable
-            Dim resposta As New RespostaNfse
-            Try
-                Dim xml As New XmlDocument
-                xml.Load(arquivoResposta)
-                Dim sit As String = RespostaNfse.Campo(xml.DocumentElement, "sit")
-                If sit <> "100" AndAlso sit <> "217" Then
-                    For Each m As XmlNode In RespostaNfse.Elementos(xml, "mot")
-                        resposta.Erros.Add({sit, m.InnerText.Trim()})
+            Return RespostaNfse.Ler(servico, arquivoResposta, numeroRps, numeroNfse,
+                Sub(xml, resposta)
+                    Dim sit As String = RespostaNfse.Campo(xml.DocumentElement, "sit")
+                    If sit <> "100" AndAlso sit <> "217" Then
+                        For Each m As XmlNode In RespostaNfse.Elementos(xml, "mot")
+                            resposta.Erros.Add({sit, m.InnerText.Trim()})
+                        Next
+                    End If
+                    For Each n As XmlNode In RespostaNfse.Elementos(xml, "NFS-e")
+                        Dim numero As String = RespostaNfse.Campo(n, "nNFS-e")
+                        resposta.Notas.Add({numero, RespostaNfse.Campo(n, "chvAcessoNFS-e", "cNFS-e"), If(String.IsNullOrEmpty(RespostaNfse.Campo(n, "nRPS")), numero, RespostaNfse.Campo(n, "nRPS")), serieRps, RespostaNfse.Campo(n, "dEmi"), String.Empty})
                     Next
-                End If
-                For Each n As XmlNode In RespostaNfse.Elementos(xml, "NFS-e")
-                    Dim numero As String = RespostaNfse.Campo(n, "nNFS-e")
-                    resposta.Notas.Add({numero, RespostaNfse.Campo(n, "chvAcessoNFS-e", "cNFS-e"), If(String.IsNullOrEmpty(RespostaNfse.Campo(n, "nRPS")), numero, RespostaNfse.Campo(n, "nRPS")), serieRps, RespostaNfse.Campo(n, "dEmi"), String.Empty})
-                Next
-                resposta.Cancelada = servico = Enumeradores.Servicos.CancelarNfse AndAlso resposta.Erros.Count = 0
-                resposta.Protocolo = RespostaNfse.Campo(xml.DocumentElement, "cLote")
-                resposta.Situacao = RespostaNfse.Campo(xml.DocumentElement, "sitLote", "sit")
-            Catch ex As Exception
-                MsgBox(GetExceptionInfo(ex, "ProcessarRespostas Infisc. Serviço: " & CInt(servico)), MsgBoxStyle.Information, "Atenção")
-            End Try
-            Return resposta.Tabela(servico, arquivoResposta, numeroRps, numeroNfse)
+                    resposta.Cancelada = servico = Enumeradores.Servicos.CancelarNfse AndAlso resposta.Erros.Count = 0
+                    resposta.Protocolo = RespostaNfse.Campo(xml.DocumentElement, "cLote")
+                    resposta.Situacao = RespostaNfse.Campo(xml.DocumentElement, "sitLote", "sit")
+                End Sub)
         End Function
     End Class
 End Namespace

@@ -87,23 +87,18 @@ Namespace Integracoes
         ''' (verification), SEQUENCIA (RPS) and LINK, a cancellation's STATUS C, or the lot's SITUACAO.
         ''' </summary>
         Public Shared Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional serieRps As String = "", Optional numeroNfse As String = "") As DataTable
-            Dim resposta As New RespostaNfse
-            Try
-                Dim xml As New XmlDocument
-                xml.Load(arquivoResposta)
-                For Each e As XmlNode In RespostaNfse.Elementos(xml, "ERRO")
-                    resposta.Erros.Add({RespostaNfse.Campo(e.ParentNode, "CODIGO"), e.InnerText.Trim()})
-                Next
-                For Each n As XmlNode In RespostaNfse.Elementos(xml, "NOTA")
-                    If RespostaNfse.Campo(n, "STATUS") = "C" Then resposta.Cancelada = True : Continue For
-                    resposta.Notas.Add({RespostaNfse.Campo(n, "NUMERO"), RespostaNfse.Campo(n, "COD"), RespostaNfse.Campo(n, "SEQUENCIA"), serieRps,
-                                        RespostaNfse.Campo(n, "DATAEMISSAO"), RespostaNfse.Campo(n, "LINK")})
-                Next
-                resposta.Situacao = RespostaNfse.Campo(xml.DocumentElement, "SITUACAO", "MENSAGEM")
-            Catch ex As Exception
-                MsgBox(GetExceptionInfo(ex, "ProcessarRespostas ISS Online. Serviço: " & CInt(servico)), MsgBoxStyle.Information, "Atenção")
-            End Try
-            Return resposta.Tabela(servico, arquivoResposta, numeroRps, numeroNfse)
+            Return RespostaNfse.Ler(servico, arquivoResposta, numeroRps, numeroNfse,
+                Sub(xml, resposta)
+                    For Each e As XmlNode In RespostaNfse.Elementos(xml, "ERRO")
+                        resposta.Erros.Add({RespostaNfse.Campo(e.ParentNode, "CODIGO"), e.InnerText.Trim()})
+                    Next
+                    For Each n As XmlNode In RespostaNfse.Elementos(xml, "NOTA")
+                        If RespostaNfse.Campo(n, "STATUS") = "C" Then resposta.Cancelada = True : Continue For
+                        resposta.Notas.Add({RespostaNfse.Campo(n, "NUMERO"), RespostaNfse.Campo(n, "COD"), RespostaNfse.Campo(n, "SEQUENCIA"), serieRps,
+                                            RespostaNfse.Campo(n, "DATAEMISSAO"), RespostaNfse.Campo(n, "LINK")})
+                    Next
+                    resposta.Situacao = RespostaNfse.Campo(xml.DocumentElement, "SITUACAO", "MENSAGEM")
+                End Sub)
         End Function
     End Class
 End Namespace

@@ -22,6 +22,29 @@ Namespace Integracoes
         ''' <summary>A lot's situation, when that is all the reply says.</summary>
         Public Situacao As String = String.Empty
 
+        ''' <summary>The reply's text, for a family whose reply is not XML.</summary>
+        Public Texto As String = String.Empty
+
+        ''' <summary>
+        ''' Reads a saved reply with leitor (the document, Nothing when the reply is not XML, and what
+        ''' it found) and returns its table; a failure is shown and what was found stays.
+        ''' </summary>
+        Public Shared Function Ler(servico As Enumeradores.Servicos, arquivoResposta As String, numeroRps As String, numeroNfse As String, leitor As Action(Of XmlDocument, RespostaNfse)) As DataTable
+            Dim resposta As New RespostaNfse
+            Try
+                resposta.Texto = File.ReadAllText(arquivoResposta).Trim()
+                Dim xml As XmlDocument = Nothing
+                If resposta.Texto.StartsWith("<") Then
+                    xml = New XmlDocument
+                    xml.LoadXml(resposta.Texto)
+                End If
+                leitor(xml, resposta)
+            Catch ex As Exception
+                MsgBox(GetExceptionInfo(ex, "ProcessarRespostas. Serviço: " & CInt(servico)), MsgBoxStyle.Information, "Atenção")
+            End Try
+            Return resposta.Tabela(servico, arquivoResposta, numeroRps, numeroNfse)
+        End Function
+
         ''' <summary>The text of the first element (by local name) of any of the names below no.</summary>
         Public Shared Function Campo(no As XmlNode, ParamArray nomes() As String) As String
             If no Is Nothing Then Return String.Empty

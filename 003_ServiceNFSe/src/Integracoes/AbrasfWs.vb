@@ -151,6 +151,15 @@ Namespace Integracoes
                          Sub(p) If Provedor.LayoutV100 Then PadraoAbrasf.GerarXmlConsultaLoteRpsV100(p, protocolo) Else PadraoAbrasf.GerarXmlConsultaLoteRpsV200(p, protocolo, Provedor.NamespaceXml))
         End Function
 
+        ''' <summary>The callers that pass only the protocol, or lot, protocol and company.</summary>
+        Public Shared Function ConsultarLoteRps(protocolo As String) As String
+            Return ConsultarLoteRps(vCODEMPRESA, protocolo, vNUMEROLOTE)
+        End Function
+
+        Public Shared Function ConsultarLoteRps(numeroLote As String, protocolo As String, codEmpresa As Integer) As String
+            Return ConsultarLoteRps(codEmpresa, protocolo, numeroLote)
+        End Function
+
         Public Shared Function ConsultarNfsePorRps(codEmpresa As Integer, numeroRps As String, serie As String, Optional numeroLote As String = "", Optional tipoRps As String = "") As String
             Return Gerar(Enumeradores.Servicos.ConsultarNfsePorRps, numeroLote, numeroRps, serie, codEmpresa, "",
                          Sub(p) If Provedor.LayoutV100 Then PadraoAbrasf.GerarXmlConsultaNfsePorRpsV100(p, numeroRps, serie) Else PadraoAbrasf.GerarXmlConsultaNfsePorRpsV200(p, numeroRps, serie, Provedor.NamespaceXml))
@@ -159,6 +168,11 @@ Namespace Integracoes
         Public Shared Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, codigoCancelamento As String, Optional descricaoCancelamento As String = "") As String
             Return Gerar(Enumeradores.Servicos.CancelarNfse, 0, 0, String.Empty, codEmpresa, numeroNfse,
                          Sub(p) If Provedor.LayoutV100 Then PadraoAbrasf.GerarXmlCancelamentoNfseV100(p, numeroNfse, codigoCancelamento) Else PadraoAbrasf.GerarXmlCancelamentoNfseV200(p, numeroNfse, codigoCancelamento, Provedor.NamespaceXml, Nothing, Provedor.EnviaMotivoCancelamento))
+        End Function
+
+        ''' <summary>The callers that pass the NFS-e's number first.</summary>
+        Public Shared Function CancelarNfse(numeroNfse As String, codEmpresa As Integer, codigoCancelamento As String) As String
+            Return CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento)
         End Function
 
         Public Shared Function CancelarNfseEnvio(codEmpresa As Integer, numeroNfse As String, codigoCancelamento As String) As String
@@ -181,6 +195,11 @@ Namespace Integracoes
                 Return String.Empty
             End Try
             Return path
+        End Function
+
+        ''' <summary>The callers that pass the NFS-e first and the city's code last.</summary>
+        Public Shared Function SubstituirNfse(numeroNfse As String, listaNotas As List(Of NotaDados), codigoCancelamento As String, codigoIbge As String) As String
+            Return SubstituirNfse(listaNotas, numeroNfse, codigoCancelamento, String.Empty, String.Empty, vSERIE, vCODEMPRESA)
         End Function
 
         ''' <summary>1.0: the lot's situation by its protocol.</summary>

@@ -22,9 +22,5 @@ Namespace Integracoes
         Protected Overrides Function VersaoAtual() As String
             Return If(UtilizaLayout202(), "2.02", "1.00")
         End Function
-
-        Public Shared Shadows Function CancelarNfse(numeroNfse As String, codEmpresa As Integer, codigoCancelamento As String) As String
-            Return AbrasfWs(Of Betha).CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento)
-        End Function
     End Class
 End Namespace

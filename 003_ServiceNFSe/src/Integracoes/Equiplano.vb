@@ -95,15 +95,15 @@ Namespace Integracoes
         End Sub
 
         Public Shared Function ConsultarLoteRps(codEmpresa As Integer, numeroLote As String, protocolo As String) As String
-            Return Gerar(Enumeradores.Servicos.ConsultarLoteRps, "esConsultarLoteRpsEnvio", numeroLote, 0, "",
-                         Sub(w)
-                             EscreverPrestador(w)
-                             w.WriteElementString("nrProtocolo", protocolo)
-                         End Sub)
+            Return ConsultarProtocolo(Enumeradores.Servicos.ConsultarLoteRps, "esConsultarLoteRpsEnvio", numeroLote, protocolo)
         End Function
 
         Public Shared Function ConsultarSituacaoLoteRps(codEmpresa As Integer, numeroLote As String, protocolo As String) As String
-            Return Gerar(Enumeradores.Servicos.ConsultarSituacao, "esConsultarSituacaoLoteRpsEnvio", numeroLote, 0, "",
+            Return ConsultarProtocolo(Enumeradores.Servicos.ConsultarSituacao, "esConsultarSituacaoLoteRpsEnvio", numeroLote, protocolo)
+        End Function
+
+        Private Shared Function ConsultarProtocolo(servico As Enumeradores.Servicos, raiz As String, numeroLote As String, protocolo As String) As String
+            Return Gerar(servico, raiz, numeroLote, 0, "",
                          Sub(w)
                              EscreverPrestador(w)
                              w.WriteElementString("nrProtocolo", protocolo)

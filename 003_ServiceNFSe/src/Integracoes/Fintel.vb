@@ -10,9 +10,5 @@ Namespace Integracoes
         Public Sub New()
             EnvioSincrono = True
         End Sub
-
-        Public Shared Shadows Function ConsultarLoteRps(protocolo As String) As String
-            Return AbrasfWs(Of Fintel).ConsultarLoteRps(vCODEMPRESA, protocolo, vNUMEROLOTE)
-        End Function
     End Class
 End Namespace

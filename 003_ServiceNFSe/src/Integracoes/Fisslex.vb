@@ -15,10 +15,6 @@ Namespace Integracoes
             Versao = "1.00"
         End Sub
 
-        Public Shared Shadows Function CancelarNfse(numeroNfse As String, codEmpresa As Integer, codigoCancelamento As String) As String
-            Return AbrasfWs(Of Fisslex).CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento)
-        End Function
-
         ''' <summary>The builder's result (dados) is the request's path, which pathArquivoAssinado already names.</summary>
         Public Shared Shadows Function TransmitirServicos(servico As Enumeradores.Servicos, pathArquivoAssinado As String, certificado As X509Certificate2, dados As Object) As Boolean
             Return AbrasfWs(Of Fisslex).TransmitirServicos(servico, pathArquivoAssinado, certificado)

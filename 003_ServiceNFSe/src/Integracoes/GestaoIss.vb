@@ -11,9 +11,5 @@ Namespace Integracoes
             Versao = "2.04"
             EnvioSincrono = True
         End Sub
-
-        Public Shared Shadows Function CancelarNfse(numeroNfse As String, codEmpresa As Integer, codigoCancelamento As String) As String
-            Return AbrasfWs(Of GestaoIss).CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento)
-        End Function
     End Class
 End Namespace

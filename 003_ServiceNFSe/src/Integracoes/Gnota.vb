@@ -10,9 +10,5 @@ Namespace Integracoes
         Public Sub New()
             Versao = "1.00"
         End Sub
-
-        Public Shared Shadows Function CancelarNfse(numeroNfse As String, codEmpresa As Integer, codigoCancelamento As String) As String
-            Return AbrasfWs(Of Gnota).CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento)
-        End Function
     End Class
 End Namespace

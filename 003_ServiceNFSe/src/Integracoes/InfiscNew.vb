@@ -11,9 +11,5 @@ Namespace Integracoes
             Versao = "2.04"
             EnvioSincrono = True
         End Sub
-
-        Public Shared Shadows Function ConsultarLoteRps(numeroLote As String, protocolo As String, codEmpresa As Integer) As String
-            Return AbrasfWs(Of InfiscNew).ConsultarLoteRps(codEmpresa, protocolo, numeroLote)
-        End Function
     End Class
 End Namespace

@@ -10,9 +10,5 @@ Namespace Integracoes
         Public Shared Shadows Function CancelarNfse(codigoCancelamento As String, numeroNfse As String) As String
             Return AbrasfWs(Of Infogov).CancelarNfse(vCODEMPRESA, numeroNfse, codigoCancelamento)
         End Function
-
-        Public Shared Shadows Function ConsultarLoteRps(protocolo As String) As String
-            Return AbrasfWs(Of Infogov).ConsultarLoteRps(vCODEMPRESA, protocolo, vNUMEROLOTE)
-        End Function
     End Class
 End Namespace

@@ -46,9 +46,5 @@ Namespace Integracoes
         Public Shared Shadows Function CancelarNfseEnvio(numeroNfse As String, codEmpresa As Integer, codigoCancelamento As String, descricaoCancelamento As String) As String
             Return CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento, descricaoCancelamento)
         End Function
-
-        Public Shared Shadows Function SubstituirNfse(numeroNfse As String, listaNotas As List(Of NotaDados), codigoCancelamento As String, codigoIbge As String) As String
-            Return AbrasfWs(Of IssNet).SubstituirNfse(listaNotas, numeroNfse, codigoCancelamento, String.Empty, String.Empty, vSERIE, vCODEMPRESA)
-        End Function
     End Class
 End Namespace

@@ -36,6 +36,15 @@ Namespace Integracoes
 
         Protected Shared ReadOnly Provedor As New T()
 
+        Public Sub New()
+        End Sub
+
+        ''' <summary>A provider that differs only in its version and send mode.</summary>
+        Protected Sub New(versao As String, sincrono As Boolean)
+            Me.Versao = versao
+            EnvioSincrono = sincrono
+        End Sub
+
         Protected Overridable Function Sincrono() As Boolean
             Return EnvioSincrono
         End Function

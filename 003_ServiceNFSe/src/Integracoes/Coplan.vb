@@ -8,8 +8,7 @@ Namespace Integracoes
         Inherits AbrasfWs(Of Coplan)
 
         Public Sub New()
-            Versao = "2.01"
-            EnvioSincrono = True
+            MyBase.New("2.01", True)
         End Sub
 
         Public Shared Shadows Function ConsultarLoteRps(codEmpresa As Integer, numeroLote As String, protocolo As String) As String

@@ -8,8 +8,7 @@ Namespace Integracoes
         Inherits AbrasfWs(Of CoplanV202)
 
         Public Sub New()
-            Versao = "2.02"
-            EnvioSincrono = True
+            MyBase.New("2.02", True)
         End Sub
 
         Public Shared Function UtilizaLayoutV202() As Boolean

@@ -8,8 +8,7 @@ Namespace Integracoes
         Inherits AbrasfWs(Of CoplanV203)
 
         Public Sub New()
-            Versao = "2.03"
-            EnvioSincrono = True
+            MyBase.New("2.03", True)
         End Sub
     End Class
 End Namespace

@@ -8,7 +8,7 @@ Namespace Integracoes
         Inherits AbrasfWs(Of DbSeller)
 
         Public Sub New()
-            Versao = "1.00"
+            MyBase.New("1.00", False)
         End Sub
 
         Public Shared Function RetornaUrlAutenticidade(url As String, cnpj As String, numeroNfse As String, codigoVerificacao As String) As String

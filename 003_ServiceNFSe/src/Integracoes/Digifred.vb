@@ -8,8 +8,7 @@ Namespace Integracoes
         Inherits AbrasfWs(Of Digifred)
 
         Public Sub New()
-            Versao = "2.00"
-            EnvioSincrono = True
+            MyBase.New("2.00", True)
         End Sub
 
         Public Shared Shadows Function SubstituirNfse(nota As NotaDados, rpsSubstituido As String, rpsSubstituto As String, numeroNfse As String, codigoCancelamento As String) As String

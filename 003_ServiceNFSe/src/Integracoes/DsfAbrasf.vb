@@ -8,7 +8,7 @@ Namespace Integracoes
         Inherits AbrasfWs(Of DsfAbrasf)
 
         Public Sub New()
-            EnvioSincrono = True
+            MyBase.New("2.02", True)
         End Sub
 
         Public Shared Function UtilizaVersao100() As Boolean

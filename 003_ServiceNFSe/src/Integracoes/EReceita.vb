@@ -8,7 +8,7 @@ Namespace Integracoes
         Inherits AbrasfWs(Of EReceita)
 
         Public Sub New()
-            EnvioSincrono = True
+            MyBase.New("2.02", True)
         End Sub
 
         Public Shared Shadows Function ConsultarLoteRps(codEmpresa As Integer, numeroLote As String, serie As String, protocolo As String) As String

@@ -8,7 +8,7 @@ Namespace Integracoes
         Inherits AbrasfWs(Of ElotechWs)
 
         Public Sub New()
-            EnvioSincrono = True
+            MyBase.New("2.02", True)
         End Sub
 
         Public Shared Function UtilizaLayout203() As Boolean

@@ -8,7 +8,7 @@ Namespace Integracoes
         Inherits AbrasfWs(Of Fintel)
 
         Public Sub New()
-            EnvioSincrono = True
+            MyBase.New("2.02", True)
         End Sub
     End Class
 End Namespace

@@ -8,7 +8,7 @@ Namespace Integracoes
         Inherits AbrasfWs(Of Fisco)
 
         Public Sub New()
-            Versao = "2.03"
+            MyBase.New("2.03", False)
         End Sub
     End Class
 End Namespace

@@ -12,7 +12,7 @@ Namespace Integracoes
         Inherits AbrasfWs(Of Fisslex)
 
         Public Sub New()
-            Versao = "1.00"
+            MyBase.New("1.00", False)
         End Sub
 
         ''' <summary>The builder's result (dados) is the request's path, which pathArquivoAssinado already names.</summary>

@@ -8,8 +8,7 @@ Namespace Integracoes
         Inherits AbrasfWs(Of GovDigital)
 
         Public Sub New()
-            Versao = "2.00"
-            EnvioSincrono = True
+            MyBase.New("2.00", True)
         End Sub
     End Class
 End Namespace

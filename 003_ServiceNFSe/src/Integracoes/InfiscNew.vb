@@ -8,8 +8,7 @@ Namespace Integracoes
         Inherits AbrasfWs(Of InfiscNew)
 
         Public Sub New()
-            Versao = "2.04"
-            EnvioSincrono = True
+            MyBase.New("2.04", True)
         End Sub
     End Class
 End Namespace

@@ -8,8 +8,7 @@ Namespace Integracoes
         Inherits AbrasfWs(Of IpmSistemasAbrasf)
 
         Public Sub New()
-            Versao = "2.04"
-            EnvioSincrono = True
+            MyBase.New("2.04", True)
         End Sub
 
         Public Shared Function ConsultarNfseFaixaEnvio(codEmpresa As Integer, numeroNfse As String) As String

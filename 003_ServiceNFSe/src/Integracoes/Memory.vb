@@ -8,7 +8,7 @@ Namespace Integracoes
         Inherits AbrasfWs(Of Memory)
 
         Public Sub New()
-            Versao = "2.01"
+            MyBase.New("2.01", False)
         End Sub
 
         Public Shared Shadows Function ConsultarLoteRps(codEmpresa As Integer, serie As String, numeroLote As String, protocolo As String) As String

@@ -8,7 +8,7 @@ Namespace Integracoes
         Inherits AbrasfWs(Of MetropolisWeb)
 
         Public Sub New()
-            Versao = "1.00"
+            MyBase.New("1.00", False)
         End Sub
     End Class
 End Namespace

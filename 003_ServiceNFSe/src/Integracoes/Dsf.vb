@@ -100,10 +100,7 @@ Namespace Integracoes
         End Function
 
         Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, pathArquivoAssinado As String, Optional certificado As X509Certificate2 = Nothing) As Boolean
-            Dim operacao As String = NomeOperacao(servico)
-            Return RespostaNfse.EnviarSoap(servico, pathArquivoAssinado, certificado, True,
-                                           Function(x) $"<proc:{operacao} xmlns:proc=""http://proces.wsnfe2.dsfnet.com.br""><mensagemXml><![CDATA[{x}]]></mensagemXml></proc:{operacao}>",
-                                           Function() String.Empty)
+            Return RespostaNfse.EnviarSoap(servico, pathArquivoAssinado, certificado, NomeOperacao(servico), "http://proces.wsnfe2.dsfnet.com.br", "mensagemXml")
         End Function
 
         ''' <summary>

@@ -64,9 +64,7 @@ Namespace Integracoes
 
         Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, pathArquivoAssinado As String, certificado As X509Certificate2) As Boolean
             Dim operacao As String = If(servico = Enumeradores.Servicos.CancelarNfse, "CancelarNota", If(servico = Enumeradores.Servicos.ConsultarNfsePorRps, "ConsultarNotaPorRps", "RecepcionarLoteNotas"))
-            Return RespostaNfse.EnviarSoap(servico, pathArquivoAssinado, certificado, True,
-                                           Function(x) $"<{operacao} xmlns=""http://tempuri.org/""><xml><![CDATA[{x}]]></xml></{operacao}>",
-                                           Function() "http://tempuri.org/" & operacao)
+            Return RespostaNfse.EnviarSoap(servico, pathArquivoAssinado, certificado, operacao, "http://tempuri.org/", "xml", "http://tempuri.org/" & operacao)
         End Function
 
         ''' <summary>The program's RPS linked to the city's RPS number; padrao when none is.</summary>

@@ -41,9 +41,7 @@ Namespace Integracoes
             Dim operacao As String = If(servico = Enumeradores.Servicos.ConsultarSituacao, "obterCriticaLote",
                                      If(servico = Enumeradores.Servicos.ConsultarNfsePorRps, "obterLoteNotaEletronica",
                                      If(servico = Enumeradores.Servicos.CancelarNfse, "cancelarNotaEletronica", "enviarLoteNotas")))
-            Return RespostaNfse.EnviarSoap(servico, pathArquivoAssinado, certificado, True,
-                                           Function(x) $"<ns:{operacao} xmlns:ns=""http://ws.pc.gif.com.br/""><xml><![CDATA[{x}]]></xml></ns:{operacao}>",
-                                           Function() String.Empty)
+            Return RespostaNfse.EnviarSoap(servico, pathArquivoAssinado, certificado, operacao, "http://ws.pc.gif.com.br/", "xml")
         End Function
 
         ''' <summary>

@@ -106,6 +106,13 @@ Namespace Integracoes
             Return dt
         End Function
 
+        ''' <summary>The usual body: the operation's element (namespace ns) with the request as its one text parameter.</summary>
+        Public Shared Function EnviarSoap(servico As Enumeradores.Servicos, pathArquivoAssinado As String, certificado As X509Certificate2,
+                                          operacao As String, ns As String, parametro As String, Optional acao As String = "") As Boolean
+            Return EnviarSoap(servico, pathArquivoAssinado, certificado, True,
+                              Function(x) $"<ws:{operacao} xmlns:ws=""{ns}""><{parametro}><![CDATA[{x}]]></{parametro}></ws:{operacao}>", Function() acao)
+        End Function
+
         ''' <summary>
         ''' Sends the signed request (its text), wrapped by corpo in a SOAP 1.1 envelope, to the configured URL
         ''' (SOAPAction from acao, read after corpo) and saves the reply under PATH_Respostas with

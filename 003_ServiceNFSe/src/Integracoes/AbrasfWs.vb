@@ -90,6 +90,7 @@ Namespace Integracoes
                 For Each nota In listaNotas
                     Dim pathRps As String = $"{Application.StartupPath}\Temp{GetType(T).Name}{nota.NumeroRps}_{nota.SerieRps}.xml"
                     Provedor.EscreverLote(New List(Of NotaDados) From {nota}, pathRps, informarAliquotaIss)
+                    Provedor.AjustarNamespace(pathRps, Enumeradores.Servicos.EnviarLoteRps)
                     GravarXmlRps(pathRps, dadosEmpresa.CodEmpresa, vNUMEROLOTE, nota.NumeroRps, nota.SerieRps)
                     File.Delete(pathRps)
                 Next

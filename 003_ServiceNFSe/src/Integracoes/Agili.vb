@@ -1,5 +1,3 @@
-Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
 Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes

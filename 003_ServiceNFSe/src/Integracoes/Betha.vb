@@ -1,4 +1,3 @@
-Imports ServiceNFSe.Util
 Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes

@@ -1,7 +1,3 @@
-Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
-
 Namespace Integracoes
     ''' <summary>Coplan: ABRASF 2.01, lot sent synchronously.</summary>
     Public Class Coplan

@@ -1,7 +1,3 @@
-Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
-
 Namespace Integracoes
     ''' <summary>Coplan on ABRASF 2.02 (the cities whose configured URL names 202); otherwise the callers use Coplan.</summary>
     Public Class CoplanV202

@@ -1,7 +1,3 @@
-Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
-
 Namespace Integracoes
     ''' <summary>Coplan on ABRASF 2.03: synchronous lot, NFS-e range query and substitution.</summary>
     Public Class CoplanV203

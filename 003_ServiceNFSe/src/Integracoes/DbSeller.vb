@@ -1,7 +1,3 @@
-Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
-
 Namespace Integracoes
     ''' <summary>DBSeller: ABRASF 1.00 (situation and period queries; a substitution is a lot whose RPS names the replaced one).</summary>
     Public Class DbSeller

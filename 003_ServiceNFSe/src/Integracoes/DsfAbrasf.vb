@@ -1,6 +1,5 @@
 Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>DSF on ABRASF: 2.03 (synchronous lot, substitution), or 1.00 where the configured URL names it.</summary>

@@ -1,6 +1,4 @@
 Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>e-Receita: ABRASF 2.02, synchronous lot, substitution.</summary>

@@ -1,5 +1,4 @@
 Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
 Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes

@@ -1,7 +1,3 @@
-Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
-
 Namespace Integracoes
     ''' <summary>Fintel: ABRASF 2.02, synchronous lot, substitution.</summary>
     Public Class Fintel

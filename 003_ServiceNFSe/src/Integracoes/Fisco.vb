@@ -1,7 +1,3 @@
-Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
-
 Namespace Integracoes
     ''' <summary>Fisco: ABRASF 2.03.</summary>
     Public Class Fisco

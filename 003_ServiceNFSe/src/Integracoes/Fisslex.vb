@@ -1,6 +1,5 @@
 Imports System.Security.Cryptography.X509Certificates
 Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>

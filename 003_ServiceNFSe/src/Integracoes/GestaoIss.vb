@@ -1,7 +1,3 @@
-Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
-
 Namespace Integracoes
     ''' <summary>Gestão ISS: ABRASF 2.04, synchronous lot.</summary>
     Public Class GestaoIss

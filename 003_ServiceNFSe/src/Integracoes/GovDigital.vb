@@ -1,7 +1,3 @@
-Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
-
 Namespace Integracoes
     ''' <summary>Gov Digital: ABRASF 2.00, synchronous lot, NFS-e range query.</summary>
     Public Class GovDigital

@@ -1,7 +1,3 @@
-Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
-
 Namespace Integracoes
     ''' <summary>Infisc's ABRASF service (2.04, synchronous lot); the older Infisc layout is Infisc.</summary>
     Public Class InfiscNew

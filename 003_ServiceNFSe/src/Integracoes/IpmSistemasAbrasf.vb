@@ -1,7 +1,3 @@
-Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
-
 Namespace Integracoes
     ''' <summary>IPM Sistemas on ABRASF 2.04 (synchronous lot); the IPM file service is IpmSistemas.</summary>
     Public Class IpmSistemasAbrasf

@@ -1,7 +1,3 @@
-Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
-
 Namespace Integracoes
     ''' <summary>ISS Web's web service: ABRASF 2.01 (synchronous lot) where the configured URL names it, 1.00 otherwise.</summary>
     Public Class IssWebWs

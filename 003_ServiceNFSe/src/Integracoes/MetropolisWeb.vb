@@ -1,7 +1,3 @@
-Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
-
 Namespace Integracoes
     ''' <summary>Metropolis Web: ABRASF 1.00 (situation query).</summary>
     Public Class MetropolisWeb

@@ -131,11 +131,23 @@ Namespace Integracoes
             End If
         End Sub
 
-        ''' <summary>The 1.0 writers name the ABRASF namespace; a provider with its own gets it here.</summary>
+        ''' <summary>
+        ''' The 1.0 writers name the ABRASF namespace (the queries none); a provider with its own
+        ''' gets it here, in place of the ABRASF one or on the root.
+        ''' </summary>
         Private Sub AjustarNamespace(path As String, servico As Enumeradores.Servicos)
             Dim ns As String = NamespaceDe(servico)
             If Not LayoutV100 OrElse ns = PadraoAbrasf.NamespacePadrao OrElse Not File.Exists(path) Then Return
-            File.WriteAllText(path, File.ReadAllText(path).Replace(PadraoAbrasf.NamespacePadrao, ns))
+            Dim texto As String = File.ReadAllText(path)
+            Dim xml As New XmlDocument
+            xml.LoadXml(texto)
+            If texto.Contains(PadraoAbrasf.NamespacePadrao) Then
+                texto = texto.Replace(PadraoAbrasf.NamespacePadrao, ns)
+            ElseIf String.IsNullOrEmpty(xml.DocumentElement.NamespaceURI) Then
+                Dim raiz As String = "<" & xml.DocumentElement.Name
+                texto = texto.Insert(texto.IndexOf(raiz) + raiz.Length, $" xmlns=""{ns}""")
+            End If
+            File.WriteAllText(path, texto)
         End Sub
 
         Protected Overridable Function NamespaceDe(servico As Enumeradores.Servicos) As String

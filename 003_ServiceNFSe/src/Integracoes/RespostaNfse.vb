@@ -62,6 +62,7 @@ Namespace Integracoes
 
         Public Function Tabela(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional numeroNfse As String = "") As DataTable
             Dim dt As New DataTable
+            Notas.RemoveAll(Function(n) String.IsNullOrWhiteSpace(n(0)))
             If Erros.Count > 0 Then
                 For Each coluna In {"NumeroLote", "Situacao", "Codigo", "Mensagem"}
                     dt.Columns.Add(coluna, GetType(String))
@@ -81,7 +82,7 @@ Namespace Integracoes
                 For Each n In Notas
                     Dim serie As String = If(String.IsNullOrWhiteSpace(n(3)), vSERIE, n(3))
                     Dim emissao As Date = Date.Now
-                    Date.TryParse(n(4), emissao)
+                    If Not Date.TryParse(n(4), emissao) Then emissao = Date.Now
                     dt.Rows.Add(vNUMEROLOTE, "NFS-e Gerada", n(0), n(1), serie, n(2), emissao.ToString("dd/MM/yyyy"), n(5))
                     UPDATE_RPS(n(0), n(1), n(5), emissao, emissao.ToString("MM-yyyy"), n(2), serie, vNUMEROLOTE, "", xmlTexto, xmlOriginal)
                 Next

@@ -1,6 +1,4 @@
 Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>e-Receita: ABRASF 2.02, synchronous lot, substitution.</summary>
@@ -8,7 +6,7 @@ Namespace Integracoes
         Inherits AbrasfWs(Of EReceita)
 
         Public Sub New()
-            EnvioSincrono = True
+            MyBase.New("2.02", True)
         End Sub
 
         Public Shared Shadows Function ConsultarLoteRps(codEmpresa As Integer, numeroLote As String, serie As String, protocolo As String) As String

@@ -1,5 +1,4 @@
 Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
 Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
@@ -8,7 +7,7 @@ Namespace Integracoes
         Inherits AbrasfWs(Of ElotechWs)
 
         Public Sub New()
-            EnvioSincrono = True
+            MyBase.New("2.02", True)
         End Sub
 
         Public Shared Function UtilizaLayout203() As Boolean

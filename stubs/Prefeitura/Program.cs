@@ -592,7 +592,9 @@ class Servicos
     }
 
     // ------------------------------------------------------------------ national standard (REST)
-    static Resposta Json(int status, JsonNode corpo) => new(status, "application/json; charset=utf-8", corpo.ToJsonString());
+    static readonly JsonSerializerOptions JsonOpc = new() { Encoder = System.Text.Encodings.Web.JavaScriptEncoder.UnsafeRelaxedJsonEscaping };
+
+    static Resposta Json(int status, JsonNode corpo) => new(status, "application/json; charset=utf-8", corpo.ToJsonString(JsonOpc));
 
     static JsonObject ErroNac(string codigo, string descricao, string complemento = null) =>
         new() { ["tipoAmbiente"] = 2, ["versaoAplicativo"] = "StandIn-1.0", ["dataHoraProcessamento"] = DateTime.Now.ToString("yyyy-MM-ddTHH:mm:sszzz"),

@@ -222,7 +222,7 @@ class Servicos
 
         XNamespace s = sns;
         object conteudo = nomeRetorno == null ? resultado
-            : new XElement(nomeRetorno, escapar ? resultado.ToString(SaveOptions.DisableFormatting) : resultado);
+            : new XElement(nomeRetorno.EndsWith("Result") ? nsOp + nomeRetorno : nomeRetorno, escapar ? resultado.ToString(SaveOptions.DisableFormatting) : resultado);
         var resposta = new XElement(nsOp + (nomeOp + "Response"), conteudo);
         if (nsOp != XNamespace.None)
             resposta.Add(new XAttribute(XNamespace.Xmlns + "ns2", nsOp.NamespaceName));
@@ -237,7 +237,7 @@ class Servicos
         foreach (var e in op.Descendants())
         {
             var nome = e.Name.LocalName;
-            if (nome.EndsWith("Envio") || nome.StartsWith("sdt_", StringComparison.OrdinalIgnoreCase))
+            if (e.HasElements && (nome.EndsWith("Envio") || nome.StartsWith("sdt_", StringComparison.OrdinalIgnoreCase)))
                 return (e, "aninhado");
             if (!e.HasElements && e.Value.TrimStart().StartsWith('<'))
             {

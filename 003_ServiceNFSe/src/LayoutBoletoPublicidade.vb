@@ -1,0 +1,7 @@
+Partial Public Class LayoutBoletoPublicidade
+
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
+End Class

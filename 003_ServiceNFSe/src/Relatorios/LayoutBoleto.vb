@@ -1,0 +1,48 @@
+Imports System.IO
+Imports QRCoder
+
+Namespace Relatorios
+    ''' <summary>
+    ''' Writes one boleto as PDF in the DevExpress layout of its type. Individual, Carnê and Aceite
+    ''' have no layout here (their PDFs come from Boleto.GeraImpressaoBoletoInside).
+    ''' </summary>
+    Public Class LayoutBoleto
+
+        ''' <summary>
+        ''' Writes the boleto to caminhoArquivo. A PIX EMV text, when there is one, is shown as its
+        ''' QR code and as copy-and-paste text. Nothing is written for a type without layout.
+        ''' </summary>
+        Public Sub GerarBoleto(caminhoArquivo As String, boleto As Models.Boleto, tipoBoleto As Enumeradores.TipoBoleto, ByRef infoEnvio As Controladores.Emails.InfoEnvioEmail, agrupado As Boolean, pixEmv As String)
+
+            Dim relatorio As DevExpress.XtraReports.UI.XtraReport
+            Select Case tipoBoleto
+                Case Enumeradores.TipoBoleto.Envelope
+                    relatorio = New LayoutBoletoEnvelope
+                Case Enumeradores.TipoBoleto.Fatura
+                    relatorio = New LayoutBoletoFatura
+                Case Enumeradores.TipoBoleto.Fatura2
+                    relatorio = New LayoutBoletoFatura2
+                Case Enumeradores.TipoBoleto.Publicidade
+                    relatorio = New LayoutBoletoPublicidade
+                Case Else
+                    Exit Sub
+            End Select
+
+            If Not String.IsNullOrWhiteSpace(pixEmv) Then
+                boleto.pixEmv = True
+                boleto.PixCopiaCola = pixEmv
+                Using gerador As New QRCodeGenerator
+                    boleto.QRCode = Image.FromStream(New MemoryStream(New PngByteQRCode(gerador.CreateQrCode(pixEmv, QRCodeGenerator.ECCLevel.M)).GetGraphic(10)))
+                End Using
+            End If
+
+            Using relatorio
+                relatorio.DataSource = New List(Of Models.Boleto) From {boleto}
+                relatorio.CreateDocument()
+                relatorio.ExportToPdf(caminhoArquivo)
+            End Using
+
+        End Sub
+
+    End Class
+End Namespace

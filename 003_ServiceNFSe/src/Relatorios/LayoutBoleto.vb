@@ -3,8 +3,9 @@ Imports QRCoder
 
 Namespace Relatorios
     ''' <summary>
-    ''' Writes one boleto as PDF in the DevExpress layout of its type. Individual, Carnê and Aceite
-    ''' have no layout here (their PDFs come from Boleto.GeraImpressaoBoletoInside).
+    ''' Writes one boleto as PDF in the DevExpress layout of its type (Envelope, Publicidade).
+    ''' Individual, Carnê and Aceite have no layout here (their PDFs come from
+    ''' Boleto.GeraImpressaoBoletoInside).
     ''' </summary>
     Public Class LayoutBoleto
 
@@ -18,12 +19,14 @@ Namespace Relatorios
             Select Case tipoBoleto
                 Case Enumeradores.TipoBoleto.Envelope
                     relatorio = New LayoutBoletoEnvelope
-                Case Enumeradores.TipoBoleto.Fatura
-                    relatorio = New LayoutBoletoFatura
-                Case Enumeradores.TipoBoleto.Fatura2
-                    relatorio = New LayoutBoletoFatura2
                 Case Enumeradores.TipoBoleto.Publicidade
                     relatorio = New LayoutBoletoPublicidade
+                Case Enumeradores.TipoBoleto.Fatura, Enumeradores.TipoBoleto.Fatura2
+                    ' LayoutBoletoFatura and LayoutBoletoFatura2 keep only their field declarations:
+                    ' their designed layout (InitializeComponent) is not in the tree.
+                    infoEnvio.TipoInformacao = Enumeradores.TipoInfoEnvioEmail.Alerta
+                    infoEnvio.Mensagem = $"O layout de boleto {tipoBoleto} não está disponível; o boleto não foi gerado."
+                    Exit Sub
                 Case Else
                     Exit Sub
             End Select

@@ -9,9 +9,9 @@ Namespace Relatorios
     Public Class EnvioLayoutNota
 
         ''' <summary>
-        ''' Writes the note to caminhoArquivo: the SYNOZA layout for those units; with DevExpress on,
-        ''' the layout the user edited (when one is stored) or the standard DevExpress mirror (when
-        ''' chosen); otherwise LayoutEspelhoNotaPadrao, which may instead fetch the city's own file
+        ''' Writes the note to caminhoArquivo: the SYNOZA layout for those units; with DevExpress on
+        ''' and a layout stored, the layout the user edited; the standard DevExpress mirror when
+        ''' chosen; otherwise LayoutEspelhoNotaPadrao, which may instead fetch the city's own file
         ''' and change caminhoArquivo to it. No present layout draws a footer, so desenharRodape
         ''' changes nothing; visualizar opens the written file. pdfNfseEspelho is left as it came:
         ''' no present layout tells whether the city's PDF was obtained.
@@ -20,9 +20,9 @@ Namespace Relatorios
 
             If LayoutNotaSynoza.EnviaLayoutSynoza_Garlenor_Selmedor() Then
                 LayoutNotaSynoza.GerarNotaSynoza(nota, caminhoArquivo)
-            ElseIf Funcoes.dadosConfigurador.UtilizarDevExpress AndAlso (Funcoes.dadosConfigurador.UtilizaLayoutDevExpressNfse OrElse Funcoes.dadosConfigurador.UtilizaLayoutEspelhoPadraoDevExpress) Then
+            ElseIf (Funcoes.dadosConfigurador.UtilizarDevExpress AndAlso Funcoes.dadosConfigurador.UtilizaLayoutDevExpressNfse) OrElse Funcoes.dadosConfigurador.UtilizaLayoutEspelhoPadraoDevExpress Then
                 Dim relatorio As DevExpress.XtraReports.UI.XtraReport
-                If Funcoes.dadosConfigurador.UtilizaLayoutDevExpressNfse Then
+                If Funcoes.dadosConfigurador.UtilizarDevExpress AndAlso Funcoes.dadosConfigurador.UtilizaLayoutDevExpressNfse Then
                     Dim espelho As New EspelhoNFSeRelatorio
                     espelho.CarregarLayout()
                     relatorio = espelho

@@ -39,6 +39,12 @@ Namespace Relatorios
                 End Using
             End If
 
+            ' The layouts read [pixEmv] through their calculated field of that name, which has no
+            ' expression of its own: it is given the boleto's value here.
+            For Each campo As DevExpress.XtraReports.UI.CalculatedField In relatorio.CalculatedFields
+                If campo.Name = "pixEmv" Then campo.Expression = boleto.pixEmv.ToString()
+            Next
+
             Using relatorio
                 relatorio.DataSource = New List(Of Models.Boleto) From {boleto}
                 relatorio.CreateDocument()

@@ -7,7 +7,6 @@ Namespace Models
 ''' One product invoice: its authorized XML, number and series.
 ''' </summary>
 Public Class NotaProduto
-    Private Shared ReadOnly spdNFCe As New NFCeX.NFCeComponent
 
     Public Property Xml As String = String.Empty
     Public Property Numero As String = String.Empty

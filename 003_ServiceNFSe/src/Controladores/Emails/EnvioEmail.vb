@@ -45,38 +45,38 @@ Namespace Controladores.Emails
         ''' cannot be used and a TypeInitializationException is raised.
         ''' </summary>
         Private Shared Property Certificado As Security.Cryptography.X509Certificates.X509Certificate = Util.Certificados.RetornarCertificado()
-        Protected Overridable Property CodEmpresa As Integer
-        Protected Overridable Property Processo As Enumeradores.ProcessoEmailWhatsapp
-        Protected Overridable Property Acao As Enumeradores.AcaoTelaEmail
-        Protected Overridable Property TipoLayoutBoleto As Enumeradores.TipoBoleto
+        Protected Overridable Property CodEmpresa As Integer Implements IEnvioEmail.CodEmpresa
+        Protected Overridable Property Processo As Enumeradores.ProcessoEmailWhatsapp Implements IEnvioEmail.Processo
+        Protected Overridable Property Acao As Enumeradores.AcaoTelaEmail Implements IEnvioEmail.Acao
+        Protected Overridable Property TipoLayoutBoleto As Enumeradores.TipoBoleto Implements IEnvioEmail.TipoLayoutBoleto
         Protected Overridable Property TipoFiltro As Enumeradores.TipoFiltroEnvioEmail
-        Protected Overridable Property ModeloEmail As Models.ModeloEmail
-        Protected Overridable Property ManterArquivos As Boolean
-        Protected Overridable Property EnviarArquivoXml As Boolean
-        Protected Overridable Property EnviarReciboLocacao As Boolean
+        Protected Overridable Property ModeloEmail As Models.ModeloEmail Implements IEnvioEmail.ModeloEmail
+        Protected Overridable Property ManterArquivos As Boolean Implements IEnvioEmail.ManterArquivos
+        Protected Overridable Property EnviarArquivoXml As Boolean Implements IEnvioEmail.EnviarArquivoXml
+        Protected Overridable Property EnviarReciboLocacao As Boolean Implements IEnvioEmail.EnviarReciboLocacao
         Protected Overridable Property EnviarDanfe As Boolean
         Protected Overridable Property EnviarDanfce As Boolean
-        Protected Overridable Property UsaEmailDadosGerais As Boolean
-        Protected Overridable Property UsaEmailEnderecoNota As Boolean
-        Protected Overridable Property UsaEmailCobrancaCliente As Boolean
-        Protected Overridable Property UsaContatoDadosGerais As Boolean
+        Protected Overridable Property UsaEmailDadosGerais As Boolean Implements IEnvioEmail.UsaEmailDadosGerais
+        Protected Overridable Property UsaEmailEnderecoNota As Boolean Implements IEnvioEmail.UsaEmailEnderecoNota
+        Protected Overridable Property UsaEmailCobrancaCliente As Boolean Implements IEnvioEmail.UsaEmailCobrancaCliente
+        Protected Overridable Property UsaContatoDadosGerais As Boolean Implements IEnvioEmail.UsaContatoDadosGerais
         Protected Overridable Property UsaContatoNota As Boolean
-        Protected Overridable Property UsaContatoCobrancaCliente As Boolean
-        Protected Overridable Property OpcaoFiltroData As Enumeradores.TipoFiltroData
-        Protected Overridable Property DataInicial As Date
-        Protected Overridable Property DataFinal As Date
-        Protected Overridable Property OpcaoFiltroNumeracao As Enumeradores.TipoFiltroNumeracao
-        Protected Overridable Property NumeroInicial As Int64
-        Protected Overridable Property NumeroFinal As Int64
-        Protected Overridable Property SerieRps As String
-        Protected Overridable Property CodCliente As Integer
-        Protected Overridable Property WorkerConsulta As System.ComponentModel.BackgroundWorker
-        Protected Overridable Property WorkerProcessamentoNotas As System.ComponentModel.BackgroundWorker
+        Protected Overridable Property UsaContatoCobrancaCliente As Boolean Implements IEnvioEmail.UsaContatoCobrancaCliente
+        Protected Overridable Property OpcaoFiltroData As Enumeradores.TipoFiltroData Implements IEnvioEmail.OpcaoFiltroData
+        Protected Overridable Property DataInicial As Date Implements IEnvioEmail.DataInicial
+        Protected Overridable Property DataFinal As Date Implements IEnvioEmail.DataFinal
+        Protected Overridable Property OpcaoFiltroNumeracao As Enumeradores.TipoFiltroNumeracao Implements IEnvioEmail.OpcaoFiltroNumeracao
+        Protected Overridable Property NumeroInicial As Int64 Implements IEnvioEmail.NumeroInicial
+        Protected Overridable Property NumeroFinal As Int64 Implements IEnvioEmail.NumeroFinal
+        Protected Overridable Property SerieRps As String Implements IEnvioEmail.SerieRps
+        Protected Overridable Property CodCliente As Integer Implements IEnvioEmail.CodCliente
+        Protected Overridable Property WorkerConsulta As System.ComponentModel.BackgroundWorker Implements IEnvioEmail.WorkerConsulta
+        Protected Overridable Property WorkerProcessamentoNotas As System.ComponentModel.BackgroundWorker Implements IEnvioEmail.WorkerProcessamentoNotas
         Protected Overridable Property LetraDuplicata As String
-        Protected Overridable Property ListarDocumentosEnviados As Boolean
-        Protected Overridable Property ListarDocumentosCancelados As Boolean
-        Protected Overridable Property ListarSomenteComEntradaConfirmada As Boolean
-        Protected Overridable Property TipoEnvioDoBoleto As Enumeradores.TipoEnvioBoleto
+        Protected Overridable Property ListarDocumentosEnviados As Boolean Implements IEnvioEmail.ListarDocumentosEnviados
+        Protected Overridable Property ListarDocumentosCancelados As Boolean Implements IEnvioEmail.ListarDocumentosCancelados
+        Protected Overridable Property ListarSomenteComEntradaConfirmada As Boolean Implements IEnvioEmail.ListarSomenteComEntradaConfirmada
+        Protected Overridable Property TipoEnvioDoBoleto As Enumeradores.TipoEnvioBoleto Implements IEnvioEmail.TipoEnvioDoBoleto
 
 #End Region
 

@@ -3,15 +3,16 @@
 # served npm package s3rver, installed into INSTALL_DIR and started in the background on
 # 127.0.0.1:PORT with its files under WORK_DIR/data. No code of its own: s3rver keeps every object
 # as a file and answers the S3 REST calls (PUT/GET/DELETE object, ListObjects, create bucket).
-# Usage: start.sh [PORT] [WORK_DIR]   (defaults 4569 and /tmp/s3-stand-in)
+# Usage: start.sh [PORT] [WORK_DIR] [BUCKET]   (defaults 4569, /tmp/s3-stand-in, servicenfse)
 # Stop it with: kill "$(cat WORK_DIR/s3rver.pid)"
 # The program is pointed at it by Config.ini, section [Bucket]:
 #   EndPoint=http://127.0.0.1:PORT/BUCKET   AccessKey=S3RVER   SecretKey=S3RVER   Region=us-east-1
-# (s3rver accepts the access key S3RVER with the secret S3RVER.) The bucket BUCKET is made on
-# the first upload.
+# (s3rver accepts the access key S3RVER with the secret S3RVER.) The bucket BUCKET is made at
+# start (an existing one keeps its files).
 set -euo pipefail
 PORT="${1:-4569}"
 WORK="${2:-/tmp/s3-stand-in}"
+BUCKET="${3:-servicenfse}"
 INSTALL="${S3RVER_INSTALL_DIR:-$WORK/node}"
 mkdir -p "$WORK/data" "$INSTALL"
 
@@ -20,12 +21,13 @@ if [ ! -x "$INSTALL/node_modules/.bin/s3rver" ]; then
 fi
 
 "$INSTALL/node_modules/.bin/s3rver" --address 127.0.0.1 --port "$PORT" --directory "$WORK/data" \
+  --configure-bucket "$BUCKET" \
   > "$WORK/s3rver.log" 2>&1 &
 PID=$!
 echo $PID > "$WORK/s3rver.pid"
 for _ in $(seq 1 100); do
   if (exec 3<>/dev/tcp/127.0.0.1/"$PORT") 2>/dev/null; then
-    echo "s3rver running on 127.0.0.1:$PORT (pid $PID, data in $WORK/data)"; exit 0
+    echo "s3rver running on 127.0.0.1:$PORT, bucket $BUCKET (pid $PID, data in $WORK/data)"; exit 0
   fi
   kill -0 $PID 2>/dev/null || break
   sleep 0.2

@@ -38,19 +38,24 @@ Partial Module Funcoes
     End Sub
 
     ''' <summary>
-    ''' No bucket storage client exists in this program, so the files always stay in the local
-    ''' folders.
+    ''' The company keeps its files in a bucket when Config.ini names one ([Bucket] EndPoint, see
+    ''' Funcoes.Bucket.vb).
     ''' </summary>
     Public Function UtilizaBucket() As Boolean
-        Return False
+        Return Not String.IsNullOrWhiteSpace(LerConfigIni("Bucket", "EndPoint"))
     End Function
 
     ''' <summary>
-    ''' Registers a produced file at its final place: the temporary file is copied over the
-    ''' destination when the two differ (the local folders are the only storage, see UtilizaBucket).
+    ''' Registers a produced file at its final place: in bucket mode it is uploaded under the
+    ''' destination's path (GravarArquivoBucket); otherwise the temporary file is copied over the
+    ''' destination when the two differ.
     ''' </summary>
     Public Sub ValidaRegistroArquivo(arquivoTemporario As String, arquivoDestino As String, Optional registrarArquivo As Boolean = True)
         If Not registrarArquivo OrElse String.IsNullOrWhiteSpace(arquivoTemporario) OrElse Not File.Exists(arquivoTemporario) Then Exit Sub
+        If _utilizaBucket Then
+            GravarArquivoBucket(arquivoTemporario, If(String.IsNullOrWhiteSpace(arquivoDestino), arquivoTemporario, If(Directory.Exists(arquivoDestino), Path.Combine(arquivoDestino, Path.GetFileName(arquivoTemporario)), arquivoDestino)))
+            Exit Sub
+        End If
         If String.IsNullOrWhiteSpace(arquivoDestino) OrElse String.Equals(Path.GetFullPath(arquivoTemporario), Path.GetFullPath(arquivoDestino), StringComparison.OrdinalIgnoreCase) Then Exit Sub
         If Directory.Exists(arquivoDestino) Then arquivoDestino = Path.Combine(arquivoDestino, Path.GetFileName(arquivoTemporario))
         Directory.CreateDirectory(Path.GetDirectoryName(Path.GetFullPath(arquivoDestino)))

@@ -4,7 +4,7 @@ using System.Threading.Tasks;
 
 namespace Inside.Service.Arquivos.Domain.Interfaces.Repositorios
 {
-    internal interface IRepositorioApi
+    public interface IRepositorioApi
     {
         /// <summary>
         /// Returns the file content as a string rather than bytes.

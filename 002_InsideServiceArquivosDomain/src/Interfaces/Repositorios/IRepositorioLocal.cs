@@ -2,7 +2,7 @@ using Inside.Service.Arquivos.Domain.Dtos.Requests;
 
 namespace Inside.Service.Arquivos.Domain.Interfaces.Repositorios
 {
-	internal interface IRepositorioLocal
+	public interface IRepositorioLocal
 	{
 		string SalvarArquivo(byte[] arquivo, string nomeArquivo);
 		byte[] AbrirArquivo(string directoryFolder);

@@ -44,7 +44,7 @@ Namespace Controladores.Emails
         ''' Shared initializer: runs once in the type's static constructor. If it throws, the type
         ''' cannot be used and a TypeInitializationException is raised.
         ''' </summary>
-        Private Shared Property Certificado As Security.Cryptography.X509Certificates.X509Certificate = Util.Certificados.RetornarCertificado()
+        Private Shared Property Certificado As System.Security.Cryptography.X509Certificates.X509Certificate = Util.Certificados.RetornarCertificado()
         Protected Overridable Property CodEmpresa As Integer Implements IEnvioEmail.CodEmpresa
         Protected Overridable Property Processo As Enumeradores.ProcessoEmailWhatsapp Implements IEnvioEmail.Processo
         Protected Overridable Property Acao As Enumeradores.AcaoTelaEmail Implements IEnvioEmail.Acao

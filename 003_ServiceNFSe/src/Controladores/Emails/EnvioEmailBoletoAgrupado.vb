@@ -68,12 +68,12 @@ Public Class EnvioEmailBoletoAgrupado
 
                     ' Trim strips commas and spaces from both ends, removing the trailing ", "
                     ' left by the loops.
-                    .NumeroLote = .NumeroLote.Trim({",", " "})
-                    .NumeroNFSe = .NumeroNFSe.Trim({",", " "})
-                    .NumeroRPS = .NumeroRPS.Trim({",", " "})
+                    .NumeroLote = .NumeroLote.Trim({","c, " "c})
+                    .NumeroNFSe = .NumeroNFSe.Trim({","c, " "c})
+                    .NumeroRPS = .NumeroRPS.Trim({","c, " "c})
                     .SerieRPS = .SerieRPS.Trim(",", " ")
-                    .NumeroReciboLocacao = .NumeroReciboLocacao.Trim({",", " "})
-                    .ChaveSigma = .ChaveSigma.Trim({",", " "})
+                    .NumeroReciboLocacao = .NumeroReciboLocacao.Trim({","c, " "c})
+                    .ChaveSigma = .ChaveSigma.Trim({","c, " "c})
 
                     ' Each flag is true if at least one item qualifies. Exists stops at the first
                     ' match, so the Processar* calls do not run for the items after it.

@@ -282,7 +282,7 @@ Public Async Function EncaminharEmailNfse(vCodCliente As String, vNFSE As String
                             Dim autenticacao As NetworkCredential = New NetworkCredential(senhasEnvio.EmailUsuario, senhasEnvio.EmailSenhaDescriptografado)
                             ' Credentials are assigned after UseDefaultCredentials, so the
                             ' explicit user and password stay in effect.
-                            clienteSmtp.UseDefaultCredentials = True
+                            clienteSmtp.UseDefaultCredentials = False
                             clienteSmtp.Credentials = autenticacao
                         Else
                             clienteSmtp.UseDefaultCredentials = False

@@ -19,6 +19,7 @@ Public Class MDIPrincipal
         WindowState = FormWindowState.Maximized
         MainMenuStrip = MenuPrincipal
         Controls.Add(MenuPrincipal)
+        AdicionarMenu(Of Forms.FrmEnvioMensagens)("Envio de Mensagens")
     End Sub
 
     ''' <summary>

@@ -347,7 +347,7 @@ Partial Public Class FrmEnvioMensagens
         End If
     End Sub
 
-    Private Sub FrmEnvioEmail_Load(sender As Object, e As EventArgs)
+    Private Sub FrmEnvioEmail_Load(sender As Object, e As EventArgs) Handles Me.Load
         TsLblInformacoes.Text = RetornaInformacaoBarraStatus()
         ' Forces the status text to paint before initialization runs.
         StsBarraStatus.Refresh()

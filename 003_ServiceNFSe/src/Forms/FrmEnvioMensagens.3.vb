@@ -115,7 +115,7 @@ Partial Public Class FrmEnvioMensagens
         End Try
     End Sub
 
-    Private Sub FrmEnvioEmail_KeyPress(sender As Object, e As KeyPressEventArgs)
+    Private Sub FrmEnvioEmail_KeyPress(sender As Object, e As KeyPressEventArgs) Handles Me.KeyPress
         ' Enter is turned into Tab to move between fields. Setting Handled stops the default Enter
         ' behaviour.
         If e.KeyChar = Convert.ToChar(Keys.Enter) Then
@@ -389,7 +389,7 @@ Partial Public Class FrmEnvioMensagens
                 End If
             Else
                 If (DgvDadosWhats.Rows.Count > 0) AndAlso e.KeyChar = Chr(Keys.Space) Then
-                    DgvDadosWhats.Item("ChkSelecionado", DgvDadosWhats.SelectedRows(0).Index).Value = Not DgvDadosWhats.Item("ChkSelecionado", DgvDadosWhats.SelectedRows(0).Index).Value
+                    DgvDadosWhats.Item("ChkSelecionadoWhats", DgvDadosWhats.SelectedRows(0).Index).Value = Not DgvDadosWhats.Item("ChkSelecionadoWhats", DgvDadosWhats.SelectedRows(0).Index).Value
                 End If
             End If
         Catch ex As Exception

@@ -26,7 +26,7 @@ Partial Public Class FrmEnvioMensagens
             ' column named ImgBoletoEnviado.
             If col = If(TabControl.SelectedIndex.Equals(0),
                         Me.DgvDados.Columns("ImgBoletoEnviado").Index,
-                        Me.DgvDadosWhats.Columns("ImgBoletoEnviado").Index) Then
+                        Me.DgvDadosWhats.Columns("ImgBoletoEnviadoWhats").Index) Then
 
                 ' Reads the bound list by row index, so the grid order has to match the order of
                 ' the data source.

@@ -2,58 +2,68 @@ Imports System.Reflection
 Imports ServiceNFSe.Forms
 Imports ServiceNFSe.Util
 
-''' <summary>FrmEnvioMensagens: the sending window's jobs through its own controls and handlers.</summary>
+''' <summary>
+''' FrmEnvioMensagens ("Envio de E-mail/Whatsapp"): the sending window's jobs through its own controls,
+''' against the SQL Server stand-in and the SMTP sink (stubs/Smtp, port SMTP_PORT, messages in SMTP_DIR).
+''' </summary>
 Public Class FrmEnvioMensagensTests
 
     Private Const Empresa As Integer = 71
-    Private Shared ReadOnly PortaSmtp As String = If(Environment.GetEnvironmentVariable("SMTP_PORT"), "2605")
+    Private Shared ReadOnly PortaSmtp As Integer = CInt(If(Environment.GetEnvironmentVariable("SMTP_PORT"), "2525"))
     Private Shared ReadOnly PastaSmtp As String = If(Environment.GetEnvironmentVariable("SMTP_DIR"), "/tmp/smtp-stand-in/mail")
+    Private Shared ReadOnly PastaWhats As String = Path.Combine(Path.GetTempPath(), "whats" & BancoTeste.Catalogo)
     Private Shared _preparado As Boolean
 
+    ''' <summary>
+    ''' The ERP rows the window reads: companies 71 and 0 with their NFS-e parameters (certificate filled), the
+    ''' sending user pointed at the SMTP sink, a client, an e-mail and a WhatsApp template, the WhatsApp folder.
+    ''' </summary>
     Private Shared Sub Preparar()
         BancoTeste.Preparar()
         Funcoes.vNOMEUsuario = "ENVIO"
         If _preparado Then Return
-        Dim pasta = Path.Combine(Path.GetTempPath(), "envio" & BancoTeste.Catalogo)
         Dim certificado As String
         Using pfx = GetType(FrmEnvioMensagensTests).Assembly.GetManifestResourceStream("certificado-teste.pfx"), memoria As New MemoryStream
             pfx.CopyTo(memoria)
             certificado = Convert.ToBase64String(memoria.ToArray())
         End Using
-        BancoTeste.Executar("INSERT INTO Empresas (CodEmpresa, Unidade, RazãoSocial, Fantasia, CGC, Município, Uf, Simples, SimplesFederal, LucroRealCumulativo, ExibirMensagemQuitação) VALUES (@p0, 1, 'EMPRESA ENVIO LTDA', 'ENVIO', '11222333000181', 'CAMPINAS', 'SP', 0, 0, 0, 0)", Empresa)
-        BancoTeste.Executar("INSERT INTO ParametrosNFSe (CodEmpresa, Prestadora, URLWebService, Producao, MaxQtdRPSLote, SerieRPS, CertificadoBase64, SenhaCertificado, DiretorioNotasPdf, PastaXMLs, EmailEnviarXml, EmailLayoutBoleto) VALUES (@p0, '', '', 1, 50, 'A', @p1, '1234', @p2, @p2, 1, 0)", Empresa, certificado, pasta)
-        ' The flags and numbers the configuration screen would save: zero where the row left them empty.
-        For Each coluna As DataRow In Funcoes.retornarResultadoSELECT("SELECT COLUMN_NAME FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = 'ParametrosNFSe' AND DATA_TYPE IN ('bit', 'int', 'numeric', 'decimal') AND COLUMN_NAME NOT LIKE 'Email%' AND COLUMN_NAME NOT LIKE 'WhatsApp%'")
+        For Each codigo In {Empresa, 0}
+            BancoTeste.Executar("INSERT INTO Empresas (CodEmpresa, Unidade, RazãoSocial, Fantasia, CGC, Município, Uf, Simples, SimplesFederal, LucroRealCumulativo, ExibirMensagemQuitação) VALUES (@p0, 1, 'EMPRESA ENVIO LTDA', 'ENVIO', '11222333000181', 'CAMPINAS', 'SP', 0, 0, 0, 0)", codigo)
+            BancoTeste.Executar("INSERT INTO ParametrosNFSe (CodEmpresa, Prestadora, URLWebService, Producao, MaxQtdRPSLote, SerieRPS, CertificadoBase64, SenhaCertificado, DiretorioNotasPdf, PastaXMLs, EmailProcesso, EmailAcao, EmailPostoDadosGerais, EmailEnviarXml, WhatsAppProcesso, WhatsAppPostoDadosGerais, WhatsAppEnviarXml) VALUES (@p0, '', '', 1, 50, 'A', @p1, '1234', @p2, @p2, 1, 1, 1, 1, 1, 1, 1)", codigo, certificado, Path.Combine(Path.GetTempPath(), "envio" & BancoTeste.Catalogo))
+            For Each whats In {0, 1}
+                BancoTeste.Executar("INSERT INTO ModeloEmailNFSe (CodEmpresa, CodModelo, Nome, Processo, Padrao, Assunto, MensagemEmail, IncluirAssinatura, Ativo, UsuarioCriacao, UsuarioAlteracao, DataHoraCriacao, DataHoraAlteracao, EnviaWhatsapp) VALUES (@p0, @p1, 'PADRAO', 0, 1, 'NFS-e emitida', '<p>Segue a <strong>nota</strong></p>', 0, 1, 'ENVIO', 'ENVIO', @p2, @p2, @p3)", codigo, whats + 1, Date.Now, whats)
+            Next
+        Next
+        ' The flags and numbers the configuration window saves, zero where these rows left them empty.
+        For Each coluna As DataRow In Funcoes.retornarResultadoSELECT("SELECT COLUMN_NAME FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = 'ParametrosNFSe' AND DATA_TYPE IN ('bit', 'int', 'numeric', 'decimal')")
             BancoTeste.Executar($"UPDATE ParametrosNFSe SET [{coluna(0)}] = 0 WHERE [{coluna(0)}] IS NULL")
         Next
-        BancoTeste.Executar("INSERT INTO Senhas (Usuário, Email, EmailSmtp, PortaEmail, SSL, EmailAutenticado, EmailUsuário, EmailSenha) VALUES ('ENVIO', 'envio@empresa.test', '127.0.0.1', @p0, 2, 0, '', '')", CInt(PortaSmtp))
+        BancoTeste.Executar("INSERT INTO Senhas (Usuário, Email, EmailSmtp, PortaEmail, SSL, EmailAutenticado, EmailUsuário, EmailSenha) VALUES ('ENVIO', 'envio@empresa.test', '127.0.0.1', @p0, 2, 0, '', '')", PortaSmtp)
         BancoTeste.Executar("INSERT INTO Clientes (CodCliente, Nome, Fantasia, Email, Celular) VALUES (5, 'CLIENTE UM', 'UM', 'cliente@um.test', '(11) 98888-7777')")
-        BancoTeste.Executar("INSERT INTO NotasFiscaisSaída (CodInterno, Empresa, Cliente, NúmeroNota, Série, Planílha, DataEmissão, ValorNF, ValorNota, Status) VALUES (1, @p0, 5, '10', 'A', 900, @p1, 100, 100, 'N')", Empresa, Date.Today)
-        BancoTeste.Executar("INSERT INTO RPS (CodEmpresa, NumeroRPS, SerieRPS, NumeroLote, NumeroNFSe, DataEmissaoNFSe, StatusRPS, RPSProducao, XmlNfse) VALUES (@p0, 10, 'A', 3, 55, @p1, 'N', 1, '<Nfse><Numero>55</Numero></Nfse>')", Empresa, Date.Today)
-        BancoTeste.Executar("INSERT INTO ModeloEmailNFSe (CodEmpresa, CodModelo, Nome, Processo, Padrao, Assunto, MensagemEmail, IncluirAssinatura, Ativo, UsuarioCriacao, UsuarioAlteracao, DataHoraCriacao, DataHoraAlteracao, EnviaWhatsapp) VALUES (@p0, 1, 'PADRAO', 0, 1, 'NFS-e emitida', '<p>Segue a nota</p>', 0, 1, 'ENVIO', 'ENVIO', @p1, @p1, 0)", Empresa, Date.Now)
+        BancoTeste.Executar("INSERT INTO DadosEntidades (CodEntidade, Descreve) VALUES (252, @p0)", PastaWhats)
         _preparado = True
     End Sub
 
-    ''' <summary>Opens the window (its Load), picks the company and runs the given steps; returns the message boxes.</summary>
-    Private Shared Function NaJanela(passos As Action(Of FrmEnvioMensagens), Optional escolherEmpresa As Boolean = True) As List(Of String)
+    ''' <summary>An issued NFS-e of client 5: its RPS numero (series A, lot 3) and NFS-e numero + 100.</summary>
+    Private Shared Sub NovaNota(numero As Integer)
+        BancoTeste.Executar("INSERT INTO NotasFiscaisSaída (CodInterno, Empresa, Cliente, NúmeroNota, Série, Planílha, DataEmissão, ValorNF, ValorNota, Status) VALUES (@p0, @p1, 5, @p2, 'A', @p0, @p3, 100, 100, 'N')", numero, Empresa, CStr(numero), Date.Today)
+        BancoTeste.Executar("INSERT INTO RPS (CodEmpresa, NumeroRPS, SerieRPS, NumeroLote, NumeroNFSe, DataEmissaoNFSe, StatusRPS, RPSProducao, XmlNfse) VALUES (@p0, @p1, 'A', 3, @p2, @p3, 'N', 1, @p4)", Empresa, numero, numero + 100, Date.Today, $"<Nfse><Numero>{numero + 100}</Numero></Nfse>")
+    End Sub
+
+    ''' <summary>Opens the window with the company FrmPrincipal leaves loaded, picks the company and runs the steps; returns the message boxes.</summary>
+    Private Shared Function NaJanela(passos As Action(Of FrmEnvioMensagens), Optional empresaEscolhida As Integer = Empresa) As List(Of String)
         Return Janelas.Executar(
             Sub()
-                ' The company FrmPrincipal leaves loaded when the window opens.
                 Funcoes.vCODEMPRESA = Empresa
                 Funcoes.dadosEmpresa = Models.Empresa.ListarDadosEmpresa(Empresa)
                 Funcoes.dadosConfigurador = Models.ConfiguracaoEmpresa.ListarDadosConfiguracao(Empresa)
                 ReportesNestaThread()
                 Using frm As New FrmEnvioMensagens
                     frm.Show()
-                    If escolherEmpresa Then frm.CboEmpresas.SelectedIndex = frm.CboEmpresas.FindString(Empresa.ToString("0000"))
+                    frm.CboEmpresas.SelectedIndex = frm.CboEmpresas.FindString(empresaEscolhida.ToString("0000"))
                     passos(frm)
                 End Using
-            End Sub, DialogResult.Yes).Select(Function(m) Log(m)).ToList()
-    End Function
-
-    Private Shared Function Log(m As String) As String
-        Console.WriteLine("MSG " & m)
-        Return m
+            End Sub, DialogResult.Yes)
     End Function
 
     ''' <summary>
@@ -73,26 +83,139 @@ Public Class FrmEnvioMensagensTests
         Loop
     End Sub
 
+    ''' <summary>Filters the open tab by NFS-e number (the default numbering option) and waits for the list.</summary>
+    Private Shared Sub Filtrar(frm As FrmEnvioMensagens, numeroNfse As Integer)
+        Dim email = frm.TabControl.SelectedIndex = 0
+        Dim numero As RadioButton = If(email, frm.rdbNumero, frm.rdbNumeroWhats)
+        numero.Checked = True
+        For Each caixa As TextBox In If(email, {frm.TxtNumeroInicial, frm.TxtNumeroFinal}, {frm.TxtNumeroInicialWhats, frm.TxtNumeroFinalWhats})
+            caixa.Text = CStr(numeroNfse)
+        Next
+        Dim filtrar As Button = If(email, frm.BtnFiltrar, frm.BtnFiltrarWhats)
+        filtrar.PerformClick()
+        Aguardar(frm.BwkFiltrarDocumentos)
+    End Sub
+
+    ''' <summary>Runs acao on the dialog of type T once it is shown (inside the job's ShowDialog).</summary>
+    Private Shared Sub AoAbrir(Of T As Form)(acao As Action(Of T))
+        Dim relogio As New Windows.Forms.Timer With {.Interval = 50}
+        AddHandler relogio.Tick,
+            Sub()
+                Dim janela = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible)
+                If janela Is Nothing Then Return
+                relogio.Stop()
+                acao(janela)
+            End Sub
+        relogio.Start()
+    End Sub
+
     <Fact>
-    Public Sub EnviarEmailChegaAoServidorComAnexos()
+    Public Sub EnviarEmailChegaAoServidorComXmlEPdfEGravaHistorico()
         Preparar()
-        Dim antes = If(Directory.Exists(PastaSmtp), Directory.GetFiles(PastaSmtp).Length, 0)
+        NovaNota(10)
+        Dim antes = If(Directory.Exists(PastaSmtp), Directory.GetFiles(PastaSmtp, "*.eml"), {})
         Dim mensagens = NaJanela(
             Sub(frm)
-                Console.WriteLine($"DBG emp={frm.CboEmpresas.Items.Count} sel={frm.CboEmpresas.SelectedIndex} modelo={frm.CboModelo.Items.Count} {frm.CboModelo.SelectedValue} filtrar={frm.BtnFiltrar.Enabled} proc={frm.CboProcesso.SelectedValue} acao={frm.CboAcao.SelectedValue}")
-                frm.BtnFiltrar.PerformClick()
-                Aguardar(frm.BwkFiltrarDocumentos)
-                Console.WriteLine($"DBG {frm.lbListados.Text}")
-                
+                Filtrar(frm, 110)
+                Assert.Equal("1 - E-mails listados", frm.lbListados.Text)
                 frm.BtnExecutar.PerformClick()
                 Aguardar(frm.BwkEnviarEmails)
             End Sub)
         Assert.Empty(mensagens)
-        Dim eml = Directory.GetFiles(PastaSmtp).OrderBy(Function(x) x).Last()
-        Assert.Equal(antes + 1, Directory.GetFiles(PastaSmtp).Length)
-        Dim texto = File.ReadAllText(eml)
-        Assert.Contains("cliente@um.test", texto)
-        Assert.Contains("NFS-e emitida", texto)
+        Dim email = File.ReadAllText(Assert.Single(Directory.GetFiles(PastaSmtp, "*.eml").Except(antes)))
+        Assert.Contains("X-Envelope-To: <cliente@um.test>", email)
+        Assert.Contains("Subject: NFS-e emitida", email)
+        Assert.Contains("filename=""XML110_CLIENTE UM.xml""", email)
+        Assert.Contains("filename=""Nota110_CLIENTE UM.pdf""", email)
+        Assert.True(CBool(BancoTeste.Executar("SELECT EmailEnviado FROM RPS WHERE CodEmpresa = @p0 AND NumeroRPS = 10", Empresa)))
+        Assert.True(CBool(BancoTeste.Executar("SELECT ProcessoFinalizado FROM HistoricoEmailNFSe WHERE NumeroNFSe = 110")))
+    End Sub
+
+    <Fact>
+    Public Sub EnviarPorWhatsappEnfileiraMensagemEArquivos()
+        Preparar()
+        NovaNota(20)
+        Dim mensagens = NaJanela(
+            Sub(frm)
+                frm.TabControl.SelectedIndex = 1
+                Filtrar(frm, 120)
+                Assert.Equal("1 - Documentos listados", frm.lbListadosWhats.Text)
+                frm.BtnExecutarWhats.PerformClick()
+                Aguardar(frm.BwkEnviarEmails)
+            End Sub)
+        Assert.Empty(mensagens)
+        Dim codigo = CInt(BancoTeste.Executar("SELECT CodInterno FROM SMSControle WHERE CodCliente = 5 AND Celular = '11988887777' AND Whats = 1 AND Status = 'A' AND Mensagem = 'Segue a *nota*'"))
+        Dim arquivos = Directory.GetFiles(Path.Combine(PastaWhats, $"Whats{codigo:D10}")).Select(Function(x) Path.GetFileName(x))
+        Assert.Contains(arquivos, Function(x) x.StartsWith("XML120") AndAlso x.EndsWith(".xml"))
+        Assert.Contains(arquivos, Function(x) x.StartsWith("Nota120") AndAlso x.EndsWith(".pdf"))
+        Assert.True(CBool(BancoTeste.Executar("SELECT EnviaWhatsapp FROM HistoricoEmailNFSe WHERE NumeroNFSe = 120")))
+    End Sub
+
+    <Theory>
+    <InlineData(0, 0, True, "Uma empresa deve ser selecionada.")>
+    <InlineData(Empresa, 1, True, "A data inicial informada não pode ser maior que data final.")>
+    <InlineData(Empresa, 0, False, "Pelo menos um campo de endereço de e-mail deverá estar selecionado.")>
+    Public Sub FiltroInvalidoMostraAMensagemDaJanela(empresaEscolhida As Integer, diasDepois As Integer, usaCamposEmail As Boolean, esperada As String)
+        Preparar()
+        Dim mensagens = NaJanela(
+            Sub(frm)
+                frm.TxtDataInicial.Value = frm.TxtDataFinal.Value.AddDays(diasDepois)
+                For Each campo In {frm.ChkUsaEmailDadosGerais, frm.ChkUsaEmailEnderecoNota, frm.ChkUsaEmailCobrancaCliente}
+                    campo.Checked = usaCamposEmail
+                Next
+                frm.BtnFiltrar.PerformClick()
+                Assert.Null(frm.DgvDados.DataSource)
+            End Sub, empresaEscolhida)
+        Assert.Equal(esperada, Assert.Single(mensagens))
+    End Sub
+
+    <Fact>
+    Public Sub AtribuirEnviadoMarcaODocumentoEOTiraDaLista()
+        Preparar()
+        NovaNota(30)
+        Dim mensagens = NaJanela(
+            Sub(frm)
+                Filtrar(frm, 130)
+                frm.BtnAtribuirEmailEnviado.PerformClick()
+                Aguardar(frm.BwkFiltrarDocumentos)
+            End Sub)
+        Assert.Equal(2, mensagens.Count)
+        Assert.StartsWith("Nenhum resultado encontrado.", mensagens(1))
+        Assert.True(CBool(BancoTeste.Executar("SELECT EmailEnviado FROM RPS WHERE CodEmpresa = @p0 AND NumeroRPS = 30", Empresa)))
+        Assert.Equal("O status deste email foi atualizado manualmente pelo usuário ENVIO", BancoTeste.Executar("SELECT Mensagem FROM HistoricoEmailNFSe WHERE NumeroNFSe = 130"))
+    End Sub
+
+    <Fact>
+    Public Sub ModelosCadastrarEditarEReativar()
+        Preparar()
+        Dim mensagens = NaJanela(
+            Sub(frm)
+                AoAbrir(Of FrmCadModeloEmail)(Sub(dlg)
+                                                  dlg.TxtNome.Text = "COBRANCA"
+                                                  dlg.TxtAssunto.Text = "Boleto"
+                                                  dlg.TxtMensagem.Text = "Segue o boleto"
+                                                  dlg.BtnGravar.PerformClick()
+                                              End Sub)
+                frm.btnCadastrarModelo.PerformClick()
+                Assert.EndsWith("COBRANCA", frm.CboModelo.Text)
+
+                AoAbrir(Of FrmCadModeloEmail)(Sub(dlg)
+                                                  dlg.TxtNome.Text = "COBRANCA MENSAL"
+                                                  dlg.ChkAtivo.Checked = False
+                                                  dlg.BtnGravar.PerformClick()
+                                              End Sub)
+                frm.btnEditarModelo.PerformClick()
+                Assert.DoesNotContain(frm.CboModelo.Items.Cast(Of KeyValuePair(Of Integer, String)), Function(x) x.Value.EndsWith("COBRANCA MENSAL"))
+
+                AoAbrir(Of FrmReativarModelos)(Sub(dlg)
+                                                   dlg.lstModelos.SetItemChecked(0, True)
+                                                   dlg.btnReativar.PerformClick()
+                                               End Sub)
+                frm.btnAtivarModelo.PerformClick()
+                Assert.Contains(frm.CboModelo.Items.Cast(Of KeyValuePair(Of Integer, String)), Function(x) x.Value.EndsWith("COBRANCA MENSAL"))
+            End Sub)
+        Assert.Empty(mensagens)
+        Assert.Equal("Segue o boleto", BancoTeste.Executar("SELECT MensagemEmail FROM ModeloEmailNFSe WHERE Nome = 'COBRANCA MENSAL' AND Ativo = 1 AND EnviaWhatsapp = 0"))
     End Sub
 
 End Class

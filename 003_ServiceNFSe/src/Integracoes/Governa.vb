@@ -64,9 +64,7 @@ Namespace Integracoes
 
         Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, pathArquivoAssinado As String, certificado As X509Certificate2) As Boolean
             Dim operacao As String = If(servico = Enumeradores.Servicos.CancelarNfse, "CancelarNota", If(servico = Enumeradores.Servicos.ConsultarNfsePorRps, "ConsultarNotaPorRps", "RecepcionarLoteNotas"))
-            Return RespostaNfse.EnviarSoap(servico, pathArquivoAssinado, certificado, True,
-                                           Function(x) $"<{operacao} xmlns=""http://tempuri.org/""><xml><![CDATA[{x}]]></xml></{operacao}>",
-                                           Function() "http://tempuri.org/" & operacao)
+            Return RespostaNfse.EnviarSoap(servico, pathArquivoAssinado, certificado, operacao, "http://tempuri.org/", "xml", "http://tempuri.org/" & operacao)
         End Function
 
         ''' <summary>The program's RPS linked to the city's RPS number; padrao when none is.</summary>
@@ -85,24 +83,19 @@ Namespace Integracoes
         ''' confirmation. numeroRps is the first RPS of the lot (or the cancelled note's series).
         ''' </summary>
         Public Shared Function ProcessarResposta(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "") As DataTable
-            Dim resposta As New RespostaNfse
-            Try
-                Dim xml As New XmlDocument
-                xml.Load(arquivoResposta)
-                For Each e As XmlNode In RespostaNfse.Elementos(xml, "des_erro")
-                    resposta.Erros.Add({RespostaNfse.Campo(e.ParentNode, "cod_erro"), e.InnerText.Trim()})
-                Next
-                For Each n As XmlNode In RespostaNfse.Elementos(xml, "num_nota")
-                    Dim nota As XmlNode = n.ParentNode
-                    resposta.Notas.Add({n.InnerText.Trim(), RespostaNfse.Campo(nota, "cod_verificacao"), RpsDoNumeroPref(RespostaNfse.Campo(nota, "num_rps"), numeroRps), String.Empty,
-                                        RespostaNfse.Campo(nota, "dat_emissao"), RespostaNfse.Campo(nota, "link_nota")})
-                Next
-                resposta.Cancelada = servico = Enumeradores.Servicos.CancelarNfse AndAlso resposta.Erros.Count = 0
-                resposta.Situacao = RespostaNfse.Campo(xml.DocumentElement, "des_situacao")
-            Catch ex As Exception
-                MsgBox(GetExceptionInfo(ex, "ProcessarResposta Governa. Serviço: " & CInt(servico)), MsgBoxStyle.Information, "Atenção")
-            End Try
-            Return resposta.Tabela(servico, arquivoResposta, numeroRps)
+            Return RespostaNfse.Ler(servico, arquivoResposta, numeroRps, "",
+                Sub(xml, resposta)
+                    For Each e As XmlNode In RespostaNfse.Elementos(xml, "des_erro")
+                        resposta.Erros.Add({RespostaNfse.Campo(e.ParentNode, "cod_erro"), e.InnerText.Trim()})
+                    Next
+                    For Each n As XmlNode In RespostaNfse.Elementos(xml, "num_nota")
+                        Dim nota As XmlNode = n.ParentNode
+                        resposta.Notas.Add({n.InnerText.Trim(), RespostaNfse.Campo(nota, "cod_verificacao"), RpsDoNumeroPref(RespostaNfse.Campo(nota, "num_rps"), numeroRps), String.Empty,
+                                            RespostaNfse.Campo(nota, "dat_emissao"), RespostaNfse.Campo(nota, "link_nota")})
+                    Next
+                    resposta.Cancelada = servico = Enumeradores.Servicos.CancelarNfse AndAlso resposta.Erros.Count = 0
+                    resposta.Situacao = RespostaNfse.Campo(xml.DocumentElement, "des_situacao")
+                End Sub)
         End Function
     End Class
 End Namespace

@@ -1,14 +1,10 @@
-Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
-
 Namespace Integracoes
     ''' <summary>ISS Web's web service: ABRASF 2.01 (synchronous lot) where the configured URL names it, 1.00 otherwise.</summary>
     Public Class IssWebWs
         Inherits AbrasfWs(Of IssWebWs)
 
         Public Sub New()
-            EnvioSincrono = True
+            MyBase.New("2.02", True)
         End Sub
 
         Public Shared Shadows Function ConsultarLoteRps(codEmpresa As Integer, numeroLote As String, protocolo As String) As String

@@ -10,8 +10,10 @@ DIR="${1:-/tmp/smtp-stand-in/certs}"
 mkdir -p "$DIR"
 cd "$DIR"
 
+# Each folder gets a CA of its own, with a name of its own, so sinks started from other folders
+# keep theirs trusted beside it.
 if [ ! -s ca.crt ] || [ ! -s ca.key ]; then
-  openssl req -x509 -newkey rsa:2048 -nodes -sha256 -days 3650 -subj "/CN=SMTP sink stand-in test CA" \
+  openssl req -x509 -newkey rsa:2048 -nodes -sha256 -days 3650 -subj "/CN=SMTP sink stand-in test CA $(openssl rand -hex 4)" \
     -addext "basicConstraints=critical,CA:TRUE" -addext "keyUsage=critical,keyCertSign,cRLSign" \
     -keyout ca.key -out ca.crt 2>/dev/null
   rm -f smtp.crt
@@ -24,8 +26,9 @@ if [ ! -s smtp.crt ] || [ ! -s smtp.key ]; then
 fi
 
 # Trust the CA: the system store and Mono's own (cert-sync).
-if ! cmp -s ca.crt /usr/local/share/ca-certificates/smtp-stand-in-ca.crt; then
-  cp ca.crt /usr/local/share/ca-certificates/smtp-stand-in-ca.crt
+CONFIAVEL="/usr/local/share/ca-certificates/smtp-stand-in-ca-$(openssl x509 -in ca.crt -noout -hash).crt"
+if ! cmp -s ca.crt "$CONFIAVEL"; then
+  cp ca.crt "$CONFIAVEL"
   update-ca-certificates >/dev/null 2>&1 || update-ca-certificates
 fi
 cert-sync --quiet /etc/ssl/certs/ca-certificates.crt >/dev/null

@@ -16,6 +16,9 @@ BUCKET="${3:-servicenfse}"
 INSTALL="${S3RVER_INSTALL_DIR:-$WORK/node}"
 mkdir -p "$WORK/data" "$INSTALL"
 
+if (exec 3<>/dev/tcp/127.0.0.1/"$PORT") 2>/dev/null; then
+  echo "port $PORT on 127.0.0.1 is already in use" >&2; exit 1
+fi
 if [ ! -x "$INSTALL/node_modules/.bin/s3rver" ]; then
   npm install --prefix "$INSTALL" --no-audit --no-fund --loglevel=error s3rver@3.7.1 >/dev/null
 fi

@@ -12,6 +12,9 @@ PORT="${1:-2525}"
 WORK="${2:-/tmp/smtp-stand-in}"
 mkdir -p "$WORK/mail"
 
+if (exec 3<>/dev/tcp/127.0.0.1/"$PORT") 2>/dev/null; then
+  echo "port $PORT on 127.0.0.1 is already in use" >&2; exit 1
+fi
 dotnet build "$HERE/SmtpSinkStub.csproj" -c Release -nologo -v q >/dev/null
 "$HERE/setup-cert.sh" "$WORK/certs"
 

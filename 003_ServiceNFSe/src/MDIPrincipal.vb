@@ -18,6 +18,8 @@ Public Class MDIPrincipal
         WindowState = FormWindowState.Maximized
         MainMenuStrip = MenuPrincipal
         Controls.Add(MenuPrincipal)
+        AdicionarMenu(Of Forms.FrmConfiguracoesNFSe)("Editar Dados da Prestadora")
+        AdicionarMenu(Of FrmVincularNFSeRPS)("Vincular NFS-e ao RPS")
     End Sub
 
     ''' <summary>

@@ -11,7 +11,7 @@ Namespace Forms
 Partial Public Class FrmConfiguracoesNFSe
     Inherits System.Windows.Forms.Form
 
-    Private Sub FrmConfiguracoesNFSe_Load(sender As Object, e As EventArgs)
+    Private Sub FrmConfiguracoesNFSe_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         TsLblInformacoes.Text = Funcoes.RetornaInformacaoBarraStatus
         StsBarraStatus.Refresh()
         InicializarFormulario()

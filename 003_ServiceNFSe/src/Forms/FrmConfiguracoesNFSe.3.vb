@@ -362,6 +362,7 @@ Partial Public Class FrmConfiguracoesNFSe
 
         chkInformaAliquotaISSEmValorPercentual.Enabled = False
         chkInformaAliquotaISSEmValorPercentual.Visible = False
+        informaAliquotaISSEmValorPercentual = False
         chkInformaAliquotaISSEmValorPercentual.Checked = False
 
         ChkEnviaInscricaoEstadual.Enabled = False

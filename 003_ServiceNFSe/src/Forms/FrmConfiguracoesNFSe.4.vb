@@ -174,6 +174,7 @@ Partial Public Class FrmConfiguracoesNFSe
 
         chkNaoEnviarBoletoQuandoAgrupamentoFaturas.Checked = dadosConfigurador.NaoEnviarBoletoQuandoAgrupamentoFaturas
 
+        informaAliquotaISSEmValorPercentual = dadosConfigurador.InformaAliquotaISSEmValorPercentual
         chkInformaAliquotaISSEmValorPercentual.Checked = dadosConfigurador.InformaAliquotaISSEmValorPercentual
 
         chkUtilizaLayoutBetha202.Checked = dadosConfigurador.UtilizaLayoutBetha202

@@ -19,13 +19,13 @@ Partial Public Class FrmConfiguracoesNFSe
         Funcoes.novoForm(My.Forms.frmConfiguracoesEmail, Nothing)
     End Sub
 
-    Private Sub chkUsaServidorEmail_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub chkUsaServidorEmail_CheckedChanged(sender As Object, e As EventArgs) Handles chkUsaServidorEmail.CheckedChanged
         btnTestarEnvioEmail.Enabled = Not chkUsaServidorEmail.Checked
     End Sub
 #End Region
 
 #Region "-- Aba Parametros NFSe --"
-    Private Sub chkInformaAliquotaISSEmValorPercentual_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub chkInformaAliquotaISSEmValorPercentual_CheckedChanged(sender As Object, e As EventArgs) Handles chkInformaAliquotaISSEmValorPercentual.CheckedChanged
         Try
             ' The field holds the last approved value. Reverting the checkbox below fires this
             ' handler again, but then both values match, so no prompt repeats.
@@ -438,7 +438,7 @@ Partial Public Class FrmConfiguracoesNFSe
             senha.PasswordChar = "*"c
         End If
     End Sub
-    Private Sub BotaoOlhoMagico_Click(sender As Object, e As EventArgs) Handles BtnOlhoMagicoUsuario.Click
+    Private Sub BotaoOlhoMagico_Click(sender As Object, e As EventArgs) Handles BtnOlhoMagicoUsuario.Click, BtnOlhoMagicoProxy.Click
         ExibirOcultarSenha(DirectCast(sender, Button))
     End Sub
 #End Region

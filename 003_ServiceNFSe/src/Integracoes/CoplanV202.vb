@@ -1,15 +1,10 @@
-Imports ServiceNFSe.Models
-Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
-
 Namespace Integracoes
     ''' <summary>Coplan on ABRASF 2.02 (the cities whose configured URL names 202); otherwise the callers use Coplan.</summary>
     Public Class CoplanV202
         Inherits AbrasfWs(Of CoplanV202)
 
         Public Sub New()
-            Versao = "2.02"
-            EnvioSincrono = True
+            MyBase.New("2.02", True)
         End Sub
 
         Public Shared Function UtilizaLayoutV202() As Boolean

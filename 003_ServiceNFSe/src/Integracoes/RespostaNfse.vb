@@ -22,6 +22,29 @@ Namespace Integracoes
         ''' <summary>A lot's situation, when that is all the reply says.</summary>
         Public Situacao As String = String.Empty
 
+        ''' <summary>The reply's text, for a family whose reply is not XML.</summary>
+        Public Texto As String = String.Empty
+
+        ''' <summary>
+        ''' Reads a saved reply with leitor (the document, Nothing when the reply is not XML, and what
+        ''' it found) and returns its table; a failure is shown and what was found stays.
+        ''' </summary>
+        Public Shared Function Ler(servico As Enumeradores.Servicos, arquivoResposta As String, numeroRps As String, numeroNfse As String, leitor As Action(Of XmlDocument, RespostaNfse)) As DataTable
+            Dim resposta As New RespostaNfse
+            Try
+                resposta.Texto = File.ReadAllText(arquivoResposta).Trim()
+                Dim xml As XmlDocument = Nothing
+                If resposta.Texto.StartsWith("<") Then
+                    xml = New XmlDocument
+                    xml.LoadXml(resposta.Texto)
+                End If
+                leitor(xml, resposta)
+            Catch ex As Exception
+                MsgBox(GetExceptionInfo(ex, "ProcessarRespostas. Serviço: " & CInt(servico)), MsgBoxStyle.Information, "Atenção")
+            End Try
+            Return resposta.Tabela(servico, arquivoResposta, numeroRps, numeroNfse)
+        End Function
+
         ''' <summary>The text of the first element (by local name) of any of the names below no.</summary>
         Public Shared Function Campo(no As XmlNode, ParamArray nomes() As String) As String
             If no Is Nothing Then Return String.Empty
@@ -39,6 +62,7 @@ Namespace Integracoes
 
         Public Function Tabela(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional numeroNfse As String = "") As DataTable
             Dim dt As New DataTable
+            Notas.RemoveAll(Function(n) String.IsNullOrWhiteSpace(n(0)))
             If Erros.Count > 0 Then
                 For Each coluna In {"NumeroLote", "Situacao", "Codigo", "Mensagem"}
                     dt.Columns.Add(coluna, GetType(String))
@@ -58,7 +82,7 @@ Namespace Integracoes
                 For Each n In Notas
                     Dim serie As String = If(String.IsNullOrWhiteSpace(n(3)), vSERIE, n(3))
                     Dim emissao As Date = Date.Now
-                    Date.TryParse(n(4), emissao)
+                    If Not Date.TryParse(n(4), emissao) Then emissao = Date.Now
                     dt.Rows.Add(vNUMEROLOTE, "NFS-e Gerada", n(0), n(1), serie, n(2), emissao.ToString("dd/MM/yyyy"), n(5))
                     UPDATE_RPS(n(0), n(1), n(5), emissao, emissao.ToString("MM-yyyy"), n(2), serie, vNUMEROLOTE, "", xmlTexto, xmlOriginal)
                 Next
@@ -81,6 +105,13 @@ Namespace Integracoes
                 dt.Rows.Add(If(String.IsNullOrWhiteSpace(Situacao), "Retorno inesperado!", Situacao))
             End If
             Return dt
+        End Function
+
+        ''' <summary>The usual body: the operation's element (namespace ns) with the request as its one text parameter.</summary>
+        Public Shared Function EnviarSoap(servico As Enumeradores.Servicos, pathArquivoAssinado As String, certificado As X509Certificate2,
+                                          operacao As String, ns As String, parametro As String, Optional acao As String = "") As Boolean
+            Return EnviarSoap(servico, pathArquivoAssinado, certificado, True,
+                              Function(x) $"<ws:{operacao} xmlns:ws=""{ns}""><{parametro}><![CDATA[{x}]]></{parametro}></ws:{operacao}>", Function() acao)
         End Function
 
         ''' <summary>

@@ -1,5 +1,4 @@
 Imports System.Data.SqlClient
-Imports ServiceNFSe.Controladores.Emails
 Imports ServiceNFSe.Util
 
 Namespace Forms
@@ -45,14 +44,14 @@ Partial Public Class FrmConfiguracoesNFSe
             janela.AcceptButton = btnOk
             janela.CancelButton = btnCancela
 
-            For Each par In {New With {.Combo = cbxProcesso, .Lista = EnvioEmail.ObterProcessosEmail(), .Valor = CallByName(dados, prefixo & "Processo", CallType.Get)},
-                             New With {.Combo = cbxAcao, .Lista = EnvioEmail.ObterAcoesTelaEmail(), .Valor = CObj(dados.EmailAcao)},
-                             New With {.Combo = cbxLayoutBoleto, .Lista = EnvioEmail.ObterTiposBoleto(), .Valor = CallByName(dados, prefixo & "LayoutBoleto", CallType.Get)}}
-                par.Combo.DataSource = par.Lista.ToList()
-                par.Combo.DisplayMember = "Value"
-                par.Combo.ValueMember = "Key"
-                par.Combo.SelectedValue = CInt(par.Valor)
-            Next
+            ' As listas são as da tela de envio (os valores gravados são os dos enumeradores).
+            cbxProcesso.DataSource = {Enumeradores.ProcessoEmailWhatsapp.DocumentoNFSe, Enumeradores.ProcessoEmailWhatsapp.DocumentoReciboLocacaoAvulso, Enumeradores.ProcessoEmailWhatsapp.DocumentoBoletosAgrupados}
+            cbxAcao.DataSource = [Enum].GetValues(GetType(Enumeradores.AcaoTelaEmail))
+            cbxLayoutBoleto.DataSource = {Enumeradores.TipoBoleto.NaoProcessar, Enumeradores.TipoBoleto.Individual, Enumeradores.TipoBoleto.Carne, Enumeradores.TipoBoleto.Envelope,
+                                          Enumeradores.TipoBoleto.Fatura, Enumeradores.TipoBoleto.Fatura2, Enumeradores.TipoBoleto.Publicidade, Enumeradores.TipoBoleto.Aceite}
+            cbxProcesso.SelectedItem = CType(CInt(CallByName(dados, prefixo & "Processo", CallType.Get)), Enumeradores.ProcessoEmailWhatsapp)
+            cbxAcao.SelectedItem = CType(dados.EmailAcao, Enumeradores.AcaoTelaEmail)
+            cbxLayoutBoleto.SelectedItem = CType(CInt(CallByName(dados, prefixo & "LayoutBoleto", CallType.Get)), Enumeradores.TipoBoleto)
             For Each opcao In opcoes
                 lstOpcoes.Items.Add(opcao.Value, CBool(CallByName(dados, prefixo & opcao.Key, CallType.Get)))
             Next
@@ -64,11 +63,11 @@ Partial Public Class FrmConfiguracoesNFSe
                 ' parâmetros.
                 Using comando As New SqlCommand(String.Empty, Funcoes.strConn1)
                     Dim campos As New List(Of String) From {$"{prefixo}Processo = @Processo", $"{prefixo}LayoutBoleto = @LayoutBoleto"}
-                    comando.Parameters.AddWithValue("@Processo", cbxProcesso.SelectedValue)
-                    comando.Parameters.AddWithValue("@LayoutBoleto", cbxLayoutBoleto.SelectedValue)
+                    comando.Parameters.AddWithValue("@Processo", CInt(cbxProcesso.SelectedItem))
+                    comando.Parameters.AddWithValue("@LayoutBoleto", CInt(cbxLayoutBoleto.SelectedItem))
                     If Not whatsapp Then
                         campos.Add("EmailAcao = @Acao")
-                        comando.Parameters.AddWithValue("@Acao", cbxAcao.SelectedValue)
+                        comando.Parameters.AddWithValue("@Acao", CInt(cbxAcao.SelectedItem))
                     End If
                     For i As Integer = 0 To opcoes.Count - 1
                         campos.Add($"{prefixo}{opcoes(i).Key} = @{opcoes(i).Key}")

@@ -81,7 +81,7 @@ Partial Public Class FrmVincularNFSeRPS
     ''' Primeiro elemento, sob o nó dado, com o nome local informado (qualquer namespace).
     ''' </summary>
     Private Shared Function PrimeiroElemento(no As XmlNode, nomeLocal As String) As XmlElement
-        If no Is Nothing Then
+        If no IsNot Nothing Then
             For Each elemento As XmlElement In DirectCast(no, XmlElement).GetElementsByTagName("*")
                 If elemento.LocalName = nomeLocal Then Return elemento
             Next

@@ -28,6 +28,7 @@ Partial Public Class FrmConfiguracoesNFSe
             If cbxPrestadora.DataSource Is Nothing Then cbxPrestadora.DataSource = [Enum].GetValues(GetType(Enumeradores.Prestadora))
 
             CbxModeloRelatorio.DataSource = [Enum].GetValues(GetType(Enumeradores.TipoRelatorio))
+            If dadosConfigurador Is Nothing Then dadosConfigurador = New Models.ConfiguracaoEmpresa
             dadosConfigurador.ModeloRelatorio = CbxModeloRelatorio.SelectedValue
 
             BtnOlhoMagicoUsuario.Image = ImgsOlhoMagico.Images.Item(0)

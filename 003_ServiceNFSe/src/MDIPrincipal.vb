@@ -18,6 +18,7 @@ Public Class MDIPrincipal
         WindowState = FormWindowState.Maximized
         MainMenuStrip = MenuPrincipal
         Controls.Add(MenuPrincipal)
+        AdicionarMenu(Of Forms.FrmPrincipal)("Transações")
     End Sub
 
     ''' <summary>

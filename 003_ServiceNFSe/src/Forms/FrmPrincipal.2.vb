@@ -33,6 +33,7 @@ Imports System.Web.Hosting
 Imports ServiceNFSe.Models
 Imports System.Net.Http
 Imports ServiceNFSe.WSGinfes
+Imports ServiceNFSe.Integracoes
 
 Namespace Forms
 Partial Class FrmPrincipal

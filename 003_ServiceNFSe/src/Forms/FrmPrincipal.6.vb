@@ -327,7 +327,7 @@ Partial Public Class FrmPrincipal
                         arquivoRetorno = AcessorPublico.ConsultarNfsePorRps(numeroLote, numeroRps, vCODEMPRESA)
 
                     Case Enumeradores.Prestadora.GOIANIA
-                        arquivoRetorno = Goiania.ConsultarNfsePorRps(vCODEMPRESA, numeroLote, numeroRps, serie)
+                        arquivoRetorno = Integracoes.Goiania.ConsultarNfsePorRps(vCODEMPRESA, numeroLote, numeroRps, serie)
 
                     Case Enumeradores.Prestadora.ISSINTEL_WS
                         arquivoRetorno = IssIntelWs.ConsultarNfsePorRps(vCODEMPRESA, numeroRps, serie, numeroLote)
@@ -742,7 +742,7 @@ Partial Public Class FrmPrincipal
                     mensagem = AcessorPublico.TransmitirServicos(Servicos.ConsultarNfsePorRps, caminhoArquivoEnviar, certificado)
 
                 Case Enumeradores.Prestadora.GOIANIA
-                    mensagem = Goiania.TransmitirServicos(Servicos.ConsultarNfsePorRps, caminhoArquivoEnviar, certificado)
+                    mensagem = Integracoes.Goiania.TransmitirServicos(Servicos.ConsultarNfsePorRps, caminhoArquivoEnviar, certificado)
 
                 Case Enumeradores.Prestadora.ISSINTEL_WS
                     mensagem = IssIntelWs.TransmitirServicos(Servicos.ConsultarNfsePorRps, caminhoArquivoEnviar, certificado)
@@ -1058,7 +1058,7 @@ Partial Public Class FrmPrincipal
                     data = AcessorPublico.ProcessarResposta(Servicos.ConsultarNfsePorRps, caminhoArquivoRetornoNome, "", "")
 
                 Case Enumeradores.Prestadora.GOIANIA
-                    data = Goiania.ProcessarRespostas(Servicos.ConsultarNfsePorRps, caminhoArquivoRetornoNome, "", "", "", "")
+                    data = Integracoes.Goiania.ProcessarRespostas(Servicos.ConsultarNfsePorRps, caminhoArquivoRetornoNome, "", "", "", "")
 
                 Case Enumeradores.Prestadora.ISSINTEL_WS
                     data = IssIntelWs.ProcessarResposta(Servicos.ConsultarNfsePorRps, caminhoArquivoRetornoNome, numeroRps, serie, "")

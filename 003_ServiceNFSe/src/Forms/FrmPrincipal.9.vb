@@ -31,7 +31,7 @@ Partial Public Class FrmPrincipal
 
 
             '--- Carregar as datas com um intervalo de dias, configurado, anterior da data final
-            Me.DataInicialDateTimePicker.Value = Now.AddDays(-Funcoes.dadosConfigurador.IntervaloDataInicialFinal).Date
+            Me.DataInicialDateTimePicker.Value = Now.AddDays(-If(Funcoes.dadosConfigurador?.IntervaloDataInicialFinal, 0)).Date
             ' Both ends are cut to midnight. For example, an interval of 30 on the 31st at 14:00
             ' gives the 1st at 00:00 through the 31st at 00:00.
             Me.DataFinalDateTimePicker.Value = Now.Date

@@ -36,6 +36,15 @@ Namespace Integracoes
 
         Protected Shared ReadOnly Provedor As New T()
 
+        Public Sub New()
+        End Sub
+
+        ''' <summary>A provider that differs only in its version and send mode.</summary>
+        Protected Sub New(versao As String, sincrono As Boolean)
+            Me.Versao = versao
+            EnvioSincrono = sincrono
+        End Sub
+
         Protected Overridable Function Sincrono() As Boolean
             Return EnvioSincrono
         End Function
@@ -81,6 +90,7 @@ Namespace Integracoes
                 For Each nota In listaNotas
                     Dim pathRps As String = $"{Application.StartupPath}\Temp{GetType(T).Name}{nota.NumeroRps}_{nota.SerieRps}.xml"
                     Provedor.EscreverLote(New List(Of NotaDados) From {nota}, pathRps, informarAliquotaIss)
+                    Provedor.AjustarNamespace(pathRps, Enumeradores.Servicos.EnviarLoteRps)
                     GravarXmlRps(pathRps, dadosEmpresa.CodEmpresa, vNUMEROLOTE, nota.NumeroRps, nota.SerieRps)
                     File.Delete(pathRps)
                 Next
@@ -121,11 +131,23 @@ Namespace Integracoes
             End If
         End Sub
 
-        ''' <summary>The 1.0 writers name the ABRASF namespace; a provider with its own gets it here.</summary>
+        ''' <summary>
+        ''' The 1.0 writers name the ABRASF namespace (the queries none); a provider with its own
+        ''' gets it here, in place of the ABRASF one or on the root.
+        ''' </summary>
         Private Sub AjustarNamespace(path As String, servico As Enumeradores.Servicos)
             Dim ns As String = NamespaceDe(servico)
             If Not LayoutV100 OrElse ns = PadraoAbrasf.NamespacePadrao OrElse Not File.Exists(path) Then Return
-            File.WriteAllText(path, File.ReadAllText(path).Replace(PadraoAbrasf.NamespacePadrao, ns))
+            Dim texto As String = File.ReadAllText(path)
+            Dim xml As New XmlDocument
+            xml.LoadXml(texto)
+            If texto.Contains(PadraoAbrasf.NamespacePadrao) Then
+                texto = texto.Replace(PadraoAbrasf.NamespacePadrao, ns)
+            ElseIf String.IsNullOrEmpty(xml.DocumentElement.NamespaceURI) Then
+                Dim raiz As String = "<" & xml.DocumentElement.Name
+                texto = texto.Insert(texto.IndexOf(raiz) + raiz.Length, $" xmlns=""{ns}""")
+            End If
+            File.WriteAllText(path, texto)
         End Sub
 
         Protected Overridable Function NamespaceDe(servico As Enumeradores.Servicos) As String
@@ -151,6 +173,15 @@ Namespace Integracoes
                          Sub(p) If Provedor.LayoutV100 Then PadraoAbrasf.GerarXmlConsultaLoteRpsV100(p, protocolo) Else PadraoAbrasf.GerarXmlConsultaLoteRpsV200(p, protocolo, Provedor.NamespaceXml))
         End Function
 
+        ''' <summary>The callers that pass only the protocol, or lot, protocol and company.</summary>
+        Public Shared Function ConsultarLoteRps(protocolo As String) As String
+            Return ConsultarLoteRps(vCODEMPRESA, protocolo, vNUMEROLOTE)
+        End Function
+
+        Public Shared Function ConsultarLoteRps(numeroLote As String, protocolo As String, codEmpresa As Integer) As String
+            Return ConsultarLoteRps(codEmpresa, protocolo, numeroLote)
+        End Function
+
         Public Shared Function ConsultarNfsePorRps(codEmpresa As Integer, numeroRps As String, serie As String, Optional numeroLote As String = "", Optional tipoRps As String = "") As String
             Return Gerar(Enumeradores.Servicos.ConsultarNfsePorRps, numeroLote, numeroRps, serie, codEmpresa, "",
                          Sub(p) If Provedor.LayoutV100 Then PadraoAbrasf.GerarXmlConsultaNfsePorRpsV100(p, numeroRps, serie) Else PadraoAbrasf.GerarXmlConsultaNfsePorRpsV200(p, numeroRps, serie, Provedor.NamespaceXml))
@@ -159,6 +190,11 @@ Namespace Integracoes
         Public Shared Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, codigoCancelamento As String, Optional descricaoCancelamento As String = "") As String
             Return Gerar(Enumeradores.Servicos.CancelarNfse, 0, 0, String.Empty, codEmpresa, numeroNfse,
                          Sub(p) If Provedor.LayoutV100 Then PadraoAbrasf.GerarXmlCancelamentoNfseV100(p, numeroNfse, codigoCancelamento) Else PadraoAbrasf.GerarXmlCancelamentoNfseV200(p, numeroNfse, codigoCancelamento, Provedor.NamespaceXml, Nothing, Provedor.EnviaMotivoCancelamento))
+        End Function
+
+        ''' <summary>The callers that pass the NFS-e's number first.</summary>
+        Public Shared Function CancelarNfse(numeroNfse As String, codEmpresa As Integer, codigoCancelamento As String) As String
+            Return CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento)
         End Function
 
         Public Shared Function CancelarNfseEnvio(codEmpresa As Integer, numeroNfse As String, codigoCancelamento As String) As String
@@ -181,6 +217,11 @@ Namespace Integracoes
                 Return String.Empty
             End Try
             Return path
+        End Function
+
+        ''' <summary>The callers that pass the NFS-e first and the city's code last.</summary>
+        Public Shared Function SubstituirNfse(numeroNfse As String, listaNotas As List(Of NotaDados), codigoCancelamento As String, codigoIbge As String) As String
+            Return SubstituirNfse(listaNotas, numeroNfse, codigoCancelamento, String.Empty, String.Empty, vSERIE, vCODEMPRESA)
         End Function
 
         ''' <summary>1.0: the lot's situation by its protocol.</summary>

@@ -1,6 +1,5 @@
 Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>DSF on ABRASF: 2.03 (synchronous lot, substitution), or 1.00 where the configured URL names it.</summary>
@@ -8,7 +7,7 @@ Namespace Integracoes
         Inherits AbrasfWs(Of DsfAbrasf)
 
         Public Sub New()
-            EnvioSincrono = True
+            MyBase.New("2.02", True)
         End Sub
 
         Public Shared Function UtilizaVersao100() As Boolean

@@ -1,6 +1,5 @@
 Imports System.Security.Cryptography.X509Certificates
 Imports ServiceNFSe.Util
-Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     ''' <summary>
@@ -12,12 +11,8 @@ Namespace Integracoes
         Inherits AbrasfWs(Of Fisslex)
 
         Public Sub New()
-            Versao = "1.00"
+            MyBase.New("1.00", False)
         End Sub
-
-        Public Shared Shadows Function CancelarNfse(numeroNfse As String, codEmpresa As Integer, codigoCancelamento As String) As String
-            Return AbrasfWs(Of Fisslex).CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento)
-        End Function
 
         ''' <summary>The builder's result (dados) is the request's path, which pathArquivoAssinado already names.</summary>
         Public Shared Shadows Function TransmitirServicos(servico As Enumeradores.Servicos, pathArquivoAssinado As String, certificado As X509Certificate2, dados As Object) As Boolean

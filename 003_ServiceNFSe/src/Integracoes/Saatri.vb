@@ -24,5 +24,10 @@ Namespace Integracoes
             End Try
             Return path
         End Function
+
+        ''' <summary>The argument order (and the number as Integer) of its one caller.</summary>
+        Public Shared Shadows Function CancelarNfse(codEmpresa As Integer, numeroNfse As Integer, codigoCancelamento As String) As String
+            Return AbrasfWs(Of Saatri).CancelarNfse(codEmpresa, numeroNfse.ToString, codigoCancelamento)
+        End Function
     End Class
 End Namespace

@@ -16,7 +16,7 @@ Partial Public Class FrmPrincipal
     ''' rotina lê de volta:
     ''' - Enviar Lote Rps / Gerar Arquivo para Exportação / Substituir NFS-e (RPS da empresa):
     '''   0 Empresa, 1 Cliente, 2 Número Rps, 3 Valor NF, 4 Série, 5 Dt Emissão, 6 Dt Movimento,
-    '''   7 Status, 8 NFS-e, 9 Cód. Cliente, 10 Planílha;
+    '''   7 Status, 8 NFS-e, 9 Cód. Cliente, 10 Planílha (na substituição, a da nota substituída);
     ''' - Consultar Lote Rps / Consultar Situação do Lote Rps / Consultar Lotes Gerados (lotes):
     '''   0 Empresa, 1 Lote, 2 Status, 3 Protocolo, 4 Data Envio, 5 RPS Inicial, 6 CodEnvioLoteRPS,
     '''   7 RPS Final, 8 Série, 9 Mensagem;
@@ -60,7 +60,7 @@ Partial Public Class FrmPrincipal
                         Dim substituir As Boolean = (TipoServico = "Substituir NFS-e")
                         ' A substituição lista as notas ativas que substituem uma nota cancelada;
                         ' o envio, as notas que ainda não têm RPS no ambiente.
-                        oCmd.CommandText = "SELECT NFS.Empresa, NFS.Cliente, NFS.DataEmissão, NFS.DataMovimento, NFS.Série, CAST(NFS.NúmeroNota AS Numeric(18,0)) AS NúmeroNota, NFS.ValorNF, NFS.TotalAcrescimo, NFS.Status, NFS.Planílha, CLI.Nome AS NomeCliente" &
+                        oCmd.CommandText = "SELECT NFS.Empresa, NFS.Cliente, NFS.DataEmissão, NFS.DataMovimento, NFS.Série, CAST(NFS.NúmeroNota AS Numeric(18,0)) AS NúmeroNota, NFS.ValorNF, NFS.TotalAcrescimo, NFS.Status, NFS.Planílha, NFS.PlaSubstituída, CLI.Nome AS NomeCliente" &
                                            " FROM NotasFiscaisSaída AS NFS INNER JOIN Clientes AS CLI ON NFS.Cliente=CLI.CodCliente" &
                                            " WHERE NFS.Empresa=@Empresa AND NFS.Série=@Serie AND " & filtroBaseISS & " AND " &
                                            If(porData, "NFS.DataEmissão>=@DataInicial AND NFS.DataEmissão<@DataFinal", "CAST(NFS.NúmeroNota AS Numeric(18,0)) BETWEEN @NumeroInicial AND @NumeroFinal") &
@@ -69,6 +69,19 @@ Partial Public Class FrmPrincipal
                                               " AND " & filtroStatus & " AND NFS.PlaSubstituída IS NULL" &
                                               " AND NOT EXISTS (SELECT 1 FROM RPS WHERE RPS.NumeroRPS=NFS.NúmeroNota AND RPS.SerieRPS=NFS.Série AND RPS.CodEmpresa=NFS.Empresa AND RPS.RPSProducao=@Producao)") &
                                            " ORDER BY NúmeroNota"
+                        ' Como em CarregarConsultaNotasNaoListadas: avisa que os RPS já transmitidos no filtro ficam fora.
+                        If exibirMensagemConferencia AndAlso Not substituir Then
+                            Using cmdConferencia As New SqlCommand("SELECT COUNT(*) FROM RPS INNER JOIN NotasFiscaisSaída AS NFS ON RPS.NumeroRPS=NFS.NúmeroNota AND RPS.SerieRPS=NFS.Série AND RPS.CodEmpresa=NFS.Empresa" &
+                                                                   " WHERE RPS.RPSProducao=@Producao AND NFS.Empresa=@Empresa AND NFS.Série=@Serie AND " &
+                                                                   If(porData, "NFS.DataEmissão>=@DataInicial AND NFS.DataEmissão<@DataFinal", "CAST(NFS.NúmeroNota AS Numeric(18,0)) BETWEEN @NumeroInicial AND @NumeroFinal"), Funcoes.strConn1)
+                                For Each parametro As SqlParameter In oCmd.Parameters
+                                    cmdConferencia.Parameters.AddWithValue(parametro.ParameterName, parametro.Value)
+                                Next
+                                If CInt(cmdConferencia.ExecuteScalar) > 0 Then
+                                    MsgBox("Neste filtro contém RPS's já transmitidos ao WeBService!" & vbNewLine & "Serão listados somente RPS's ainda não transmitidos.", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "Informação")
+                                End If
+                            End Using
+                        End If
                         PrepararColunas(Lista, colunas)
                         Using oDr As SqlDataReader = oCmd.ExecuteReader
                             While oDr.Read
@@ -82,7 +95,7 @@ Partial Public Class FrmPrincipal
                                     .SubItems.Add(oDr("Status").ToString)
                                     .SubItems.Add("")
                                     .SubItems.Add(oDr("Cliente").ToString)
-                                    .SubItems.Add(oDr("Planílha").ToString)
+                                    .SubItems.Add(If(substituir, oDr("PlaSubstituída"), oDr("Planílha")).ToString)
                                     If oDr("Status").ToString = "C" Then .ForeColor = Color.Red
                                 End With
                                 iTotalRegistro += 1

@@ -51,7 +51,7 @@ CREATE TABLE [Senhas] (
     [EmailDireto] bit,
     [GeraEmailToken] bit,
     [Smtp] bit,
-    [SSL] bit,
+    [SSL] int,
     [UsuárioInativo] bit,
     [Email] nvarchar(255),
     [EmailCadastro] nvarchar(255),

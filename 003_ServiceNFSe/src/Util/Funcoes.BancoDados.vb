@@ -19,10 +19,11 @@ Partial Module Funcoes
     Public ReadOnly CultureInfoBr As New CultureInfo("pt-BR")
 
     ''' <summary>
-    ''' Like Access's Nz: the default when the value is Nothing or DBNull, else the value itself.
+    ''' Like Access's Nz: the default when the value is Nothing, DBNull or an empty text (callers
+    ''' pass column.ToString, where NULL reads as ""), else the value itself.
     ''' </summary>
     Public Function NZ(valor As Object, Optional padrao As Object = "") As Object
-        If valor Is Nothing OrElse IsDBNull(valor) Then Return padrao
+        If valor Is Nothing OrElse IsDBNull(valor) OrElse (TypeOf valor Is String AndAlso CStr(valor) = String.Empty) Then Return padrao
         Return valor
     End Function
 

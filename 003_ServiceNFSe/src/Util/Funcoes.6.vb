@@ -219,24 +219,33 @@ Partial Module Funcoes
     End Sub
 
     ''' <summary>
-    ''' Grava as NFS-e de uma tabela de retorno com as colunas "Lote", "NFS-e", "Autenticidade",
-    ''' "Data Emissão NFS-e", "Número RPS" e "Série RPS" (uma linha por RPS).
+    ''' Grava as NFS-e de uma tabela de retorno (uma linha por RPS), com as colunas "Lote", "NFS-e",
+    ''' "Autenticidade", "Data Emissão NFS-e", "Número RPS", "Série RPS" e "URL NFS-e" (WebGoverno) ou
+    ''' "NumeroLote", "Numero", "ID Nota", "DataProcessamento", "Rps Numero" e "URL NFS-e", sem série
+    ''' (ElIssOnline: vale vSERIE).
     ''' </summary>
     Public Sub UPDATE_RPS(ByVal dtRps As DataTable)
         For Each linha As DataRow In dtRps.Rows
             Dim dataEmissao As DateTime
-            If Not DateTime.TryParse(NZ(linha("Data Emissão NFS-e"), "").ToString, dataEmissao) Then dataEmissao = DateTime.Now
-            UPDATE_RPS(NZ(linha("NFS-e"), "").ToString,
-                       NZ(linha("Autenticidade"), "").ToString,
-                       String.Empty,
+            If Not DateTime.TryParse(CampoRetorno(linha, "Data Emissão NFS-e", "DataProcessamento"), dataEmissao) Then dataEmissao = DateTime.Now
+            Dim lote As String = CampoRetorno(linha, "Lote", "NumeroLote")
+            UPDATE_RPS(CampoRetorno(linha, "NFS-e", "Numero"),
+                       CampoRetorno(linha, "Autenticidade", "ID Nota"),
+                       CampoRetorno(linha, "URL NFS-e"),
                        dataEmissao,
                        dataEmissao.ToString("MM-yyyy"),
-                       NZ(linha("Número RPS"), "").ToString,
-                       NZ(linha("Série RPS"), "").ToString,
-                       CInt(Val(NZ(linha("Lote"), vNUMEROLOTE))),
+                       CampoRetorno(linha, "Número RPS", "Rps Numero"),
+                       If(dtRps.Columns.Contains("Série RPS"), CampoRetorno(linha, "Série RPS"), vSERIE),
+                       CInt(Val(If(lote = String.Empty, vNUMEROLOTE, lote))),
                        String.Empty)
         Next
     End Sub
+
+    ' Texto da primeira das colunas que a tabela tem; "" quando não tem nenhuma ou o valor é nulo.
+    Private Function CampoRetorno(ByVal linha As DataRow, ByVal ParamArray colunas() As String) As String
+        Dim coluna As String = colunas.FirstOrDefault(Function(c) linha.Table.Columns.Contains(c))
+        Return If(coluna Is Nothing, String.Empty, NZ(linha(coluna), "").ToString)
+    End Function
 
     ''' <summary>
     ''' Marca como cancelado (StatusRps "C") o RPS da NFS-e, com a data e o usuário do cancelamento.

@@ -71,6 +71,18 @@ Public Class NotaDadosRelatorioTests
     End Sub
 
     <Fact>
+    Public Sub FaturamentoSeparadoListaORestanteDaNotaEOsServicosAdicionais()
+        NovaNota(9003, "503", "FatLote", Nothing, 0, Nothing)
+        BancoTeste.Executar("INSERT INTO ServiçosAdicionais (CodInterno, Descrição) VALUES (61, 'Rastreamento')")
+        BancoTeste.Executar("INSERT INTO NotasServiçosAdicionais (CodServiço, Planílha, ValorServiço) VALUES (61, 9003, 250)")
+
+        Dim notas = Listar(New ConfiguracaoEmpresa With {.SeparaServicos = True},
+                           Function() NotaDadosRelatorio.ListarNotaDadosRelatorio(341, "WHERE Nfs.Planílha = 9003"))
+
+        Assert.Equal("MONITORAMENTO ELETRÔNICO MENSAL - R$: 750,00" & vbCrLf & "RASTREAMENTO - R$: 250,00", Assert.Single(notas).DiscriminacaoServicos)
+    End Sub
+
+    <Fact>
     Public Sub ReciboDeLocacaoTemNumeroTituloETextoEmMaiusculas()
         NovaNota(9101, "601", "Locação", Nothing, 300, 7001)
         NovaNota(9102, "602", "Locação", Nothing, 300, Nothing)

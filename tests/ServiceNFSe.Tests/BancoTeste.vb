@@ -16,8 +16,20 @@ Public Module BancoTeste
         Return New BancoDeDados.DadosConfigIni With {.Servidor = If(servidor, "127.0.0.1," & Porta), .Banco = Catalogo, .Usuario = "sa", .Senha = "sa"}
     End Function
 
+    ''' <summary>
+    ''' Also reopens the program's connections when a test of the start (a refused server) left
+    ''' them closed.
+    ''' </summary>
     Public Sub Preparar()
-        If _preparado Then Return
+        If _preparado Then
+            If strConn1.State <> ConnectionState.Open OrElse strConn2.State <> ConnectionState.Open Then
+                Assert.Empty(Janelas.Executar(Sub()
+                                                  BancoDeDados.NovaConexao(ConfigTeste(), 1)
+                                                  BancoDeDados.NovaConexao(ConfigTeste(), 2)
+                                              End Sub))
+            End If
+            Return
+        End If
         Dim mensagens = Janelas.Executar(
             Sub()
                 Dim config = ConfigTeste()

@@ -9,7 +9,7 @@ Imports ServiceNFSe.Util
 Public Class DadosEmpresaTests
 
     Private Shared Sub NovaEmpresa(codEmpresa As Integer, unidade As Integer, cnpj As String, razaoSocial As String, Optional comParametros As Boolean = True)
-        BancoAberto.Preparar()
+        BancoTeste.Preparar()
         If CInt(BancoTeste.Executar("SELECT COUNT(*) FROM Empresas WHERE CodEmpresa = @p0", codEmpresa)) > 0 Then Return
         BancoTeste.Executar("INSERT INTO Empresas (CodEmpresa, Unidade, CGC, RazãoSocial, Fantasia, InscriçãoMunicipal, Uf, Município, Endereço, Simples, SimplesFederal, TipoLucro) " &
                             "VALUES (@p0, @p1, @p2, @p3, 'Ação', '1.234.567-8', 'SP', 'São Paulo', 'Rua das Flores, 120', 1, 0, '0')", codEmpresa, unidade, cnpj, razaoSocial)
@@ -78,7 +78,7 @@ Public Class DadosEmpresaTests
 
     <Fact>
     Public Sub LogRPSGravaELeDeVoltaOsNumerosDoLote()
-        BancoAberto.Preparar()
+        BancoTeste.Preparar()
         Dim mensagens = Janelas.Executar(
             Sub()
                 Dim log As New LogRPS(301, 1001, 1003, 5, 77, "GERACAO", "ADMIN", Date.Now)

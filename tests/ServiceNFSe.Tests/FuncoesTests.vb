@@ -21,7 +21,7 @@ Public Class FuncoesTests
 
     <Fact>
     Public Sub PesquisaEAgregadosSemLinhaDaoVazioComoOsChamadoresEsperam()
-        BancoAberto.Preparar()
+        BancoTeste.Preparar()
         BancoTeste.Executar("INSERT INTO ContasReceber (Planílha, Vencimento) VALUES (880, @p0)", #3/10/2026#)
         BancoTeste.Executar("INSERT INTO ContasReceber (Planílha, Vencimento) VALUES (880, @p0)", #2/10/2026#)
 
@@ -69,7 +69,7 @@ Public Class FuncoesTests
     End Sub
 
     Private Shared Sub NovoLoteComRps(lote As Integer)
-        BancoAberto.Preparar()
+        BancoTeste.Preparar()
         vCODEMPRESA = 331
         dadosConfigurador = New ConfiguracaoEmpresa With {.AmbienteProducao = False}
         BancoTeste.Executar("INSERT INTO EnviosLoteRPS (NumeroLote, CodEmpresa, LoteProducao, Protocolo, Status) VALUES (@p0, 331, 0, 'P1', 'Enviado')", lote)

@@ -11,7 +11,7 @@ Imports ServiceNFSe.Util
 Public Class NotaDadosRelatorioTests
 
     Private Shared Sub NovaNota(planilha As Integer, numero As String, operacao As String, observacao As String, locacao As Decimal, recibo As Object)
-        BancoAberto.Preparar()
+        BancoTeste.Preparar()
         If CInt(BancoTeste.Executar("SELECT COUNT(*) FROM Empresas WHERE CodEmpresa = 341")) = 0 Then
             BancoTeste.Executar("INSERT INTO Empresas (CodEmpresa, Unidade, CGC, RazãoSocial) VALUES (341, 41, '12.345.678/0001-90', 'Vigilância Ltda')")
             BancoTeste.Executar("INSERT INTO Clientes (CodCliente, Nome, Endereço, Cidade, Estado) VALUES (5001, 'Cliente Um', 'Rua B', 'Campinas', 'SP')")

@@ -21,5 +21,10 @@ Namespace Integracoes
         Protected Overrides Function VersaoAtual() As String
             Return If(UtilizaLayout202(), "2.02", "1.00")
         End Function
+
+        ''' <summary>GerarLoteRPS sends the 2.02 lot to RecepcionarLoteRpsSincrono, so it is written as one.</summary>
+        Protected Overrides Function Sincrono() As Boolean
+            Return UtilizaLayout202()
+        End Function
     End Class
 End Namespace

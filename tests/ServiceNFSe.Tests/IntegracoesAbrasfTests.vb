@@ -1,0 +1,122 @@
+Imports System.Xml
+Imports ServiceNFSe.Integracoes
+Imports ServiceNFSe.Models
+Imports ServiceNFSe.Util
+
+''' <summary>
+''' The ABRASF providers (AbrasfWs classes over PadraoAbrasf) as GerarLoteRPS, ConsultarLoteRps
+''' and ConsultarSituacaoLoteRps call them: the lot written from NotaDados, the reply parsing
+''' that fills the grid and the RPS/lot rows, and the round trip with the city stand-in.
+''' </summary>
+Public Class IntegracoesAbrasfTests
+
+    Private Shared Function Valor(xml As XmlDocument, caminho As String) As String
+        Dim ns As New XmlNamespaceManager(xml.NameTable)
+        ns.AddNamespace("n", xml.DocumentElement.NamespaceURI)
+        Return xml.SelectSingleNode(caminho.Replace("/", "/n:").Replace("/n:/n:", "//n:"), ns)?.InnerText
+    End Function
+
+    <Fact>
+    Public Sub LoteAbrasfEscritoDosDadosDaNota()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.BETHA)
+        Dim caminho = IntegracaoTeste.Rodar(Function() Betha.GerarXml(New List(Of NotaDados) From {IntegracaoTeste.Nota(numeroRps)}))
+        Dim xml As New XmlDocument
+        xml.Load(caminho)
+        Assert.Equal("http://www.betha.com.br/e-nota-contribuinte-ws", xml.DocumentElement.NamespaceURI)
+        Assert.Equal("EnviarLoteRpsSincronoEnvio", xml.DocumentElement.LocalName)
+        Assert.Equal(vNUMEROLOTE, Valor(xml, "//LoteRps/NumeroLote"))
+        Assert.Equal("11222333000181", Valor(xml, "//LoteRps/CpfCnpj/Cnpj"))
+        Assert.Equal("123456", Valor(xml, "//LoteRps/InscricaoMunicipal"))
+        Assert.Equal("1", Valor(xml, "//LoteRps/QuantidadeRps"))
+        Assert.Equal(numeroRps & "A1", String.Concat(xml.SelectNodes("//*[local-name()='IdentificacaoRps']/*").Cast(Of XmlNode).Select(Function(n) n.InnerText)))
+        Assert.Equal(Date.Today.ToString("yyyy-MM-dd"), Valor(xml, "//Rps/DataEmissao"))
+        Assert.Equal("1000.00", Valor(xml, "//Servico/Valores/ValorServicos"))
+        Assert.Equal("50.00", Valor(xml, "//Servico/Valores/ValorIss"))
+        Assert.Equal("0.0500", Valor(xml, "//Servico/Valores/Aliquota"))
+        Assert.Equal("01.07", Valor(xml, "//Servico/ItemListaServico"))
+        Assert.Equal("Suporte tecnico mensal", Valor(xml, "//Servico/Discriminacao"))
+        Assert.Equal("11444777000161", Valor(xml, "//Tomador/IdentificacaoTomador/CpfCnpj/Cnpj"))
+        Assert.Equal("Cliente Teste Ltda", Valor(xml, "//Tomador/RazaoSocial"))
+        ' Each RPS is kept on its RPS row as well.
+        Assert.Contains("<Numero>" & numeroRps & "</Numero>", IntegracaoTeste.Rps(numeroRps)("XmlNfse").ToString())
+    End Sub
+
+    Private Const CompNfse As String = "<EnviarLoteRpsSincronoResposta xmlns=""http://www.abrasf.org.br/nfse.xsd""><Protocolo>P77</Protocolo><ListaNfse><CompNfse><Nfse><InfNfse>" &
+        "<Numero>{0}</Numero><CodigoVerificacao>CV-{0}</CodigoVerificacao><DataEmissao>2024-03-05T10:20:30</DataEmissao><ValoresNfse><ValorIss>50.00</ValorIss></ValoresNfse>" &
+        "<DeclaracaoPrestacaoServico><InfDeclaracaoPrestacaoServico><Rps><IdentificacaoRps><Numero>{1}</Numero><Serie>A</Serie><Tipo>1</Tipo></IdentificacaoRps></Rps>" &
+        "</InfDeclaracaoPrestacaoServico></DeclaracaoPrestacaoServico></InfNfse></Nfse></CompNfse></ListaNfse></EnviarLoteRpsSincronoResposta>"
+
+    <Fact>
+    Public Sub RespostaComCompNfsePreencheGradeEGravaRpsELote()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.BETHA)
+        dadosConfigurador.UrlAutenticidade = "http://nfse.teste/{CNPJ}/{NFSE}/{CV}"
+        Dim resposta = IntegracaoTeste.Resposta(String.Format(CompNfse, "901", numeroRps))
+        Dim tabela = IntegracaoTeste.Rodar(Function() Betha.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, resposta, "", "", ""))
+        Dim linha = Assert.Single(tabela.Rows.Cast(Of DataRow))
+        Assert.Equal({vNUMEROLOTE, "NFS-e Gerada", "901", "CV-901", "A", numeroRps, "2024-03-05 10:20:30", "50.00", "http://nfse.teste/11222333000181/901/CV-901"}, linha.ItemArray)
+        Dim rps = IntegracaoTeste.Rps(numeroRps)
+        Assert.Equal(901D, rps("NumeroNFSe"))
+        Assert.Equal("CV-901", rps("CodigoVerificacao"))
+        Assert.Equal(New Date(2024, 3, 5, 10, 20, 30), rps("DataEmissaoNFSe"))
+        Assert.Equal("03-2024", rps("DataCompetencia"))
+        Assert.Equal("NFS-e Gerada", IntegracaoTeste.Lote()("Status"))
+        Assert.Equal("P77", IntegracaoTeste.Lote()("Protocolo"))
+    End Sub
+
+    <Fact>
+    Public Sub RespostaComMensagemRetornoMostraErroNaGradeENoLote()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.BETHA)
+        Dim resposta = IntegracaoTeste.Resposta("<EnviarLoteRpsSincronoResposta xmlns=""http://www.abrasf.org.br/nfse.xsd""><ListaMensagemRetorno><MensagemRetorno>" &
+                                                "<Codigo>E18</Codigo><Mensagem>Valor dos servicos invalido</Mensagem><Correcao>Informe o valor</Correcao></MensagemRetorno></ListaMensagemRetorno></EnviarLoteRpsSincronoResposta>")
+        Dim tabela = IntegracaoTeste.Rodar(Function() Betha.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, resposta, "", "", ""))
+        Assert.Equal({vNUMEROLOTE, "Processado com Erro", "E18", "Valor dos servicos invalido", "Informe o valor"}, Assert.Single(tabela.Rows.Cast(Of DataRow)).ItemArray)
+        Assert.Equal("Processado com Erro", IntegracaoTeste.Lote()("Status"))
+        Assert.Equal("E18: Valor dos servicos invalido-Informe o valor;", IntegracaoTeste.Lote()("MensagemErro"))
+        Assert.True(IsDBNull(IntegracaoTeste.Rps(numeroRps)("NumeroNFSe")))
+    End Sub
+
+    <Fact>
+    Public Sub RespostaInesperadaMostraAvisoENaoMexeNoLote()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.BETHA)
+        Dim resposta = IntegracaoTeste.Resposta("<EnviarLoteRpsSincronoResposta xmlns=""http://www.abrasf.org.br/nfse.xsd""><Protocolo>1</Protocolo></EnviarLoteRpsSincronoResposta>")
+        Dim tabela As DataTable = Nothing
+        Dim mensagens = Janelas.Executar(Sub() tabela = Betha.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, resposta, "", "", ""))
+        Assert.Contains("Retorno inesperado!", Assert.Single(mensagens))
+        Assert.Empty(tabela.Rows)
+        Assert.Equal("Gerado", IntegracaoTeste.Lote()("Status"))
+    End Sub
+
+    ''' <summary>ABRASF 2.02 (Betha's current layout): the synchronous send as GerarLoteRPS does it.</summary>
+    <Fact>
+    Public Sub BethaEnviaLoteSincronoEGravaNfseDaPrefeitura()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.BETHA)
+        Dim caminho = IntegracaoTeste.Rodar(Function() Betha.GerarXml(New List(Of NotaDados) From {IntegracaoTeste.Nota(numeroRps)}))
+        Assert.True(IntegracaoTeste.Rodar(Function() Betha.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsSincrono, caminho, Nothing, True)))
+        Dim tabela = IntegracaoTeste.Rodar(Function() Betha.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, PATH_Respostas & Path.GetFileName(caminho), "", "", ""))
+        Dim linha = Assert.Single(tabela.Rows.Cast(Of DataRow))
+        Assert.Equal("NFS-e Gerada", linha("Situacao"))
+        Assert.Equal(numeroRps, linha("RPS"))
+        Assert.Equal(CDec(linha("NFS-e")), IntegracaoTeste.Rps(numeroRps)("NumeroNFSe"))
+        Assert.Equal(linha("Autenticidade"), IntegracaoTeste.Rps(numeroRps)("CodigoVerificacao"))
+    End Sub
+
+    ''' <summary>ABRASF 1.00 (Ginfes): asynchronous send, situation and lot query read by the 1.00 parser.</summary>
+    <Fact>
+    Public Sub GinfesEnviaLoteConsultaSituacaoELoteEGravaNfse()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.GINFES)
+        Dim caminho = IntegracaoTeste.Rodar(Function() Ginfes.GerarXml(New List(Of NotaDados) From {IntegracaoTeste.Nota(numeroRps)}, "", ""))
+        Assert.Contains("servico_enviar_lote_rps_envio_v03.xsd", File.ReadAllText(caminho))
+        Assert.True(IntegracaoTeste.Rodar(Function() Ginfes.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, caminho, Nothing)))
+        Dim enviado = IntegracaoTeste.Rodar(Function() Ginfes.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, PATHTEMP_Resposta, vNUMEROLOTE, "", "", ""))
+        Assert.Equal("Enviado", enviado.Rows(0)("Situacao"))
+        Assert.False(String.IsNullOrEmpty(vPROTOCOLO))
+        Assert.Equal(vPROTOCOLO, IntegracaoTeste.Lote()("Protocolo"))
+
+        Dim consulta = IntegracaoTeste.Rodar(Function() Ginfes.ConsultarLoteRps(vCODEMPRESA, vPROTOCOLO, vNUMEROLOTE))
+        Assert.True(IntegracaoTeste.Rodar(Function() Ginfes.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, consulta, Nothing)))
+        Dim tabela = IntegracaoTeste.Rodar(Function() Ginfes.ProcessarRespostas(Enumeradores.Servicos.ConsultarLoteRps, PATHTEMP_Resposta, "", "", "", ""))
+        Assert.Equal(numeroRps, Assert.Single(tabela.Rows.Cast(Of DataRow))("RPS"))
+        Assert.Equal(CDec(tabela.Rows(0)("NFS-e")), IntegracaoTeste.Rps(numeroRps)("NumeroNFSe"))
+    End Sub
+
+End Class

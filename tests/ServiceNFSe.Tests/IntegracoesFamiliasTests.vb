@@ -1,0 +1,195 @@
+Imports System.IO.Compression
+Imports System.Security.Cryptography
+Imports System.Security.Cryptography.X509Certificates
+Imports System.Xml
+Imports Newtonsoft.Json.Linq
+Imports ServiceNFSe.Integracoes
+Imports ServiceNFSe.Models
+Imports ServiceNFSe.Util
+
+''' <summary>
+''' One test per provider family outside plain ABRASF, through a class of the family as the
+''' dispatch (FrmPrincipal.2-.8) calls it: the request built from NotaDados, then the reply of the
+''' family's format read into the grid's table and the lot/RPS rows. The national standard goes
+''' through the city stand-in; the families it does not speak get their reply as a file.
+''' </summary>
+Public Class IntegracoesFamiliasTests
+
+    Private Shared Function Notas(numeroRps As String) As List(Of NotaDados)
+        Return New List(Of NotaDados) From {IntegracaoTeste.Nota(numeroRps)}
+    End Function
+
+    Private Shared Function Campo(caminho As String, nome As String) As String
+        Dim xml As New XmlDocument
+        xml.Load(caminho)
+        Return RespostaNfse.Campo(xml.DocumentElement, nome)
+    End Function
+
+    ''' <summary>The row of the grid for an issued NFS-e and the RPS row it updated.</summary>
+    Private Shared Sub ConfereNfse(tabela As DataTable, numeroRps As String, numeroNfse As String, codigo As String)
+        Dim linha = Assert.Single(tabela.Rows.Cast(Of DataRow))
+        Assert.Equal({"NFS-e Gerada", numeroNfse, codigo}, {linha("Situacao"), linha("NFS-e"), linha("Autenticidade")})
+        Assert.Equal(CDec(numeroNfse), IntegracaoTeste.Rps(numeroRps)("NumeroNFSe"))
+        Assert.Equal(codigo, IntegracaoTeste.Rps(numeroRps)("CodigoVerificacao"))
+    End Sub
+
+    Private Shared Function CertificadoTeste() As X509Certificate2
+        Using rsa = New RSACryptoServiceProvider(2048)
+            Return New CertificateRequest("CN=Teste", rsa, HashAlgorithmName.SHA256, RSASignaturePadding.Pkcs1).CreateSelfSigned(Date.Now.AddDays(-1), Date.Now.AddDays(1))
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub NacionalEnviaDpsGzipBase64EGravaNfse()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL, "/SefinNacional")
+        dadosConfigurador.UrlAutenticidade = "http://nfse.teste/{chaveAcesso}"
+        Dim certificado = CertificadoTeste()
+        Dim caminho = IntegracaoTeste.Rodar(Function() PadraoNFSeNacional.GerarXml(Notas(numeroRps), certificado))
+        Assert.True(IntegracaoTeste.Rodar(Function() PadraoNFSeNacional.TransmitirServicos(Enumeradores.Servicos.GerarNfse, caminho, certificado)))
+        Dim resposta = PATH_Respostas & Path.GetFileName(caminho)
+        ' The stand-in returns the NFS-e with the DPS it unpacked from dpsXmlGZipB64.
+        Dim json = JObject.Parse(Campo(resposta, "json").Replace("<![CDATA[", "").Replace("]]>", ""))
+        Dim nfse As New XmlDocument
+        Using gzip As New GZipStream(New MemoryStream(Convert.FromBase64String(json("nfseXmlGZipB64").ToString())), CompressionMode.Decompress), leitor As New StreamReader(gzip)
+            nfse.LoadXml(leitor.ReadToEnd())
+        End Using
+        Dim dps = nfse.SelectSingleNode("//*[local-name()='infDPS']")
+        Assert.Equal($"DPS3550308211222333000181{"A".PadLeft(5, "0"c)}{numeroRps.PadLeft(15, "0"c)}", dps.Attributes("Id").Value)
+        Assert.Equal({numeroRps, "11222333000181", "11444777000161", "1000.00", "2"},
+                     {RespostaNfse.Campo(dps, "nDPS"), RespostaNfse.Campo(dps.SelectSingleNode("*[local-name()='prest']"), "CNPJ"),
+                      RespostaNfse.Campo(dps.SelectSingleNode("*[local-name()='toma']"), "CNPJ"), RespostaNfse.Campo(dps, "vServ"), RespostaNfse.Campo(dps, "tpAmb")})
+
+        Dim tabela = IntegracaoTeste.Rodar(Function() PadraoNFSeNacional.ProcessarRespostas(Enumeradores.Servicos.GerarNfse, resposta))
+        Dim linha = Assert.Single(tabela.Rows.Cast(Of DataRow))
+        Assert.Equal({numeroRps, json("chaveAcesso").ToString(), "http://nfse.teste/" & json("chaveAcesso").ToString()}, {linha("Numero DPS"), linha("CodigoVerificacao"), linha("URL NFS-e")})
+        Assert.Equal(CDec(linha("Numero NFSe")), IntegracaoTeste.Rps(numeroRps)("NumeroNFSe"))
+        Assert.Equal("NFS-e Gerada", IntegracaoTeste.Lote()("Status"))
+    End Sub
+
+    ''' <summary>Tecnos: ABRASF 2.01 in its own envelope (mEnvioLoteRPSSincrono) at its own .asmx.</summary>
+    <Fact>
+    Public Sub TecnosEnviaLoteAoSeuAsmxEGravaNfse()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.TECNOS, "/tecnos/Servico.asmx")
+        Dim caminho = IntegracaoTeste.Rodar(Function() Tecnos.GerarXml(Notas(numeroRps)))
+        Assert.True(IntegracaoTeste.Rodar(Function() Tecnos.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsSincrono, caminho, Nothing, True)))
+        Assert.EndsWith("/tecnos/Servico.asmx", dadosConfigurador.UrlWebService)
+        Dim tabela = IntegracaoTeste.Rodar(Function() Tecnos.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, PATH_Respostas & Path.GetFileName(caminho), String.Empty, vSERIE, ""))
+        Assert.Equal(numeroRps, Assert.Single(tabela.Rows.Cast(Of DataRow))("RPS"))
+        Assert.Equal(CDec(tabela.Rows(0)("NFS-e")), IntegracaoTeste.Rps(numeroRps)("NumeroNFSe"))
+    End Sub
+
+    <Fact>
+    Public Sub EquiplanoEscreveLoteELeProtocolo()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.EQUIPLANO)
+        Dim caminho = IntegracaoTeste.Rodar(Function() Equiplano.GerarXml(Notas(numeroRps)))
+        Assert.Equal({vNUMEROLOTE, numeroRps, "11444777000161", "1000.00", "5.00"},
+                     {Campo(caminho, "nrLote"), Campo(caminho, "nrRps"), Campo(caminho, "nrDocumento"), Campo(caminho, "vlServico"), Campo(caminho, "vlAliquota")})
+        Dim resposta = IntegracaoTeste.Resposta("<es:enviarLoteRpsResposta xmlns:es=""http://www.equiplano.com.br/esnfs""><nrProtocolo>EQ-9</nrProtocolo></es:enviarLoteRpsResposta>")
+        Dim tabela = IntegracaoTeste.Rodar(Function() Equiplano.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, resposta, "", ""))
+        Assert.Equal({vNUMEROLOTE, "Enviado", "EQ-9"}, tabela.Rows(0).ItemArray)
+        Assert.Equal("EQ-9", IntegracaoTeste.Lote()("Protocolo"))
+    End Sub
+
+    <Fact>
+    Public Sub DsfEscreveLoteELeNotasDoRetorno()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.DSF)
+        Dim caminho = IntegracaoTeste.Rodar(Function() Dsf.GerarXml(Notas(numeroRps)))
+        Assert.Equal({"7107", numeroRps, "1000.00"}, {Campo(caminho, "CodCidade"), Campo(caminho, "NumeroRPS"), Campo(caminho, "ValorTotalServicos")})
+        Dim resposta = IntegracaoTeste.Resposta($"<ns1:RetornoEnvioLoteRPS xmlns:ns1=""http://localhost:8080/WsNFe2/lote""><Cabecalho><Sucesso>true</Sucesso><NumeroLote>D5</NumeroLote></Cabecalho>" &
+                                                $"<ChavesNFSeRPS><ChaveNFSeRPS><ChaveNFe><NumeroNFe>311</NumeroNFe><CodigoVerificacao>DSF311</CodigoVerificacao></ChaveNFe>" &
+                                                $"<ChaveRPS><NumeroRPS>{numeroRps}</NumeroRPS><SerieRPS>A</SerieRPS></ChaveRPS></ChaveNFSeRPS></ChavesNFSeRPS></ns1:RetornoEnvioLoteRPS>")
+        ConfereNfse(IntegracaoTeste.Rodar(Function() Dsf.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, resposta, "", 0, "")), numeroRps, "311", "DSF311")
+    End Sub
+
+    <Fact>
+    Public Sub InfiscEscreveLoteELeNotas()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.INFISC)
+        Dim caminho = IntegracaoTeste.Rodar(Function() Infisc.GerarXml(Notas(numeroRps)))
+        Assert.Equal({"11222333000181", numeroRps, "11444777000161"}, {Campo(caminho, "CNPJ"), Campo(caminho, "nNFS-e"), RespostaNfse.Campo(CarregarNo(caminho, "TomS"), "CNPJ")})
+        Dim resposta = IntegracaoTeste.Resposta($"<confirmaLote><sit>100</sit><NFS-e><nNFS-e>412</nNFS-e><chvAcessoNFS-e>INF412</chvAcessoNFS-e><nRPS>{numeroRps}</nRPS><dEmi>2024-03-05</dEmi></NFS-e></confirmaLote>")
+        ConfereNfse(IntegracaoTeste.Rodar(Function() Infisc.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, resposta, vNUMEROLOTE, 0, 0)), numeroRps, "412", "INF412")
+    End Sub
+
+    Private Shared Function CarregarNo(caminho As String, nome As String) As XmlNode
+        Dim xml As New XmlDocument
+        xml.Load(caminho)
+        Return RespostaNfse.Elementos(xml, nome)(0)
+    End Function
+
+    <Fact>
+    Public Sub IssOnlineEscreveLoteELeNotasDaConsulta()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.ISSONLINE)
+        Dim caminho = IntegracaoTeste.Rodar(Function() IssOnline.GerarXml(Notas(numeroRps)))
+        Assert.Equal({"123456", numeroRps, "11444777000161", "1000,00"}, {Campo(caminho, "INSCRICAO"), Campo(caminho, "SEQUENCIA"), Campo(caminho, "CPFCNPJ"), Campo(caminho, "VALORUNIT")})
+        Dim resposta = IntegracaoTeste.Resposta($"<RETORNO><NOTA><NUMERO>513</NUMERO><COD>ISS513</COD><SEQUENCIA>{numeroRps}</SEQUENCIA><DATAEMISSAO>05/03/2024</DATAEMISSAO></NOTA></RETORNO>")
+        ConfereNfse(IntegracaoTeste.Rodar(Function() IssOnline.ProcessarRespostas(Enumeradores.Servicos.ConsultarLoteRps, resposta, "", 0, 0)), numeroRps, "513", "ISS513")
+    End Sub
+
+    <Fact>
+    Public Sub GovernaEscreveLoteComAidfELeNota()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.GOVERNA)
+        BancoTeste.Executar("UPDATE RPS SET NumeroRpsPref = 8801 WHERE NumeroRPS = @p0", numeroRps)
+        Dim nota = IntegracaoTeste.Nota(numeroRps)
+        nota.AIDFGoverna = New AIDFGoverna With {.NumeroRpsPref = 8801, .CodigoVerificacaoPref = "AIDF1", .NumeroSequencialPref = 3}
+        Dim caminho = IntegracaoTeste.Rodar(Function() Governa.GerarXml(New List(Of NotaDados) From {nota}))
+        Assert.Equal({"123456", "8801", "AIDF1", "11444777000161", "1000.00"},
+                     {Campo(caminho, "cod_cadastro"), Campo(caminho, "num_rps"), Campo(caminho, "cod_verificacao_rps"), Campo(caminho, "num_cpf_cnpj_tomador"), Campo(caminho, "vlr_servico")})
+        Dim resposta = IntegracaoTeste.Resposta("<tcRetornoNota><tcInfNota><num_nota>614</num_nota><cod_verificacao>GOV614</cod_verificacao><num_rps>8801</num_rps><dat_emissao>05/03/2024</dat_emissao></tcInfNota></tcRetornoNota>")
+        ConfereNfse(IntegracaoTeste.Rodar(Function() Governa.ProcessarResposta(Enumeradores.Servicos.EnviarLoteRpsSincrono, resposta, CLng(vNOTAi))), numeroRps, "614", "GOV614")
+    End Sub
+
+    <Fact>
+    Public Sub SaoPauloEscreveLoteELeChaveNFeRps()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.SAO_PAULO_WS)
+        Dim caminho = IntegracaoTeste.Rodar(Function() SaoPauloWs.GerarXml(Notas(numeroRps), Nothing))
+        Assert.Equal({"00123456", numeroRps, "1000.00", "0.0500", "11444777000161"},
+                     {Campo(caminho, "InscricaoPrestador"), Campo(caminho, "NumeroRPS"), Campo(caminho, "ValorServicos"), Campo(caminho, "AliquotaServicos"), RespostaNfse.Campo(CarregarNo(caminho, "CPFCNPJTomador"), "CNPJ")})
+        PATHTEMP_Resposta = IntegracaoTeste.Resposta($"<RetornoEnvioLoteRPS xmlns=""http://www.prefeitura.sp.gov.br/nfe""><Cabecalho><Sucesso>true</Sucesso></Cabecalho><ChaveNFeRPS xmlns=""""><ChaveNFe><NumeroNFe>715</NumeroNFe>" &
+                                                     $"<CodigoVerificacao>SP715</CodigoVerificacao></ChaveNFe><ChaveRPS><SerieRPS>A</SerieRPS><NumeroRPS>{numeroRps}</NumeroRPS></ChaveRPS></ChaveNFeRPS></RetornoEnvioLoteRPS>")
+        ConfereNfse(IntegracaoTeste.Rodar(Function() SaoPauloWs.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, PATHTEMP_Resposta, "", 0, 0)), numeroRps, "715", "SP715")
+    End Sub
+
+    <Fact>
+    Public Sub SoftplanEscreveRpsELeNotasJson()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.SOFTPLAN)
+        Dim caminho = IntegracaoTeste.Rodar(Function() Softplan.EnvioRps(Notas(numeroRps)))
+        Assert.Equal({"11222333000181", "11444777000161", "1000.00", "5.00"}, {Campo(caminho, "cnpjPrestador"), Campo(caminho, "cpfCnpjTomador"), Campo(caminho, "valorServicos"), Campo(caminho, "aliquota")})
+        Dim resposta = IntegracaoTeste.Resposta($"<msg><json><![CDATA[{{""notas"":[{{""cdVerificacao"":""SOF816"",""numero"":""816"",""dataProcessamento"":""2024-03-05T10:00:00""}}]}}]]></json><rps numero=""{numeroRps}"" serie=""A"" /></msg>")
+        ConfereNfse(IntegracaoTeste.Rodar(Function() Softplan.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, resposta, "", "", "")), numeroRps, "816", "SOF816")
+    End Sub
+
+    <Fact>
+    Public Sub SaturnoEscreveGerarNfseELeNota()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.SATURNO)
+        Dim caminho = IntegracaoTeste.Rodar(Function() Saturno.GerarXml(Notas(numeroRps)))
+        Assert.Equal({"GerarNfseEnvio", numeroRps}, {CarregarNo(caminho, "GerarNfseEnvio").LocalName, RespostaNfse.Campo(CarregarNo(caminho, "IdentificacaoRps"), "Numero")})
+        Dim resposta = IntegracaoTeste.Resposta("<Nota><numero>917</numero><mensagem></mensagem></Nota>")
+        IntegracaoTeste.Rodar(Function() Saturno.ProcessarRespostas(Enumeradores.Servicos.GerarNfse, resposta, vSERIE, 0, 0))
+        Assert.Equal(917D, IntegracaoTeste.Rps(numeroRps)("NumeroNFSe"))
+        Assert.Equal("NFS-e Gerada", IntegracaoTeste.Lote()("Status"))
+    End Sub
+
+    <Fact>
+    Public Sub BauhausConsultaRpsJsonELeNota()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.BAUHAUS)
+        Dim caminho = IntegracaoTeste.Rodar(Function() Bauhaus.ConsultarNfsePorRps(numeroRps))
+        Assert.Equal(numeroRps, JObject.Parse(File.ReadAllText(caminho))("NumeroRps").ToString())
+        Dim resposta = IntegracaoTeste.Resposta($"{{""DadosNfse"":{{""NumeroNfse"":""118"",""CodigoValidacao"":""BH118"",""Numero"":""{numeroRps}"",""DataEmissao"":""2024-03-05T10:00:00"",""LinkNfse"":""http://nfse/118""}}}}")
+        ConfereNfse(IntegracaoTeste.Rodar(Function() Bauhaus.ProcessarRespostas(Enumeradores.Servicos.ConsultarNfsePorRps, resposta, numeroRps, "", "")), numeroRps, "118", "BH118")
+        Assert.Equal("http://nfse/118", IntegracaoTeste.Rps(numeroRps)("UrlNFSe"))
+    End Sub
+
+    <Fact>
+    Public Sub BelsavikCancelaComJsonEMarcaRpsCancelado()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.BELSAVIK_INFORMATICA)
+        BancoTeste.Executar("UPDATE RPS SET NumeroNFSe = 219 WHERE NumeroRPS = @p0", numeroRps)
+        Dim caminho = IntegracaoTeste.Rodar(Function() BelsavikInformatica.CancelarNfse(vCODEMPRESA, "219", "Emitida com erro"))
+        Dim pedido = JObject.Parse(File.ReadAllText(caminho))
+        Assert.Equal({"123456", "219", "Emitida com erro"}, {pedido("im").ToString(), pedido("numeroNota").ToString(), pedido("motivoCancelamento").ToString()})
+        Dim resposta = IntegracaoTeste.Resposta("<SetCancelNfeOnlyResponse><SetCancelNfeOnlyResult>{""status"":""OK""}</SetCancelNfeOnlyResult></SetCancelNfeOnlyResponse>")
+        Dim tabela = IntegracaoTeste.Rodar(Function() BelsavikInformatica.ProcessarResposta(Enumeradores.Servicos.CancelarNfse, resposta, "", "", "219"))
+        Assert.Equal("219", tabela.Rows(0)("NumeroNFSe"))
+        Assert.Equal("C", IntegracaoTeste.Rps(numeroRps)("StatusRps"))
+    End Sub
+
+End Class

@@ -172,10 +172,10 @@ Public Class IntegracoesFamiliasTests
     <Fact>
     Public Sub BauhausConsultaRpsJsonELeNota()
         Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.BAUHAUS)
-        Dim caminho = IntegracaoTeste.Rodar(Function() Bauhaus.ConsultarNfsePorRps(numeroRps))
+        Dim caminho = IntegracaoTeste.Rodar(Function() Integracoes.Bauhaus.ConsultarNfsePorRps(numeroRps))
         Assert.Equal(numeroRps, JObject.Parse(File.ReadAllText(caminho))("NumeroRps").ToString())
         Dim resposta = IntegracaoTeste.Resposta($"{{""DadosNfse"":{{""NumeroNfse"":""118"",""CodigoValidacao"":""BH118"",""Numero"":""{numeroRps}"",""DataEmissao"":""2024-03-05T10:00:00"",""LinkNfse"":""http://nfse/118""}}}}")
-        ConfereNfse(IntegracaoTeste.Rodar(Function() Bauhaus.ProcessarRespostas(Enumeradores.Servicos.ConsultarNfsePorRps, resposta, numeroRps, "", "")), numeroRps, "118", "BH118")
+        ConfereNfse(IntegracaoTeste.Rodar(Function() Integracoes.Bauhaus.ProcessarRespostas(Enumeradores.Servicos.ConsultarNfsePorRps, resposta, numeroRps, "", "")), numeroRps, "118", "BH118")
         Assert.Equal("http://nfse/118", IntegracaoTeste.Rps(numeroRps)("UrlNFSe"))
     End Sub
 

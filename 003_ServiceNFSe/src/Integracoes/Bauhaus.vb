@@ -3,7 +3,7 @@ Imports System.Net
 Imports System.Security.Cryptography.X509Certificates
 Imports Newtonsoft.Json
 Imports RestSharp
-Imports ServiceNFSe.Integracoes.Models.Bauhaus
+Imports ServiceNFSe.Models.Bauhaus
 Imports ServiceNFSe.Util
 Imports ServiceNFSe.Util.Funcoes
 

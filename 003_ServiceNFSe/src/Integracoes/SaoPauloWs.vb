@@ -195,7 +195,7 @@ Namespace Integracoes
         Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, path As String, certificado As X509Certificate2, Optional vMensagem As Boolean = True) As Boolean
             PATHTEMP_Resposta = PATH_Respostas & IO.Path.GetFileName(path)
             Return RespostaNfse.EnviarSoap(servico, path, certificado, vMensagem,
-                                           Function(xml) $"<{Metodo(servico)}Request xmlns=""{NamespaceNfe}""><VersaoSchema>1</VersaoSchema><MensagemXML><![CDATA[{xml.DocumentElement.OuterXml}]]></MensagemXML></{Metodo(servico)}Request>",
+                                           Function(xml) $"<{Metodo(servico)}Request xmlns=""{NamespaceNfe}""><VersaoSchema>1</VersaoSchema><MensagemXML><![CDATA[{xml}]]></MensagemXML></{Metodo(servico)}Request>",
                                            Function() $"{NamespaceNfe}/ws/{Metodo(servico)}")
         End Function
 

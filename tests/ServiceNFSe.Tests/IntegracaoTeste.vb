@@ -21,7 +21,7 @@ Public Module IntegracaoTeste
         vCODEMPRESA = 1
         vPrestadora = prestadora
         dadosEmpresa = New Empresa With {.CodEmpresa = "1", .CNPJ = "11222333000181", .IM = "123456", .IBGE = "3550308", .Cidade = "SAO PAULO",
-                                         .Estado = "SP", .CodigoSiafi = "7107"}
+                                         .Estado = "SP", .CodigoSiafi = "7107", .RazaoSocial = "Prestadora Teste Ltda", .Telefone = "1133334444", .Unidade = "1"}
         dadosConfigurador = New ConfiguracaoEmpresa With {.UrlWebService = $"http://127.0.0.1:{PortaPrefeitura}{caminhoUrl}", .TipoRps = "1",
                                                           .RegimeTributacao = "0", .Usuario = "usuario", .Senha = "senha"}
         vPastaXMLs = Path.Combine(Path.GetTempPath(), "IntegracaoTeste") & "\"
@@ -42,7 +42,8 @@ Public Module IntegracaoTeste
             .ClienteRazao = "Cliente Teste Ltda", .Endereco = "Rua Um", .EnderecoNumero = "10", .Bairro = "Centro", .Estado = "SP", .Cep = "01001000",
             .IbgeNotaFiscal = "3550308", .IbgeClienteDadosGerais = "3550308", .IbgePrestacaoServico = "3550308", .ClienteNaturezaOperacao = "1",
             .ItemListaServico = "0107", .CodigoTributacaoMunicipio = "0107", .DiscriminacaoServico = "Suporte tecnico mensal", .ValorServicos = 1000,
-            .AliquotaISS = 0.05, .ValorISS = 50, .ValorLiquido = 1000, .ClienteInscricaoEstadual = "ISENTO", .ClienteEmailNotaDigital = "cliente@teste.com"}
+            .AliquotaISS = 0.05, .ValorISS = 50, .ValorLiquido = 1000, .ClienteInscricaoEstadual = "ISENTO", .ClienteEmailNotaDigital = "cliente@teste.com",
+            .Cidade = "SAO PAULO", .ClienteCidade = "SAO PAULO", .ClienteCodigoSIAFI = "7107", .ClienteTelefone = "1144445555", .Status = "A", .Operacao = "FatAvulso", .CFOP = ""}
     End Function
 
     ''' <summary>Runs a job of the program, answering its message boxes; fails when it shows one.</summary>

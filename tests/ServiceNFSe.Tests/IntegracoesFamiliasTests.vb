@@ -1,5 +1,4 @@
 Imports System.IO.Compression
-Imports System.Security.Cryptography
 Imports System.Security.Cryptography.X509Certificates
 Imports System.Xml
 Imports Newtonsoft.Json.Linq
@@ -29,21 +28,23 @@ Public Class IntegracoesFamiliasTests
     Private Shared Sub ConfereNfse(tabela As DataTable, numeroRps As String, numeroNfse As String, codigo As String)
         Dim linha = Assert.Single(tabela.Rows.Cast(Of DataRow))
         Assert.Equal({"NFS-e Gerada", numeroNfse, codigo}, {linha("Situacao"), linha("NFS-e"), linha("Autenticidade")})
-        Assert.Equal(CDec(numeroNfse), IntegracaoTeste.Rps(numeroRps)("NumeroNFSe"))
-        Assert.Equal(codigo, IntegracaoTeste.Rps(numeroRps)("CodigoVerificacao"))
+        Dim rps = IntegracaoTeste.Rps(numeroRps)
+        Assert.Equal({numeroNfse, codigo}, {Convert.ToString(rps("NumeroNFSe")), Convert.ToString(rps("CodigoVerificacao"))})
     End Sub
 
-    Private Shared Function CertificadoTeste() As X509Certificate2
-        Using rsa = New RSACryptoServiceProvider(2048)
-            Return New CertificateRequest("CN=Teste", rsa, HashAlgorithmName.SHA256, RSASignaturePadding.Pkcs1).CreateSelfSigned(Date.Now.AddDays(-1), Date.Now.AddDays(1))
-        End Using
-    End Function
+    ''' <summary>A self-signed test certificate (public part): the class hands it to RestSharp as the client certificate.</summary>
+    Private Shared ReadOnly CertificadoTeste As New X509Certificate2(Convert.FromBase64String(
+        "MIIB/jCCAWegAwIBAgIUTgxmqWv9Qp4df2aCgbz0uh+znB0wDQYJKoZIhvcNAQELBQAwEDEOMAwGA1UEAwwFVGVzdGUwIBcNMjYxMjE1MDEwMDUxWhgPMjEyNjExMjEwMTAwNTFaMBAxDjAMBgNVBA" &
+        "MMBVRlc3RlMIGfMA0GCSqGSIb3DQEBAQUAA4GNADCBiQKBgQD5Ob/8gdZ8dGNBFvYBvsSQhJ5Hiu6qgGSwI0rYb5fVzd2Hgh3Z0nQoGqraujh+kitD6vvDByYrSK+n+lq3m/6iSDfWLjAUEmQVNlLg" &
+        "k98tTSoaYwMgOeAf8LQNLZFGHZ1ceHMiLDLhOT5wW80kBMyYDGvyJtf1g4d2fziCa/piFwIDAQABo1MwUTAdBgNVHQ4EFgQU7iwFaTGCJa06mC6XL00ueJuasukwHwYDVR0jBBgwFoAU7iwFaTGCJa" &
+        "06mC6XL00ueJuasukwDwYDVR0TAQH/BAUwAwEB/zANBgkqhkiG9w0BAQsFAAOBgQAkMoJdfqhCOJTTHWwLLmtchXW2AYkB4Wk6gk40EVV5KMIRlA+mcri6He/ybmLB49sv31dWqqMuJCeQFadkcgXI" &
+        "0Lm2GmlzK9b5/ohrGayksRApe3PR8//yf3qdI5yPfoK1Xdk/zUs+rFAlv/b02mRcVOUhATfjPxH6XWtXbNtRDQ=="))
 
     <Fact>
     Public Sub NacionalEnviaDpsGzipBase64EGravaNfse()
         Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL, "/SefinNacional")
         dadosConfigurador.UrlAutenticidade = "http://nfse.teste/{chaveAcesso}"
-        Dim certificado = CertificadoTeste()
+        Dim certificado = CertificadoTeste
         Dim caminho = IntegracaoTeste.Rodar(Function() PadraoNFSeNacional.GerarXml(Notas(numeroRps), certificado))
         Assert.True(IntegracaoTeste.Rodar(Function() PadraoNFSeNacional.TransmitirServicos(Enumeradores.Servicos.GerarNfse, caminho, certificado)))
         Dim resposta = PATH_Respostas & Path.GetFileName(caminho)

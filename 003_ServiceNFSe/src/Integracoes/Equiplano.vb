@@ -70,7 +70,7 @@ Namespace Integracoes
         End Function
 
         Private Shared Sub EscreverRps(w As XmlWriter, nota As NotaDados)
-            Dim documento As String = nota.CnpjCpf.Replace(".", "").Replace("-", "").Replace("/", "")
+            Dim documento As String = nota.CnpjCpf.Replace("Cpf", "").Replace("Cnpj", "").Replace(".", "").Replace("-", "").Replace("/", "")
             w.WriteStartElement("rps")
             RespostaNfse.EscreverCampos(w, {{"nrRps", nota.NumeroRps}, {"nrEmissorRps", "1"}, {"dtEmissaoRps", CDate(nota.DataEmissao).ToString("yyyy-MM-ddTHH:mm:ss")},
                                             {"stRps", "1"}, {"tpTributacao", "1"}, {"isIssRetido", If(nota.DeduzISS = "1", "1", "2")}})

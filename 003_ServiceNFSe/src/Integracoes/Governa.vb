@@ -42,7 +42,7 @@ Namespace Integracoes
                         w.WriteStartElement("tcInfNota")
                         RespostaNfse.EscreverCampos(w, {{"num_rps", nota.AIDFGoverna.NumeroRpsPref}, {"cod_verificacao_rps", nota.AIDFGoverna.CodigoVerificacaoPref},
                             {"num_sequencial", nota.AIDFGoverna.NumeroSequencialPref}, {"dat_emissao", CDate(nota.DataEmissao).ToString("dd/MM/yyyy")},
-                            {"num_cpf_cnpj_tomador", nota.CnpjCpf.Replace(".", "").Replace("-", "").Replace("/", "")}, {"des_tomador", Left(nota.ClienteRazao, 100)},
+                            {"num_cpf_cnpj_tomador", nota.CnpjCpf.Replace("Cpf", "").Replace("Cnpj", "").Replace(".", "").Replace("-", "").Replace("/", "")}, {"des_tomador", Left(nota.ClienteRazao, 100)},
                             {"des_endereco_tomador", nota.Endereco}, {"num_endereco_tomador", nota.EnderecoNumero}, {"des_bairro_tomador", nota.Bairro},
                             {"num_cep_tomador", nota.Cep.Replace("-", "")}, {"cod_ibge_tomador", nota.IbgeNotaFiscal}, {"cod_atividade", nota.CodigoTributacaoMunicipio},
                             {"des_servico", Left(nota.DiscriminacaoServico, 1000)}, {"vlr_servico", nota.ValorServicos.ToString("0.00", CultureInfo.InvariantCulture)},

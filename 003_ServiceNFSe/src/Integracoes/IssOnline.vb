@@ -44,7 +44,7 @@ Namespace Integracoes
                             {"HORAEMISSAO", emissao.ToString("HH:mm:ss")}, {"LOCAL", If(nota.IbgeNotaFiscal = dadosEmpresa.IBGE, "D", "F")}, {"SITUACAO", "1"},
                             {"RETIDO", If(nota.DeduzISS = "1", "S", "N")}, {"ATIVIDADE", nota.CodigoTributacaoMunicipio}, {"ALIQUOTAAPLICADA", Valor(nota.AliquotaISS * 100)},
                             {"DEDUCAO", "0,00"}, {"IMPOSTO", Valor(nota.ValorISS)}, {"RETENCAO", If(nota.DeduzISS = "1", Valor(nota.ValorISS), "0,00")}, {"OBSERVACAO", ""},
-                            {"CPFCNPJ", nota.CnpjCpf.Replace(".", "").Replace("-", "").Replace("/", "")}, {"NOMERAZAO", Left(nota.ClienteRazao, 100)},
+                            {"CPFCNPJ", nota.CnpjCpf.Replace("Cpf", "").Replace("Cnpj", "").Replace(".", "").Replace("-", "").Replace("/", "")}, {"NOMERAZAO", Left(nota.ClienteRazao, 100)},
                             {"MUNICIPIO", nota.IbgeNotaFiscal}, {"BAIRRO", nota.Bairro}, {"CEP", nota.Cep.Replace("-", "")}, {"LOGRADOURO", nota.Endereco},
                             {"COMPLEMENTO", nota.ComplementoEndereco}, {"NUMERO", nota.EnderecoNumero}, {"EMAIL", nota.ClienteEmailNotaDigital}, {"DENTROPAIS", "S"}})
                         w.WriteStartElement("SERVICOS")

@@ -79,7 +79,7 @@ Public Class Demms
                     linha += Dados.BaseISS.ToString("F2", CultureInfo.InvariantCulture).Replace(".", "").PadLeft(12, "0")
                     linha += Dados.BaseISS.ToString("F2", CultureInfo.InvariantCulture).Replace(".", "").PadLeft(12, "0")
                     If Dados.DeduzISS Then
-                        Valor += CDec(Dados.ValorISS.ToString("F2", Funcoes.CultureInfoBr))
+                        Valor += CDec(Dados.ValorISS.ToString("F2"))
                         linha += Dados.ValorISS.ToString("F2", CultureInfo.InvariantCulture).Replace(".", "").PadLeft(12, "0")
                     Else
                         linha += "000000000000"
@@ -90,7 +90,7 @@ Public Class Demms
                     linha += Dados.ValorISS.ToString("F2", CultureInfo.InvariantCulture).Replace(".", "").PadLeft(14, "0")
                     'Calculo Valor Contábil
                     If Not Dados.DeduzISS And Dados.Status = "1" And If(Funcoes.dadosEmpresa.OptanteSimples, "1", "2") = 2 Then
-                        outrasbases += CDec(Dados.ValorISS.ToString("F2", Funcoes.CultureInfoBr))
+                        outrasbases += CDec(Dados.ValorISS.ToString("F2"))
                         linha += Dados.ValorISS.ToString("F2", CultureInfo.InvariantCulture).Replace(".", "").PadLeft(12, "0")
                     Else
                         linha += "000000000000"
@@ -111,9 +111,9 @@ Public Class Demms
                 Else
                     If Dados.DeduzISS Then
                         ' The net value is the base minus the tax.
-                        linha += Format((CDec(Dados.BaseISS.ToString("F2", Funcoes.CultureInfoBr)) - CDec(Dados.ValorISS.ToString("F2", Funcoes.CultureInfoBr))), "0.00").Replace(",", "").PadLeft(14, "0")
+                        linha += Format((CDec(Dados.BaseISS.ToString("F2")) - CDec(Dados.ValorISS.ToString("F2"))), "0.00").Replace(",", "").PadLeft(14, "0")
                     Else
-                        linha += Format(CDec(Dados.BaseISS.ToString("F2", Funcoes.CultureInfoBr)), "0.00").Replace(",", "").PadLeft(14, "0")
+                        linha += Format(CDec(Dados.BaseISS.ToString("F2")), "0.00").Replace(",", "").PadLeft(14, "0")
                     End If
 
                 End If

@@ -52,13 +52,13 @@ Namespace Integracoes
                     ' Each value is rounded to two decimals through a string before summing. This
                     ' keeps the header totals equal to the sum of the per-invoice amounts as
                     ' written.
-                    intValorTotalServicos = intValorTotalServicos + CDec(nota.ValorServicos.ToString("F2", Funcoes.CultureInfoBr))
-                    intValorTotalDeducoes = intValorTotalDeducoes + CDec(nota.ValorTotalNotasDeducaoISS.ToString("F2", Funcoes.CultureInfoBr))
-                    If nota.DeduzIR Then intValorTotalDeducoes += CDec(nota.ValorIR.ToString("F2", Funcoes.CultureInfoBr))
-                    If nota.DeduzINSS Then intValorTotalDeducoes += CDec(nota.ValorINSS.ToString("F2", Funcoes.CultureInfoBr))
-                    If nota.DeduzPIS Then intValorTotalDeducoes += CDec(nota.ValorPIS.ToString("F2", Funcoes.CultureInfoBr))
-                    If nota.DeduzCOFINS Then intValorTotalDeducoes += CDec(nota.ValorCOFINS.ToString("F2", Funcoes.CultureInfoBr))
-                    If nota.DeduzCSLL Then intValorTotalDeducoes += CDec(nota.ValorCSLL.ToString("F2", Funcoes.CultureInfoBr))
+                    intValorTotalServicos = intValorTotalServicos + CDec(nota.ValorServicos.ToString("F2"))
+                    intValorTotalDeducoes = intValorTotalDeducoes + CDec(nota.ValorTotalNotasDeducaoISS.ToString("F2"))
+                    If nota.DeduzIR Then intValorTotalDeducoes += CDec(nota.ValorIR.ToString("F2"))
+                    If nota.DeduzINSS Then intValorTotalDeducoes += CDec(nota.ValorINSS.ToString("F2"))
+                    If nota.DeduzPIS Then intValorTotalDeducoes += CDec(nota.ValorPIS.ToString("F2"))
+                    If nota.DeduzCOFINS Then intValorTotalDeducoes += CDec(nota.ValorCOFINS.ToString("F2"))
+                    If nota.DeduzCSLL Then intValorTotalDeducoes += CDec(nota.ValorCSLL.ToString("F2"))
                 Next
 
                 ' Format follows the current culture, so a decimal comma is turned into a dot. For

@@ -60,7 +60,7 @@ Namespace Integracoes
                     End If
                     For Each n As XmlNode In RespostaNfse.Elementos(xml, "NFS-e")
                         Dim numero As String = RespostaNfse.Campo(n, "nNFS-e")
-                        resposta.Notas.Add({numero, RespostaNfse.Campo(n, "chvAcessoNFS-e", "cNFS-e"), If(String.IsNullOrEmpty(RespostaNfse.Campo(n, "nRPS")), numero, RespostaNfse.Campo(n, "nRPS")), serieRps, RespostaNfse.Campo(n, "dEmi"), String.Empty})
+                        resposta.Notas.Add({numero, RespostaNfse.Campo(n, "chvAcessoNFS-e", "cNFS-e"), If(String.IsNullOrEmpty(RespostaNfse.Campo(n, "nRPS")), numero, RespostaNfse.Campo(n, "nRPS")), String.Empty, RespostaNfse.Campo(n, "dEmi"), String.Empty})
                     Next
                     resposta.Cancelada = servico = Enumeradores.Servicos.CancelarNfse AndAlso resposta.Erros.Count = 0
                     resposta.Protocolo = RespostaNfse.Campo(xml.DocumentElement, "cLote")

@@ -94,7 +94,7 @@ Namespace Integracoes
                     Next
                     For Each n As XmlNode In RespostaNfse.Elementos(xml, "NOTA")
                         If RespostaNfse.Campo(n, "STATUS") = "C" Then resposta.Cancelada = True : Continue For
-                        resposta.Notas.Add({RespostaNfse.Campo(n, "NUMERO"), RespostaNfse.Campo(n, "COD"), RespostaNfse.Campo(n, "SEQUENCIA"), serieRps,
+                        resposta.Notas.Add({RespostaNfse.Campo(n, "NUMERO"), RespostaNfse.Campo(n, "COD"), RespostaNfse.Campo(n, "SEQUENCIA"), String.Empty,
                                             RespostaNfse.Campo(n, "DATAEMISSAO"), RespostaNfse.Campo(n, "LINK")})
                     Next
                     resposta.Situacao = RespostaNfse.Campo(xml.DocumentElement, "SITUACAO", "MENSAGEM")

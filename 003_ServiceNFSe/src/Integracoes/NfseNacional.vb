@@ -36,8 +36,8 @@ Public Class NfseNacional
                 nota = New Models.NotaDados
                 nota = lista.Item(i)
                 'Somatória
-                If CDec(nota.BaseISS.ToString("F2", Funcoes.CultureInfoBr)) <> 0D Then
-                    TotServi += Format(CDec(nota.BaseISS.ToString("F2", Funcoes.CultureInfoBr)), "0.00")
+                If CDec(nota.BaseISS.ToString("F2")) <> 0D Then
+                    TotServi += Format(CDec(nota.BaseISS.ToString("F2")), "0.00")
                 End If
 
                 ' Formatação

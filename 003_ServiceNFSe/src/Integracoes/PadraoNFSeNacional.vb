@@ -68,10 +68,9 @@ Public Class PadraoNFSeNacional
 
     Private Shared Sub MontarXml(listaNotas As List(Of ServiceNFSe.Models.NotaDados), path As String, substituicao As Boolean, certificado As X509Certificate2, Optional informarAliquota As Boolean = False, Optional InscricaoMunicipal As Boolean = False, Optional chaveAcessoDpsSubstituido As String = "", Optional motivoCancelamento As String = "")
 
-        Dim xmlWriter As XmlTextWriter = Nothing
+        Dim xmlWriter As XmlTextWriter = New XmlTextWriter(path, System.Text.Encoding.UTF8)
 
         Using xmlWriter
-            xmlWriter = New XmlTextWriter(path, System.Text.Encoding.UTF8)
 
             With xmlWriter
 

@@ -45,7 +45,12 @@ Public Class IntegracoesFamiliasTests
         Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL, "/SefinNacional")
         dadosConfigurador.UrlAutenticidade = "http://nfse.teste/{chaveAcesso}"
         Dim certificado = CertificadoTeste
-        Dim caminho = IntegracaoTeste.Rodar(Function() PadraoNFSeNacional.GerarXml(Notas(numeroRps), certificado))
+        ' The national DPS series is numeric (5 digits in the DPS Id).
+        vSERIE = "1"
+        BancoTeste.Executar("UPDATE RPS SET SerieRPS = '1' WHERE NumeroRPS = @p0", numeroRps)
+        Dim nota = IntegracaoTeste.Nota(numeroRps)
+        nota.SerieRps = "1"
+        Dim caminho = IntegracaoTeste.Rodar(Function() PadraoNFSeNacional.GerarXml(New List(Of NotaDados) From {nota}, certificado))
         Assert.True(IntegracaoTeste.Rodar(Function() PadraoNFSeNacional.TransmitirServicos(Enumeradores.Servicos.GerarNfse, caminho, certificado)))
         Dim resposta = PATH_Respostas & Path.GetFileName(caminho)
         ' The stand-in returns the NFS-e with the DPS it unpacked from dpsXmlGZipB64.
@@ -55,7 +60,7 @@ Public Class IntegracoesFamiliasTests
             nfse.LoadXml(leitor.ReadToEnd())
         End Using
         Dim dps = nfse.SelectSingleNode("//*[local-name()='infDPS']")
-        Assert.Equal($"DPS3550308211222333000181{"A".PadLeft(5, "0"c)}{numeroRps.PadLeft(15, "0"c)}", dps.Attributes("Id").Value)
+        Assert.Equal($"DPS355030821122233300018100001{numeroRps.PadLeft(15, "0"c)}", dps.Attributes("Id").Value)
         Assert.Equal({numeroRps, "11222333000181", "11444777000161", "1000.00", "2"},
                      {RespostaNfse.Campo(dps, "nDPS"), RespostaNfse.Campo(dps.SelectSingleNode("*[local-name()='prest']"), "CNPJ"),
                       RespostaNfse.Campo(dps.SelectSingleNode("*[local-name()='toma']"), "CNPJ"), RespostaNfse.Campo(dps, "vServ"), RespostaNfse.Campo(dps, "tpAmb")})

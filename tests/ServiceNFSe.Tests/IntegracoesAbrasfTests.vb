@@ -100,6 +100,26 @@ Public Class IntegracoesAbrasfTests
         Assert.Equal(linha("Autenticidade"), IntegracaoTeste.Rps(numeroRps)("CodigoVerificacao"))
     End Sub
 
+    ''' <summary>
+    ''' ABRASF 2.04 (V204 writer) and 2.03 synchronous providers, sent and read with the services
+    ''' GerarLoteRPS passes them (Vila Velha: sent as EnviarLoteRps, read as the synchronous reply).
+    ''' </summary>
+    <Theory>
+    <InlineData(Enumeradores.Prestadora.TCHE_INFORMATICA, Enumeradores.Servicos.EnviarLoteRpsSincrono)>
+    <InlineData(Enumeradores.Prestadora.VILAVELHA_WS, Enumeradores.Servicos.EnviarLoteRps)>
+    Public Sub AbrasfV2SincronoEnviaComoODespachoEGravaNfse(prestadora As Enumeradores.Prestadora, envio As Enumeradores.Servicos)
+        Dim numeroRps = IntegracaoTeste.Preparar(prestadora)
+        Dim tche = prestadora = Enumeradores.Prestadora.TCHE_INFORMATICA
+        Dim notas = New List(Of NotaDados) From {IntegracaoTeste.Nota(numeroRps)}
+        Dim caminho = IntegracaoTeste.Rodar(Function() If(tche, TcheInformatica.GerarXml(notas), VilaVelhaWs.GerarXml(notas)))
+        Assert.True(IntegracaoTeste.Rodar(Function() If(tche, TcheInformatica.TransmitirServicos(envio, caminho, Nothing), VilaVelhaWs.TransmitirServicos(envio, caminho, Nothing, True))))
+        Dim resposta = PATH_Respostas & Path.GetFileName(caminho)
+        Dim tabela = IntegracaoTeste.Rodar(Function() If(tche, TcheInformatica.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, resposta, "", "", "", ""),
+                                                          VilaVelhaWs.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, resposta, "", "", "")))
+        Assert.Equal(numeroRps, Assert.Single(tabela.Rows.Cast(Of DataRow))("RPS"))
+        Assert.Equal(CDec(tabela.Rows(0)("NFS-e")), IntegracaoTeste.Rps(numeroRps)("NumeroNFSe"))
+    End Sub
+
     ''' <summary>ABRASF 1.00 (Ginfes): asynchronous send, situation and lot query read by the 1.00 parser.</summary>
     <Fact>
     Public Sub GinfesEnviaLoteConsultaSituacaoELoteEGravaNfse()
@@ -111,6 +131,10 @@ Public Class IntegracoesAbrasfTests
         Assert.Equal("Enviado", enviado.Rows(0)("Situacao"))
         Assert.False(String.IsNullOrEmpty(vPROTOCOLO))
         Assert.Equal(vPROTOCOLO, IntegracaoTeste.Lote()("Protocolo"))
+
+        Dim situacao = IntegracaoTeste.Rodar(Function() Ginfes.ConsultarSituacaoLoteRps(vCODEMPRESA, vPROTOCOLO, vNUMEROLOTE, False))
+        Assert.True(IntegracaoTeste.Rodar(Function() Ginfes.TransmitirServicos(Enumeradores.Servicos.ConsultarSituacao, situacao, Nothing)))
+        Assert.NotEmpty(IntegracaoTeste.Rodar(Function() Ginfes.ProcessarRespostas(Enumeradores.Servicos.ConsultarSituacao, PATHTEMP_Resposta, "", "", "", "")).Rows)
 
         Dim consulta = IntegracaoTeste.Rodar(Function() Ginfes.ConsultarLoteRps(vCODEMPRESA, vPROTOCOLO, vNUMEROLOTE))
         Assert.True(IntegracaoTeste.Rodar(Function() Ginfes.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, consulta, Nothing)))

@@ -143,4 +143,34 @@ Public Class IntegracoesAbrasfTests
         Assert.Equal(CDec(tabela.Rows(0)("NFS-e")), IntegracaoTeste.Rps(numeroRps)("NumeroNFSe"))
     End Sub
 
+    ''' <summary>BH-ISS (BhWs over PortoAlegre): ABRASF 1.00 lot sent, its protocol kept, the lot query read into the RPS row.</summary>
+    <Fact>
+    Public Sub BhWsEnviaLoteEConsultaLoteComProtocolo()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.BH_WS)
+        Dim caminho = IntegracaoTeste.Rodar(Function() BhWs.GerarXml(New List(Of NotaDados) From {IntegracaoTeste.Nota(numeroRps)}))
+        Assert.True(IntegracaoTeste.Rodar(Function() BhWs.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, caminho, Nothing)))
+        IntegracaoTeste.Rodar(Function() BhWs.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, PATH_Respostas & Path.GetFileName(caminho), "", "", ""))
+        Assert.Equal(vPROTOCOLO, IntegracaoTeste.Lote()("Protocolo"))
+        Dim consulta = IntegracaoTeste.Rodar(Function() BhWs.ConsultarLoteRps(vCODEMPRESA, vNUMEROLOTE, vPROTOCOLO))
+        Assert.True(IntegracaoTeste.Rodar(Function() BhWs.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, consulta, Nothing)))
+        Dim tabela = IntegracaoTeste.Rodar(Function() BhWs.ProcessarRespostas(Enumeradores.Servicos.ConsultarLoteRps, PATH_Respostas & Path.GetFileName(consulta), "", "", ""))
+        Assert.NotEmpty(tabela.Rows)
+        Assert.False(IsDBNull(IntegracaoTeste.Rps(numeroRps)("NumeroNFSe")))
+    End Sub
+
+    ''' <summary>The cancellation of an NFS-e the stand-in issued: Confirmacao marks the RPS cancelled.</summary>
+    <Fact>
+    Public Sub BethaCancelaNfseEMarcaRpsCancelado()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.BETHA)
+        Dim lote = IntegracaoTeste.Rodar(Function() Betha.GerarXml(New List(Of NotaDados) From {IntegracaoTeste.Nota(numeroRps)}))
+        IntegracaoTeste.Rodar(Function() Betha.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsSincrono, lote, Nothing, True))
+        IntegracaoTeste.Rodar(Function() Betha.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, PATH_Respostas & Path.GetFileName(lote), "", "", ""))
+        Dim numeroNfse = IntegracaoTeste.Rps(numeroRps)("NumeroNFSe").ToString()
+        Dim caminho = IntegracaoTeste.Rodar(Function() Betha.CancelarNfse(numeroNfse, vCODEMPRESA, "1"))
+        Assert.True(IntegracaoTeste.Rodar(Function() Betha.TransmitirServicos(Enumeradores.Servicos.CancelarNfse, caminho, Nothing, True)))
+        Dim tabela = IntegracaoTeste.Rodar(Function() Betha.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, PATH_Respostas & Path.GetFileName(caminho), "A", "", numeroNfse))
+        Assert.Equal(numeroNfse, Assert.Single(tabela.Rows.Cast(Of DataRow))("NumeroNFSe"))
+        Assert.Equal("C", IntegracaoTeste.Rps(numeroRps)("StatusRps"))
+    End Sub
+
 End Class

@@ -12,7 +12,7 @@ Public Module IntegracaoTeste
 
     Public ReadOnly PortaPrefeitura As String = If(Environment.GetEnvironmentVariable("PREF_PORT"), "8085")
     ' Lot and RPS numbers new to the stand-in on every run (it keeps what it issued).
-    Private _numero As Integer = CInt((Date.Now - Date.Today).TotalSeconds) * 10
+    Private _numero As Integer = CInt((Date.Now - Date.Today).TotalSeconds) * 100
 
     ''' <summary>Prepares the company and one lot holding one RPS; returns the RPS number.</summary>
     Public Function Preparar(prestadora As Enumeradores.Prestadora, Optional caminhoUrl As String = "/abrasf") As String

@@ -120,6 +120,21 @@ Public Class IntegracoesAbrasfTests
         Assert.Equal(CDec(tabela.Rows(0)("NFS-e")), IntegracaoTeste.Rps(numeroRps)("NumeroNFSe"))
     End Sub
 
+    ''' <summary>ABRASF 2.03 asynchronous (Fisco): protocol from the send, NFS-e from the lot query.</summary>
+    <Fact>
+    Public Sub FiscoEnviaLoteAssincronoEConsultaLote()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.FISCO)
+        Dim caminho = IntegracaoTeste.Rodar(Function() Fisco.GerarXml(New List(Of NotaDados) From {IntegracaoTeste.Nota(numeroRps)}))
+        Assert.True(IntegracaoTeste.Rodar(Function() Fisco.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, caminho, Nothing)))
+        Dim enviado = IntegracaoTeste.Rodar(Function() Fisco.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, PATH_Respostas & Path.GetFileName(caminho), "", "", ""))
+        Assert.Equal({vNUMEROLOTE, "Enviado", vPROTOCOLO}, {enviado.Rows(0)("NumeroLote"), enviado.Rows(0)("Situacao"), IntegracaoTeste.Lote()("Protocolo")})
+        Dim consulta = IntegracaoTeste.Rodar(Function() Fisco.ConsultarLoteRps(vCODEMPRESA, vPROTOCOLO))
+        Assert.True(IntegracaoTeste.Rodar(Function() Fisco.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, consulta, Nothing)))
+        Dim tabela = IntegracaoTeste.Rodar(Function() Fisco.ProcessarRespostas(Enumeradores.Servicos.ConsultarLoteRps, PATH_Respostas & Path.GetFileName(consulta), "", "", ""))
+        Assert.Equal(numeroRps, Assert.Single(tabela.Rows.Cast(Of DataRow))("RPS"))
+        Assert.Equal(CDec(tabela.Rows(0)("NFS-e")), IntegracaoTeste.Rps(numeroRps)("NumeroNFSe"))
+    End Sub
+
     ''' <summary>ABRASF 1.00 (Ginfes): asynchronous send, situation and lot query read by the 1.00 parser.</summary>
     <Fact>
     Public Sub GinfesEnviaLoteConsultaSituacaoELoteEGravaNfse()

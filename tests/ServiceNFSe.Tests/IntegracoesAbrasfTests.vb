@@ -101,21 +101,33 @@ Public Class IntegracoesAbrasfTests
     End Sub
 
     ''' <summary>
-    ''' ABRASF 2.04 (V204 writer) and 2.03 synchronous providers, sent and read with the services
-    ''' GerarLoteRPS passes them (Vila Velha: sent as EnviarLoteRps, read as the synchronous reply).
+    ''' ABRASF 2.04 (V204 writer), 2.03 synchronous and GerarNfse (Saatri, 2.01) providers, sent and read
+    ''' with the services GerarLoteRPS passes them (Vila Velha: sent as EnviarLoteRps, read as synchronous).
     ''' </summary>
     <Theory>
-    <InlineData(Enumeradores.Prestadora.TCHE_INFORMATICA, Enumeradores.Servicos.EnviarLoteRpsSincrono)>
-    <InlineData(Enumeradores.Prestadora.VILAVELHA_WS, Enumeradores.Servicos.EnviarLoteRps)>
-    Public Sub AbrasfV2SincronoEnviaComoODespachoEGravaNfse(prestadora As Enumeradores.Prestadora, envio As Enumeradores.Servicos)
+    <InlineData(Enumeradores.Prestadora.TCHE_INFORMATICA)>
+    <InlineData(Enumeradores.Prestadora.VILAVELHA_WS)>
+    <InlineData(Enumeradores.Prestadora.SAATRI)>
+    Public Sub AbrasfV2SincronoEnviaComoODespachoEGravaNfse(prestadora As Enumeradores.Prestadora)
         Dim numeroRps = IntegracaoTeste.Preparar(prestadora)
-        Dim tche = prestadora = Enumeradores.Prestadora.TCHE_INFORMATICA
         Dim notas = New List(Of NotaDados) From {IntegracaoTeste.Nota(numeroRps)}
-        Dim caminho = IntegracaoTeste.Rodar(Function() If(tche, TcheInformatica.GerarXml(notas), VilaVelhaWs.GerarXml(notas)))
-        Assert.True(IntegracaoTeste.Rodar(Function() If(tche, TcheInformatica.TransmitirServicos(envio, caminho, Nothing), VilaVelhaWs.TransmitirServicos(envio, caminho, Nothing, True))))
-        Dim resposta = PATH_Respostas & Path.GetFileName(caminho)
-        Dim tabela = IntegracaoTeste.Rodar(Function() If(tche, TcheInformatica.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, resposta, "", "", "", ""),
-                                                          VilaVelhaWs.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, resposta, "", "", "")))
+        Dim caminho As String = Nothing, tabela As DataTable = Nothing
+        Dim resposta = Function() PATH_Respostas & Path.GetFileName(caminho)
+        Const Sincrono = Enumeradores.Servicos.EnviarLoteRpsSincrono
+        Select Case prestadora
+            Case Enumeradores.Prestadora.TCHE_INFORMATICA
+                caminho = IntegracaoTeste.Rodar(Function() TcheInformatica.GerarXml(notas))
+                Assert.True(IntegracaoTeste.Rodar(Function() TcheInformatica.TransmitirServicos(Sincrono, caminho, Nothing)))
+                tabela = IntegracaoTeste.Rodar(Function() TcheInformatica.ProcessarRespostas(Sincrono, resposta(), "", "", "", ""))
+            Case Enumeradores.Prestadora.VILAVELHA_WS
+                caminho = IntegracaoTeste.Rodar(Function() VilaVelhaWs.GerarXml(notas))
+                Assert.True(IntegracaoTeste.Rodar(Function() VilaVelhaWs.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, caminho, Nothing, True)))
+                tabela = IntegracaoTeste.Rodar(Function() VilaVelhaWs.ProcessarRespostas(Sincrono, resposta(), "", "", ""))
+            Case Else
+                caminho = IntegracaoTeste.Rodar(Function() Saatri.GerarXml(notas))
+                Assert.True(IntegracaoTeste.Rodar(Function() Saatri.TransmitirServicos(Enumeradores.Servicos.GerarNfse, caminho)))
+                tabela = IntegracaoTeste.Rodar(Function() Saatri.ProcessarRespostas(Enumeradores.Servicos.GerarNfse, resposta(), "", "", ""))
+        End Select
         Assert.Equal(numeroRps, Assert.Single(tabela.Rows.Cast(Of DataRow))("RPS"))
         Assert.Equal(CDec(tabela.Rows(0)("NFS-e")), IntegracaoTeste.Rps(numeroRps)("NumeroNFSe"))
     End Sub

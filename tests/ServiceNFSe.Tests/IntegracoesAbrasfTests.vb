@@ -76,6 +76,28 @@ Public Class IntegracoesAbrasfTests
     End Sub
 
     <Fact>
+    Public Sub FalhaSoapMostraFaultEDicaDeCertificado()
+        IntegracaoTeste.Preparar(Enumeradores.Prestadora.BETHA)
+        Dim resposta = IntegracaoTeste.Resposta("<s:Envelope xmlns:s=""http://schemas.xmlsoap.org/soap/envelope/""><s:Body><s:Fault><faultcode>s:Client</faultcode>" &
+                                                "<faultstring xml:lang=""pt-BR"">Certificado nao autorizado</faultstring></s:Fault></s:Body></s:Envelope>")
+        Dim tabela = IntegracaoTeste.Rodar(Function() Betha.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, resposta, "", "", ""))
+        Assert.Equal({vNUMEROLOTE, "Processado com Erro", "s:Client", "Certificado nao autorizado", "Verifique se o certificado digital vinculado é o correto."},
+                     Assert.Single(tabela.Rows.Cast(Of DataRow)).ItemArray)
+    End Sub
+
+    ''' <summary>E79 (already cancelled) to a cancellation still marks the RPS cancelled; the lot is left alone.</summary>
+    <Fact>
+    Public Sub CancelamentoJaFeitoE79MarcaRpsCancelado()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.BETHA)
+        BancoTeste.Executar("UPDATE RPS SET NumeroNFSe = 5079 WHERE NumeroRPS = @p0", numeroRps)
+        Dim resposta = IntegracaoTeste.Resposta("<CancelarNfseResposta xmlns=""http://www.abrasf.org.br/nfse.xsd""><ListaMensagemRetorno><MensagemRetorno>" &
+                                                "<Codigo>E79</Codigo><Mensagem>NFS-e ja cancelada</Mensagem></MensagemRetorno></ListaMensagemRetorno></CancelarNfseResposta>")
+        IntegracaoTeste.Rodar(Function() Betha.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, resposta, "A", "", "5079"))
+        Assert.Equal("C", IntegracaoTeste.Rps(numeroRps)("StatusRps"))
+        Assert.Equal("Gerado", IntegracaoTeste.Lote()("Status"))
+    End Sub
+
+    <Fact>
     Public Sub RespostaInesperadaMostraAvisoENaoMexeNoLote()
         Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.BETHA)
         Dim resposta = IntegracaoTeste.Resposta("<EnviarLoteRpsSincronoResposta xmlns=""http://www.abrasf.org.br/nfse.xsd""><Protocolo>1</Protocolo></EnviarLoteRpsSincronoResposta>")

@@ -72,6 +72,19 @@ Public Class IntegracoesFamiliasTests
         Assert.Equal("NFS-e Gerada", IntegracaoTeste.Lote()("Status"))
     End Sub
 
+    ''' <summary>A DPS the national API refuses: its errors go to the grid and the lot.</summary>
+    <Fact>
+    Public Sub NacionalRecusaDpsMostraErrosNaGradeENoLote()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL, "/SefinNacional")
+        ' A letter series does not fit the DPS Id (5 digits).
+        Dim caminho = IntegracaoTeste.Rodar(Function() PadraoNFSeNacional.GerarXml(Notas(numeroRps), CertificadoTeste))
+        Assert.True(IntegracaoTeste.Rodar(Function() PadraoNFSeNacional.TransmitirServicos(Enumeradores.Servicos.GerarNfse, caminho, CertificadoTeste)))
+        Dim tabela = IntegracaoTeste.Rodar(Function() PadraoNFSeNacional.ProcessarRespostas(Enumeradores.Servicos.GerarNfse, PATH_Respostas & Path.GetFileName(caminho)))
+        Assert.Contains("E0006", Assert.Single(tabela.Rows.Cast(Of DataRow))("Codigo").ToString())
+        Assert.Equal("Processado com Erro", IntegracaoTeste.Lote()("Status"))
+        Assert.True(IsDBNull(IntegracaoTeste.Rps(numeroRps)("NumeroNFSe")))
+    End Sub
+
     ''' <summary>Tecnos: ABRASF 2.01 in its own envelope (mEnvioLoteRPSSincrono) at its own .asmx.</summary>
     <Fact>
     Public Sub TecnosEnviaLoteAoSeuAsmxEGravaNfse()
@@ -137,6 +150,8 @@ Public Class IntegracoesFamiliasTests
         BancoTeste.Executar("UPDATE RPS SET NumeroRpsPref = 8801 WHERE NumeroRPS = @p0", numeroRps)
         Dim nota = IntegracaoTeste.Nota(numeroRps)
         nota.AIDFGoverna = New AIDFGoverna With {.NumeroRpsPref = 8801, .CodigoVerificacaoPref = "AIDF1", .NumeroSequencialPref = 3}
+        ' An RPS without the city's AIDF number is not sent.
+        Assert.Contains("AIDF", Assert.Single(Janelas.Executar(Sub() Assert.Equal("", Governa.GerarXml(Notas(numeroRps))))))
         Dim caminho = IntegracaoTeste.Rodar(Function() Governa.GerarXml(New List(Of NotaDados) From {nota}))
         Assert.Equal({"123456", "8801", "AIDF1", "11444777000161", "1000.00"},
                      {Campo(caminho, "cod_cadastro"), Campo(caminho, "num_rps"), Campo(caminho, "cod_verificacao_rps"), Campo(caminho, "num_cpf_cnpj_tomador"), Campo(caminho, "vlr_servico")})

@@ -195,7 +195,7 @@ Namespace Integracoes
         Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, path As String, certificado As X509Certificate2, Optional vMensagem As Boolean = True) As Boolean
             PATHTEMP_Resposta = PATH_Respostas & IO.Path.GetFileName(path)
             Return RespostaNfse.EnviarSoap(servico, path, certificado, vMensagem,
-                                           Function(xml) $"<{Metodo(servico)}Request xmlns=""{NamespaceNfe}""><VersaoSchema>1</VersaoSchema><MensagemXML><![CDATA[{xml}]]></MensagemXML></{Metodo(servico)}Request>",
+                                           Function(xml) $"<{Metodo(servico)}Request xmlns=""{NamespaceNfe}""><VersaoSchema>1</VersaoSchema><MensagemXML><![CDATA[{Text.RegularExpressions.Regex.Replace(xml, "^\s*<\?xml[^>]*\?>\s*", "")}]]></MensagemXML></{Metodo(servico)}Request>",
                                            Function() $"{NamespaceNfe}/ws/{Metodo(servico)}")
         End Function
 
@@ -216,7 +216,7 @@ Namespace Integracoes
             retorno.Load(Funcoes.PATHTEMP_Resposta)
             For Each nfe As XmlNode In RespostaNfse.Elementos(retorno, "NFe")
                 Dim emissao As Date = Date.Now
-                If Not Date.TryParse(RespostaNfse.Campo(nfe, "DataEmissaoNFe"), emissao) Then emissao = Date.Now
+                Date.TryParse(RespostaNfse.Campo(nfe, "DataEmissaoNFe"), emissao)
                 existentes.Add(New DadosNFSe With {
                     .NumeroRps = Val(RespostaNfse.Campo(nfe, "NumeroRPS")), .SerieRps = RespostaNfse.Campo(nfe, "SerieRPS"), .NumeroLote = Val(Funcoes.vNUMEROLOTE),
                     .NumeroNFSe = RespostaNfse.Campo(nfe, "NumeroNFe"), .CodigoVerificacao = RespostaNfse.Campo(nfe, "CodigoVerificacao"),
@@ -268,7 +268,7 @@ Namespace Integracoes
                 Next
                 For Each nota As XmlNode In notas
                     Dim emissao As Date = Date.Now
-                    If Not Date.TryParse(RespostaNfse.Campo(nota, "DataEmissaoNFe"), emissao) Then emissao = Date.Now
+                    Date.TryParse(RespostaNfse.Campo(nota, "DataEmissaoNFe"), emissao)
                     Dim numero = RespostaNfse.Campo(nota, "NumeroNFe")
                     Dim codigo = RespostaNfse.Campo(nota, "CodigoVerificacao")
                     Dim serie = If(String.IsNullOrWhiteSpace(RespostaNfse.Campo(nota, "SerieRPS")), Funcoes.vSERIE, RespostaNfse.Campo(nota, "SerieRPS"))

@@ -216,7 +216,7 @@ Namespace Integracoes
             retorno.Load(Funcoes.PATHTEMP_Resposta)
             For Each nfe As XmlNode In RespostaNfse.Elementos(retorno, "NFe")
                 Dim emissao As Date = Date.Now
-                Date.TryParse(RespostaNfse.Campo(nfe, "DataEmissaoNFe"), emissao)
+                If Not Date.TryParse(RespostaNfse.Campo(nfe, "DataEmissaoNFe"), emissao) Then emissao = Date.Now
                 existentes.Add(New DadosNFSe With {
                     .NumeroRps = Val(RespostaNfse.Campo(nfe, "NumeroRPS")), .SerieRps = RespostaNfse.Campo(nfe, "SerieRPS"), .NumeroLote = Val(Funcoes.vNUMEROLOTE),
                     .NumeroNFSe = RespostaNfse.Campo(nfe, "NumeroNFe"), .CodigoVerificacao = RespostaNfse.Campo(nfe, "CodigoVerificacao"),
@@ -268,7 +268,7 @@ Namespace Integracoes
                 Next
                 For Each nota As XmlNode In notas
                     Dim emissao As Date = Date.Now
-                    Date.TryParse(RespostaNfse.Campo(nota, "DataEmissaoNFe"), emissao)
+                    If Not Date.TryParse(RespostaNfse.Campo(nota, "DataEmissaoNFe"), emissao) Then emissao = Date.Now
                     Dim numero = RespostaNfse.Campo(nota, "NumeroNFe")
                     Dim codigo = RespostaNfse.Campo(nota, "CodigoVerificacao")
                     Dim serie = If(String.IsNullOrWhiteSpace(RespostaNfse.Campo(nota, "SerieRPS")), Funcoes.vSERIE, RespostaNfse.Campo(nota, "SerieRPS"))

@@ -19,6 +19,7 @@ Public Class MDIPrincipal
         WindowState = FormWindowState.Maximized
         MainMenuStrip = MenuPrincipal
         Controls.Add(MenuPrincipal)
+        AdicionarMenu(Of Forms.FrmPrincipal)("Transações")
         AdicionarMenu(Of Forms.FrmConfiguracoesNFSe)("Editar Dados da Prestadora")
         AdicionarMenu(Of FrmVincularNFSeRPS)("Vincular NFS-e ao RPS")
     End Sub

@@ -51,7 +51,7 @@ CREATE TABLE [Senhas] (
     [EmailDireto] bit,
     [GeraEmailToken] bit,
     [Smtp] bit,
-    [SSL] bit,
+    [SSL] int,
     [UsuárioInativo] bit,
     [Email] nvarchar(255),
     [EmailCadastro] nvarchar(255),
@@ -548,7 +548,8 @@ CREATE TABLE [ServiçosTextos] (
 );
 CREATE TABLE [NotasServiçosAdicionais] (
     [CodServiço] int,
-    [Planílha] int
+    [Planílha] int,
+    [ValorServiço] decimal(18,2)
 );
 CREATE TABLE [TabelaAcspServiços] (
     [CodServiço] nvarchar(255),

@@ -32,13 +32,13 @@ Partial Public Class FrmConfiguracoesNFSe
         Using janela As New Form With {.Text = If(whatsapp, "Filtros Padrões de WhatsApp", "Filtros Padrões de E-mail"), .FormBorderStyle = FormBorderStyle.FixedDialog,
                                        .StartPosition = FormStartPosition.CenterParent, .MinimizeBox = False, .MaximizeBox = False, .ClientSize = New Size(360, 330)}
             Dim cbxProcesso As New ComboBox With {.Name = "CboProcesso", .DropDownStyle = ComboBoxStyle.DropDownList, .Location = New Point(110, 12), .Width = 238}
-            Dim cbxAcao As New ComboBox With {.Name = "CboAcao", .DropDownStyle = ComboBoxStyle.DropDownList, .Location = New Point(110, 40), .Width = 238, .Enabled = Not whatsapp}
+            Dim cbxAcao As New ComboBox With {.Name = "CboAcao", .DropDownStyle = ComboBoxStyle.DropDownList, .Location = New Point(110, 40), .Width = 238, .Visible = Not whatsapp}
             Dim cbxLayoutBoleto As New ComboBox With {.Name = "CboLayoutBoleto", .DropDownStyle = ComboBoxStyle.DropDownList, .Location = New Point(110, 68), .Width = 238}
             Dim lstOpcoes As New CheckedListBox With {.Name = "ChkListFiltros", .CheckOnClick = True, .Location = New Point(12, 100), .Size = New Size(336, 180)}
             Dim btnOk As New Button With {.Name = "BtnGravar", .Text = "&Gravar", .DialogResult = DialogResult.OK, .Location = New Point(192, 292)}
             Dim btnCancela As New Button With {.Name = "BtnCancelar", .Text = "&Cancelar", .DialogResult = DialogResult.Cancel, .Location = New Point(273, 292)}
             janela.Controls.AddRange({New Label With {.Text = "Processo:", .Location = New Point(12, 15), .AutoSize = True}, cbxProcesso,
-                                      New Label With {.Text = "Ação:", .Location = New Point(12, 43), .AutoSize = True}, cbxAcao,
+                                      New Label With {.Text = "Ação:", .Location = New Point(12, 43), .AutoSize = True, .Visible = Not whatsapp}, cbxAcao,
                                       New Label With {.Text = "Layout Boleto:", .Location = New Point(12, 71), .AutoSize = True}, cbxLayoutBoleto,
                                       lstOpcoes, btnOk, btnCancela})
             janela.AcceptButton = btnOk

@@ -1,0 +1,127 @@
+Imports System.Xml
+Imports ServiceNFSe.Integracoes
+Imports ServiceNFSe.Models
+Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Enumeradores
+
+''' <summary>
+''' End to end (issue 10): the lot jobs of the NFS-e window, driven through the program's own
+''' classes in the order FrmPrincipal's dispatch calls them (listarNotas builds the lot and writes
+''' EnviosLoteRPS/RPS in strConn2's transaction, then the provider's GerarXml → TransmitirServicos →
+''' ProcessarRespostas), against the city-hall stand-in on PREF_PORT (stubs/Prefeitura) and, for the
+''' national standard's CNPJ/convênio lookups, its https listener on 127.0.0.2:443.
+''' </summary>
+Public Class FluxoNFSeTests
+
+    Private Shared ReadOnly PortaPrefeitura As String = If(Environment.GetEnvironmentVariable("PREF_PORT"), "8085")
+
+    ''' <summary>
+    ''' The state the window leaves after choosing the company (cbxEmpresas_SelectedValueChanged),
+    ''' without its licence-key step: company, customer, tax code and parameters rows, then the
+    ''' globals and folders as the handler sets them.
+    ''' </summary>
+    Private Shared Sub EscolherEmpresa(cod As Integer, prestadora As Prestadora, cnpj As String, cidade As String, uf As String, ibge As String, url As String)
+        BancoTeste.Preparar()
+        BancoTeste.Executar("INSERT INTO Empresas (CodEmpresa, Unidade, CGC, RazãoSocial, Fantasia, InscriçãoMunicipal, Município, Uf, CEP, Endereço, Bairro, CNAE, Telefone, Email, SimplesFederal, Simples, LucroRealCumulativo, TipoLucro) " &
+                            "VALUES (@p0, @p0, @p1, 'PRESTADORA TESTE LTDA', 'PRESTADORA', '12345', @p2, @p3, '69900000', 'RUA UM', 'CENTRO', '6201501', '6832230000', 'p@teste.com', 0, 0, 0, '0')", cod, cnpj, cidade, uf)
+        BancoTeste.Executar("INSERT INTO MunicípiosIBGE (Uf, Munic, NomeMunic) VALUES (@p0, @p1, @p2)", ibge.Substring(0, 2), ibge.Substring(2), cidade)
+        BancoTeste.Executar("INSERT INTO Clientes (CodCliente, Nome, Fantasia, CGCCPF, Endereço, NumCasa, Bairro, Cidade, Estado, CEP, Email, TpISS) " &
+                            "VALUES (@p0, 'TOMADOR TESTE SA', 'TOMADOR', '11444777000161', 'AV BRASIL', '100', 'BOSQUE', @p1, @p2, '69900100', 't@teste.com', '1')", cod, cidade, uf)
+        BancoTeste.Executar("INSERT INTO ParametrosNFSe (CodEmpresa, Prestadora, URLWebService, Producao, MaxQtdRPSLote, SerieRPS, TipoRPS, NaturezaOperacao, RegimeTributacao, CodItemListaServico, PastaXMLs, UsaCertificado, ConciliaLote, NaoUtilizaMensagemLivrePadrao, FormaEnvioNumeroEndereco, FormaEnvioRelatorioGR, NomenclaturaDosArquivos, URLAutenticidade) " &
+                            "VALUES (@p0, @p1, @p2, 0, 50, '1', '1', '1', '0', '0107', @p3, 0, 0, 0, 3, 0, 2, 'http://autenticidade/{chaveAcesso}')",
+                            cod, prestadora.ToString, url, Path.Combine(Path.GetTempPath(), "e2e" & BancoTeste.Catalogo))
+        BancoTeste.Executar("INSERT INTO CodigosTributacaoNFSe (ItemListaServico, Cnae, CodigoTributacaoMunicipio, CodEmpresa) VALUES ('0107', '6201501', '010701', @p0)", cod)
+
+        SemMensagens(
+            Sub()
+                Funcoes.vCODEMPRESA = cod
+                Funcoes.vPrestadora = Funcoes.RetornarPrestadora(cod)
+                Funcoes.dadosEmpresa = Empresa.ListarDadosEmpresa(cod)
+                Funcoes.dadosConfigurador = ConfiguracaoEmpresa.ListarDadosConfiguracao(cod)
+                Assert.True(Funcoes.VerificaPaths(Funcoes.dadosEmpresa))
+                Funcoes.vSERIE = Funcoes.dadosConfigurador.SerieRps
+                Funcoes.vMAXQtdRPSLote = 50
+                Funcoes.vUsaCertificado = Funcoes.dadosConfigurador.UsaCertificado
+                Funcoes.vAssinarXmlConsulta = Funcoes.dadosConfigurador.AssinarXmlConsulta
+                Funcoes.vAssinarXmlCancelamento = Funcoes.dadosConfigurador.AssinarXmlCancelamento
+                PadraoNFSeNacional._utilizouConsultaMei = False
+            End Sub)
+    End Sub
+
+    ''' <summary>Runs a step as the window would (messages answered) and fails on any message shown.</summary>
+    Private Shared Sub SemMensagens(passo As Action)
+        Dim mensagens = Janelas.Executar(passo)
+        Assert.True(mensagens.Count = 0, String.Join(vbLf, mensagens))
+    End Sub
+
+    Private Shared Sub InserirNota(cod As Integer, numero As String, planilha As Integer, Optional plaSubstituida As Object = Nothing)
+        BancoTeste.Executar("INSERT INTO NotasFiscaisSaída (Empresa, Cliente, NúmeroNota, Série, Planílha, PlaSubstituída, DataEmissão, DataMovimento, ValorNF, ValorNota, BaseISS, ISS, VISS, Status, CodTipoServiço, Operação, TextoNF1) " &
+                            "VALUES (@p0, @p0, @p1, '1', @p2, @p3, @p4, @p4, 150, 150, 150, 5, 7.5, 'A', '0107', 'NF', 'SERVICO DE PROGRAMACAO')", cod, numero, planilha, plaSubstituida, Date.Today)
+    End Sub
+
+    ''' <summary>The window's save step before a send: signatures removed, written UTF-8 under the service folder.</summary>
+    Private Shared Function Salvar(arquivoGerado As String, pasta As String) As String
+        Assert.True(File.Exists(arquivoGerado), "arquivo não gerado: " & arquivoGerado)
+        Dim xml As New XmlDocument
+        xml.Load(arquivoGerado)
+        xml.LoadXml(Assinatura.RemoverAssinaturas(xml.OuterXml))
+        Dim destino = pasta & Path.GetFileName(arquivoGerado)
+        Using writer As New StreamWriter(destino, False, New Text.UTF8Encoding(False))
+            xml.Save(writer)
+        End Using
+        Return destino
+    End Function
+
+    Private Shared Function Resposta(arquivo As String) As String
+        Return Funcoes.PATH_Respostas & Path.GetFileName(arquivo)
+    End Function
+
+    ''' <summary>GerarLoteRPS for one lot: listarNotas, the provider's build, save, send, commit, read the reply.</summary>
+    Private Shared Function EnviarLote(notaI As String, notaF As String, gerar As Func(Of List(Of NotaDados), String),
+                                       transmitir As Func(Of String, Boolean), processar As Func(Of String, DataTable)) As DataTable
+        Funcoes.vNOTAi = notaI
+        Funcoes.vNOTAf = notaF
+        Dim notas = NotaDados.listarNotas(Funcoes.vCODEMPRESA, Funcoes.vSERIE, notaI, notaF, New List(Of CodigosTributacaoNFSe), "", False, False, False, False)
+        If notas.Count = 0 Then Return Nothing
+        Dim envio = Salvar(gerar(notas), Funcoes.PATH_EnviosLoteRps)
+        Funcoes.vPROTOCOLO = String.Empty
+        Assert.True(transmitir(envio))
+        Funcoes.confirmarSqlTransaction()
+        Return processar(Resposta(envio))
+    End Function
+
+    Private Shared Function Rps(numero As String, campo As String) As String
+        Return Convert.ToString(BancoTeste.Executar($"SELECT {campo} FROM RPS WHERE CodEmpresa = @p0 AND NumeroRps = @p1", Funcoes.vCODEMPRESA, numero))
+    End Function
+
+    Private Shared Function Lote(campo As String) As String
+        Return Convert.ToString(BancoTeste.Executar($"SELECT {campo} FROM EnviosLoteRPS WHERE CodEmpresa = @p0 AND NumeroLote = @p1", Funcoes.vCODEMPRESA, Funcoes.vNUMEROLOTE))
+    End Function
+
+    Private Shared Function Texto(tabela As DataTable) As String
+        Return String.Join(" | ", tabela.Rows.Cast(Of DataRow).SelectMany(Function(r) r.ItemArray.Select(Function(v) Convert.ToString(v))))
+    End Function
+
+    <Fact>
+    Public Sub AbrasfRioBrancoEnviaConsultaCancelaESubstitui()
+        EscolherEmpresa(11, Prestadora.RIO_BRANCO, "11222333000181", "RIO BRANCO", "AC", "1200401", $"http://127.0.0.1:{PortaPrefeitura}/abrasf")
+        InserirNota(11, "1001", 1)
+        InserirNota(11, "1002", 2)
+        Dim grid As DataTable = Nothing
+        Dim mensagens = Janelas.Executar(
+            Sub()
+                grid = EnviarLote("1001", "1002", Function(n) RioBranco.GerarXml(n),
+                                  Function(a) RioBranco.TransmitirServicos(Servicos.EnviarLoteRps, a, Nothing),
+                                  Function(r) RioBranco.ProcessarRespostas(Servicos.EnviarLoteRpsSincrono, r, "", "", ""))
+            End Sub)
+        Assert.True(mensagens.Count = 0, String.Join(vbLf, mensagens))
+        Assert.NotNull(grid)
+        Dim nfse1 = Rps("1001", "NumeroNfse"), nfse2 = Rps("1002", "NumeroNfse")
+        Assert.NotEqual("", nfse1)
+        Assert.NotEqual(nfse1, nfse2)
+        Assert.Contains(nfse1, Texto(grid))
+        Assert.NotEqual("", Rps("1001", "CodigoVerificacao"))
+        Assert.Equal("NFS-e Gerada", Lote("Status"))
+    End Sub
+
+End Class

@@ -234,7 +234,7 @@ class Servicos
     // (CDATA or escaped) of an element that holds XML; an ABRASF "cabecalho" is skipped.
     static (XElement, string) AcharDados(XElement op)
     {
-        foreach (var e in op.Descendants())
+        foreach (var e in op.DescendantsAndSelf())
         {
             var nome = e.Name.LocalName;
             if (e.HasElements && (nome.EndsWith("Envio") || nome.StartsWith("sdt_", StringComparison.OrdinalIgnoreCase)))

@@ -91,6 +91,9 @@ CREATE TABLE [Liberações] (
     [Mensagem] nvarchar(max)
 );
 CREATE TABLE [NotasFiscaisSaída] (
+    [CodPosto] int,
+    [BINSS] decimal(18,2),
+    [ValorDesconto] decimal(18,2),
     [Cliente] int,
     [CodInterno] int,
     [Empresa] int,
@@ -221,6 +224,7 @@ CREATE TABLE [Clientes] (
     [EstadoPrestação] nvarchar(255),
     [Fantasia] nvarchar(255),
     [Fone1] nvarchar(255),
+    [Fone2] nvarchar(255),
     [InscriçãoEstadual] nvarchar(255),
     [InscriçãoMunicipal] nvarchar(255),
     [Modalidade] nvarchar(255),

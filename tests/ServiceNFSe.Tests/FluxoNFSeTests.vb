@@ -15,6 +15,16 @@ Public Class FluxoNFSeTests
 
     Private Shared ReadOnly PortaPrefeitura As String = If(Environment.GetEnvironmentVariable("PREF_PORT"), "8085")
 
+    ''' <summary>A CNPJ with valid check digits, new on each run (the stand-in keeps lots per CNPJ across runs).</summary>
+    Private Shared Function NovoCnpj() As String
+        Dim cnpj = (Date.Now.Ticks Mod 100000000).ToString("00000000") & "0001"
+        For Each pesos In {"543298765432", "6543298765432"}
+            Dim soma = Enumerable.Range(0, pesos.Length).Sum(Function(i) Val(cnpj(i)) * Val(pesos(i)))
+            cnpj &= If(soma Mod 11 < 2, 0, 11 - soma Mod 11).ToString
+        Next
+        Return cnpj
+    End Function
+
     ''' <summary>
     ''' The state the window leaves after choosing the company (cbxEmpresas_SelectedValueChanged),
     ''' without its licence-key step: company, customer, tax code and parameters rows, then the
@@ -25,11 +35,13 @@ Public Class FluxoNFSeTests
         BancoTeste.Executar("INSERT INTO Empresas (CodEmpresa, Unidade, CGC, RazãoSocial, Fantasia, InscriçãoMunicipal, Município, Uf, CEP, Endereço, Bairro, CNAE, Telefone, Email, SimplesFederal, Simples, LucroRealCumulativo, TipoLucro) " &
                             "VALUES (@p0, @p0, @p1, 'PRESTADORA TESTE LTDA', 'PRESTADORA', '12345', @p2, @p3, '69900000', 'RUA UM', 'CENTRO', '6201501', '6832230000', 'p@teste.com', 0, 0, 0, '0')", cod, cnpj, cidade, uf)
         BancoTeste.Executar("INSERT INTO MunicípiosIBGE (Uf, Munic, NomeMunic) VALUES (@p0, @p1, @p2)", ibge.Substring(0, 2), ibge.Substring(2), cidade)
-        BancoTeste.Executar("INSERT INTO Clientes (CodCliente, Nome, Fantasia, CGCCPF, Endereço, NumCasa, Bairro, Cidade, Estado, CEP, Email, TpISS) " &
-                            "VALUES (@p0, 'TOMADOR TESTE SA', 'TOMADOR', '11444777000161', 'AV BRASIL', '100', 'BOSQUE', @p1, @p2, '69900100', 't@teste.com', '1')", cod, cidade, uf)
+        BancoTeste.Executar("INSERT INTO Clientes (CodCliente, Nome, Fantasia, CGCCPF, Endereço, NumCasa, Bairro, Cidade, Estado, CEP, Email, TpISS, CodOcupação) " &
+                            "VALUES (@p0, 'TOMADOR TESTE SA', 'TOMADOR', '11444777000161', 'AV BRASIL', '100', 'BOSQUE', @p1, @p2, '69900100', 't@teste.com', '1', '1')", cod, cidade, uf)
         BancoTeste.Executar("INSERT INTO ParametrosNFSe (CodEmpresa, Prestadora, URLWebService, Producao, MaxQtdRPSLote, SerieRPS, TipoRPS, NaturezaOperacao, RegimeTributacao, CodItemListaServico, PastaXMLs, UsaCertificado, ConciliaLote, NaoUtilizaMensagemLivrePadrao, FormaEnvioNumeroEndereco, FormaEnvioRelatorioGR, NomenclaturaDosArquivos, URLAutenticidade) " &
                             "VALUES (@p0, @p1, @p2, 0, 50, '1', '1', '1', '0', '0107', @p3, 0, 0, 0, 3, 0, 2, 'http://autenticidade/{chaveAcesso}')",
                             cod, prestadora.ToString, url, Path.Combine(Path.GetTempPath(), "e2e" & BancoTeste.Catalogo))
+        BancoTeste.Executar("INSERT INTO DadosEntidades (CodEntidade, Unidade, Codigo) VALUES (160, @p0, 'False')", cod)
+        BancoTeste.Executar("INSERT INTO DadosEntidades (CodEntidade, Codigo, Descreve) VALUES (227, @p0, '')", cod)
         BancoTeste.Executar("INSERT INTO CodigosTributacaoNFSe (ItemListaServico, Cnae, CodigoTributacaoMunicipio, CodEmpresa) VALUES ('0107', '6201501', '010701', @p0)", cod)
 
         SemMensagens(
@@ -55,8 +67,8 @@ Public Class FluxoNFSeTests
     End Sub
 
     Private Shared Sub InserirNota(cod As Integer, numero As String, planilha As Integer, Optional plaSubstituida As Object = Nothing)
-        BancoTeste.Executar("INSERT INTO NotasFiscaisSaída (Empresa, Cliente, NúmeroNota, Série, Planílha, PlaSubstituída, DataEmissão, DataMovimento, ValorNF, ValorNota, BaseISS, ISS, VISS, Status, CodTipoServiço, Operação, TextoNF1) " &
-                            "VALUES (@p0, @p0, @p1, '1', @p2, @p3, @p4, @p4, 150, 150, 150, 5, 7.5, 'A', '0107', 'NF', 'SERVICO DE PROGRAMACAO')", cod, numero, planilha, plaSubstituida, Date.Today)
+        BancoTeste.Executar("INSERT INTO NotasFiscaisSaída (Empresa, Cliente, NúmeroNota, Série, Planílha, PlaSubstituída, DataEmissão, DataMovimento, ValorNF, ValorNota, BaseISS, ISS, VISS, Status, CodTipoServiço, Operação, TextoNF1, DISS, DPIS, DCOFINS, DCSLL, DINSS, DIRPF) " &
+                            "VALUES (@p0, @p0, @p1, '1', @p2, @p3, @p4, @p4, 150, 150, 150, 5, 7.5, 'A', '0107', 'NF', 'SERVICO DE PROGRAMACAO', 0, 0, 0, 0, 0, 0)", cod, numero, planilha, plaSubstituida, Date.Today)
     End Sub
 
     ''' <summary>The window's save step before a send: signatures removed, written UTF-8 under the service folder.</summary>
@@ -104,7 +116,7 @@ Public Class FluxoNFSeTests
 
     <Fact>
     Public Sub AbrasfRioBrancoEnviaConsultaCancelaESubstitui()
-        EscolherEmpresa(11, Prestadora.RIO_BRANCO, "11222333000181", "RIO BRANCO", "AC", "1200401", $"http://127.0.0.1:{PortaPrefeitura}/abrasf")
+        EscolherEmpresa(11, Prestadora.RIO_BRANCO, NovoCnpj(), "RIO BRANCO", "AC", "1200401", $"http://127.0.0.1:{PortaPrefeitura}/abrasf")
         InserirNota(11, "1001", 1)
         InserirNota(11, "1002", 2)
         Dim grid As DataTable = Nothing

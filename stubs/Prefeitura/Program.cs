@@ -455,7 +455,10 @@ class Servicos
             return E(resp, E("NumeroLote", l.NumeroLote), E("DataRecebimento", dataRec), E("Protocolo", l.Protocolo), E("ListaNfse", notas.Select(n => CompNfse(n))));
         }
 
-        Lote LoteDe(XElement req) => s.db.Lotes.FirstOrDefault(l => l.Familia == "abrasf" && l.Protocolo == V(req, "Protocolo"));
+        // By protocol; layouts that ask by lot number instead (RioBranco's ConsultarLoteRpsEnvio) get the requester's lot.
+        Lote LoteDe(XElement req) => V(req, "Protocolo") is var p && p != ""
+            ? s.db.Lotes.FirstOrDefault(l => l.Familia == "abrasf" && l.Protocolo == p)
+            : s.db.Lotes.LastOrDefault(l => l.Familia == "abrasf" && l.NumeroLote == V(req, "NumeroLote") && l.NumeroLote != "" && l.Cnpj == Digitos(V(req, "Cnpj")));
 
         public XElement Situacao(XElement req, string resp)
         {
@@ -552,7 +555,8 @@ class Servicos
                     E("InscricaoMunicipal", n.Im), E("CodigoMunicipio", n.Municipio)),
                 E("CodigoCancelamento", n.CodigoCancelamento)));
             var quando = n.Cancelamento.Value.ToString("yyyy-MM-ddTHH:mm:ss");
-            return E("Confirmacao", pedido, n.Versao == "1.00" ? E("DataHoraCancelamento", quando) : E("DataHora", quando));
+            // webpublico's 2.03 layout (RioBranco) names the confirmation ConfirmacaoCancelamento.
+            return E((n.Ns ?? "").Contains("webpublico") ? "ConfirmacaoCancelamento" : "Confirmacao", pedido, n.Versao == "1.00" ? E("DataHoraCancelamento", quando) : E("DataHora", quando));
         }
 
         // The NFS-e: one InfNfse, one IdentificacaoRps and one Valores/ValoresNfse per CompNfse

@@ -60,9 +60,15 @@ Public Class FluxoNFSeTests
             End Sub)
     End Sub
 
-    ''' <summary>Runs a step as the window would (messages answered) and fails on any message shown.</summary>
+    ''' <summary>
+    ''' Runs a step as the window would, on a Brazilian Windows (pt-BR dates and numbers), with its
+    ''' messages answered; fails on any message shown.
+    ''' </summary>
     Private Shared Sub SemMensagens(passo As Action)
-        Dim mensagens = Janelas.Executar(passo)
+        Dim mensagens = Janelas.Executar(Sub()
+                                             Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("pt-BR")
+                                             passo()
+                                         End Sub)
         Assert.True(mensagens.Count = 0, String.Join(vbLf, mensagens))
     End Sub
 
@@ -114,26 +120,71 @@ Public Class FluxoNFSeTests
         Return String.Join(" | ", tabela.Rows.Cast(Of DataRow).SelectMany(Function(r) r.ItemArray.Select(Function(v) Convert.ToString(v))))
     End Function
 
+    ''' <summary>A query, cancel or substitute step: the provider's build, the window's save, send, read the reply.</summary>
+    Private Shared Function Executar(arquivoGerado As String, pasta As String, transmitir As Func(Of String, Boolean), processar As Func(Of String, DataTable)) As DataTable
+        Dim envio = Salvar(arquivoGerado, pasta)
+        Assert.True(transmitir(envio))
+        Return processar(Resposta(envio))
+    End Function
+
+    ''' <summary>SubstituirNfse's lookup of the cancelled original by the replacement's PlaSubstituída.</summary>
+    Private Shared Function Original(planilha As Integer, campo As String) As String
+        Return Convert.ToString(BancoTeste.Executar($"SELECT r.{campo} FROM NotasFiscaisSaída nfs INNER JOIN RPS r ON r.CodEmpresa = nfs.Empresa AND r.NumeroRps = nfs.NúmeroNota AND r.SerieRps = nfs.Série WHERE nfs.Status = 'C' AND nfs.Planílha = @p0 AND nfs.Empresa = @p1", planilha, Funcoes.vCODEMPRESA))
+    End Function
+
     <Fact>
     Public Sub AbrasfRioBrancoEnviaConsultaCancelaESubstitui()
         EscolherEmpresa(11, Prestadora.RIO_BRANCO, NovoCnpj(), "RIO BRANCO", "AC", "1200401", $"http://127.0.0.1:{PortaPrefeitura}/abrasf")
         InserirNota(11, "1001", 1)
         InserirNota(11, "1002", 2)
         Dim grid As DataTable = Nothing
-        Dim mensagens = Janelas.Executar(
-            Sub()
-                grid = EnviarLote("1001", "1002", Function(n) RioBranco.GerarXml(n),
-                                  Function(a) RioBranco.TransmitirServicos(Servicos.EnviarLoteRps, a, Nothing),
-                                  Function(r) RioBranco.ProcessarRespostas(Servicos.EnviarLoteRpsSincrono, r, "", "", ""))
-            End Sub)
-        Assert.True(mensagens.Count = 0, String.Join(vbLf, mensagens))
-        Assert.NotNull(grid)
-        Dim nfse1 = Rps("1001", "NumeroNfse"), nfse2 = Rps("1002", "NumeroNfse")
+        SemMensagens(Sub() grid = EnviarLote("1001", "1002", Function(n) RioBranco.GerarXml(n),
+                                              Function(a) RioBranco.TransmitirServicos(Servicos.EnviarLoteRps, a, Nothing),
+                                              Function(r) RioBranco.ProcessarRespostas(Servicos.EnviarLoteRpsSincrono, r, "", "", "")))
+        Dim nfse1 = Rps("1001", "NumeroNfse"), nfse2 = Rps("1002", "NumeroNfse"), numeroLote = Funcoes.vNUMEROLOTE
         Assert.NotEqual("", nfse1)
         Assert.NotEqual(nfse1, nfse2)
         Assert.Contains(nfse1, Texto(grid))
         Assert.NotEqual("", Rps("1001", "CodigoVerificacao"))
         Assert.Equal("NFS-e Gerada", Lote("Status"))
+
+        ' Consultar Lote Rps (FrmPrincipal.3) and Consultar NFS-e por Rps (FrmPrincipal.6).
+        SemMensagens(Sub() grid = Executar(RioBranco.ConsultarLoteRps(Funcoes.vCODEMPRESA, numeroLote), Funcoes.PATH_Consultas,
+                                           Function(a) RioBranco.TransmitirServicos(Servicos.ConsultarLoteRps, a, Nothing),
+                                           Function(r) RioBranco.ProcessarRespostas(Servicos.ConsultarLoteRps, r, "", "", "")))
+        Assert.Contains(nfse1, Texto(grid))
+        Assert.Contains(nfse2, Texto(grid))
+        SemMensagens(Sub() grid = Executar(RioBranco.ConsultarNfsePorRps(CStr(Funcoes.vCODEMPRESA), "1002", "1", numeroLote), Funcoes.PATH_Consultas,
+                                           Function(a) RioBranco.TransmitirServicos(Servicos.ConsultarNfsePorRps, a, Nothing),
+                                           Function(r) RioBranco.ProcessarRespostas(Servicos.ConsultarNfsePorRps, r, "", "", "")))
+        Assert.Contains(nfse2, Texto(grid))
+
+        ' Cancelar NFS-e (FrmPrincipal.2, ABRASF 2.x group, reason code from FrmMotivoCancela).
+        SemMensagens(Sub() grid = Executar(RioBranco.CancelarNfse(Funcoes.dadosEmpresa.CNPJ, nfse1, "1"), Funcoes.PATH_Cancelamentos,
+                                           Function(a) RioBranco.TransmitirServicos(Servicos.CancelarNfse, a, Nothing),
+                                           Function(r) RioBranco.ProcessarRespostas(Servicos.CancelarNfse, r, "1001", nfse1, "")))
+        Assert.Equal("C", Rps("1001", "StatusRps"))
+        Assert.NotEqual("", Rps("1001", "DataCancelamento"))
+
+        ' Substituir NFS-e (FrmPrincipal.8): the ERP cancelled note 1002 and made 1003 to replace it.
+        BancoTeste.Executar("UPDATE NotasFiscaisSaída SET Status = 'C' WHERE Empresa = 11 AND Planílha = 2")
+        InserirNota(11, "1003", 3, 2)
+        SemMensagens(
+            Sub()
+                Dim notas = NotaDados.listarNotas(Funcoes.vCODEMPRESA, "1", "1003", "1003", New List(Of CodigosTributacaoNFSe), "", False, True, False, False)
+                Dim envio = Salvar(RioBranco.SubstituirNfse(notas, Original(2, "NumeroRps"), Original(2, "NumeroNfse"), "1003", "1"), Funcoes.PATH_Substituicao)
+                Assert.True(RioBranco.TransmitirServicos(Servicos.SubstituirNfse, envio, Nothing))
+                Funcoes.confirmarSqlTransaction()
+                ' FrmPrincipal.8 passes ("", notaSubstituta, notaOriginal) here, which lands the new RPS number
+                ' in serieRps and no RPS gets the new NFS-e (reported); the parameters' own order is used.
+                grid = RioBranco.ProcessarRespostas(Servicos.SubstituirNfse, Resposta(envio), "1002", Funcoes.vSERIE, Original(2, "NumeroNfse"))
+            End Sub)
+        Dim nfse3 = Rps("1003", "NumeroNfse")
+        Assert.NotEqual("", nfse3)
+        Assert.NotEqual(nfse2, nfse3)
+        Assert.Contains(nfse3, Texto(grid))
+        Assert.Equal(nfse3, Rps("1002", "NFSeSubstituta"))
+        Assert.Equal("C", Rps("1002", "StatusRps"))
     End Sub
 
 End Class

@@ -1,3 +1,4 @@
+Imports System.Security.Cryptography.X509Certificates
 Imports System.Xml
 Imports ServiceNFSe.Integracoes
 Imports ServiceNFSe.Models
@@ -185,6 +186,83 @@ Public Class FluxoNFSeTests
         Assert.Contains(nfse3, Texto(grid))
         Assert.Equal(nfse3, Rps("1002", "NFSeSubstituta"))
         Assert.Equal("C", Rps("1002", "StatusRps"))
+    End Sub
+
+    ''' <summary>A throwaway self-signed certificate (openssl; a PFX Mono reads): the national client puts one in every request.</summary>
+    Private Shared Function CertificadoDescartavel() As X509Certificate2
+        Dim pasta = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "cert" & Guid.NewGuid().ToString("N"))).FullName
+        For Each argumentos In {"req -x509 -newkey rsa:2048 -nodes -keyout k.pem -out c.pem -days 30 -subj /CN=PrestadoraTeste",
+                                "pkcs12 -export -certpbe PBE-SHA1-3DES -keypbe PBE-SHA1-3DES -macalg sha1 -in c.pem -inkey k.pem -out c.pfx -passout pass:x"}
+            Using processo = Process.Start(New ProcessStartInfo("openssl", argumentos) With {.WorkingDirectory = pasta, .UseShellExecute = False, .RedirectStandardError = True})
+                processo.StandardError.ReadToEnd()
+                processo.WaitForExit()
+            End Using
+        Next
+        Return New X509Certificate2(Path.Combine(pasta, "c.pfx"), "x")
+    End Function
+
+    <Fact>
+    Public Sub NacionalEmiteConsultaCancelaESubstitui()
+        EscolherEmpresa(13, Prestadora.PADRAO_NFSE_NACIONAL, NovoCnpj(), "PORTO VELHO", "RO", "1100205", $"http://127.0.0.1:{PortaPrefeitura}/SefinNacional")
+        InserirNota(13, "3001", 31)
+        InserirNota(13, "3002", 32)
+        Dim certificado = CertificadoDescartavel()
+        Dim grid As DataTable = Nothing
+        ' Enviar Lote Rps, one DPS a lot: GerarLoteRPS has no national case (reported); the class's emission call.
+        For Each numero In {"3002", "3001"}
+            SemMensagens(Sub() grid = EnviarLote(numero, numero, Function(n) PadraoNFSeNacional.GerarXml(n, certificado),
+                                                  Function(a) PadraoNFSeNacional.TransmitirServicos(Servicos.GerarNfse, a, certificado),
+                                                  Function(r) PadraoNFSeNacional.ProcessarRespostas(Servicos.GerarNfse, r)))
+        Next
+        Dim chave = Rps("3001", "CodigoVerificacao"), nfse = Rps("3001", "NumeroNfse")
+        Assert.NotEqual("", nfse)
+        Assert.Contains(nfse, Texto(grid))
+        Assert.Equal(chave, Lote("Protocolo"))
+        Assert.Equal("NFS-e Gerada", Lote("Status"))
+
+        ' Consultar NFS-e (FrmPrincipal.5): the national API's one query, by access key.
+        SemMensagens(Sub() grid = Executar(PadraoNFSeNacional.ConsultarNfse(chave, nfse), Funcoes.PATH_Consultas,
+                                           Function(a) PadraoNFSeNacional.TransmitirServicos(Servicos.ConsultarNfse, a, certificado, chave),
+                                           Function(r) PadraoNFSeNacional.ProcessarRespostas(Servicos.ConsultarNfse, r)))
+        Assert.Contains(nfse, Texto(grid))
+
+        ' Cancelar NFS-e (FrmPrincipal.2): event e101101 on the key.
+        SemMensagens(Sub() grid = Executar(PadraoNFSeNacional.CancelarNfse(nfse, "1", "Erro na emissao da nota", chave), Funcoes.PATH_Cancelamentos,
+                                           Function(a) PadraoNFSeNacional.TransmitirServicos(Servicos.CancelarNfse, a, certificado, chave),
+                                           Function(r) PadraoNFSeNacional.ProcessarRespostas(Servicos.CancelarNfse, r, "3001", "", nfse)))
+        Assert.Equal("C", Rps("3001", "StatusRps"))
+
+        ' Substituir NFS-e (FrmPrincipal.8): DPS 3003 replaces the NFS-e of 3002 (chSubstda = its key).
+        BancoTeste.Executar("UPDATE NotasFiscaisSaída SET Status = 'C' WHERE Empresa = 13 AND Planílha = 32")
+        InserirNota(13, "3003", 33, 32)
+        Dim nfse2 = Rps("3002", "NumeroNfse")
+        SemMensagens(
+            Sub()
+                Dim notas = NotaDados.listarNotas(Funcoes.vCODEMPRESA, "1", "3003", "3003", New List(Of CodigosTributacaoNFSe), "", False, True, False, False)
+                ' FrmPrincipal.8 leaves out InscricaoMunicipal, shifting every later argument (reported).
+                Dim envio = Salvar(PadraoNFSeNacional.GerarXml(notas, certificado, False, False, Original(32, "NumeroRps"), "3003", Original(32, "CodigoVerificacao"), "1"), Funcoes.PATH_Substituicao)
+                Assert.True(PadraoNFSeNacional.TransmitirServicos(Servicos.SubstituirNfse, envio, certificado, ""))
+                Funcoes.confirmarSqlTransaction()
+                ' FrmPrincipal.8 reads no national reply (reported); it is an emission reply.
+                grid = PadraoNFSeNacional.ProcessarRespostas(Servicos.GerarNfse, Resposta(envio))
+            End Sub)
+        Dim nfse3 = Rps("3003", "NumeroNfse")
+        Assert.NotEqual("", nfse3)
+        Assert.NotEqual(nfse2, nfse3)
+        Assert.Contains(nfse3, Texto(grid))
+    End Sub
+
+    <Fact>
+    Public Sub AbrasfLoteComErroTrazMensagemDaPrefeituraNaGrade()
+        EscolherEmpresa(12, Prestadora.RIO_BRANCO, "11222333000100", "RIO BRANCO", "AC", "1200401", $"http://127.0.0.1:{PortaPrefeitura}/abrasf")
+        InserirNota(12, "2001", 21)
+        Dim grid As DataTable = Nothing
+        SemMensagens(Sub() grid = EnviarLote("2001", "2001", Function(n) RioBranco.GerarXml(n),
+                                              Function(a) RioBranco.TransmitirServicos(Servicos.EnviarLoteRps, a, Nothing),
+                                              Function(r) RioBranco.ProcessarRespostas(Servicos.EnviarLoteRpsSincrono, r, "", "", "")))
+        Assert.Contains("E47", Texto(grid))
+        Assert.Equal("", Rps("2001", "NumeroNfse"))
+        Assert.Equal("Processado com Erro", Lote("Status"))
     End Sub
 
 End Class

@@ -68,10 +68,9 @@ Public Class PadraoNFSeNacional
 
     Private Shared Sub MontarXml(listaNotas As List(Of ServiceNFSe.Models.NotaDados), path As String, substituicao As Boolean, certificado As X509Certificate2, Optional informarAliquota As Boolean = False, Optional InscricaoMunicipal As Boolean = False, Optional chaveAcessoDpsSubstituido As String = "", Optional motivoCancelamento As String = "")
 
-        Dim xmlWriter As XmlTextWriter = Nothing
+        Dim xmlWriter As XmlTextWriter = New XmlTextWriter(path, System.Text.Encoding.UTF8)
 
         Using xmlWriter
-            xmlWriter = New XmlTextWriter(path, System.Text.Encoding.UTF8)
 
             With xmlWriter
 
@@ -539,14 +538,14 @@ Public Class PadraoNFSeNacional
             client.ClientCertificates = New X509CertificateCollection
             client.ClientCertificates.Add(certificado)
 
-            ' Only generation and cancellation are sent as POST with a body; every other operation
+            ' Generation, substitution (a DPS with subst) and cancellation are sent as POST with a body; every other operation
             ' is a GET without one.
-            Dim method As Method = If(operacao.Equals(Enumeradores.Servicos.GerarNfse) OrElse operacao.Equals(Enumeradores.Servicos.CancelarNfse), Method.POST, Method.GET)
+            Dim method As Method = If(operacao.Equals(Enumeradores.Servicos.GerarNfse) OrElse operacao.Equals(Enumeradores.Servicos.SubstituirNfse) OrElse operacao.Equals(Enumeradores.Servicos.CancelarNfse), Method.POST, Method.GET)
 
             Dim request = New RestRequest(method)
             request.AddHeader("Content-Type", "application/json")
 
-            If operacao.Equals(Enumeradores.Servicos.GerarNfse) Then
+            If operacao.Equals(Enumeradores.Servicos.GerarNfse) OrElse operacao.Equals(Enumeradores.Servicos.SubstituirNfse) Then
                 Dim dadosZipados As String = CompactaGZip(dadosXml.OuterXml)
                 request.AddParameter("application/json", $"{{""dpsXmlGZipB64"": ""{dadosZipados}""}}", ParameterType.RequestBody)
             ElseIf operacao.Equals(Enumeradores.Servicos.CancelarNfse) Then

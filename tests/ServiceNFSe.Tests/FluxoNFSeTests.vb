@@ -265,4 +265,22 @@ Public Class FluxoNFSeTests
         Assert.Equal("Processado com Erro", Lote("Status"))
     End Sub
 
+    <Fact>
+    Public Sub NacionalDpsJaUsadoTrazErroDaSefinNaGrade()
+        EscolherEmpresa(14, Prestadora.PADRAO_NFSE_NACIONAL, NovoCnpj(), "PORTO VELHO", "RO", "1100205", $"http://127.0.0.1:{PortaPrefeitura}/SefinNacional")
+        InserirNota(14, "4001", 41)
+        Dim certificado = CertificadoDescartavel()
+        Dim grid As DataTable = Nothing
+        ' The DPS is sent, its lot deleted here (as "Excluir Lote" does), and the same DPS sent again.
+        For Each vez In {1, 2}
+            If vez = 2 Then BancoTeste.Executar("DELETE FROM RPS WHERE CodEmpresa = 14; DELETE FROM EnviosLoteRPS WHERE CodEmpresa = 14")
+            SemMensagens(Sub() grid = EnviarLote("4001", "4001", Function(n) PadraoNFSeNacional.GerarXml(n, certificado),
+                                                  Function(a) PadraoNFSeNacional.TransmitirServicos(Servicos.GerarNfse, a, certificado),
+                                                  Function(r) PadraoNFSeNacional.ProcessarRespostas(Servicos.GerarNfse, r)))
+        Next
+        Assert.Contains("E0014", Texto(grid))
+        Assert.Equal("", Rps("4001", "NumeroNfse"))
+        Assert.Equal("Processado com Erro", Lote("Status"))
+    End Sub
+
 End Class

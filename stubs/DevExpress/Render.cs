@@ -113,7 +113,7 @@ namespace DevExpress.XtraReports.UI
                 if (b.PropertyName == "Text") item.Text = Format(Value(b.Expression, row), c.TextFormatString);
                 else if (b.PropertyName == "ImageSource") item.Image = Value(b.Expression, row);
             }
-            if (!string.IsNullOrEmpty(item.Text) && item.Text.IndexOf('[') >= 0 && !(c is XRRichText))
+            if (!string.IsNullOrEmpty(item.Text) && item.Text.IndexOf('[') >= 0)
                 item.Text = MergeFields.Replace(item.Text, m => Known(m.Groups[1].Value, row) ? Format(Field(m.Groups[1].Value, row), c.TextFormatString) : m.Value);
             page.Add(item);
             foreach (var child in c.Controls) Place(page, child, item.Bounds.X, item.Bounds.Y, row);

@@ -38,6 +38,10 @@ Public Class RelatoriosTests
                                 "VALUES (5101, 'PADARIA BOM PAO', 'BOM PAO', '98.765.432/0001-98', 'RUA B', 'CENTRO', 'UBA', 'MG', '36500-000', 'pao@teste.local')")
             BancoTeste.Executar("INSERT INTO ParametrosNFSe (CodEmpresa, Prestadora, URLWebService, Producao, MaxQtdRPSLote, NaturezaOperacao, ConciliaLote, SempreEnviarValorIss, " &
                                 "NaoUtilizaMensagemLivrePadrao, FormaEnvioNumeroEndereco, FormaEnvioRelatorioGR, NomenclaturaDosArquivos) VALUES (@p0, 'PORTAL_FACIL', '', 1, 50, '1', 0, 0, 0, 0, 0, 0)", Empresa)
+            BancoTeste.Executar("INSERT INTO BancosEmpresa (Empresa, FormaPagamento, CodBanco, Agência, Conta, DígitoConta, TipoCobrança, Pagavel, Espécie, Aceite, Multa, Mora) " &
+                                "VALUES (@p0, 7, 341, '1234', '56789', '0', '109', 'PAGAVEL EM QUALQUER BANCO', 'DM', 'N', 2, 0.033)", Empresa)
+            BancoTeste.Executar("INSERT INTO FormasPagto (Bloqueto, CodFormaPagto, DébitoAutomático, FormaPagto) VALUES (341, 7, 0, 'BOLETO ITAU')")
+            BancoTeste.Executar("INSERT INTO Bancos (CodBanco, Banco) VALUES (341, 'BANCO ITAU')")
             BancoTeste.Executar("INSERT INTO EnviosLoteRPS (NumeroLote, CodEnvioLoteRPS, CodEmpresa, Status, LoteProducao) VALUES (5101, 5101, @p0, 'A', 1)", Empresa)
         End If
         Assert.Empty(Janelas.Executar(Sub()
@@ -68,6 +72,34 @@ Public Class RelatoriosTests
             Assert.Contains(valor, texto)
         Next
         Assert.DoesNotContain("[Nota.", texto)
+    End Sub
+
+    <Theory>
+    <InlineData(Enumeradores.TipoBoleto.Envelope, 12)>
+    <InlineData(Enumeradores.TipoBoleto.Publicidade, 13)>
+    Public Sub BoletoDaNotaSaiNoLayoutComPagadorNossoNumeroELinhaDigitavel(layout As Enumeradores.TipoBoleto, rps As Integer)
+        GravarNotas(rps)
+        BancoTeste.Executar("INSERT INTO ContasReceber (Empresa, Cliente, CodInterno, Planílha, Número, Letra, NotaFiscal, Série, FormaPagamento, NossoNumero, DataEmissão, " &
+                            "Vencimento, ValorDuplicata, Saldo, Pago) VALUES (@p0, 5101, @p1, @p1, @p2, 'A', @p2, 'RPS', 7, @p3, '2026-12-01', '2027-01-10', 150.75, 150.75, 0)",
+                            Empresa, 5100 + rps, rps, "123456" & rps)
+        Directory.CreateDirectory(Path.Combine(Application.StartupPath, "Log"))
+        Dim pasta = Path.Combine(Path.GetTempPath(), "boletos-" & Guid.NewGuid().ToString()) & Path.DirectorySeparatorChar
+        Directory.CreateDirectory(pasta)
+        Dim boletos As New List(Of Models.Boleto), arquivos As List(Of String) = Nothing, info As New Controladores.Emails.InfoEnvioEmail
+
+        ' The user's machine runs in Brazilian Portuguese: the code formats and parses values with it.
+        Assert.Empty(Janelas.Executar(Sub()
+                                          Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("pt-BR")
+                                          arquivos = New Models.Boleto().GeraImpressaoBoleto(rps.ToString(), (5100 + rps).ToString(), "PADARIA BOM PAO", Empresa.ToString(),
+                                                                                             Nothing, layout, boletos, Nothing, info, novoLocalArquivo:=pasta)
+                                      End Sub))
+
+        Dim boleto = boletos.Single()
+        Assert.EndsWith("0000015075", boleto.LinhaDigitavel.Replace(".", "").Replace(" ", ""))
+        Dim texto = TextoPdf(arquivos.Single())
+        For Each valor In {"00005101  PADARIA BOM PAO", "109/123456" & rps, boleto.LinhaDigitavel, "PAGAVEL EM QUALQUER BANCO"}
+            Assert.Contains(valor, texto)
+        Next
     End Sub
 
 End Class

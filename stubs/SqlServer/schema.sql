@@ -548,7 +548,8 @@ CREATE TABLE [ServiçosTextos] (
 );
 CREATE TABLE [NotasServiçosAdicionais] (
     [CodServiço] int,
-    [Planílha] int
+    [Planílha] int,
+    [ValorServiço] decimal(18,2)
 );
 CREATE TABLE [TabelaAcspServiços] (
     [CodServiço] nvarchar(255),

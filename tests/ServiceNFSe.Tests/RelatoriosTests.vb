@@ -26,9 +26,9 @@ Public Class RelatoriosTests
 
     ''' <summary>
     ''' One company, one client and, per RPS number, an invoice (planilha = 5100 + RPS) with its RPS
-    ''' in lot 5101 (NFS-e 900 + RPS) in the production environment.
+    ''' in the lot (NFS-e 900 + RPS) in the production environment.
     ''' </summary>
-    Private Shared Sub GravarNotas(ParamArray rps() As Integer)
+    Private Shared Sub GravarNotas(lote As Integer, ParamArray rps() As Integer)
         BancoTeste.Preparar()
         vCODEMPRESA = Empresa
         If CInt(BancoTeste.Executar("SELECT COUNT(*) FROM Empresas WHERE CodEmpresa = @p0", Empresa)) = 0 Then
@@ -42,8 +42,8 @@ Public Class RelatoriosTests
                                 "VALUES (@p0, 7, 341, '1234', '56789', '0', '109', 'PAGAVEL EM QUALQUER BANCO', 'DM', 'N', 2, 0.033)", Empresa)
             BancoTeste.Executar("INSERT INTO FormasPagto (Bloqueto, CodFormaPagto, DébitoAutomático, FormaPagto) VALUES (341, 7, 0, 'BOLETO ITAU')")
             BancoTeste.Executar("INSERT INTO Bancos (CodBanco, Banco) VALUES (341, 'BANCO ITAU')")
-            BancoTeste.Executar("INSERT INTO EnviosLoteRPS (NumeroLote, CodEnvioLoteRPS, CodEmpresa, Status, LoteProducao) VALUES (5101, 5101, @p0, 'A', 1)", Empresa)
         End If
+        BancoTeste.Executar("INSERT INTO EnviosLoteRPS (NumeroLote, CodEnvioLoteRPS, CodEmpresa, Status, LoteProducao) VALUES (@p0, @p0, @p1, 'A', 1)", lote, Empresa)
         Assert.Empty(Janelas.Executar(Sub()
                                           dadosEmpresa = Models.Empresa.ListarDadosEmpresa(Empresa)
                                           dadosConfigurador = Models.ConfiguracaoEmpresa.ListarDadosConfiguracao(Empresa)
@@ -52,15 +52,15 @@ Public Class RelatoriosTests
             BancoTeste.Executar("INSERT INTO NotasFiscaisSaída (Empresa, Cliente, CodInterno, Planílha, NúmeroNota, Série, DataEmissão, NomeCliente, CGCCPF, Endereço, " &
                                 "Bairro, Cidade, Estado, CEP, ValorNF, ValorNota, BaseISS, ISS, VISS, Operação, Status, TextoNF1, FormaPgto) " &
                                 "VALUES (@p0, 5101, @p1, @p1, @p2, 'RPS', '2026-12-01', 'PADARIA BOM PAO', '98.765.432/0001-98', 'RUA B', 'CENTRO', 'UBA', 'MG', " &
-                                "'36500-000', 150.75, 150.75, 150.75, 2, 3.02, 'NFSe', 'A', @p3, 7)", Empresa, 5100 + numero, numero.ToString(), "MONITORAMENTO ALARME RPS " & numero)
+                                "'36500-000', 150.75, 150.75, 150.75, 2, 3.02, 'FatLote', 'A', @p3, 7)", Empresa, 5100 + numero, numero.ToString(), "MONITORAMENTO ALARME RPS " & numero)
             BancoTeste.Executar("INSERT INTO RPS (NumeroRPS, SerieRPS, NumeroLote, CodEnvioLoteRPS, NumeroNFSe, CodigoVerificacao, DataEmissaoNFSe, StatusRps, RPSProducao, CodEmpresa) " &
-                                "VALUES (@p0, 'RPS', 5101, 5101, @p1, @p2, '2026-12-02', 'A', 1, @p3)", numero, 900 + numero, "CV" & numero & "XYZ", Empresa)
+                                "VALUES (@p0, 'RPS', @p4, @p4, @p1, @p2, '2026-12-02', 'A', 1, @p3)", numero, 900 + numero, "CV" & numero & "XYZ", Empresa, lote)
         Next
     End Sub
 
     <Fact>
     Public Sub EspelhoNFSePadraoDevExpressMostraOsDadosDaNotaLidosDoBanco()
-        GravarNotas(11)
+        GravarNotas(5111, 11)
         dadosConfigurador.UtilizaLayoutEspelhoPadraoDevExpress = True
         Dim nota = Models.NotaDadosRelatorio.ListarNotaDadosRelatorio(Empresa, "WHERE Nfs.Planílha = 5111").Single()
         Dim caminho = Path.Combine(Path.GetTempPath(), "espelho-" & Guid.NewGuid().ToString() & ".pdf")
@@ -78,7 +78,7 @@ Public Class RelatoriosTests
     <InlineData(Enumeradores.TipoBoleto.Envelope, 12)>
     <InlineData(Enumeradores.TipoBoleto.Publicidade, 13)>
     Public Sub BoletoDaNotaSaiNoLayoutComPagadorNossoNumeroELinhaDigitavel(layout As Enumeradores.TipoBoleto, rps As Integer)
-        GravarNotas(rps)
+        GravarNotas(5100 + rps, rps)
         BancoTeste.Executar("INSERT INTO ContasReceber (Empresa, Cliente, CodInterno, Planílha, Número, Letra, NotaFiscal, Série, FormaPagamento, NossoNumero, DataEmissão, " &
                             "Vencimento, ValorDuplicata, Saldo, Pago) VALUES (@p0, 5101, @p1, @p1, @p2, 'A', @p2, 'RPS', 7, @p3, '2026-12-01', '2027-01-10', 150.75, 150.75, 0)",
                             Empresa, 5100 + rps, rps, "123456" & rps)
@@ -100,6 +100,26 @@ Public Class RelatoriosTests
         For Each valor In {"00005101  PADARIA BOM PAO", "109/123456" & rps, boleto.LinhaDigitavel, "PAGAVEL EM QUALQUER BANCO"}
             Assert.Contains(valor, texto)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub ImprimirRpsDoLoteEscrevePdfComOsRpsNaoCancelados()
+        GravarNotas(5121, 21, 22, 23)
+        BancoTeste.Executar("UPDATE RPS SET StatusRps = 'C' WHERE NumeroRPS = 23 AND CodEmpresa = @p0", Empresa)
+        Dim pasta = Path.Combine(Application.StartupPath, "Reports")
+        Directory.CreateDirectory(pasta)
+        Dim arquivo = Path.Combine(pasta, "RelRPS_000021_000023.pdf")
+        File.Delete(arquivo)
+
+        ' The PDF is opened after it is written; Mono 6.8 cannot open a document in its viewer (its
+        ' shell execute gives up before xdg-open), so the program may then show that error.
+        Janelas.Executar(Sub() Relatorios.LayoutEspelhoNotaPadrao.GerarRelatorioRps(5121, "RPS", Empresa, True, True))
+
+        Dim texto = TextoPdf(arquivo)
+        Assert.Contains("Número RPS:   21", texto)
+        Assert.Contains("Número RPS:   22", texto)
+        Assert.DoesNotContain("Número RPS:   23", texto)
+        Assert.Contains("MONITORAMENTO ALARME RPS 22", texto)
     End Sub
 
 End Class

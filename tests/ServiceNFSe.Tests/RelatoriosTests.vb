@@ -1,0 +1,127 @@
+Imports iTextSharp.text.pdf
+Imports ServiceNFSe.Util
+
+''' <summary>
+''' The PDFs of the reports: the NFS-e mirror (LayoutPadraoNFSeDevExpress) and the boletos
+''' (LayoutBoletoEnvelope, LayoutBoletoPublicidade) from the rows the e-mail job reads, and the
+''' RPS-lot print (LayoutEspelhoNotaPadrao.GerarRelatorioRps) of FrmPrincipal's menu.
+''' </summary>
+Public Class RelatoriosTests
+
+    Private Const Empresa As Integer = 51
+
+    ''' <summary>The text the PDF shows (the string operands of its page contents).</summary>
+    Private Shared Function TextoPdf(caminho As String) As String
+        Dim leitor As New PdfReader(caminho)
+        Dim texto As New Text.StringBuilder
+        For pagina = 1 To leitor.NumberOfPages
+            Dim tk As New PrTokeniser(leitor.GetPageContent(pagina))
+            While tk.NextToken()
+                If tk.TokenType = PrTokeniser.TK_STRING Then texto.Append(tk.StringValue).Append(" "c)
+            End While
+        Next
+        leitor.Close()
+        Return texto.ToString()
+    End Function
+
+    ''' <summary>
+    ''' One company, one client and, per RPS number, an invoice (planilha = 5100 + RPS) with its RPS
+    ''' in the lot (NFS-e 900 + RPS) in the production environment.
+    ''' </summary>
+    Private Shared Sub GravarNotas(lote As Integer, ParamArray rps() As Integer)
+        BancoTeste.Preparar()
+        ' A test of the start may have left the program's connection on a refused server.
+        If strConn1.State <> ConnectionState.Open Then Janelas.Executar(Sub() BancoDeDados.NovaConexao(BancoTeste.ConfigTeste(), 1))
+        vCODEMPRESA = Empresa
+        If CInt(BancoTeste.Executar("SELECT COUNT(*) FROM Empresas WHERE CodEmpresa = @p0", Empresa)) = 0 Then
+            BancoTeste.Executar("INSERT INTO Empresas (CodEmpresa, Unidade, RazãoSocial, CGC, Endereço, Bairro, Município, Uf, CEP, Telefone, InscriçãoMunicipal, Simples, SimplesFederal, LucroRealCumulativo) " &
+                                "VALUES (@p0, 1, 'VIGIA SEGURANCA LTDA', '11.222.333/0001-81', 'RUA A, 10', 'CENTRO', 'UBA', 'MG', '36500-000', '3233334444', '12345', 0, 0, 0)", Empresa)
+            BancoTeste.Executar("INSERT INTO Clientes (CodCliente, Nome, Fantasia, CGCCPF, Endereço, Bairro, Cidade, Estado, CEP, Email) " &
+                                "VALUES (5101, 'PADARIA BOM PAO', 'BOM PAO', '98.765.432/0001-98', 'RUA B', 'CENTRO', 'UBA', 'MG', '36500-000', 'pao@teste.local')")
+            BancoTeste.Executar("INSERT INTO ParametrosNFSe (CodEmpresa, Prestadora, URLWebService, Producao, MaxQtdRPSLote, NaturezaOperacao, ConciliaLote, SempreEnviarValorIss, " &
+                                "NaoUtilizaMensagemLivrePadrao, FormaEnvioNumeroEndereco, FormaEnvioRelatorioGR, NomenclaturaDosArquivos) VALUES (@p0, 'PORTAL_FACIL', '', 1, 50, '1', 0, 0, 0, 0, 0, 0)", Empresa)
+            BancoTeste.Executar("INSERT INTO BancosEmpresa (Empresa, FormaPagamento, CodBanco, Agência, Conta, DígitoConta, TipoCobrança, Pagavel, Espécie, Aceite, Multa, Mora) " &
+                                "VALUES (@p0, 7, 341, '1234', '56789', '0', '109', 'PAGAVEL EM QUALQUER BANCO', 'DM', 'N', 2, 0.033)", Empresa)
+            BancoTeste.Executar("INSERT INTO FormasPagto (Bloqueto, CodFormaPagto, DébitoAutomático, FormaPagto) VALUES (341, 7, 0, 'BOLETO ITAU')")
+            BancoTeste.Executar("INSERT INTO Bancos (CodBanco, Banco) VALUES (341, 'BANCO ITAU')")
+        End If
+        BancoTeste.Executar("INSERT INTO EnviosLoteRPS (NumeroLote, CodEnvioLoteRPS, CodEmpresa, Status, LoteProducao) VALUES (@p0, @p0, @p1, 'A', 1)", lote, Empresa)
+        Assert.Empty(Janelas.Executar(Sub()
+                                          dadosEmpresa = Models.Empresa.ListarDadosEmpresa(Empresa)
+                                          dadosConfigurador = Models.ConfiguracaoEmpresa.ListarDadosConfiguracao(Empresa)
+                                      End Sub))
+        For Each numero In rps
+            BancoTeste.Executar("INSERT INTO NotasFiscaisSaída (Empresa, Cliente, CodInterno, Planílha, NúmeroNota, Série, DataEmissão, NomeCliente, CGCCPF, Endereço, " &
+                                "Bairro, Cidade, Estado, CEP, ValorNF, ValorNota, BaseISS, ISS, VISS, Operação, Status, TextoNF1, FormaPgto) " &
+                                "VALUES (@p0, 5101, @p1, @p1, @p2, 'RPS', '2026-12-01', 'PADARIA BOM PAO', '98.765.432/0001-98', 'RUA B', 'CENTRO', 'UBA', 'MG', " &
+                                "'36500-000', 150.75, 150.75, 150.75, 2, 3.02, 'FatLote', 'A', @p3, 7)", Empresa, 5100 + numero, numero.ToString(), "MONITORAMENTO ALARME RPS " & numero)
+            BancoTeste.Executar("INSERT INTO RPS (NumeroRPS, SerieRPS, NumeroLote, CodEnvioLoteRPS, NumeroNFSe, CodigoVerificacao, DataEmissaoNFSe, StatusRps, RPSProducao, CodEmpresa) " &
+                                "VALUES (@p0, 'RPS', @p4, @p4, @p1, @p2, '2026-12-02', 'A', 1, @p3)", numero, 900 + numero, "CV" & numero & "XYZ", Empresa, lote)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub EspelhoNFSePadraoDevExpressMostraOsDadosDaNotaLidosDoBanco()
+        GravarNotas(5111, 11)
+        dadosConfigurador.UtilizaLayoutEspelhoPadraoDevExpress = True
+        Dim nota = Models.NotaDadosRelatorio.ListarNotaDadosRelatorio(Empresa, "WHERE Nfs.Planílha = 5111").Single()
+        Dim caminho = Path.Combine(Path.GetTempPath(), "espelho-" & Guid.NewGuid().ToString() & ".pdf")
+
+        Relatorios.EnvioLayoutNota.GerarLayoutNota(caminho, nota, Nothing, False, False)
+
+        Dim texto = TextoPdf(caminho)
+        For Each valor In {"911", "CV11XYZ", "PADARIA BOM PAO", "98.765.432/0001-98", "VIGIA SEGURANCA LTDA", "MONITORAMENTO ALARME RPS 11", (150.75D).ToString("N2")}
+            Assert.Contains(valor, texto)
+        Next
+        Assert.DoesNotContain("[Nota.", texto)
+    End Sub
+
+    <Theory>
+    <InlineData(Enumeradores.TipoBoleto.Envelope, 12)>
+    <InlineData(Enumeradores.TipoBoleto.Publicidade, 13)>
+    Public Sub BoletoDaNotaSaiNoLayoutComPagadorNossoNumeroELinhaDigitavel(layout As Enumeradores.TipoBoleto, rps As Integer)
+        GravarNotas(5100 + rps, rps)
+        BancoTeste.Executar("INSERT INTO ContasReceber (Empresa, Cliente, CodInterno, Planílha, Número, Letra, NotaFiscal, Série, FormaPagamento, NossoNumero, DataEmissão, " &
+                            "Vencimento, ValorDuplicata, Saldo, Pago) VALUES (@p0, 5101, @p1, @p1, @p2, 'A', @p2, 'RPS', 7, @p3, '2026-12-01', '2027-01-10', 150.75, 150.75, 0)",
+                            Empresa, 5100 + rps, rps, "123456" & rps)
+        Directory.CreateDirectory(Path.Combine(Application.StartupPath, "Log"))
+        Dim pasta = Path.Combine(Path.GetTempPath(), "boletos-" & Guid.NewGuid().ToString()) & Path.DirectorySeparatorChar
+        Directory.CreateDirectory(pasta)
+        Dim boletos As New List(Of Models.Boleto), arquivos As List(Of String) = Nothing, info As New Controladores.Emails.InfoEnvioEmail
+
+        ' The user's machine runs in Brazilian Portuguese: the code formats and parses values with it.
+        Assert.Empty(Janelas.Executar(Sub()
+                                          Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("pt-BR")
+                                          arquivos = New Models.Boleto().GeraImpressaoBoleto(rps.ToString(), (5100 + rps).ToString(), "PADARIA BOM PAO", Empresa.ToString(),
+                                                                                             Nothing, layout, boletos, Nothing, info, novoLocalArquivo:=pasta)
+                                      End Sub))
+
+        Dim boleto = boletos.Single()
+        Assert.EndsWith("0000015075", boleto.LinhaDigitavel.Replace(".", "").Replace(" ", ""))
+        Dim texto = TextoPdf(arquivos.Single())
+        For Each valor In {"00005101  PADARIA BOM PAO", "109/123456" & rps, boleto.LinhaDigitavel, "PAGAVEL EM QUALQUER BANCO"}
+            Assert.Contains(valor, texto)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ImprimirRpsDoLoteEscrevePdfComOsRpsNaoCancelados()
+        GravarNotas(5121, 21, 22, 23)
+        BancoTeste.Executar("UPDATE RPS SET StatusRps = 'C' WHERE NumeroRPS = 23 AND CodEmpresa = @p0", Empresa)
+        Dim pasta = Path.Combine(Application.StartupPath, "Reports")
+        Directory.CreateDirectory(pasta)
+        Dim arquivo = Path.Combine(pasta, "RelRPS_000021_000023.pdf")
+        File.Delete(arquivo)
+
+        ' The PDF is opened after it is written; Mono 6.8 cannot open a document in its viewer (its
+        ' shell execute gives up before xdg-open), so the program may then show that error.
+        Janelas.Executar(Sub() Relatorios.LayoutEspelhoNotaPadrao.GerarRelatorioRps(5121, "RPS", Empresa, True, True))
+
+        Dim texto = TextoPdf(arquivo)
+        Assert.Contains("Número RPS:   21", texto)
+        Assert.Contains("Número RPS:   22", texto)
+        Assert.DoesNotContain("Número RPS:   23", texto)
+        Assert.Contains("MONITORAMENTO ALARME RPS 22", texto)
+    End Sub
+
+End Class

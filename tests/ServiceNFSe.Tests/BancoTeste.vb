@@ -17,13 +17,14 @@ Public Module BancoTeste
     End Function
 
     ''' <summary>
-    ''' Also reopens the program's connections when a test of the start (a refused server) left
-    ''' them closed.
+    ''' Also points My.Settings and the program's connections back at the test catalog when a test
+    ''' of the start (a refused server) left them elsewhere.
     ''' </summary>
     Public Sub Preparar()
         If _preparado Then
-            If strConn1.State <> ConnectionState.Open OrElse strConn2.State <> ConnectionState.Open Then
+            If Global.ServiceNFSe.My.MySettings.Default.Servidor <> ConfigTeste().Servidor OrElse strConn1.State <> ConnectionState.Open OrElse strConn2.State <> ConnectionState.Open Then
                 Assert.Empty(Janelas.Executar(Sub()
+                                                  BancoDeDados.AtualizarMySettings(ConfigTeste())
                                                   BancoDeDados.NovaConexao(ConfigTeste(), 1)
                                                   BancoDeDados.NovaConexao(ConfigTeste(), 2)
                                               End Sub))

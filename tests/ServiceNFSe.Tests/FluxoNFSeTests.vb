@@ -33,11 +33,6 @@ Public Class FluxoNFSeTests
     ''' </summary>
     Private Shared Sub EscolherEmpresa(cod As Integer, prestadora As Prestadora, cnpj As String, cidade As String, uf As String, ibge As String, url As String)
         BancoTeste.Preparar()
-        ' Other tests (the start's) may leave the connection closed and My.Settings elsewhere.
-        SemMensagens(Sub()
-                         BancoDeDados.AtualizarMySettings(BancoTeste.ConfigTeste())
-                         If Funcoes.strConn1.State <> ConnectionState.Open Then BancoDeDados.NovaConexao(BancoTeste.ConfigTeste(), 1)
-                     End Sub)
         BancoTeste.Executar("INSERT INTO Empresas (CodEmpresa, Unidade, CGC, RazãoSocial, Fantasia, InscriçãoMunicipal, Município, Uf, CEP, Endereço, Bairro, CNAE, Telefone, Email, SimplesFederal, Simples, LucroRealCumulativo, TipoLucro) " &
                             "VALUES (@p0, @p0, @p1, 'PRESTADORA TESTE LTDA', 'PRESTADORA', '12345', @p2, @p3, '69900000', 'RUA UM', 'CENTRO', '6201501', '6832230000', 'p@teste.com', 0, 0, 0, '0')", cod, cnpj, cidade, uf)
         BancoTeste.Executar("INSERT INTO MunicípiosIBGE (Uf, Munic, NomeMunic) VALUES (@p0, @p1, @p2)", ibge.Substring(0, 2), ibge.Substring(2), cidade)

@@ -17,8 +17,6 @@ Public Module IntegracaoTeste
     ''' <summary>Prepares the company and one lot holding one RPS; returns the RPS number.</summary>
     Public Function Preparar(prestadora As Enumeradores.Prestadora, Optional caminhoUrl As String = "/abrasf") As String
         BancoTeste.Preparar()
-        ' Another test (a refused start) may have left the program's connection closed.
-        If strConn1.State <> ConnectionState.Open Then Assert.Empty(Janelas.Executar(Sub() BancoDeDados.NovaConexao(BancoTeste.ConfigTeste(), 1)))
         _numero += 1
         vCODEMPRESA = 1
         vPrestadora = prestadora

@@ -30,8 +30,6 @@ Public Class RelatoriosTests
     ''' </summary>
     Private Shared Sub GravarNotas(lote As Integer, ParamArray rps() As Integer)
         BancoTeste.Preparar()
-        ' A test of the start may have left the program's connection on a refused server.
-        If strConn1.State <> ConnectionState.Open Then Janelas.Executar(Sub() BancoDeDados.NovaConexao(BancoTeste.ConfigTeste(), 1))
         vCODEMPRESA = Empresa
         If CInt(BancoTeste.Executar("SELECT COUNT(*) FROM Empresas WHERE CodEmpresa = @p0", Empresa)) = 0 Then
             BancoTeste.Executar("INSERT INTO Empresas (CodEmpresa, Unidade, RazãoSocial, CGC, Endereço, Bairro, Município, Uf, CEP, Telefone, InscriçãoMunicipal, Simples, SimplesFederal, LucroRealCumulativo) " &

@@ -3,7 +3,7 @@ Imports QRCoder
 
 Namespace Relatorios
     ''' <summary>
-    ''' Writes one boleto as PDF in the DevExpress layout of its type (Envelope, Publicidade).
+    ''' Writes one boleto as PDF in the DevExpress layout of its type (Envelope, Publicidade, Fatura, Fatura2).
     ''' Individual, Carnê and Aceite have no layout here (their PDFs come from
     ''' Boleto.GeraImpressaoBoletoInside).
     ''' </summary>
@@ -21,12 +21,10 @@ Namespace Relatorios
                     relatorio = New LayoutBoletoEnvelope
                 Case Enumeradores.TipoBoleto.Publicidade
                     relatorio = New LayoutBoletoPublicidade
-                Case Enumeradores.TipoBoleto.Fatura, Enumeradores.TipoBoleto.Fatura2
-                    ' LayoutBoletoFatura and LayoutBoletoFatura2 keep only their field declarations:
-                    ' their designed layout (InitializeComponent) is not in the tree.
-                    infoEnvio.TipoInformacao = Enumeradores.TipoInfoEnvioEmail.Alerta
-                    infoEnvio.Mensagem = $"O layout de boleto {tipoBoleto} não está disponível; o boleto não foi gerado."
-                    Exit Sub
+                Case Enumeradores.TipoBoleto.Fatura
+                    relatorio = New LayoutBoletoFatura
+                Case Enumeradores.TipoBoleto.Fatura2
+                    relatorio = New LayoutBoletoFatura2
                 Case Else
                     Exit Sub
             End Select

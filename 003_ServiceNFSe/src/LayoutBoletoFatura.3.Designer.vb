@@ -130,7 +130,7 @@ Partial Class LayoutBoletoFatura
         '
         Detail.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrPictureBox2, XrLabel82, XrLabel83, XrLabel81, XrLabel53, XrLabel57, XrPanel13, panel1, panel2, panel3, panel4, XrPanel8, XrPictureBox4, XrPanel9, XrPanel11, XrPanel10, XrPanel15, XrPanel19, XrPanel18, XrPanel20, XrPanel17, XrPanel32, XrPanel33, XrPanel34, XrPanel35, XrPanel21, XrPanel16, XrPanel28, XrPanel29, XrPanel30, XrPanel31, XrPanel22, XrPanel14, XrPanel23, XrPanel24, XrPanel25, XrPanel26, XrPanel27, XrPanel12, XrPanel7})
         Detail.Dpi = 254.0!
-        Detail.HeightF = 1900.0!
+        Detail.HeightF = 2700.0!
         Detail.Name = "Detail"
         Detail.Padding = New DevExpress.XtraPrinting.PaddingInfo(0, 0, 0, 0, 254.0!)
         Detail.SnapLinePadding = New DevExpress.XtraPrinting.PaddingInfo(0, 0, 0, 0, 254.0!)
@@ -475,7 +475,7 @@ Partial Class LayoutBoletoFatura
         XrPanel8.Dpi = 254.0!
         XrPanel8.LocationFloat = New DevExpress.Utils.PointFloat(0.0!, 430.0!)
         XrPanel8.Name = "XrPanel8"
-        XrPanel8.SizeF = New System.Drawing.SizeF(1480.0!, 500.0!)
+        XrPanel8.SizeF = New System.Drawing.SizeF(1480.0!, 1300.0!)
         XrPanel8.StylePriority.UseBorders = False
         '
         'XrLabel88
@@ -489,7 +489,7 @@ Partial Class LayoutBoletoFatura
         XrLabel88.Multiline = True
         XrLabel88.Name = "XrLabel88"
         XrLabel88.Padding = New DevExpress.XtraPrinting.PaddingInfo(5, 5, 0, 0, 254.0!)
-        XrLabel88.SizeF = New System.Drawing.SizeF(1470.0!, 490.0!)
+        XrLabel88.SizeF = New System.Drawing.SizeF(1470.0!, 1290.0!)
         XrLabel88.StylePriority.UseBorders = False
         XrLabel88.StylePriority.UseFont = False
         XrLabel88.StylePriority.UseTextAlignment = False
@@ -512,7 +512,7 @@ Partial Class LayoutBoletoFatura
         XrPanel9.CanGrow = False
         XrPanel9.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrPictureBox1})
         XrPanel9.Dpi = 254.0!
-        XrPanel9.LocationFloat = New DevExpress.Utils.PointFloat(3.000037!, 1030.0!)
+        XrPanel9.LocationFloat = New DevExpress.Utils.PointFloat(3.000037!, 1830.0!)
         XrPanel9.Name = "XrPanel9"
         XrPanel9.SizeF = New System.Drawing.SizeF(389.4999!, 79.00018!)
         XrPanel9.StylePriority.UseBorders = False
@@ -534,7 +534,7 @@ Partial Class LayoutBoletoFatura
         XrPanel11.CanGrow = False
         XrPanel11.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel24})
         XrPanel11.Dpi = 254.0!
-        XrPanel11.LocationFloat = New DevExpress.Utils.PointFloat(392.4999!, 1030.0!)
+        XrPanel11.LocationFloat = New DevExpress.Utils.PointFloat(392.4999!, 1830.0!)
         XrPanel11.Name = "XrPanel11"
         XrPanel11.SizeF = New System.Drawing.SizeF(169.9999!, 79.0!)
         XrPanel11.StylePriority.UseBorders = False
@@ -560,7 +560,7 @@ Partial Class LayoutBoletoFatura
         XrPanel10.CanGrow = False
         XrPanel10.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel25})
         XrPanel10.Dpi = 254.0!
-        XrPanel10.LocationFloat = New DevExpress.Utils.PointFloat(562.4999!, 1030.0!)
+        XrPanel10.LocationFloat = New DevExpress.Utils.PointFloat(562.4999!, 1830.0!)
         XrPanel10.Name = "XrPanel10"
         XrPanel10.SizeF = New System.Drawing.SizeF(1317.5!, 78.99994!)
         XrPanel10.StylePriority.UseBorders = False
@@ -586,7 +586,7 @@ Partial Class LayoutBoletoFatura
         XrPanel15.CanGrow = False
         XrPanel15.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel40, XrLabel41})
         XrPanel15.Dpi = 254.0!
-        XrPanel15.LocationFloat = New DevExpress.Utils.PointFloat(2.499982!, 1109.0!)
+        XrPanel15.LocationFloat = New DevExpress.Utils.PointFloat(2.499982!, 1909.0!)
         XrPanel15.Name = "XrPanel15"
         XrPanel15.SizeF = New System.Drawing.SizeF(1431.0!, 50.00006!)
         XrPanel15.StylePriority.UseBorders = False
@@ -625,7 +625,7 @@ Partial Class LayoutBoletoFatura
         XrPanel19.CanGrow = False
         XrPanel19.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel45, XrLabel46})
         XrPanel19.Dpi = 254.0!
-        XrPanel19.LocationFloat = New DevExpress.Utils.PointFloat(1433.5!, 1109.25!)
+        XrPanel19.LocationFloat = New DevExpress.Utils.PointFloat(1433.5!, 1909.25!)
         XrPanel19.Name = "XrPanel19"
         XrPanel19.SizeF = New System.Drawing.SizeF(446.4999!, 50.0!)
         XrPanel19.StylePriority.UseBorders = False
@@ -665,7 +665,7 @@ Partial Class LayoutBoletoFatura
         XrPanel18.CanGrow = False
         XrPanel18.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel44, XrLabel43, XrLabel42})
         XrPanel18.Dpi = 254.0!
-        XrPanel18.LocationFloat = New DevExpress.Utils.PointFloat(2.499972!, 1159.0!)
+        XrPanel18.LocationFloat = New DevExpress.Utils.PointFloat(2.499972!, 1959.0!)
         XrPanel18.Name = "XrPanel18"
         XrPanel18.SizeF = New System.Drawing.SizeF(1431.0!, 95.0!)
         XrPanel18.StylePriority.UseBorders = False
@@ -719,7 +719,7 @@ Partial Class LayoutBoletoFatura
         XrPanel20.CanGrow = False
         XrPanel20.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel47, XrLabel48})
         XrPanel20.Dpi = 254.0!
-        XrPanel20.LocationFloat = New DevExpress.Utils.PointFloat(1433.5!, 1159.25!)
+        XrPanel20.LocationFloat = New DevExpress.Utils.PointFloat(1433.5!, 1959.25!)
         XrPanel20.Name = "XrPanel20"
         XrPanel20.SizeF = New System.Drawing.SizeF(446.4999!, 59.99994!)
         XrPanel20.StylePriority.UseBorders = False
@@ -758,7 +758,7 @@ Partial Class LayoutBoletoFatura
         XrPanel17.CanGrow = False
         XrPanel17.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel63, XrLabel64})
         XrPanel17.Dpi = 254.0!
-        XrPanel17.LocationFloat = New DevExpress.Utils.PointFloat(2.499972!, 1254.0!)
+        XrPanel17.LocationFloat = New DevExpress.Utils.PointFloat(2.499972!, 2054.0!)
         XrPanel17.Name = "XrPanel17"
         XrPanel17.SizeF = New System.Drawing.SizeF(240.0!, 60.0!)
         XrPanel17.StylePriority.UseBorders = False
@@ -800,7 +800,7 @@ Partial Class LayoutBoletoFatura
         XrPanel32.CanGrow = False
         XrPanel32.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel65, XrLabel66})
         XrPanel32.Dpi = 254.0!
-        XrPanel32.LocationFloat = New DevExpress.Utils.PointFloat(242.4999!, 1254.0!)
+        XrPanel32.LocationFloat = New DevExpress.Utils.PointFloat(242.4999!, 2054.0!)
         XrPanel32.Name = "XrPanel32"
         XrPanel32.SizeF = New System.Drawing.SizeF(340.0!, 59.99988!)
         XrPanel32.StylePriority.UseBorders = False
@@ -843,7 +843,7 @@ Partial Class LayoutBoletoFatura
         XrPanel33.CanGrow = False
         XrPanel33.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel67, XrLabel68})
         XrPanel33.Dpi = 254.0!
-        XrPanel33.LocationFloat = New DevExpress.Utils.PointFloat(582.4998!, 1254.0!)
+        XrPanel33.LocationFloat = New DevExpress.Utils.PointFloat(582.4998!, 2054.0!)
         XrPanel33.Name = "XrPanel33"
         XrPanel33.SizeF = New System.Drawing.SizeF(260.0!, 60.00018!)
         XrPanel33.StylePriority.UseBorders = False
@@ -886,7 +886,7 @@ Partial Class LayoutBoletoFatura
         XrPanel34.CanGrow = False
         XrPanel34.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel69, XrLabel70})
         XrPanel34.Dpi = 254.0!
-        XrPanel34.LocationFloat = New DevExpress.Utils.PointFloat(842.5!, 1254.0!)
+        XrPanel34.LocationFloat = New DevExpress.Utils.PointFloat(842.5!, 2054.0!)
         XrPanel34.Name = "XrPanel34"
         XrPanel34.SizeF = New System.Drawing.SizeF(240.0!, 60.0!)
         XrPanel34.StylePriority.UseBorders = False
@@ -927,7 +927,7 @@ Partial Class LayoutBoletoFatura
         XrPanel35.CanGrow = False
         XrPanel35.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel71, XrLabel72})
         XrPanel35.Dpi = 254.0!
-        XrPanel35.LocationFloat = New DevExpress.Utils.PointFloat(1082.5!, 1254.0!)
+        XrPanel35.LocationFloat = New DevExpress.Utils.PointFloat(1082.5!, 2054.0!)
         XrPanel35.Name = "XrPanel35"
         XrPanel35.SizeF = New System.Drawing.SizeF(351.0!, 60.0!)
         XrPanel35.StylePriority.UseBorders = False
@@ -969,7 +969,7 @@ Partial Class LayoutBoletoFatura
         XrPanel21.CanGrow = False
         XrPanel21.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel49, XrLabel50})
         XrPanel21.Dpi = 254.0!
-        XrPanel21.LocationFloat = New DevExpress.Utils.PointFloat(1433.5!, 1219.25!)
+        XrPanel21.LocationFloat = New DevExpress.Utils.PointFloat(1433.5!, 2019.25!)
         XrPanel21.Name = "XrPanel21"
         XrPanel21.SizeF = New System.Drawing.SizeF(446.5!, 60.0!)
         XrPanel21.StylePriority.UseBorders = False
@@ -1008,7 +1008,7 @@ Partial Class LayoutBoletoFatura
         XrPanel16.CanGrow = False
         XrPanel16.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel79, XrLabel80})
         XrPanel16.Dpi = 254.0!
-        XrPanel16.LocationFloat = New DevExpress.Utils.PointFloat(2.499932!, 1314.0!)
+        XrPanel16.LocationFloat = New DevExpress.Utils.PointFloat(2.499932!, 2114.0!)
         XrPanel16.Name = "XrPanel16"
         XrPanel16.SizeF = New System.Drawing.SizeF(240.0!, 60.00006!)
         XrPanel16.StylePriority.UseBorders = False
@@ -1049,7 +1049,7 @@ Partial Class LayoutBoletoFatura
         XrPanel28.CanGrow = False
         XrPanel28.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel77, XrLabel78})
         XrPanel28.Dpi = 254.0!
-        XrPanel28.LocationFloat = New DevExpress.Utils.PointFloat(242.4998!, 1314.0!)
+        XrPanel28.LocationFloat = New DevExpress.Utils.PointFloat(242.4998!, 2114.0!)
         XrPanel28.Name = "XrPanel28"
         XrPanel28.SizeF = New System.Drawing.SizeF(240.0!, 60.0!)
         XrPanel28.StylePriority.UseBorders = False
@@ -1090,7 +1090,7 @@ Partial Class LayoutBoletoFatura
         XrPanel29.CanGrow = False
         XrPanel29.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel75, XrLabel76})
         XrPanel29.Dpi = 254.0!
-        XrPanel29.LocationFloat = New DevExpress.Utils.PointFloat(482.4998!, 1314.25!)
+        XrPanel29.LocationFloat = New DevExpress.Utils.PointFloat(482.4998!, 2114.25!)
         XrPanel29.Name = "XrPanel29"
         XrPanel29.SizeF = New System.Drawing.SizeF(209.9999!, 59.74951!)
         XrPanel29.StylePriority.UseBorders = False
@@ -1131,7 +1131,7 @@ Partial Class LayoutBoletoFatura
         XrPanel30.CanGrow = False
         XrPanel30.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel73})
         XrPanel30.Dpi = 254.0!
-        XrPanel30.LocationFloat = New DevExpress.Utils.PointFloat(692.4999!, 1314.0!)
+        XrPanel30.LocationFloat = New DevExpress.Utils.PointFloat(692.4999!, 2114.0!)
         XrPanel30.Name = "XrPanel30"
         XrPanel30.SizeF = New System.Drawing.SizeF(310.0!, 59.99994!)
         XrPanel30.StylePriority.UseBorders = False
@@ -1159,7 +1159,7 @@ Partial Class LayoutBoletoFatura
         XrPanel31.CanGrow = False
         XrPanel31.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel74})
         XrPanel31.Dpi = 254.0!
-        XrPanel31.LocationFloat = New DevExpress.Utils.PointFloat(1002.5!, 1314.0!)
+        XrPanel31.LocationFloat = New DevExpress.Utils.PointFloat(1002.5!, 2114.0!)
         XrPanel31.Name = "XrPanel31"
         XrPanel31.SizeF = New System.Drawing.SizeF(431.0001!, 59.99994!)
         XrPanel31.StylePriority.UseBorders = False
@@ -1187,7 +1187,7 @@ Partial Class LayoutBoletoFatura
         XrPanel22.CanGrow = False
         XrPanel22.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel51, XrLabel52})
         XrPanel22.Dpi = 254.0!
-        XrPanel22.LocationFloat = New DevExpress.Utils.PointFloat(1433.5!, 1279.25!)
+        XrPanel22.LocationFloat = New DevExpress.Utils.PointFloat(1433.5!, 2079.25!)
         XrPanel22.Name = "XrPanel22"
         XrPanel22.SizeF = New System.Drawing.SizeF(446.5!, 62.0!)
         XrPanel22.StylePriority.UseBorders = False
@@ -1226,7 +1226,7 @@ Partial Class LayoutBoletoFatura
         XrPanel14.Borders = CType(DevExpress.XtraPrinting.BorderSide.Left Or DevExpress.XtraPrinting.BorderSide.Bottom, DevExpress.XtraPrinting.BorderSide)
         XrPanel14.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel23, XrLabel15, XrLabel39, XrLabel38, XrLabel37, XrLabel36, XrLabel35, XrLabel34, XrLabel32})
         XrPanel14.Dpi = 254.0!
-        XrPanel14.LocationFloat = New DevExpress.Utils.PointFloat(2.999964!, 1374.0!)
+        XrPanel14.LocationFloat = New DevExpress.Utils.PointFloat(2.999964!, 2174.0!)
         XrPanel14.Name = "XrPanel14"
         XrPanel14.SizeF = New System.Drawing.SizeF(1430.5!, 237.4999!)
         XrPanel14.StylePriority.UseBorders = False
@@ -1381,7 +1381,7 @@ Partial Class LayoutBoletoFatura
         XrPanel23.CanGrow = False
         XrPanel23.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel54})
         XrPanel23.Dpi = 254.0!
-        XrPanel23.LocationFloat = New DevExpress.Utils.PointFloat(1433.5!, 1341.5!)
+        XrPanel23.LocationFloat = New DevExpress.Utils.PointFloat(1433.5!, 2141.5!)
         XrPanel23.Name = "XrPanel23"
         XrPanel23.SizeF = New System.Drawing.SizeF(446.5!, 60.0!)
         XrPanel23.StylePriority.UseBorders = False
@@ -1405,7 +1405,7 @@ Partial Class LayoutBoletoFatura
         XrPanel24.CanGrow = False
         XrPanel24.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel56})
         XrPanel24.Dpi = 254.0!
-        XrPanel24.LocationFloat = New DevExpress.Utils.PointFloat(1433.5!, 1401.5!)
+        XrPanel24.LocationFloat = New DevExpress.Utils.PointFloat(1433.5!, 2201.5!)
         XrPanel24.Name = "XrPanel24"
         XrPanel24.SizeF = New System.Drawing.SizeF(446.5!, 50.0!)
         XrPanel24.StylePriority.UseBorders = False
@@ -1429,7 +1429,7 @@ Partial Class LayoutBoletoFatura
         XrPanel25.CanGrow = False
         XrPanel25.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel58})
         XrPanel25.Dpi = 254.0!
-        XrPanel25.LocationFloat = New DevExpress.Utils.PointFloat(1433.5!, 1451.5!)
+        XrPanel25.LocationFloat = New DevExpress.Utils.PointFloat(1433.5!, 2251.5!)
         XrPanel25.Name = "XrPanel25"
         XrPanel25.SizeF = New System.Drawing.SizeF(446.5!, 50.0!)
         XrPanel25.StylePriority.UseBorders = False
@@ -1453,7 +1453,7 @@ Partial Class LayoutBoletoFatura
         XrPanel26.CanGrow = False
         XrPanel26.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel60})
         XrPanel26.Dpi = 254.0!
-        XrPanel26.LocationFloat = New DevExpress.Utils.PointFloat(1433.5!, 1501.5!)
+        XrPanel26.LocationFloat = New DevExpress.Utils.PointFloat(1433.5!, 2301.5!)
         XrPanel26.Name = "XrPanel26"
         XrPanel26.SizeF = New System.Drawing.SizeF(446.5!, 50.0!)
         XrPanel26.StylePriority.UseBorders = False
@@ -1477,7 +1477,7 @@ Partial Class LayoutBoletoFatura
         XrPanel27.CanGrow = False
         XrPanel27.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel62})
         XrPanel27.Dpi = 254.0!
-        XrPanel27.LocationFloat = New DevExpress.Utils.PointFloat(1433.5!, 1551.5!)
+        XrPanel27.LocationFloat = New DevExpress.Utils.PointFloat(1433.5!, 2351.5!)
         XrPanel27.Name = "XrPanel27"
         XrPanel27.SizeF = New System.Drawing.SizeF(446.5!, 60.0!)
         XrPanel27.StylePriority.UseBorders = False
@@ -1500,7 +1500,7 @@ Partial Class LayoutBoletoFatura
         XrPanel12.Borders = CType((DevExpress.XtraPrinting.BorderSide.Left Or DevExpress.XtraPrinting.BorderSide.Bottom), DevExpress.XtraPrinting.BorderSide)
         XrPanel12.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel31, XrLabel30, XrLabel29, XrLabel28, XrLabel27})
         XrPanel12.Dpi = 254.0!
-        XrPanel12.LocationFloat = New DevExpress.Utils.PointFloat(2.499847!, 1611.5!)
+        XrPanel12.LocationFloat = New DevExpress.Utils.PointFloat(2.499847!, 2411.5!)
         XrPanel12.Name = "XrPanel12"
         XrPanel12.SizeF = New System.Drawing.SizeF(1877.5!, 99.99988!)
         XrPanel12.StylePriority.UseBorders = False
@@ -1587,7 +1587,7 @@ Partial Class LayoutBoletoFatura
         XrPanel7.Borders = DevExpress.XtraPrinting.BorderSide.Bottom
         XrPanel7.Controls.AddRange(New DevExpress.XtraReports.UI.XRControl() {XrLabel33, XrBarCode1, XrLabel26})
         XrPanel7.Dpi = 254.0!
-        XrPanel7.LocationFloat = New DevExpress.Utils.PointFloat(0.0!, 1711.5!)
+        XrPanel7.LocationFloat = New DevExpress.Utils.PointFloat(0.0!, 2511.5!)
         XrPanel7.Name = "XrPanel7"
         XrPanel7.SizeF = New System.Drawing.SizeF(1880.0!, 176.7764!)
         XrPanel7.StylePriority.UseBorders = False

@@ -3,7 +3,7 @@ Imports ServiceNFSe.Util
 
 ''' <summary>
 ''' The PDFs of the reports: the NFS-e mirror (LayoutPadraoNFSeDevExpress) and the boletos
-''' (LayoutBoletoEnvelope, LayoutBoletoPublicidade) from the rows the e-mail job reads, and the
+''' (LayoutBoletoEnvelope, LayoutBoletoPublicidade, LayoutBoletoFatura, LayoutBoletoFatura2) from the rows the e-mail job reads, and the
 ''' RPS-lot print (LayoutEspelhoNotaPadrao.GerarRelatorioRps) of FrmPrincipal's menu.
 ''' </summary>
 Public Class RelatoriosTests
@@ -77,6 +77,8 @@ Public Class RelatoriosTests
     <Theory>
     <InlineData(Enumeradores.TipoBoleto.Envelope, 12)>
     <InlineData(Enumeradores.TipoBoleto.Publicidade, 13)>
+    <InlineData(Enumeradores.TipoBoleto.Fatura, 14)>
+    <InlineData(Enumeradores.TipoBoleto.Fatura2, 15)>
     Public Sub BoletoDaNotaSaiNoLayoutComPagadorNossoNumeroELinhaDigitavel(layout As Enumeradores.TipoBoleto, rps As Integer)
         GravarNotas(5100 + rps, rps)
         BancoTeste.Executar("INSERT INTO ContasReceber (Empresa, Cliente, CodInterno, Planílha, Número, Letra, NotaFiscal, Série, FormaPagamento, NossoNumero, DataEmissão, " &

@@ -15,7 +15,7 @@ Namespace Integracoes
 
         ''' <summary>The 2.02 service is the one whose URL does not name the 1.00 e-Nota service.</summary>
         Public Shared Function UtilizaLayout202() As Boolean
-            Return dadosConfigurador IsNot Nothing AndAlso Not dadosConfigurador.UrlWebService.ToLower().Contains("e-nota-contribuinte-ws")
+            Return dadosConfigurador IsNot Nothing AndAlso Not If(dadosConfigurador.UrlWebService, "").ToLower().Contains("e-nota-contribuinte-ws")
         End Function
 
         Protected Overrides Function VersaoAtual() As String

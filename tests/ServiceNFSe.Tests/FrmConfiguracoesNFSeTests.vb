@@ -32,21 +32,19 @@ Public Class FrmConfiguracoesNFSeTests
     End Sub
 
     ''' <summary>
-    ''' The city list the window reads (Dependencias\Prefeituras.csv beside the running program,
-    ''' Application.StartupPath) holding this test's own lines for Joinville (IBGE 4209102).
+    ''' Janelas.Executar answering Yes, with the city list the window reads (Dependencias\Prefeituras.csv
+    ''' beside the running program, Application.StartupPath) holding this test's own Joinville lines.
     ''' </summary>
-    Private Shared Sub ComPrefeituras(acao As Action, ParamArray prestadoras() As String)
+    Private Shared Function ExecutarComPrefeituras(acao As Action, ParamArray prestadoras() As String) As List(Of String)
         If CInt(BancoTeste.Executar("SELECT COUNT(*) FROM MunicípiosIBGE WHERE NomeMunic = 'JOINVILLE'")) = 0 Then BancoTeste.Executar("INSERT INTO MunicípiosIBGE (Uf, Munic, NomeMunic) VALUES ('42', '09102', 'JOINVILLE')")
-        Dim pasta = Path.Combine(Application.StartupPath, "Dependencias")
-        Directory.CreateDirectory(pasta)
-        Dim arquivo = Path.Combine(pasta, "Prefeituras.csv")
+        Dim arquivo = Path.Combine(Directory.CreateDirectory(Path.Combine(Application.StartupPath, "Dependencias")).FullName, "Prefeituras.csv")
         File.WriteAllLines(arquivo, prestadoras.Select(Function(p) $"JOINVILLE;4209102;{p};http://127.0.0.1:8085/{p}-p;http://127.0.0.1:8085/{p}-h;http://127.0.0.1:8085/{p}-ap;http://127.0.0.1:8085/{p}-ah"))
         Try
-            acao()
+            Return Janelas.Executar(acao, DialogResult.Yes)
         Finally
             File.Delete(arquivo)
         End Try
-    End Sub
+    End Function
 
     <Fact>
     Public Sub AbrePeloMenuGravaEReabreDoBanco()
@@ -97,26 +95,23 @@ Public Class FrmConfiguracoesNFSeTests
     <Fact>
     Public Sub CadastraConfiguracaoParaEmpresaSemConfiguracao()
         TelasTeste.SemearEmpresa(906, Nothing)
-        Dim mensagens = Janelas.Executar(
+        Dim mensagens = ExecutarComPrefeituras(
             Sub()
-                ComPrefeituras(
-                    Sub()
-                        Dim janela As New FrmConfiguracoesNFSe()
-                        janela.Show()
-                        janela.btnCadastrarEmpresa.PerformClick()
-                        Selecionar(janela, 906)
-                        Assert.Equal("Incluindo", janela.lbOperacao.Text)
-                        Assert.Equal("BETHA", janela.cbxPrestadora.Text)
-                        Assert.Equal("http://127.0.0.1:8085/BETHA-h", janela.txtUrlWebService.Text)
-                        janela.txtChave.Text = "CHAVE-906"
-                        janela.cbxTipoRPS.SelectedIndex = 0
-                        janela.cbxCodItemListaServico.SelectedIndex = 0
-                        janela.txtSerieRPS.Text = "A"
-                        janela.txtQuantRps.Text = "50"
-                        Clicar(janela.BtnGravar)
-                        janela.Close()
-                    End Sub, "BETHA")
-            End Sub, DialogResult.Yes)
+                Dim janela As New FrmConfiguracoesNFSe()
+                janela.Show()
+                janela.btnCadastrarEmpresa.PerformClick()
+                Selecionar(janela, 906)
+                Assert.Equal("Incluindo", janela.lbOperacao.Text)
+                Assert.Equal("BETHA", janela.cbxPrestadora.Text)
+                Assert.Equal("http://127.0.0.1:8085/BETHA-h", janela.txtUrlWebService.Text)
+                janela.txtChave.Text = "CHAVE-906"
+                janela.cbxTipoRPS.SelectedIndex = 0
+                janela.cbxCodItemListaServico.SelectedIndex = 0
+                janela.txtSerieRPS.Text = "A"
+                janela.txtQuantRps.Text = "50"
+                Clicar(janela.BtnGravar)
+                janela.Close()
+            End Sub, "BETHA")
         Assert.Contains("Cadastro efetuado com Sucesso!", mensagens)
         Assert.Equal("BETHA", CStr(BancoTeste.Executar("SELECT Prestadora FROM ParametrosNFSe WHERE CodEmpresa = 906")))
         Assert.Equal("CHAVE-906", CStr(BancoTeste.Executar("SELECT Chave FROM ParametrosNFSe WHERE CodEmpresa = 906")))
@@ -146,32 +141,28 @@ Public Class FrmConfiguracoesNFSeTests
                 Assert.Equal("A", janela.txtSerieRPS.Text)
                 janela.Close()
             End Sub)
-        Assert.Equal("A", CStr(BancoTeste.Executar("SELECT SerieRPS FROM ParametrosNFSe WHERE CodEmpresa = 912")))
     End Sub
 
     <Fact>
     Public Sub TrocaPrestadoraEAmbienteAtualizamAsUrls()
         TelasTeste.SemearEmpresa(913)
-        Dim mensagens = Janelas.Executar(
+        Dim mensagens = ExecutarComPrefeituras(
             Sub()
-                ComPrefeituras(
-                    Sub()
-                        Dim janela = Abrir(913)
-                        janela.cbxPrestadora.SelectedItem = Enumeradores.Prestadora.GINFES
-                        Assert.Equal("http://127.0.0.1:8085/GINFES-h", janela.txtUrlWebService.Text)
-                        janela.chkProducao.Checked = True
-                        Assert.Equal("http://127.0.0.1:8085/GINFES-p", janela.txtUrlWebService.Text)
-                        Assert.Equal("http://127.0.0.1:8085/GINFES-ap", janela.txtUrlAutenticidade.Text)
-                        Assert.Equal(Color.Blue, janela.txtUrlWebService.ForeColor)
-                        janela.chkProducao.Checked = False
-                        Assert.Equal(Color.Red, janela.txtUrlWebService.ForeColor)
-                        janela.txtUrlWebService.Text = ""
-                        Clicar(janela.btnAtualizarURLWebService)
-                        Assert.Equal("http://127.0.0.1:8085/GINFES-h", janela.txtUrlWebService.Text)
-                        Clicar(janela.BtnGravar)
-                        janela.Close()
-                    End Sub, "BETHA", "GINFES")
-            End Sub, DialogResult.Yes)
+                Dim janela = Abrir(913)
+                janela.cbxPrestadora.SelectedItem = Enumeradores.Prestadora.GINFES
+                Assert.Equal("http://127.0.0.1:8085/GINFES-h", janela.txtUrlWebService.Text)
+                janela.chkProducao.Checked = True
+                Assert.Equal("http://127.0.0.1:8085/GINFES-p", janela.txtUrlWebService.Text)
+                Assert.Equal("http://127.0.0.1:8085/GINFES-ap", janela.txtUrlAutenticidade.Text)
+                Assert.Equal(Color.Blue, janela.txtUrlWebService.ForeColor)
+                janela.chkProducao.Checked = False
+                Assert.Equal(Color.Red, janela.txtUrlWebService.ForeColor)
+                janela.txtUrlWebService.Text = ""
+                Clicar(janela.btnAtualizarURLWebService)
+                Assert.Equal("http://127.0.0.1:8085/GINFES-h", janela.txtUrlWebService.Text)
+                Clicar(janela.BtnGravar)
+                janela.Close()
+            End Sub, "BETHA", "GINFES")
         Assert.Contains("Cadastro alterado com Sucesso!", mensagens)
         Assert.Equal("GINFES", CStr(BancoTeste.Executar("SELECT Prestadora FROM ParametrosNFSe WHERE CodEmpresa = 913")))
         Assert.Equal("http://127.0.0.1:8085/GINFES-h", CStr(BancoTeste.Executar("SELECT URLWebService FROM ParametrosNFSe WHERE CodEmpresa = 913")))

@@ -192,7 +192,7 @@ Public Class FrmConfiguracoesNFSeTests
                 Clicar(janela.BtnGravar)
                 janela.Close()
             End Sub, DialogResult.No)
-        Assert.Equal("0107|6209100|107", CStr(BancoTeste.Executar("SELECT CodigoTributacaoMunicipio + '|' + Cnae + '|' + ItemListaServico FROM CodigosTributacaoNFSe WHERE CodEmpresa = 914")))
+        Assert.Equal("1|0107|6209100|107", CStr(BancoTeste.Executar("SELECT CAST(COUNT(*) AS nvarchar(10)) + '|' + MAX(CodigoTributacaoMunicipio + '|' + Cnae + '|' + ItemListaServico) FROM CodigosTributacaoNFSe WHERE CodEmpresa = 914")))
     End Sub
 
     <Fact>

@@ -31,13 +31,9 @@ Partial Module Funcoes
     ''' First column of the first row of "SELECT campo FROM tabela [WHERE criterio]" on strConn1;
     ''' DBNull.Value when no row comes back, so ToString gives "" like a NULL column.
     ''' </summary>
-    Public Function pesquisa(campo As String, tabela As String, criterio As String) As Object
-        Using cmd As New SqlCommand(MontarSelect(campo, tabela, criterio), strConn1)
-            Using dr As SqlDataReader = cmd.ExecuteReader()
-                If dr.Read() Then Return dr(0)
-            End Using
-        End Using
-        Return DBNull.Value
+    Public Function pesquisa(campo As String, tabela As String, criterio As String, Optional parametros As Dictionary(Of String, Object) = Nothing) As Object
+        Dim linhas As DataRowCollection = retornarResultadoSELECT(MontarSelect(campo, tabela, criterio), parametros)
+        Return If(linhas.Count = 0, DBNull.Value, linhas(0)(0))
     End Function
 
     Private Function MontarSelect(campo As String, tabela As String, criterio As String) As String
@@ -171,7 +167,7 @@ Partial Module Funcoes
     ''' (or its number); Nenhuma when the company has none.
     ''' </summary>
     Public Function RetornarPrestadora(codEmpresa As Integer) As Enumeradores.Prestadora
-        Dim prestadora As String = NZ(pesquisa("Prestadora", "ParametrosNFSe", $"CodEmpresa = {codEmpresa}"), String.Empty).ToString.Trim()
+        Dim prestadora As String = Models.ConfiguracaoEmpresa.RetornaPrestadoraEmpresa(codEmpresa).Trim()
         If String.IsNullOrWhiteSpace(prestadora) Then Return Enumeradores.Prestadora.Nenhuma
         If IsNumeric(prestadora) Then Return CType(CInt(prestadora), Enumeradores.Prestadora)
         Return CType([Enum].Parse(GetType(Enumeradores.Prestadora), prestadora, True), Enumeradores.Prestadora)

@@ -209,7 +209,7 @@ Partial Module Funcoes
     ''' </summary>
     Public Sub SincronizarNaturezaOperacaoService()
         If dadosConfigurador Is Nothing Then Exit Sub
-        Dim natureza As String = NZ(pesquisa("NaturezaOperacao", "ParametrosNFSe", $"CodEmpresa = {Val(dadosConfigurador.CodEmpresa)}"), String.Empty).ToString.Trim()
+        Dim natureza As String = NZ(pesquisa("NaturezaOperacao", "ParametrosNFSe", "CodEmpresa = @CodEmpresa", New Dictionary(Of String, Object) From {{"@CodEmpresa", Val(dadosConfigurador.CodEmpresa)}}), String.Empty).ToString.Trim()
         If String.IsNullOrWhiteSpace(natureza) Then Exit Sub
         Using cmd As New SqlCommand("IF NOT EXISTS (SELECT 1 FROM DadosEntidades WHERE CodEntidade = 221 AND Codigo = @Codigo AND (Empresa = @Empresa OR Empresa IS NULL)) INSERT INTO DadosEntidades (CodEntidade, Codigo, Descreve, Empresa) VALUES (221, @Codigo, @Codigo, @Empresa)", strConn1)
             cmd.Parameters.AddWithValue("@Codigo", natureza)

@@ -261,7 +261,7 @@ Partial Module Funcoes
     Public Function RetornarTextoTransparencia(nota As NotaDados) As String
         If nota.usaTransparenciaImpostos <> "1" Then Return String.Empty
         If nota.tipoIndiceUtilizado = "0" Then
-            Dim percentual As String = NZ(pesquisa("Descreve", "DadosEntidades", $"CodEntidade = 227 AND Codigo = '{Val(vCODEMPRESA)}'"), "0").ToString.Replace(".", ",")
+            Dim percentual As String = NZ(pesquisa("Descreve", "DadosEntidades", "CodEntidade = 227 AND Codigo = @Codigo", New Dictionary(Of String, Object) From {{"@Codigo", Val(vCODEMPRESA).ToString()}}), "0").ToString.Replace(".", ",")
             Return $"Valor aproximado dos tributos R$ {nota.percentualPadrao} ({Format(CDec(Val(percentual.Replace(",", "."))), "0.00")}%) - Lei N. 12.741/2012"
         End If
         If Not String.IsNullOrWhiteSpace(nota.textoIbpt) Then Return nota.textoIbpt

@@ -13,7 +13,6 @@ Namespace Util
     ''' </summary>
     Public Class Assinatura
 
-        Private Const XmlDsigNamespace As String = "http://www.w3.org/2000/09/xmldsig#"
 
         ''' <summary>
         ''' Assina o XML conforme o serviço: no envio, cada RPS (InfDeclaracaoPrestacaoServico ou

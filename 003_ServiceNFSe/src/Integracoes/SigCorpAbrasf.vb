@@ -23,10 +23,6 @@ Namespace Integracoes
             Return If(UtilizaLayout204(), "2.04", "2.03")
         End Function
 
-        Public Shared Shadows Function ConsultarLoteRps(numeroLote As String, protocolo As String, codEmpresa As Integer) As String
-            Return AbrasfWs(Of SigCorpAbrasf).ConsultarLoteRps(codEmpresa, protocolo, numeroLote)
-        End Function
-
         Public Shared Shadows Function ConsultarNfsePorRps(numeroLote As String, numeroRps As String, serie As String, codEmpresa As Integer) As String
             Return AbrasfWs(Of SigCorpAbrasf).ConsultarNfsePorRps(codEmpresa, numeroRps, serie, numeroLote)
         End Function

@@ -7,10 +7,6 @@ Namespace Integracoes
     Public Class SpeedGov
         Inherits AbrasfV100
 
-        Public Shared Shadows Function ConsultarLoteRps(numeroLote As String, protocolo As String, codEmpresa As Integer) As String
-            Return AbrasfV100.ConsultarLoteRps(codEmpresa, protocolo, numeroLote)
-        End Function
-
         Public Shared Shadows Function ConsultarNfse(codEmpresa As Integer, dataInicial As String, dataFinal As String, cpfCnpjPrestador As String, numeroLote As String, serie As String, numeroNfse As String) As String
             Return AbrasfV100.ConsultarNfse(codEmpresa, dataInicial, dataFinal, cpfCnpjPrestador, numeroNfse)
         End Function

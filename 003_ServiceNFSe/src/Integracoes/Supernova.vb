@@ -14,10 +14,6 @@ Namespace Integracoes
             Versao = "2.02"
         End Sub
 
-        Public Shared Shadows Function ConsultarLoteRps(numeroLote As String, protocolo As String, codEmpresa As Integer) As String
-            Return AbrasfWs(Of Supernova).ConsultarLoteRps(codEmpresa, protocolo, numeroLote)
-        End Function
-
         Public Shared Shadows Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, codigoCancelamento As String, codigoIbge As String) As String
             Return CancelamentoAbrasf.Ajustar(AbrasfWs(Of Supernova).CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento), codigoIbge, "")
         End Function

@@ -41,10 +41,6 @@ Namespace Integracoes
             End Try
         End Function
 
-        Public Shared Shadows Function ConsultarLoteRps(numeroLote As String, protocolo As String, codEmpresa As Integer) As String
-            Return AbrasfWs(Of Tecnos).ConsultarLoteRps(codEmpresa, protocolo, numeroLote)
-        End Function
-
         Public Shared Shadows Function SubstituirNfse(listaNotas As List(Of NotaDados), rpsSubstituido As String, numeroNfse As String, rpsSubstituto As String, codigoCancelamento As String) As String
             Return AbrasfWs(Of Tecnos).SubstituirNfse(listaNotas, numeroNfse, codigoCancelamento, rpsSubstituido, rpsSubstituto, vSERIE, vCODEMPRESA)
         End Function

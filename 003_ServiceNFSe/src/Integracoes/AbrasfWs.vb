@@ -192,8 +192,8 @@ Namespace Integracoes
                          Sub(p) If Provedor.LayoutV100 Then PadraoAbrasf.GerarXmlCancelamentoNfseV100(p, numeroNfse, codigoCancelamento) Else PadraoAbrasf.GerarXmlCancelamentoNfseV200(p, numeroNfse, codigoCancelamento, Provedor.NamespaceXml, Nothing, Provedor.EnviaMotivoCancelamento))
         End Function
 
-        ''' <summary>The callers that pass the NFS-e's number first.</summary>
-        Public Shared Function CancelarNfse(numeroNfse As String, codEmpresa As Integer, codigoCancelamento As String) As String
+        ''' <summary>The callers that pass the NFS-e's number first; those that ask no reason send code 1 (error in the issue).</summary>
+        Public Shared Function CancelarNfse(numeroNfse As String, codEmpresa As Integer, Optional codigoCancelamento As String = "1") As String
             Return CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento)
         End Function
 

@@ -19,10 +19,5 @@ Namespace Integracoes
         Public Shared Shadows Function ConsultarSituacaoLoteRps(codEmpresa As Integer, protocolo As String, numeroLote As String) As String
             Return AbrasfWs(Of RioDeJaneiro).ConsultarSituacaoLoteRps(codEmpresa, numeroLote, protocolo)
         End Function
-
-        ''' <summary>No reason is asked for: code 1 (error in the issue) is sent.</summary>
-        Public Shared Shadows Function CancelarNfse(numeroNfse As String, codEmpresa As Integer) As String
-            Return AbrasfWs(Of RioDeJaneiro).CancelarNfse(codEmpresa, numeroNfse, "1")
-        End Function
     End Class
 End Namespace

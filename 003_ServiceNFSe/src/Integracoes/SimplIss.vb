@@ -23,10 +23,6 @@ Namespace Integracoes
             Return AbrasfWs(Of SimplIss).ConsultarLoteRps(codEmpresa, protocolo, numeroLote)
         End Function
 
-        Public Shared Shadows Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, codigoCancelamento As String) As String
-            Return AbrasfWs(Of SimplIss).CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento)
-        End Function
-
         ''' <summary>The cancellation passes the RPS series before the RPS number.</summary>
         Public Shared Shadows Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, serieRps As String, numeroRps As String, numeroNfse As String) As DataTable
             Return AbrasfWs(Of SimplIss).ProcessarRespostas(servico, arquivoResposta, numeroRps, serieRps, numeroNfse)

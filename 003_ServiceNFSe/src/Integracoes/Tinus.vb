@@ -14,10 +14,6 @@ Namespace Integracoes
             Return AbrasfV100.GerarXml(listaNotas, rpsSubstituido, rpsSubstituto)
         End Function
 
-        Public Shared Shadows Function CancelarNfse(numeroNfse As String, codEmpresa As Integer, codigoCancelamento As String) As String
-            Return AbrasfV100.CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento)
-        End Function
-
         Public Shared Function RetornaUrlAutenticidade(numeroNfse As String, codigoVerificacao As String) As String
             Return MontarUrlNfse(dadosConfigurador.UrlAutenticidade, dadosEmpresa.CNPJ, numeroNfse, codigoVerificacao)
         End Function

@@ -187,12 +187,12 @@ Namespace Integracoes
                          Sub(p) If Provedor.LayoutV100 Then PadraoAbrasf.GerarXmlConsultaNfsePorRpsV100(p, numeroRps, serie) Else PadraoAbrasf.GerarXmlConsultaNfsePorRpsV200(p, numeroRps, serie, Provedor.NamespaceXml))
         End Function
 
-        Public Shared Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, codigoCancelamento As String, Optional descricaoCancelamento As String = "") As String
+        Public Shared Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, Optional codigoCancelamento As String = "1", Optional descricaoCancelamento As String = "") As String
             Return Gerar(Enumeradores.Servicos.CancelarNfse, 0, 0, String.Empty, codEmpresa, numeroNfse,
                          Sub(p) If Provedor.LayoutV100 Then PadraoAbrasf.GerarXmlCancelamentoNfseV100(p, numeroNfse, codigoCancelamento) Else PadraoAbrasf.GerarXmlCancelamentoNfseV200(p, numeroNfse, codigoCancelamento, Provedor.NamespaceXml, Nothing, Provedor.EnviaMotivoCancelamento))
         End Function
 
-        ''' <summary>The callers that pass the NFS-e's number first; those that ask no reason send code 1 (error in the issue).</summary>
+        ''' <summary>The callers that pass the NFS-e's number first. Without a code, 1 (error in the issue) is sent, as above.</summary>
         Public Shared Function CancelarNfse(numeroNfse As String, codEmpresa As Integer, Optional codigoCancelamento As String = "1") As String
             Return CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento)
         End Function

@@ -8,9 +8,5 @@ Namespace Integracoes
         Protected Overrides Function Corpo() As String
             Return CorpoSoap.Replace("<nfseCabecMsg>", $"<ChaveAutenticacao>{Security.SecurityElement.Escape(dadosConfigurador.ChaveAutenticacao)}</ChaveAutenticacao><nfseCabecMsg>")
         End Function
-
-        Public Shared Shadows Function CancelarNfse(codEmpresa As Integer, numeroNfse As String) As String
-            Return AbrasfWs(Of EIssNfe).CancelarNfse(codEmpresa, numeroNfse, "1")
-        End Function
     End Class
 End Namespace

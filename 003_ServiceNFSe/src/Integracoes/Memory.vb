@@ -17,10 +17,6 @@ Namespace Integracoes
             Return AbrasfWs(Of Memory).ConsultarNfsePorRps(codEmpresa, numeroRps, serie, numeroLote)
         End Function
 
-        Public Shared Shadows Function CancelarNfse(codEmpresa As Integer, numeroNfse As String) As String
-            Return AbrasfWs(Of Memory).CancelarNfse(codEmpresa, numeroNfse, "1")
-        End Function
-
         Public Shared Function RetornaUrlNfse(numeroNfse As String) As String
             Return MontarUrlNfse(dadosConfigurador.UrlAutenticidade, dadosEmpresa.CNPJ, numeroNfse, String.Empty)
         End Function

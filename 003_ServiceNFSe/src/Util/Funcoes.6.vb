@@ -365,15 +365,10 @@ Partial Module Funcoes
     ''' </summary>
     Public Function VerificaRPSgeradaOS(ByVal numeroRps As String, ByVal serieRps As String, ByRef idOs As String) As Boolean
         Try
-            Using comando As New SqlCommand("SELECT TOP 1 Ordem FROM OSs WHERE NFServiços = @NumeroRPS AND SérieServiços = @SerieRPS AND Empresa = @CodEmpresa", strConn1)
-                comando.Parameters.AddWithValue("@NumeroRPS", Val(numeroRps))
-                comando.Parameters.AddWithValue("@SerieRPS", If(serieRps, String.Empty))
-                comando.Parameters.AddWithValue("@CodEmpresa", Val(vCODEMPRESA))
-                Dim ordem As Object = comando.ExecuteScalar
-                If ordem Is Nothing OrElse IsDBNull(ordem) Then Return False
-                idOs = ordem.ToString
-                Return True
-            End Using
+            Dim ordem As String = BuscaNumeroOs(numeroRps, serieRps)
+            If ordem = "0" Then Return False
+            idOs = ordem
+            Return True
         Catch ex As Exception
             Return False
         End Try

@@ -2,7 +2,7 @@
 // Util/Funcoes.3.vb uses. SmtpClient.SendMail hands the message to System.Net.Mail.SmtpClient.
 // ConnectNormal sends in plain text, ConnectSTARTTLS with EnableSsl; implicit SSL (ConnectDirectSSL)
 // and XOAUTH2 are not available through System.Net.Mail and are refused. The licence code given to
-// SmtpMail is kept as given; this stand-in does not check it.
+// SmtpMail is not checked.
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -50,8 +50,7 @@ namespace EASendMail
     {
         readonly List<string> attachments = new List<string>();
 
-        public SmtpMail(string licenseCode) { LicenseCode = licenseCode; }
-        public string LicenseCode { get; }
+        public SmtpMail(string licenseCode) { }
         public string Charset { get; set; }
         public MailAddress From { get; set; }
         public AddressCollection To { get; set; } = new AddressCollection();

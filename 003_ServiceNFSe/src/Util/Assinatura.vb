@@ -91,9 +91,7 @@ Namespace Util
         ''' </summary>
         Public Shared Function RemoverElemento(ByVal xml As String, ByVal nomeElemento As String) As String
             Dim documento As XmlDocument = CarregarDocumento(xml)
-            For Each elemento In ElementosPorNome(documento, nomeElemento)
-                elemento.ParentNode.RemoveChild(elemento)
-            Next
+            Funcoes.RemoveElementoXML(documento, nomeElemento)
             Return documento.OuterXml
         End Function
 

@@ -112,8 +112,8 @@ Partial Module Funcoes
     End Sub
 
     ''' <summary>
-    ''' Conteúdo do cabeçalho Content-Type conforme o envelope: SOAP 1.2 leva a ação no próprio
-    ''' Content-Type; SOAP 1.1 usa text/xml e o cabeçalho SOAPAction.
+    ''' True quando o envelope é SOAP 1.2 (a ação vai no próprio Content-Type); SOAP 1.1 usa text/xml e
+    ''' o cabeçalho SOAPAction.
     ''' </summary>
     Private Function EhSoap12(ByVal envelope As String) As Boolean
         Return envelope IsNot Nothing AndAlso envelope.Contains("http://www.w3.org/2003/05/soap-envelope")

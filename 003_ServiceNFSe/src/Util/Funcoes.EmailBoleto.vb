@@ -64,7 +64,8 @@ Partial Module Funcoes
 
     ''' <summary>
     ''' Saves the stored XML of the lot's RPS (RPS.XmlNfse) as files in a folder the user picks.
-    ''' For a sent lot (loteEnviado) the whole RPS range of each log entry is exported.
+    ''' Each log entry gives its lot (CodEnvioLoteRPS), narrowed to its RPS range when it has one;
+    ''' loteEnviado changes nothing.
     ''' </summary>
     Public Sub ExportarArquivo(codLog As Integer, loteEnviado As Boolean, listaLog As List(Of Models.LogRPS))
         Using dialogo As New FolderBrowserDialog With {.Description = "Selecione a pasta para exportar os XML's"}

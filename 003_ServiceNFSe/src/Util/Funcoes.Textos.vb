@@ -54,8 +54,8 @@ Partial Module Funcoes
     End Function
 
     ''' <summary>
-    ''' Removes symbols that the XML layouts and file names reject (&amp; &lt; &gt; quotes, ¨ º ª ° §, ...),
-    ''' keeping letters, digits, spaces, line breaks and . , - / \ : ( ) _ @.
+    ''' Removes the symbols that the XML layouts and file names reject: &amp; &lt; &gt; quotes ´ ` ~ ^ ¨ º ª ° §
+    ''' ¹ ² ³ £ ¢ ¬ # $ | { } [ ] and ;. Every other character stays.
     ''' </summary>
     Public Function removerCaracteresEspeciais(texto As Object) As String
         Return Regex.Replace(NZ(texto, String.Empty).ToString, "[&<>""'´`~^¨ºª°§¹²³£¢¬#$|{}\[\];]", String.Empty)

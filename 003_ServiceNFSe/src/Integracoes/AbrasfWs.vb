@@ -30,9 +30,6 @@ Namespace Integracoes
         Protected CorpoSoap As String = "<{0}Request xmlns=""{1}""><nfseCabecMsg><![CDATA[{2}]]></nfseCabecMsg><nfseDadosMsg><![CDATA[{3}]]></nfseDadosMsg></{0}Request>"
         ''' <summary>The 2.0x send goes to RecepcionarLoteRpsSincrono.</summary>
         Protected EnvioSincrono As Boolean
-        Protected ItemListaServicoComPonto As Boolean = True
-        ''' <summary>The cancel request repeats the reason in MotivoCancelamento.</summary>
-        Protected EnviaMotivoCancelamento As Boolean
 
         Protected Shared ReadOnly Provedor As New T()
 
@@ -125,9 +122,9 @@ Namespace Integracoes
             If LayoutV100 Then
                 PadraoAbrasf.GerarXmlEnvioLoteRpsV100(listaNotas, path)
             ElseIf VersaoAtual() = "2.04" Then
-                PadraoAbrasf.GerarXmlEnvioLoteRpsV204(listaNotas, vNUMEROLOTE, path, Sincrono(), NamespaceXml, ItemListaServicoComPonto, False, New UTF8Encoding(False), True, removerAliquotaIss:=Not informarAliquotaIss)
+                PadraoAbrasf.GerarXmlEnvioLoteRpsV204(listaNotas, vNUMEROLOTE, path, Sincrono(), NamespaceXml, True, False, New UTF8Encoding(False), True, removerAliquotaIss:=Not informarAliquotaIss)
             Else
-                PadraoAbrasf.GerarXmlEnvioLoteRpsV200(listaNotas, vNUMEROLOTE, path, Sincrono(), NamespaceXml, VersaoAtual(), ItemListaServicoComPonto, False, New UTF8Encoding(False), True, removerAliquotaIss:=Not informarAliquotaIss)
+                PadraoAbrasf.GerarXmlEnvioLoteRpsV200(listaNotas, vNUMEROLOTE, path, Sincrono(), NamespaceXml, VersaoAtual(), True, False, New UTF8Encoding(False), True, removerAliquotaIss:=Not informarAliquotaIss)
             End If
         End Sub
 
@@ -189,7 +186,7 @@ Namespace Integracoes
 
         Public Shared Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, Optional codigoCancelamento As String = "1", Optional descricaoCancelamento As String = "") As String
             Return Gerar(Enumeradores.Servicos.CancelarNfse, 0, 0, String.Empty, codEmpresa, numeroNfse,
-                         Sub(p) If Provedor.LayoutV100 Then PadraoAbrasf.GerarXmlCancelamentoNfseV100(p, numeroNfse, codigoCancelamento) Else PadraoAbrasf.GerarXmlCancelamentoNfseV200(p, numeroNfse, codigoCancelamento, Provedor.NamespaceXml, Nothing, Provedor.EnviaMotivoCancelamento))
+                         Sub(p) If Provedor.LayoutV100 Then PadraoAbrasf.GerarXmlCancelamentoNfseV100(p, numeroNfse, codigoCancelamento) Else PadraoAbrasf.GerarXmlCancelamentoNfseV200(p, numeroNfse, codigoCancelamento, Provedor.NamespaceXml, Nothing, False))
         End Function
 
         ''' <summary>The callers that pass the NFS-e's number first. Without a code, 1 (error in the issue) is sent, as above.</summary>
@@ -211,7 +208,7 @@ Namespace Integracoes
             Dim path = RetornaPathPorServico(Enumeradores.Servicos.SubstituirNfse, False, String.Empty, rpsSubstituido, rpsSubstituto, serieRps, codEmpresa, "", False)
             Try
                 PadraoAbrasf.GerarXmlSubstituicaoV200(listaNotas, CLng(numeroNfse), codigoCancelamento, dadosEmpresa.IBGE, path, Provedor.NamespaceXml, Provedor.VersaoAtual(),
-                                                      Provedor.ItemListaServicoComPonto, False, New UTF8Encoding(False), True)
+                                                      True, False, New UTF8Encoding(False), True)
             Catch ex As Exception
                 MsgBox(GetExceptionInfo(ex, "SubstituirNfse " & GetType(T).Name), vbCritical + vbOKOnly, "Erro")
                 Return String.Empty

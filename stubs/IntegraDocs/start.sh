@@ -6,6 +6,7 @@
 # Stop it with: kill "$(cat WORK_DIR/stand-in.pid)". Run as root.
 set -euo pipefail
 HERE="$(cd "$(dirname "$0")" && pwd)"
+. "$HERE/../comum.sh"
 WORK="${1:-/tmp/integradocs-stand-in}"
 mkdir -p "$WORK"
 
@@ -17,14 +18,5 @@ dotnet "$HERE/bin/Release/net10.0/IntegraDocsStub.dll" --https-port 443 --http-p
   > "$WORK/stand-in.log" 2>&1 &
 PID=$!
 echo $PID > "$WORK/stand-in.pid"
-for _ in $(seq 1 150); do
-  if (exec 3<>/dev/tcp/127.0.0.1/443) 2>/dev/null && (exec 3<>/dev/tcp/127.0.0.1/80) 2>/dev/null; then
-    echo "IntegraDocs stand-in running (pid $PID)"; exit 0
-  fi
-  kill -0 $PID 2>/dev/null || break
-  sleep 0.2
-done
-cat "$WORK/stand-in.log" >&2
-echo "IntegraDocs stand-in did not start" >&2
-kill $PID 2>/dev/null || true
-exit 1
+esperar $PID "$WORK/stand-in.log" "IntegraDocs stand-in" 127.0.0.1:443 127.0.0.1:80
+echo "IntegraDocs stand-in running (pid $PID)"

@@ -8,6 +8,7 @@
 # Run as root.
 set -euo pipefail
 HERE="$(cd "$(dirname "$0")" && pwd)"
+. "$HERE/../comum.sh"
 PORT="${1:-8085}"
 WORK="${2:-/tmp/prefeitura-stand-in}"
 mkdir -p "$WORK"
@@ -20,14 +21,5 @@ dotnet "$HERE/bin/Release/net10.0/PrefeituraStub.dll" --port "$PORT" --data "$WO
   > "$WORK/stand-in.log" 2>&1 &
 PID=$!
 echo $PID > "$WORK/stand-in.pid"
-for _ in $(seq 1 150); do
-  if (exec 3<>/dev/tcp/127.0.0.1/"$PORT") 2>/dev/null && (exec 3<>/dev/tcp/127.0.0.2/443) 2>/dev/null; then
-    echo "Prefeitura stand-in running (pid $PID): http://127.0.0.1:$PORT, https://127.0.0.2:443"; exit 0
-  fi
-  kill -0 $PID 2>/dev/null || break
-  sleep 0.2
-done
-cat "$WORK/stand-in.log" >&2
-echo "Prefeitura stand-in did not start" >&2
-kill $PID 2>/dev/null || true
-exit 1
+esperar $PID "$WORK/stand-in.log" "Prefeitura stand-in" 127.0.0.1:"$PORT" 127.0.0.2:443
+echo "Prefeitura stand-in running (pid $PID): http://127.0.0.1:$PORT, https://127.0.0.2:443"

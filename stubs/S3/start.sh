@@ -10,6 +10,7 @@
 # (s3rver accepts the access key S3RVER with the secret S3RVER.) The bucket BUCKET is made at
 # start (an existing one keeps its files).
 set -euo pipefail
+. "$(dirname "$0")/../comum.sh"
 PORT="${1:-4569}"
 WORK="${2:-/tmp/s3-stand-in}"
 BUCKET="${3:-servicenfse}"
@@ -28,14 +29,5 @@ fi
   > "$WORK/s3rver.log" 2>&1 &
 PID=$!
 echo $PID > "$WORK/s3rver.pid"
-for _ in $(seq 1 100); do
-  if (exec 3<>/dev/tcp/127.0.0.1/"$PORT") 2>/dev/null; then
-    echo "s3rver running on 127.0.0.1:$PORT, bucket $BUCKET (pid $PID, data in $WORK/data)"; exit 0
-  fi
-  kill -0 $PID 2>/dev/null || break
-  sleep 0.2
-done
-cat "$WORK/s3rver.log" >&2
-echo "s3rver did not start" >&2
-kill $PID 2>/dev/null || true
-exit 1
+esperar $PID "$WORK/s3rver.log" "s3rver" 127.0.0.1:"$PORT"
+echo "s3rver running on 127.0.0.1:$PORT, bucket $BUCKET (pid $PID, data in $WORK/data)"

@@ -8,6 +8,7 @@
 # PortaEmail=PORT, SSL=2 (or 0 for the EASendMail path without encryption).
 set -euo pipefail
 HERE="$(cd "$(dirname "$0")" && pwd)"
+. "$HERE/../comum.sh"
 PORT="${1:-2525}"
 WORK="${2:-/tmp/smtp-stand-in}"
 mkdir -p "$WORK/mail"
@@ -36,14 +37,5 @@ OPENSSL_CONF="$WORK/openssl-tls10.cnf" dotnet "$HERE/bin/Release/net10.0/SmtpSin
   > "$WORK/sink.log" 2>&1 &
 PID=$!
 echo $PID > "$WORK/sink.pid"
-for _ in $(seq 1 150); do
-  if (exec 3<>/dev/tcp/127.0.0.1/"$PORT") 2>/dev/null; then
-    echo "SMTP sink running on 127.0.0.1:$PORT (pid $PID, messages in $WORK/mail)"; exit 0
-  fi
-  kill -0 $PID 2>/dev/null || break
-  sleep 0.2
-done
-cat "$WORK/sink.log" >&2
-echo "SMTP sink did not start" >&2
-kill $PID 2>/dev/null || true
-exit 1
+esperar $PID "$WORK/sink.log" "SMTP sink" 127.0.0.1:"$PORT"
+echo "SMTP sink running on 127.0.0.1:$PORT (pid $PID, messages in $WORK/mail)"

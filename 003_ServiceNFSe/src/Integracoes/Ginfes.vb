@@ -47,10 +47,6 @@ Namespace Integracoes
             Return enviado
         End Function
 
-        Public Shared Shadows Function CancelarNfse(numeroNfse As String, codEmpresa As Integer) As String
-            Return AbrasfWs(Of Ginfes).CancelarNfse(codEmpresa, numeroNfse, "1")
-        End Function
-
         ''' <summary>The signed cancellation needs the certificate; without it the city hall cancels.</summary>
         Public Shared Function CancelamentoAdministrativo() As Boolean
             Return Not dadosConfigurador.UsaCertificado

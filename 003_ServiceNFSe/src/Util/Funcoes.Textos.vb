@@ -54,8 +54,8 @@ Partial Module Funcoes
     End Function
 
     ''' <summary>
-    ''' Removes symbols that the XML layouts and file names reject (&amp; &lt; &gt; quotes, ¨ º ª ° §, ...),
-    ''' keeping letters, digits, spaces, line breaks and . , - / \ : ( ) _ @.
+    ''' Removes the symbols that the XML layouts and file names reject: &amp; &lt; &gt; quotes ´ ` ~ ^ ¨ º ª ° §
+    ''' ¹ ² ³ £ ¢ ¬ # $ | { } [ ] and ;. Every other character stays.
     ''' </summary>
     Public Function removerCaracteresEspeciais(texto As Object) As String
         Return Regex.Replace(NZ(texto, String.Empty).ToString, "[&<>""'´`~^¨ºª°§¹²³£¢¬#$|{}\[\];]", String.Empty)
@@ -261,7 +261,7 @@ Partial Module Funcoes
     Public Function RetornarTextoTransparencia(nota As NotaDados) As String
         If nota.usaTransparenciaImpostos <> "1" Then Return String.Empty
         If nota.tipoIndiceUtilizado = "0" Then
-            Dim percentual As String = NZ(pesquisa("Descreve", "DadosEntidades", $"CodEntidade = 227 AND Codigo = '{Val(vCODEMPRESA)}'"), "0").ToString.Replace(".", ",")
+            Dim percentual As String = NZ(pesquisa("Descreve", "DadosEntidades", "CodEntidade = 227 AND Codigo = @Codigo", New Dictionary(Of String, Object) From {{"@Codigo", Val(vCODEMPRESA).ToString()}}), "0").ToString.Replace(".", ",")
             Return $"Valor aproximado dos tributos R$ {nota.percentualPadrao} ({Format(CDec(Val(percentual.Replace(",", "."))), "0.00")}%) - Lei N. 12.741/2012"
         End If
         If Not String.IsNullOrWhiteSpace(nota.textoIbpt) Then Return nota.textoIbpt

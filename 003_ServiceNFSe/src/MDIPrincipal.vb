@@ -19,6 +19,9 @@ Public Class MDIPrincipal
         WindowState = FormWindowState.Maximized
         MainMenuStrip = MenuPrincipal
         Controls.Add(MenuPrincipal)
+        AdicionarMenu(Of Forms.FrmPrincipal)("Transações")
+        AdicionarMenu(Of Forms.FrmConfiguracoesNFSe)("Editar Dados da Prestadora")
+        AdicionarMenu(Of FrmVincularNFSeRPS)("Vincular NFS-e ao RPS")
         AdicionarMenu(Of Forms.FrmEnvioMensagens)("Envio de Mensagens")
     End Sub
 

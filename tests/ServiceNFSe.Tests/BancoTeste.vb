@@ -16,8 +16,21 @@ Public Module BancoTeste
         Return New BancoDeDados.DadosConfigIni With {.Servidor = If(servidor, "127.0.0.1," & Porta), .Banco = Catalogo, .Usuario = "sa", .Senha = "sa"}
     End Function
 
+    ''' <summary>
+    ''' Also points My.Settings and the program's connections back at the test catalog when a test
+    ''' of the start (a refused server) left them elsewhere.
+    ''' </summary>
     Public Sub Preparar()
-        If _preparado Then Return
+        If _preparado Then
+            If Global.ServiceNFSe.My.MySettings.Default.Servidor <> ConfigTeste().Servidor OrElse strConn1.State <> ConnectionState.Open OrElse strConn2.State <> ConnectionState.Open Then
+                Assert.Empty(Janelas.Executar(Sub()
+                                                  BancoDeDados.AtualizarMySettings(ConfigTeste())
+                                                  BancoDeDados.NovaConexao(ConfigTeste(), 1)
+                                                  BancoDeDados.NovaConexao(ConfigTeste(), 2)
+                                              End Sub))
+            End If
+            Return
+        End If
         Dim mensagens = Janelas.Executar(
             Sub()
                 Dim config = ConfigTeste()

@@ -13,7 +13,6 @@ Namespace Util
     ''' </summary>
     Public Class Assinatura
 
-        Private Const XmlDsigNamespace As String = "http://www.w3.org/2000/09/xmldsig#"
 
         ''' <summary>
         ''' Assina o XML conforme o serviço: no envio, cada RPS (InfDeclaracaoPrestacaoServico ou
@@ -92,9 +91,7 @@ Namespace Util
         ''' </summary>
         Public Shared Function RemoverElemento(ByVal xml As String, ByVal nomeElemento As String) As String
             Dim documento As XmlDocument = CarregarDocumento(xml)
-            For Each elemento In ElementosPorNome(documento, nomeElemento)
-                elemento.ParentNode.RemoveChild(elemento)
-            Next
+            Funcoes.RemoveElementoXML(documento, nomeElemento)
             Return documento.OuterXml
         End Function
 

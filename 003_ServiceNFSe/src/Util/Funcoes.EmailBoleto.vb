@@ -64,7 +64,8 @@ Partial Module Funcoes
 
     ''' <summary>
     ''' Saves the stored XML of the lot's RPS (RPS.XmlNfse) as files in a folder the user picks.
-    ''' For a sent lot (loteEnviado) the whole RPS range of each log entry is exported.
+    ''' Each log entry gives its lot (CodEnvioLoteRPS), narrowed to its RPS range when it has one;
+    ''' loteEnviado changes nothing.
     ''' </summary>
     Public Sub ExportarArquivo(codLog As Integer, loteEnviado As Boolean, listaLog As List(Of Models.LogRPS))
         Using dialogo As New FolderBrowserDialog With {.Description = "Selecione a pasta para exportar os XML's"}
@@ -209,7 +210,7 @@ Partial Module Funcoes
     ''' </summary>
     Public Sub SincronizarNaturezaOperacaoService()
         If dadosConfigurador Is Nothing Then Exit Sub
-        Dim natureza As String = NZ(pesquisa("NaturezaOperacao", "ParametrosNFSe", $"CodEmpresa = {Val(dadosConfigurador.CodEmpresa)}"), String.Empty).ToString.Trim()
+        Dim natureza As String = NZ(pesquisa("NaturezaOperacao", "ParametrosNFSe", "CodEmpresa = @CodEmpresa", New Dictionary(Of String, Object) From {{"@CodEmpresa", Val(dadosConfigurador.CodEmpresa)}}), String.Empty).ToString.Trim()
         If String.IsNullOrWhiteSpace(natureza) Then Exit Sub
         Using cmd As New SqlCommand("IF NOT EXISTS (SELECT 1 FROM DadosEntidades WHERE CodEntidade = 221 AND Codigo = @Codigo AND (Empresa = @Empresa OR Empresa IS NULL)) INSERT INTO DadosEntidades (CodEntidade, Codigo, Descreve, Empresa) VALUES (221, @Codigo, @Codigo, @Empresa)", strConn1)
             cmd.Parameters.AddWithValue("@Codigo", natureza)

@@ -28,25 +28,21 @@ Public Class FrmEnvioMensagensTests
             certificado = Convert.ToBase64String(memoria.ToArray())
         End Using
         For Each codigo In {Empresa, 0}
-            BancoTeste.Executar("INSERT INTO Empresas (CodEmpresa, Unidade, RazãoSocial, Fantasia, CGC, Município, Uf, Simples, SimplesFederal, LucroRealCumulativo, ExibirMensagemQuitação) VALUES (@p0, 1, 'EMPRESA ENVIO LTDA', 'ENVIO', '11222333000181', 'CAMPINAS', 'SP', 0, 0, 0, 0)", codigo)
-            BancoTeste.Executar("INSERT INTO ParametrosNFSe (CodEmpresa, Prestadora, URLWebService, Producao, MaxQtdRPSLote, SerieRPS, CertificadoBase64, SenhaCertificado, DiretorioNotasPdf, PastaXMLs, EmailProcesso, EmailAcao, EmailPostoDadosGerais, EmailEnviarXml, WhatsAppProcesso, WhatsAppPostoDadosGerais, WhatsAppEnviarXml) VALUES (@p0, '', '', 1, 50, 'A', @p1, '1234', @p2, @p2, 1, 1, 1, 1, 1, 1, 1)", codigo, certificado, Path.Combine(Path.GetTempPath(), "envio" & BancoTeste.Catalogo))
+            TelasTeste.SemearEmpresa(codigo, String.Empty)
+            BancoTeste.Executar("UPDATE ParametrosNFSe SET Producao = 1, CertificadoBase64 = @p1, SenhaCertificado = '1234', DiretorioNotasPdf = @p2, PastaXMLs = @p2, EmailProcesso = 1, EmailAcao = 1, EmailPostoDadosGerais = 1, EmailEnviarXml = 1, WhatsAppProcesso = 1, WhatsAppPostoDadosGerais = 1, WhatsAppEnviarXml = 1 WHERE CodEmpresa = @p0", codigo, certificado, Path.Combine(Path.GetTempPath(), "envio" & BancoTeste.Catalogo))
             For Each whats In {0, 1}
                 BancoTeste.Executar("INSERT INTO ModeloEmailNFSe (CodEmpresa, CodModelo, Nome, Processo, Padrao, Assunto, MensagemEmail, IncluirAssinatura, Ativo, UsuarioCriacao, UsuarioAlteracao, DataHoraCriacao, DataHoraAlteracao, EnviaWhatsapp) VALUES (@p0, @p1, 'PADRAO', 0, 1, 'NFS-e emitida', '<p>Segue a <strong>nota</strong></p>', 0, 1, 'ENVIO', 'ENVIO', @p2, @p2, @p3)", codigo, whats + 1, Date.Now, whats)
             Next
         Next
-        ' The flags and numbers the configuration window saves, zero where these rows left them empty.
-        For Each coluna As DataRow In Funcoes.retornarResultadoSELECT("SELECT COLUMN_NAME FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = 'ParametrosNFSe' AND DATA_TYPE IN ('bit', 'int', 'numeric', 'decimal')")
-            BancoTeste.Executar($"UPDATE ParametrosNFSe SET [{coluna(0)}] = 0 WHERE [{coluna(0)}] IS NULL")
-        Next
         BancoTeste.Executar("INSERT INTO Senhas (Usuário, Email, EmailSmtp, PortaEmail, SSL, EmailAutenticado, EmailUsuário, EmailSenha) VALUES ('ENVIO', 'envio@empresa.test', '127.0.0.1', @p0, 2, 0, '', '')", PortaSmtp)
-        BancoTeste.Executar("INSERT INTO Clientes (CodCliente, Nome, Fantasia, Email, Celular) VALUES (5, 'CLIENTE UM', 'UM', 'cliente@um.test', '(11) 98888-7777')")
+        BancoTeste.Executar("INSERT INTO Clientes (CodCliente, Nome, Fantasia, Email, Celular) VALUES (7101, 'CLIENTE UM', 'UM', 'cliente@um.test', '(11) 98888-7777')")
         BancoTeste.Executar("INSERT INTO DadosEntidades (CodEntidade, Descreve) VALUES (252, @p0)", PastaWhats)
         _preparado = True
     End Sub
 
-    ''' <summary>An issued NFS-e of client 5: its RPS numero (series A, lot 3) and NFS-e numero + 100.</summary>
+    ''' <summary>An issued NFS-e of client 7101 (sheet 7100 + numero): its RPS numero (series A, lot 3) and NFS-e numero + 100.</summary>
     Private Shared Sub NovaNota(numero As Integer)
-        BancoTeste.Executar("INSERT INTO NotasFiscaisSaída (CodInterno, Empresa, Cliente, NúmeroNota, Série, Planílha, DataEmissão, ValorNF, ValorNota, Status) VALUES (@p0, @p1, 5, @p2, 'A', @p0, @p3, 100, 100, 'N')", numero, Empresa, CStr(numero), Date.Today)
+        BancoTeste.Executar("INSERT INTO NotasFiscaisSaída (CodInterno, Empresa, Cliente, NúmeroNota, Série, Planílha, DataEmissão, ValorNF, ValorNota, Status) VALUES (@p0, @p1, 7101, @p2, 'A', @p0, @p3, 100, 100, 'N')", 7100 + numero, Empresa, CStr(numero), Date.Today)
         BancoTeste.Executar("INSERT INTO RPS (CodEmpresa, NumeroRPS, SerieRPS, NumeroLote, NumeroNFSe, DataEmissaoNFSe, StatusRPS, RPSProducao, XmlNfse) VALUES (@p0, @p1, 'A', 3, @p2, @p3, 'N', 1, @p4)", Empresa, numero, numero + 100, Date.Today, $"<Nfse><Numero>{numero + 100}</Numero></Nfse>")
     End Sub
 
@@ -96,19 +92,6 @@ Public Class FrmEnvioMensagensTests
         Aguardar(frm.BwkFiltrarDocumentos)
     End Sub
 
-    ''' <summary>Runs acao on the dialog of type T once it is shown (inside the job's ShowDialog).</summary>
-    Private Shared Sub AoAbrir(Of T As Form)(acao As Action(Of T))
-        Dim relogio As New Windows.Forms.Timer With {.Interval = 50}
-        AddHandler relogio.Tick,
-            Sub()
-                Dim janela = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible)
-                If janela Is Nothing Then Return
-                relogio.Stop()
-                acao(janela)
-            End Sub
-        relogio.Start()
-    End Sub
-
     <Fact>
     Public Sub EnviarEmailChegaAoServidorComXmlEPdfEGravaHistorico()
         Preparar()
@@ -128,7 +111,7 @@ Public Class FrmEnvioMensagensTests
         Assert.Contains("filename=""XML110_CLIENTE UM.xml""", email)
         Assert.Contains("filename=""Nota110_CLIENTE UM.pdf""", email)
         Assert.True(CBool(BancoTeste.Executar("SELECT EmailEnviado FROM RPS WHERE CodEmpresa = @p0 AND NumeroRPS = 10", Empresa)))
-        Assert.True(CBool(BancoTeste.Executar("SELECT ProcessoFinalizado FROM HistoricoEmailNFSe WHERE NumeroNFSe = 110")))
+        Assert.True(CBool(BancoTeste.Executar("SELECT ProcessoFinalizado FROM HistoricoEmailNFSe WHERE CodEmpresa = 71 AND NumeroNFSe = 110")))
     End Sub
 
     <Fact>
@@ -144,11 +127,28 @@ Public Class FrmEnvioMensagensTests
                 Aguardar(frm.BwkEnviarEmails)
             End Sub)
         Assert.Empty(mensagens)
-        Dim codigo = CInt(BancoTeste.Executar("SELECT CodInterno FROM SMSControle WHERE CodCliente = 5 AND Celular = '11988887777' AND Whats = 1 AND Status = 'A' AND Mensagem = 'Segue a *nota*'"))
+        Dim codigo = CInt(BancoTeste.Executar("SELECT CodInterno FROM SMSControle WHERE CodCliente = 7101 AND Celular = '11988887777' AND Whats = 1 AND Status = 'A' AND Mensagem = 'Segue a *nota*'"))
         Dim arquivos = Directory.GetFiles(Path.Combine(PastaWhats, $"Whats{codigo:D10}")).Select(Function(x) Path.GetFileName(x))
         Assert.Contains(arquivos, Function(x) x.StartsWith("XML120") AndAlso x.EndsWith(".xml"))
         Assert.Contains(arquivos, Function(x) x.StartsWith("Nota120") AndAlso x.EndsWith(".pdf"))
-        Assert.True(CBool(BancoTeste.Executar("SELECT EnviaWhatsapp FROM HistoricoEmailNFSe WHERE NumeroNFSe = 120")))
+        Assert.True(CBool(BancoTeste.Executar("SELECT EnviaWhatsapp FROM HistoricoEmailNFSe WHERE CodEmpresa = 71 AND NumeroNFSe = 120")))
+    End Sub
+
+    <Fact>
+    Public Sub EspacoNaListaDoWhatsappDesmarcaEMarcaODocumento()
+        Preparar()
+        NovaNota(40)
+        Dim mensagens = NaJanela(
+            Sub(frm)
+                frm.TabControl.SelectedIndex = 1
+                Filtrar(frm, 140)
+                Dim espaco = Sub() GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm.DgvDadosWhats, {New KeyPressEventArgs(" "c)})
+                espaco()
+                Assert.Equal("0 - Documentos selecionados", frm.lbSelecionadosWhats.Text)
+                espaco()
+                Assert.Equal("1 - Documentos selecionados", frm.lbSelecionadosWhats.Text)
+            End Sub)
+        Assert.Empty(mensagens)
     End Sub
 
     <Theory>
@@ -182,7 +182,7 @@ Public Class FrmEnvioMensagensTests
         Assert.Equal(2, mensagens.Count)
         Assert.StartsWith("Nenhum resultado encontrado.", mensagens(1))
         Assert.True(CBool(BancoTeste.Executar("SELECT EmailEnviado FROM RPS WHERE CodEmpresa = @p0 AND NumeroRPS = 30", Empresa)))
-        Assert.Equal("O status deste email foi atualizado manualmente pelo usuário ENVIO", BancoTeste.Executar("SELECT Mensagem FROM HistoricoEmailNFSe WHERE NumeroNFSe = 130"))
+        Assert.Equal("O status deste email foi atualizado manualmente pelo usuário ENVIO", BancoTeste.Executar("SELECT Mensagem FROM HistoricoEmailNFSe WHERE CodEmpresa = 71 AND NumeroNFSe = 130"))
     End Sub
 
     <Fact>
@@ -190,7 +190,7 @@ Public Class FrmEnvioMensagensTests
         Preparar()
         Dim mensagens = NaJanela(
             Sub(frm)
-                AoAbrir(Of FrmCadModeloEmail)(Sub(dlg)
+                TelasTeste.AoAbrir(Of FrmCadModeloEmail)(Sub(dlg)
                                                   dlg.TxtNome.Text = "COBRANCA"
                                                   dlg.TxtAssunto.Text = "Boleto"
                                                   dlg.TxtMensagem.Text = "Segue o boleto"
@@ -199,7 +199,7 @@ Public Class FrmEnvioMensagensTests
                 frm.btnCadastrarModelo.PerformClick()
                 Assert.EndsWith("COBRANCA", frm.CboModelo.Text)
 
-                AoAbrir(Of FrmCadModeloEmail)(Sub(dlg)
+                TelasTeste.AoAbrir(Of FrmCadModeloEmail)(Sub(dlg)
                                                   dlg.TxtNome.Text = "COBRANCA MENSAL"
                                                   dlg.ChkAtivo.Checked = False
                                                   dlg.BtnGravar.PerformClick()
@@ -207,7 +207,7 @@ Public Class FrmEnvioMensagensTests
                 frm.btnEditarModelo.PerformClick()
                 Assert.DoesNotContain(frm.CboModelo.Items.Cast(Of KeyValuePair(Of Integer, String)), Function(x) x.Value.EndsWith("COBRANCA MENSAL"))
 
-                AoAbrir(Of FrmReativarModelos)(Sub(dlg)
+                TelasTeste.AoAbrir(Of FrmReativarModelos)(Sub(dlg)
                                                    dlg.lstModelos.SetItemChecked(0, True)
                                                    dlg.btnReativar.PerformClick()
                                                End Sub)

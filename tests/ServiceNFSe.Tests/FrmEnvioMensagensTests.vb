@@ -79,6 +79,11 @@ Public Class FrmEnvioMensagensTests
         Loop
     End Sub
 
+    ''' <summary>Raises a control's event as the user would (its protected On{evento}).</summary>
+    Private Shared Sub Disparar(controle As Control, evento As String, argumentos As EventArgs)
+        GetType(Control).GetMethod("On" & evento, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {argumentos.GetType()}, Nothing).Invoke(controle, {argumentos})
+    End Sub
+
     ''' <summary>Filters the open tab by NFS-e number (the default numbering option) and waits for the list.</summary>
     Private Shared Sub Filtrar(frm As FrmEnvioMensagens, numeroNfse As Integer)
         Dim email = frm.TabControl.SelectedIndex = 0
@@ -115,6 +120,39 @@ Public Class FrmEnvioMensagensTests
     End Sub
 
     <Fact>
+    Public Sub SalvarArquivosGuardaXmlEPdfSemEnviarEmail()
+        Preparar()
+        NovaNota(50)
+        Dim antes = If(Directory.Exists(PastaSmtp), Directory.GetFiles(PastaSmtp, "*.eml").Length, 0)
+        Dim mensagens = NaJanela(
+            Sub(frm)
+                frm.CboAcao.SelectedValue = CInt(Enumeradores.AcaoTelaEmail.SalvarArquivos)
+                Filtrar(frm, 150)
+                frm.BtnExecutar.PerformClick()
+                Aguardar(frm.BwkEnviarEmails)
+            End Sub)
+        Assert.Empty(mensagens)
+        Dim arquivos = Directory.GetFiles(Funcoes.vPastaNFSe).Select(Function(x) Path.GetFileName(x))
+        Assert.Contains("XML150_CLIENTE UM.xml", arquivos)
+        Assert.Contains("Nota150_CLIENTE UM.pdf", arquivos)
+        Assert.Equal(antes, If(Directory.Exists(PastaSmtp), Directory.GetFiles(PastaSmtp, "*.eml").Length, 0))
+        Assert.True(CBool(BancoTeste.Executar("SELECT ProcessoFinalizado FROM HistoricoEmailNFSe WHERE CodEmpresa = 71 AND NumeroNFSe = 150 AND Acao = 4")))
+    End Sub
+
+    <Fact>
+    Public Sub CodigoDoClienteBuscaOClienteEMostraSeuNome()
+        Preparar()
+        Dim mensagens = NaJanela(
+            Sub(frm)
+                TelasTeste.AoAbrir(Of FrmBusca)(Sub(dlg) dlg.btnSelecionar.PerformClick())
+                frm.TxtCodCliente.Text = "CLIENTE UM"
+                Disparar(frm.TxtCodCliente, "Leave", EventArgs.Empty)
+                Assert.Equal("7101 | CLIENTE UM", frm.TxtCodCliente.Text)
+            End Sub)
+        Assert.Empty(mensagens)
+    End Sub
+
+    <Fact>
     Public Sub EnviarPorWhatsappEnfileiraMensagemEArquivos()
         Preparar()
         NovaNota(20)
@@ -142,7 +180,7 @@ Public Class FrmEnvioMensagensTests
             Sub(frm)
                 frm.TabControl.SelectedIndex = 1
                 Filtrar(frm, 140)
-                Dim espaco = Sub() GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm.DgvDadosWhats, {New KeyPressEventArgs(" "c)})
+                Dim espaco = Sub() Disparar(frm.DgvDadosWhats, "KeyPress", New KeyPressEventArgs(" "c))
                 espaco()
                 Assert.Equal("0 - Documentos selecionados", frm.lbSelecionadosWhats.Text)
                 espaco()

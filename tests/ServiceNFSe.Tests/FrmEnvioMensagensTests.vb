@@ -81,7 +81,7 @@ Public Class FrmEnvioMensagensTests
 
     ''' <summary>Raises a control's event as the user would (its protected On{evento}).</summary>
     Private Shared Sub Disparar(controle As Control, evento As String, argumentos As EventArgs)
-        GetType(Control).GetMethod("On" & evento, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {argumentos.GetType()}, Nothing).Invoke(controle, {argumentos})
+        controle.GetType().GetMethod("On" & evento, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {argumentos.GetType()}, Nothing).Invoke(controle, {argumentos})
     End Sub
 
     ''' <summary>Filters the open tab by NFS-e number (the default numbering option) and waits for the list.</summary>
@@ -187,6 +187,21 @@ Public Class FrmEnvioMensagensTests
                 Assert.Equal("1 - Documentos selecionados", frm.lbSelecionadosWhats.Text)
             End Sub)
         Assert.Empty(mensagens)
+    End Sub
+
+    <Fact>
+    Public Sub DoisCliquesNoBoletoDoWhatsappMostramAMensagemLivre()
+        Preparar()
+        NovaNota(60)
+        BancoTeste.Executar("INSERT INTO BancosEmpresa (Empresa, CodBanco, FormaPagamento, MensagemLivre) VALUES (@p0, 1, 9, 'Nao receber apos o vencimento')", Empresa)
+        BancoTeste.Executar("INSERT INTO ContasReceber (CodInterno, Empresa, Planílha, FormaPagamento) VALUES (7160, @p0, 7160, 9)", Empresa)
+        Dim mensagens = NaJanela(
+            Sub(frm)
+                frm.TabControl.SelectedIndex = 1
+                Filtrar(frm, 160)
+                Disparar(frm.DgvDadosWhats, "CellContentDoubleClick", New DataGridViewCellEventArgs(frm.ImgBoletoEnviadoWhats.Index, 0))
+            End Sub)
+        Assert.Equal({"Nao receber apos o vencimento"}, mensagens)
     End Sub
 
     <Theory>

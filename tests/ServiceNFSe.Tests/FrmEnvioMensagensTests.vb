@@ -46,18 +46,26 @@ Public Class FrmEnvioMensagensTests
         BancoTeste.Executar("INSERT INTO RPS (CodEmpresa, NumeroRPS, SerieRPS, NumeroLote, NumeroNFSe, DataEmissaoNFSe, StatusRPS, RPSProducao, XmlNfse) VALUES (@p0, @p1, 'A', 3, @p2, @p3, 'N', 1, @p4)", Empresa, numero, numero + 100, Date.Today, $"<Nfse><Numero>{numero + 100}</Numero></Nfse>")
     End Sub
 
-    ''' <summary>Opens the window with the company FrmPrincipal leaves loaded, picks the company and runs the steps; returns the message boxes.</summary>
+    ''' <summary>
+    ''' Opens the window from the main window's menu as at the program's start (no company loaded yet), picks
+    ''' the company and runs the steps; returns the message boxes.
+    ''' </summary>
     Private Shared Function NaJanela(passos As Action(Of FrmEnvioMensagens), Optional empresaEscolhida As Integer = Empresa) As List(Of String)
         Return Janelas.Executar(
             Sub()
-                Funcoes.vCODEMPRESA = Empresa
-                Funcoes.dadosEmpresa = Models.Empresa.ListarDadosEmpresa(Empresa)
-                Funcoes.dadosConfigurador = Models.ConfiguracaoEmpresa.ListarDadosConfiguracao(Empresa)
+                Funcoes.vCODEMPRESA = 0
+                Funcoes.dadosEmpresa = Nothing
+                Funcoes.dadosConfigurador = Nothing
                 ReportesNestaThread()
-                Using frm As New FrmEnvioMensagens
-                    frm.Show()
+                Using mdi As New MDIPrincipal
+                    mdi.Show()
+                    CType(mdi.MenuPrincipal.Items.Cast(Of ToolStripItem)().First(Function(i) i.Text = "Envio de Mensagens"), ToolStripMenuItem).PerformClick()
+                    Dim frm = mdi.MdiChildren.OfType(Of FrmEnvioMensagens)().Single()
                     frm.CboEmpresas.SelectedIndex = frm.CboEmpresas.FindString(empresaEscolhida.ToString("0000"))
                     passos(frm)
+                    MDIPrincipal.FinalizarSistema = True
+                    mdi.Close()
+                    MDIPrincipal.FinalizarSistema = False
                 End Using
             End Sub, DialogResult.Yes)
     End Function

@@ -100,6 +100,7 @@ Partial Public Class FrmEnvioMensagens
     End Sub
 
     Private Sub LimparFiltros(processo As ProcessoEmailWhatsapp)
+        If dadosConfigurador Is Nothing Then Exit Sub
         If TabControl.SelectedIndex.Equals(0) Then
             ChkUsaEmailDadosGerais.Checked = dadosConfigurador.EmailPostoDadosGerais
             rdbData.Checked = True

@@ -35,7 +35,7 @@ Public Class FrmEnvioMensagensTests
             Next
         Next
         BancoTeste.Executar("INSERT INTO Senhas (Usuário, Email, EmailSmtp, PortaEmail, SSL, EmailAutenticado, EmailUsuário, EmailSenha) VALUES ('ENVIO', 'envio@empresa.test', '127.0.0.1', @p0, 2, 0, '', '')", PortaSmtp)
-        BancoTeste.Executar("INSERT INTO Clientes (CodCliente, Nome, Fantasia, Email, Celular) VALUES (7101, 'CLIENTE UM', 'UM', 'cliente@um.test', '(11) 98888-7777')")
+        BancoTeste.Executar("INSERT INTO Clientes (CodCliente, Nome, Fantasia, Email, Celular) VALUES (7101, 'CLIENTE ENVIO MENSAGENS', 'ENVIO', 'cliente@um.test', '(11) 98888-7777')")
         BancoTeste.Executar("INSERT INTO DadosEntidades (CodEntidade, Descreve) VALUES (252, @p0)", PastaWhats)
         _preparado = True
     End Sub
@@ -121,8 +121,8 @@ Public Class FrmEnvioMensagensTests
         Dim email = File.ReadAllText(Assert.Single(Directory.GetFiles(PastaSmtp, "*.eml").Except(antes)))
         Assert.Contains("X-Envelope-To: <cliente@um.test>", email)
         Assert.Contains("Subject: NFS-e emitida", email)
-        Assert.Contains("filename=""XML110_CLIENTE UM.xml""", email)
-        Assert.Contains("filename=""Nota110_CLIENTE UM.pdf""", email)
+        Assert.Contains("filename=""XML110_CLIENTE ENVIO MENSAGENS.xml""", email)
+        Assert.Contains("filename=""Nota110_CLIENTE ENVIO MENSAGENS.pdf""", email)
         Assert.True(CBool(BancoTeste.Executar("SELECT EmailEnviado FROM RPS WHERE CodEmpresa = @p0 AND NumeroRPS = 10", Empresa)))
         Assert.True(CBool(BancoTeste.Executar("SELECT ProcessoFinalizado FROM HistoricoEmailNFSe WHERE CodEmpresa = 71 AND NumeroNFSe = 110")))
     End Sub
@@ -141,8 +141,8 @@ Public Class FrmEnvioMensagensTests
             End Sub)
         Assert.Empty(mensagens)
         Dim arquivos = Directory.GetFiles(Funcoes.vPastaNFSe).Select(Function(x) Path.GetFileName(x))
-        Assert.Contains("XML150_CLIENTE UM.xml", arquivos)
-        Assert.Contains("Nota150_CLIENTE UM.pdf", arquivos)
+        Assert.Contains("XML150_CLIENTE ENVIO MENSAGENS.xml", arquivos)
+        Assert.Contains("Nota150_CLIENTE ENVIO MENSAGENS.pdf", arquivos)
         Assert.Equal(antes, If(Directory.Exists(PastaSmtp), Directory.GetFiles(PastaSmtp, "*.eml").Length, 0))
         Assert.True(CBool(BancoTeste.Executar("SELECT ProcessoFinalizado FROM HistoricoEmailNFSe WHERE CodEmpresa = 71 AND NumeroNFSe = 150 AND Acao = 4")))
     End Sub
@@ -153,9 +153,9 @@ Public Class FrmEnvioMensagensTests
         Dim mensagens = NaJanela(
             Sub(frm)
                 TelasTeste.AoAbrir(Of FrmBusca)(Sub(dlg) dlg.btnSelecionar.PerformClick())
-                frm.TxtCodCliente.Text = "CLIENTE UM"
+                frm.TxtCodCliente.Text = "ENVIO MENSAGENS"
                 Disparar(frm.TxtCodCliente, "Leave", EventArgs.Empty)
-                Assert.Equal("7101 | CLIENTE UM", frm.TxtCodCliente.Text)
+                Assert.Equal("7101 | CLIENTE ENVIO MENSAGENS", frm.TxtCodCliente.Text)
             End Sub)
         Assert.Empty(mensagens)
     End Sub

@@ -252,31 +252,31 @@ Public Class FrmEnvioMensagensTests
         Dim mensagens = NaJanela(
             Sub(frm)
                 TelasTeste.AoAbrir(Of FrmCadModeloEmail)(Sub(dlg)
-                                                  dlg.TxtNome.Text = "COBRANCA"
-                                                  dlg.TxtAssunto.Text = "Boleto"
-                                                  dlg.TxtMensagem.Text = "Segue o boleto"
-                                                  dlg.BtnGravar.PerformClick()
-                                              End Sub)
+                    dlg.TxtNome.Text = "COBRANCA"
+                    dlg.TxtAssunto.Text = "Boleto"
+                    dlg.TxtMensagem.Text = "Segue o boleto"
+                    dlg.BtnGravar.PerformClick()
+                End Sub)
                 frm.btnCadastrarModelo.PerformClick()
                 Assert.EndsWith("COBRANCA", frm.CboModelo.Text)
 
                 TelasTeste.AoAbrir(Of FrmCadModeloEmail)(Sub(dlg)
-                                                  dlg.TxtNome.Text = "COBRANCA MENSAL"
-                                                  dlg.ChkAtivo.Checked = False
-                                                  dlg.BtnGravar.PerformClick()
-                                              End Sub)
+                    dlg.TxtNome.Text = "COBRANCA MENSAL"
+                    dlg.ChkAtivo.Checked = False
+                    dlg.BtnGravar.PerformClick()
+                End Sub)
                 frm.btnEditarModelo.PerformClick()
                 Assert.DoesNotContain(frm.CboModelo.Items.Cast(Of KeyValuePair(Of Integer, String)), Function(x) x.Value.EndsWith("COBRANCA MENSAL"))
 
                 TelasTeste.AoAbrir(Of FrmReativarModelos)(Sub(dlg)
-                                                   dlg.lstModelos.SetItemChecked(0, True)
-                                                   dlg.btnReativar.PerformClick()
-                                               End Sub)
+                    dlg.lstModelos.SetItemChecked(0, True)
+                    dlg.btnReativar.PerformClick()
+                End Sub)
                 frm.btnAtivarModelo.PerformClick()
                 Assert.Contains(frm.CboModelo.Items.Cast(Of KeyValuePair(Of Integer, String)), Function(x) x.Value.EndsWith("COBRANCA MENSAL"))
             End Sub)
         Assert.Empty(mensagens)
-        Assert.Equal("Segue o boleto", BancoTeste.Executar("SELECT MensagemEmail FROM ModeloEmailNFSe WHERE Nome = 'COBRANCA MENSAL' AND Ativo = 1 AND EnviaWhatsapp = 0"))
+        Assert.Equal("Segue o boleto", BancoTeste.Executar("SELECT MensagemEmail FROM ModeloEmailNFSe WHERE CodEmpresa = 71 AND Nome = 'COBRANCA MENSAL' AND Ativo = 1 AND EnviaWhatsapp = 0"))
     End Sub
 
 End Class

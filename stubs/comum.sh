@@ -1,13 +1,14 @@
 # Shared by the stand-ins' scripts (not part of the product); sourced, not run.
 
-# certificado DIR NAME CN SAN CA_NAME: in DIR a test CA named CA_NAME (made once) and a server
+# certificado DIR NAME CN SAN CA_NAME: in DIR a test CA named CA_NAME and a random suffix (made once;
+# an own name each, so Mono, which looks an issuer up by name, never takes an older CA) and a server
 # certificate NAME.crt/NAME.key for CN with the subjectAltName SAN, signed by it (made once); the
 # machine's store and Mono's own (cert-sync) trust the CA. Run as root.
 certificado() {
   local dir="$1" nome="$2" cn="$3" san="$4" ca="$5"
   mkdir -p "$dir"
   if [ ! -s "$dir/ca.crt" ] || [ ! -s "$dir/ca.key" ]; then
-    openssl req -x509 -newkey rsa:2048 -nodes -sha256 -days 3650 -subj "/CN=$ca" \
+    openssl req -x509 -newkey rsa:2048 -nodes -sha256 -days 3650 -subj "/CN=$ca $(openssl rand -hex 4)" \
       -addext "basicConstraints=critical,CA:TRUE" -addext "keyUsage=critical,keyCertSign,cRLSign" \
       -keyout "$dir/ca.key" -out "$dir/ca.crt" 2>/dev/null
     rm -f "$dir/$nome.crt"

@@ -1,0 +1,230 @@
+Imports System.Reflection
+Imports ServiceNFSe.Forms
+Imports ServiceNFSe.Models
+Imports ServiceNFSe.Util
+Imports ServiceNFSe.Util.Enumeradores
+
+''' <summary>
+''' The jobs of the NFS-e window (issue 11), each through the window's own controls: the window is
+''' opened, the state that choosing the company leaves is set up behind the licence check (the
+''' company picked in the list with the selection handler held off, then the globals and the steps
+''' that handler runs after the check), the operation picked, the filter filled and the job's
+''' control clicked, against the SQL Server stand-in and the city-hall stand-in on PREF_PORT.
+''' </summary>
+Public Class FrmPrincipalTests
+
+    Private Shared ReadOnly Prefeitura As String = "http://127.0.0.1:" & If(Environment.GetEnvironmentVariable("PREF_PORT"), "8085")
+    Private Shared _codigo As Integer = 600
+
+    ''' <summary>A CNPJ with valid check digits, new on each run (the stand-in keeps lots per CNPJ).</summary>
+    Private Shared Function NovoCnpj() As String
+        Dim cnpj = ((Date.Now.Ticks \ 10 + _codigo) Mod 100000000).ToString("00000000") & "0001"
+        For Each pesos In {"543298765432", "6543298765432"}
+            Dim soma = Enumerable.Range(0, pesos.Length).Sum(Function(i) Val(cnpj(i)) * Val(pesos(i)))
+            cnpj &= If(soma Mod 11 < 2, 0, 11 - soma Mod 11).ToString
+        Next
+        Return cnpj
+    End Function
+
+    ''' <summary>A new company of the provider with a customer and its NFS-e parameters; returns its code.</summary>
+    Private Shared Function NovaEmpresa(prestadora As Prestadora, Optional url As String = "/abrasf", Optional cnpj As String = Nothing,
+                                        Optional cidade As String = "RIO BRANCO", Optional uf As String = "AC", Optional ibge As String = "1200401") As Integer
+        BancoTeste.Preparar()
+        _codigo += 1
+        Dim cod = _codigo
+        BancoTeste.Executar("INSERT INTO Empresas (CodEmpresa, Unidade, CGC, RazãoSocial, Fantasia, InscriçãoMunicipal, Município, Uf, CEP, Endereço, Bairro, CNAE, Telefone, Email, SimplesFederal, Simples, LucroRealCumulativo, TipoLucro) " &
+                            "VALUES (@p0, @p0, @p1, 'PRESTADORA TESTE LTDA', 'PRESTADORA', '12345', @p2, @p3, '69900000', 'RUA UM', 'CENTRO', '6201501', '6832230000', 'p@teste.com', 0, 0, 0, '0')", cod, If(cnpj, NovoCnpj()), cidade, uf)
+        If CInt(BancoTeste.Executar("SELECT COUNT(*) FROM MunicípiosIBGE WHERE Uf = @p0 AND Munic = @p1", ibge.Substring(0, 2), ibge.Substring(2))) = 0 Then
+            BancoTeste.Executar("INSERT INTO MunicípiosIBGE (Uf, Munic, NomeMunic) VALUES (@p0, @p1, @p2)", ibge.Substring(0, 2), ibge.Substring(2), cidade)
+        End If
+        BancoTeste.Executar("INSERT INTO Clientes (CodCliente, Nome, Fantasia, CGCCPF, Endereço, NumCasa, Bairro, Cidade, Estado, CEP, Email, TpISS, CodOcupação) " &
+                            "VALUES (@p0, 'TOMADOR TESTE SA', 'TOMADOR', '11444777000161', 'AV BRASIL', '100', 'BOSQUE', @p1, @p2, '69900100', 't@teste.com', '1', '1')", cod, cidade, uf)
+        BancoTeste.Executar("INSERT INTO ParametrosNFSe (CodEmpresa, Prestadora, URLWebService, Producao, MaxQtdRPSLote, SerieRPS, TipoRPS, NaturezaOperacao, RegimeTributacao, CodItemListaServico, PastaXMLs, UsaCertificado, ConciliaLote, NaoUtilizaMensagemLivrePadrao, FormaEnvioNumeroEndereco, FormaEnvioRelatorioGR, NomenclaturaDosArquivos, URLAutenticidade) " &
+                            "VALUES (@p0, @p1, @p2, 0, 50, '1', '1', '1', '0', '0107', @p3, 0, 0, 0, 3, 0, 2, 'http://autenticidade/{NFSE}/{CV}')",
+                            cod, prestadora.ToString, If(url.StartsWith("/"), Prefeitura & url, url), Path.Combine(Path.GetTempPath(), "frm" & BancoTeste.Catalogo))
+        BancoTeste.Executar("INSERT INTO DadosEntidades (CodEntidade, Unidade, Codigo) VALUES (160, @p0, 'False')", cod)
+        BancoTeste.Executar("INSERT INTO DadosEntidades (CodEntidade, Codigo, Descreve) VALUES (227, @p0, '')", cod)
+        BancoTeste.Executar("INSERT INTO CodigosTributacaoNFSe (ItemListaServico, Cnae, CodigoTributacaoMunicipio, CodEmpresa) VALUES ('0107', '6201501', '010701', @p0)", cod)
+        Return cod
+    End Function
+
+    Private Shared Sub InserirNota(cod As Integer, numero As Integer, Optional plaSubstituida As Object = Nothing)
+        BancoTeste.Executar("INSERT INTO NotasFiscaisSaída (Empresa, Cliente, NúmeroNota, Série, Planílha, PlaSubstituída, DataEmissão, DataMovimento, ValorNF, ValorNota, BaseISS, ISS, VISS, Status, CodTipoServiço, Operação, TextoNF1, DISS, DPIS, DCOFINS, DCSLL, DINSS, DIRPF) " &
+                            "VALUES (@p0, @p0, @p1, '1', @p1, @p2, @p3, @p3, 150, 150, 150, 5, 7.5, 'A', '0107', 'NF', 'SERVICO DE PROGRAMACAO', 0, 0, 0, 0, 0, 0)", cod, numero.ToString, plaSubstituida, Date.Today)
+    End Sub
+
+    ''' <summary>
+    ''' Opens the window on the company as choosing it leaves the window once the licence check has
+    ''' passed: the company picked with cbxEmpresas' handler held off (the check is not run, nor
+    ''' passed), then what cbxEmpresas_SelectedValueChanged sets after it.
+    ''' </summary>
+    Private Shared Function Abrir(cod As Integer) As FrmPrincipal
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("pt-BR")
+        BancoDeDados.AtualizarMySettings(BancoTeste.ConfigTeste())
+        Dim janela As New FrmPrincipal
+        janela.Show()
+        Dim selecao = DirectCast([Delegate].CreateDelegate(GetType(EventHandler), janela, Metodo("cbxEmpresas_SelectedValueChanged")), EventHandler)
+        RemoveHandler janela.cbxEmpresas.SelectedValueChanged, selecao
+        janela.cbxEmpresas.SelectedIndex = janela.cbxEmpresas.FindString(cod.ToString("0000"))
+        AddHandler janela.cbxEmpresas.SelectedValueChanged, selecao
+        vCODEMPRESA = cod
+        vPrestadora = RetornarPrestadora(cod)
+        dadosEmpresa = Empresa.ListarDadosEmpresa(cod)
+        dadosConfigurador = ConfiguracaoEmpresa.ListarDadosConfiguracao(cod)
+        Assert.True(VerificaPaths(dadosEmpresa))
+        vSERIE = dadosConfigurador.SerieRps
+        vMAXQtdRPSLote = 50
+        janela.CarregarComboBox(janela.cbxServicos)
+        vUsaCertificado = dadosConfigurador.UsaCertificado
+        vAssinarXmlConsulta = dadosConfigurador.AssinarXmlConsulta
+        vAssinarXmlCancelamento = dadosConfigurador.AssinarXmlCancelamento
+        Metodo("PrepararFormularioPorPrestadora").Invoke(janela, Nothing)
+        Integracoes.PadraoNFSeNacional._utilizouConsultaMei = False
+        janela.gbxGerarLote.Enabled = True
+        Return janela
+    End Function
+
+    Private Shared Function Metodo(nome As String) As MethodInfo
+        Return GetType(FrmPrincipal).GetMethod(nome, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance)
+    End Function
+
+    ''' <summary>Picks the operation and searches by RPS (or lot) number, as the user does with btnPesquisar.</summary>
+    Private Shared Sub Pesquisar(janela As FrmPrincipal, operacao As String, inicial As Integer, final As Integer, Optional porLote As Boolean = False)
+        With janela
+            .cbxServicos.SelectedIndex = .cbxServicos.FindStringExact(operacao)
+            Assert.Equal(operacao, .cbxServicos.Text)
+            If porLote Then .rdbPorLoteRPS.Checked = True Else .rdbPorRPS.Checked = True
+            .txtNotaInicial.Text = inicial.ToString
+            .txtNotaFinal.Text = final.ToString
+            .txtSerie.Text = "1"
+            .btnPesquisar.PerformClick()
+        End With
+    End Sub
+
+    Private Shared Function Rps(cod As Integer, numero As Integer, campo As String) As String
+        Return Convert.ToString(BancoTeste.Executar($"SELECT {campo} FROM RPS WHERE CodEmpresa = @p0 AND NumeroRps = @p1", cod, numero))
+    End Function
+
+    Private Shared Function Grade(janela As FrmPrincipal) As String
+        Dim tabela = DirectCast(janela.gridResposta.DataSource, DataView).ToTable()
+        Return String.Join(" | ", tabela.Rows.Cast(Of DataRow).SelectMany(Function(r) r.ItemArray.Select(Function(v) Convert.ToString(v))))
+    End Function
+
+    ''' <summary>Answers each dialog of type T the window opens (on the window's thread) with the given steps.</summary>
+    Private Shared Sub Responder(Of T As Form)(resposta As Action(Of T))
+        Dim relogio As New Windows.Forms.Timer With {.Interval = 100}
+        AddHandler relogio.Tick, Sub()
+                                     For Each dialogo In Application.OpenForms.OfType(Of T)().Where(Function(f) f.Visible).ToList()
+                                         resposta(dialogo)
+                                     Next
+                                 End Sub
+        relogio.Start()
+    End Sub
+
+    Private Shared Sub Selecionar(janela As FrmPrincipal, Optional linha As Integer = 0)
+        janela.listaDados.SelectedItems.Clear()
+        janela.listaDados.Items(linha).Selected = True
+    End Sub
+
+    ''' <summary>Pesquisar lists the RPS not yet sent in the range and enables Gerar Lote; each empty field stops it with the window's message.</summary>
+    <Theory>
+    <InlineData("", "")>
+    <InlineData("txtNotaInicial", "Informe o Número Inicial!")>
+    <InlineData("txtSerie", "Informe a Série!      ")>
+    Public Sub PesquisarListaOsRpsOuCobraOCampoVazio(campo As String, mensagem As String)
+        Dim cod = NovaEmpresa(Prestadora.RIO_BRANCO)
+        InserirNota(cod, 101)
+        InserirNota(cod, 102)
+        InserirNota(cod, 103)
+        Dim janela As FrmPrincipal = Nothing
+        Dim mensagens = Janelas.Executar(
+            Sub()
+                janela = Abrir(cod)
+                janela.cbxServicos.SelectedIndex = janela.cbxServicos.FindStringExact("Enviar Lote Rps")
+                janela.rdbPorRPS.Checked = True
+                janela.txtNotaInicial.Text = "101"
+                janela.txtNotaFinal.Text = "102"
+                janela.txtSerie.Text = "1"
+                If campo.StartsWith("txt") Then janela.Controls.Find(campo, True).Single().Text = ""
+                janela.btnPesquisar.PerformClick()
+                janela.Close()
+            End Sub)
+        If campo = "" Then
+            Assert.Empty(mensagens)
+            Assert.Equal({"101", "102"}, janela.listaDados.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text))
+            Assert.True(janela.btnGerarLote.Enabled)
+            Assert.Equal("2 RPS's listados.", janela.lbRegistros.Text)
+        Else
+            Assert.Equal(mensagem, Assert.Single(mensagens))
+            Assert.Empty(janela.listaDados.Items)
+            Assert.False(janela.btnGerarLote.Enabled)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' ABRASF (RIO_BRANCO) end to end through the window: Gerar Lote sends the listed RPS, then Consultar
+    ''' (lot, NFS-e by RPS, NFS-e by period), Cancelar NFS-e with the reason dialog answered, and
+    ''' Gerar Lote on "Substituir NFS-e" for the note that replaces a cancelled one.
+    ''' </summary>
+    <Fact>
+    Public Sub AbrasfEnviaConsultaCancelaESubstituiPelaJanela()
+        Dim cod = NovaEmpresa(Prestadora.RIO_BRANCO)
+        InserirNota(cod, 201)
+        InserirNota(cod, 202)
+        Dim grades As New Dictionary(Of String, String)
+        Dim mensagens = Janelas.Executar(
+            Sub()
+                Responder(Of FrmMotivoCancela)(Sub(f)
+                                                   f.cbxMotivo.SelectedIndex = 0
+                                                   f.btnConfirmar.PerformClick()
+                                               End Sub)
+                Dim janela = Abrir(cod)
+                Pesquisar(janela, "Enviar Lote Rps", 201, 202)
+                janela.btnGerarLote.PerformClick()
+                grades("envio") = Grade(janela)
+                Dim lote = CInt(Rps(cod, 201, "NumeroLote"))
+
+                Pesquisar(janela, "Consultar Lote Rps", lote, lote, porLote:=True)
+                Selecionar(janela)
+                janela.btnTransmitir.PerformClick()
+                grades("lote") = Grade(janela)
+
+                Pesquisar(janela, "Consultar NFS-e por Rps", 202, 202)
+                Selecionar(janela)
+                janela.btnTransmitir.PerformClick()
+                grades("rps") = Grade(janela)
+
+                Pesquisar(janela, "Consultar NFS-e", 201, 202)
+                Selecionar(janela)
+                janela.btnTransmitir.PerformClick()
+                grades("periodo") = Grade(janela)
+
+                Pesquisar(janela, "Cancelar NFS-e", 201, 201)
+                Selecionar(janela)
+                janela.btnCancelarNF.PerformClick()
+                grades("cancelamento") = Grade(janela)
+
+                ' The ERP cancelled note 202 and made 203 to replace it.
+                BancoTeste.Executar("UPDATE NotasFiscaisSaída SET Status = 'C' WHERE Empresa = @p0 AND NúmeroNota = '202'", cod)
+                InserirNota(cod, 203, 202)
+                Pesquisar(janela, "Substituir NFS-e", 203, 203)
+                Selecionar(janela)
+                janela.btnGerarLote.PerformClick()
+                grades("substituicao") = Grade(janela)
+                janela.Close()
+            End Sub, DialogResult.Yes)
+
+        Assert.True(mensagens.All(Function(m) m.Contains("Confirma")), String.Join(vbLf, mensagens))
+        Dim nfse1 = Rps(cod, 201, "NumeroNfse"), nfse2 = Rps(cod, 202, "NumeroNfse"), nfse3 = Rps(cod, 203, "NumeroNfse")
+        Assert.NotEqual("", nfse1)
+        Assert.NotEqual("", nfse2)
+        Assert.Contains(nfse1, grades("envio"))
+        Assert.Contains(nfse2, grades("lote"))
+        Assert.Contains(nfse2, grades("rps"))
+        Assert.Contains(nfse1, grades("periodo"))
+        Assert.Equal("C", Rps(cod, 201, "StatusRps"))
+        Assert.NotEqual("", nfse3)
+        Assert.Equal(nfse3, Rps(cod, 202, "NFSeSubstituta"))
+    End Sub
+
+End Class

@@ -106,8 +106,8 @@ Public Class FrmPrincipalTests
     End Function
 
     Private Shared Function Grade(janela As FrmPrincipal) As String
-        Dim tabela = DirectCast(janela.gridResposta.DataSource, DataView).ToTable()
-        Return String.Join(" | ", tabela.Rows.Cast(Of DataRow).SelectMany(Function(r) r.ItemArray.Select(Function(v) Convert.ToString(v))))
+        Dim tabela = If(TryCast(janela.gridResposta.DataSource, DataView)?.ToTable(), New DataTable)
+        Return janela.lbMensagem.Text & ": " & String.Join(" | ", tabela.Rows.Cast(Of DataRow).SelectMany(Function(r) r.ItemArray.Select(Function(v) Convert.ToString(v))))
     End Function
 
     ''' <summary>Answers each dialog of type T the window opens (on the window's thread) with the given steps.</summary>
@@ -119,6 +119,13 @@ Public Class FrmPrincipalTests
                                      Next
                                  End Sub
         relogio.Start()
+    End Sub
+
+    ''' <summary>The reason dialog answered as a user does: code 1 picked, its description typed.</summary>
+    Private Shared Sub MotivoErroNaEmissao(dialogo As FrmMotivoCancela)
+        dialogo.cbxMotivo.SelectedIndex = 0
+        dialogo.txtDescricao.Text = "Erro na emissão da nota"
+        dialogo.btnConfirmar.PerformClick()
     End Sub
 
     Private Shared Sub Selecionar(janela As FrmPrincipal, Optional linha As Integer = 0)
@@ -174,10 +181,7 @@ Public Class FrmPrincipalTests
         Dim grades As New Dictionary(Of String, String)
         Dim mensagens = Janelas.Executar(
             Sub()
-                Responder(Of FrmMotivoCancela)(Sub(f)
-                                                   f.cbxMotivo.SelectedIndex = 0
-                                                   f.btnConfirmar.PerformClick()
-                                               End Sub)
+                Responder(Of FrmMotivoCancela)(AddressOf MotivoErroNaEmissao)
                 Dim janela = Abrir(cod)
                 Pesquisar(janela, "Enviar Lote Rps", 201, 202)
                 janela.btnGerarLote.PerformClick()
@@ -225,6 +229,57 @@ Public Class FrmPrincipalTests
         Assert.Equal("C", Rps(cod, 201, "StatusRps"))
         Assert.NotEqual("", nfse3)
         Assert.Equal(nfse3, Rps(cod, 202, "NFSeSubstituta"))
+    End Sub
+
+    ''' <summary>A throwaway self-signed PFX (openssl, in a form Mono reads), as the company stores it (Base64).</summary>
+    Private Shared Function CertificadoBase64() As String
+        Dim pasta = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "cert" & Guid.NewGuid().ToString("N"))).FullName
+        For Each argumentos In {"req -x509 -newkey rsa:2048 -nodes -keyout k.pem -out c.pem -days 30 -subj /CN=PrestadoraTeste",
+                                "pkcs12 -export -certpbe PBE-SHA1-3DES -keypbe PBE-SHA1-3DES -macalg sha1 -in c.pem -inkey k.pem -out c.pfx -passout pass:x"}
+            Using processo = Process.Start(New ProcessStartInfo("openssl", argumentos) With {.WorkingDirectory = pasta, .UseShellExecute = False, .RedirectStandardError = True})
+                processo.StandardError.ReadToEnd()
+                processo.WaitForExit()
+            End Using
+        Next
+        Return Convert.ToBase64String(File.ReadAllBytes(Path.Combine(pasta, "c.pfx")))
+    End Function
+
+    ''' <summary>
+    ''' National standard through the window, with the company's stored certificate: Gerar Lote emits
+    ''' the DPS, Consultar NFS-e reads it back by its access key, Cancelar NFS-e cancels it.
+    ''' </summary>
+    <Fact>
+    Public Sub NacionalEmiteConsultaECancelaPelaJanela()
+        Dim cod = NovaEmpresa(Prestadora.PADRAO_NFSE_NACIONAL, "/SefinNacional", cidade:="PORTO VELHO", uf:="RO", ibge:="1100205")
+        BancoTeste.Executar("UPDATE ParametrosNFSe SET UsaCertificado = 1, AssinarXmlConsulta = 1, AssinarXmlCancelamento = 1, CertificadoBase64 = @p1, SenhaCertificado = 'x' WHERE CodEmpresa = @p0", cod, CertificadoBase64())
+        InserirNota(cod, 301)
+        Dim grades As New Dictionary(Of String, String)
+        Dim mensagens = Janelas.Executar(
+            Sub()
+                Responder(Of FrmMotivoCancela)(AddressOf MotivoErroNaEmissao)
+                Dim janela = Abrir(cod)
+                Pesquisar(janela, "Enviar Lote Rps", 301, 301)
+                janela.btnGerarLote.PerformClick()
+                grades("envio") = Grade(janela)
+
+                Pesquisar(janela, "Consultar NFS-e", 301, 301)
+                Selecionar(janela)
+                janela.btnTransmitir.PerformClick()
+                grades("consulta") = Grade(janela)
+
+                Pesquisar(janela, "Cancelar NFS-e", 301, 301)
+                Selecionar(janela)
+                janela.btnCancelarNF.PerformClick()
+                grades("cancelamento") = Grade(janela) & " / " & janela.lbMensagem.Text
+                janela.Close()
+            End Sub, DialogResult.Yes)
+
+        Assert.True(mensagens.All(Function(m) m.Contains("Confirma")), String.Join(vbLf, mensagens))
+        Dim nfse = Rps(cod, 301, "NumeroNfse")
+        Assert.NotEqual("", nfse)
+        Assert.Contains(nfse, grades("envio"))
+        Assert.Contains(nfse, grades("consulta"))
+        Assert.Equal("C", Rps(cod, 301, "StatusRps"))
     End Sub
 
 End Class

@@ -591,7 +591,7 @@ Partial Class FrmPrincipal
                             Case Enumeradores.Prestadora.GESTAO_ISS
                                 Str = Integracoes.GestaoIss.CancelarNfse(vNumeroNF, vCODEMPRESA, vMotivoCancelamentoNfse)
                             Case Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL
-                                Str = Integracoes.PadraoNFSeNacional.CancelarNfse(vNumeroNF, vMotivoCancelamentoNfse, descricaoDoMotivoCancelamento, cnpjPrestadora)
+                                Str = Integracoes.PadraoNFSeNacional.CancelarNfse(vNumeroNF, vMotivoCancelamentoNfse, descricaoDoMotivoCancelamento, listaDados.SelectedItems(0).SubItems(10).Text)
                             Case Enumeradores.Prestadora.UDIGITAL
                                 Str = Integracoes.Udigital.CancelarNfse(vCODEMPRESA, vNumeroNF, vMotivoCancelamentoNfse)
                             Case Enumeradores.Prestadora.TCHE_INFORMATICA
@@ -804,7 +804,7 @@ Partial Class FrmPrincipal
                             Case Enumeradores.Prestadora.BAUHAUS
                                 retorno = Integracoes.Bauhaus.TransmitirServicos(vSÉrieNFSeCanc, caminho, certificado, VMES, vSerieNfse)
                             Case Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL
-                                retorno = Integracoes.PadraoNFSeNacional.TransmitirServicos(Enumeradores.Servicos.CancelarNfse, caminho, certificado, cnpjPrestadora)
+                                retorno = Integracoes.PadraoNFSeNacional.TransmitirServicos(Enumeradores.Servicos.CancelarNfse, caminho, certificado, listaDados.SelectedItems(0).SubItems(10).Text)
                             Case Enumeradores.Prestadora.SIG_ISS_WEB_WS
                                 retorno = Integracoes.SigIssWebWs.TransmitirServicos(Enumeradores.Servicos.CancelarNfse, caminho)
                             Case Enumeradores.Prestadora.CENTI

@@ -510,7 +510,7 @@ Partial Public Class FrmPrincipal
                        vPrestadora = Enumeradores.Prestadora.IPM_SISTEMAS_ABRASF OrElse vPrestadora = Enumeradores.Prestadora.FISCO OrElse vPrestadora = Enumeradores.Prestadora.EL_NFSE OrElse
                        vPrestadora = Enumeradores.Prestadora.E_NOTAFISCAL_WS OrElse vPrestadora = Enumeradores.Prestadora.LIBRE OrElse vPrestadora = Enumeradores.Prestadora.GESTAO_ISS OrElse
                        vPrestadora = Enumeradores.Prestadora.SIG_ISS_WEB_WS OrElse vPrestadora = Enumeradores.Prestadora.PRIMAX OrElse vPrestadora = Enumeradores.Prestadora.UDIGITAL OrElse
-                       vPrestadora = Enumeradores.Prestadora.TCHE_INFORMATICA OrElse vPrestadora = Enumeradores.Prestadora.GISSONLINE Then
+                       vPrestadora = Enumeradores.Prestadora.TCHE_INFORMATICA OrElse vPrestadora = Enumeradores.Prestadora.GISSONLINE OrElse vPrestadora = Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL Then
                     ' Main path for providers with a web service. For each batch: list the notes,
                     ' build the provider's file, sign it when a certificate is used, save it,
                     ' validate it against the XSD, send it and read the reply. Where the provider
@@ -874,6 +874,8 @@ Partial Public Class FrmPrincipal
                                 vArquivoGerado = Integracoes.TcheInformatica.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.GISSONLINE
                                 vArquivoGerado = Integracoes.GissOnline.GerarXml(NotasComErro)
+                            Case Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL
+                                If VerificarCertificado(objCertificado, btnGerarLote) Then vArquivoGerado = Integracoes.PadraoNFSeNacional.GerarXml(NotasComErro, objCertificado, chkInformarAliquotaISS.Checked)
                         End Select
 
                         ' For municipalities reported by MunicipiosAjustadosBucket, the generated
@@ -914,7 +916,7 @@ Partial Public Class FrmPrincipal
                             ' signing, even when a certificate is in use. All other providers have
                             ' existing signatures removed first and are then signed, with the note
                             ' count passed to Assinar.
-                            If vPrestadora = Enumeradores.Prestadora.WEBISS_WS And Not WebIssWs.UtilizaLayoutV202() Then
+                            If vPrestadora = Enumeradores.Prestadora.WEBISS_WS And Not WebIssWs.UtilizaLayoutV202() OrElse vPrestadora = Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL Then
                                 vXmlDoc.Load(vArquivoGerado)
                                 vXMLInicial = vXmlDoc.OuterXml
                             Else
@@ -1270,6 +1272,8 @@ Partial Public Class FrmPrincipal
                                 vTransmitirServico = Integracoes.TcheInformatica.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsSincrono, CaminhoXMLenvio, objCertificado)
                             Case Enumeradores.Prestadora.GISSONLINE
                                 vTransmitirServico = Integracoes.GissOnline.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, CaminhoXMLenvio, objCertificado)
+                            Case Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL
+                                vTransmitirServico = Integracoes.PadraoNFSeNacional.TransmitirServicos(Enumeradores.Servicos.GerarNfse, CaminhoXMLenvio, objCertificado)
                         End Select
                         ' EL_ISSONLINE is left out of this check because the transmit Select above
                         ' has no Case for it, so vTransmitirServico is still False at this point.
@@ -1527,6 +1531,8 @@ Partial Public Class FrmPrincipal
                                 dtRetorno = Integracoes.TcheInformatica.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, "", "", "", "")
                             Case Enumeradores.Prestadora.GISSONLINE
                                 dtRetorno = Integracoes.GissOnline.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, PATHTEMP_Resposta, "", "", "", "")
+                            Case Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL
+                                dtRetorno = Integracoes.PadraoNFSeNacional.ProcessarRespostas(Enumeradores.Servicos.GerarNfse, vCaminhoXMLResposta)
                         End Select
 
                         ' For EL_ISSONLINE and GOVERNA any reply row counts as a result, and the
@@ -1737,7 +1743,8 @@ Fallback_0:
                                     Enumeradores.Prestadora.ISSNET,
                                     Enumeradores.Prestadora.COPLAN_V203,
                                     Enumeradores.Prestadora.UDIGITAL,
-                                    Enumeradores.Prestadora.TCHE_INFORMATICA
+                                    Enumeradores.Prestadora.TCHE_INFORMATICA,
+                                    Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL
                                 }).Contains(vPrestadora) OrElse
                             vPrestadora.Equals(Enumeradores.Prestadora.AGILI) AndAlso Integracoes.Agili.UtilizaLayoutV100 AndAlso vPrestadora.Equals(Enumeradores.Prestadora.RLZ_INFORMATICA) AndAlso dadosEmpresa.Cidade.Equals("CACERES") AndAlso vPrestadora.Equals(Enumeradores.Prestadora.COPLAN) AndAlso dadosEmpresa.Cidade.Equals("GUARANTA DO NORTE") AndAlso vPrestadora.Equals(Enumeradores.Prestadora.BETHA) AndAlso Not Integracoes.Betha.UtilizaLayout202 AndAlso vPrestadora.Equals(Enumeradores.Prestadora.TIPLAN) AndAlso Not Integracoes.Tiplan.UtilizaLayout203 OrElse
                             vPrestadora.Equals(Enumeradores.Prestadora.SIGCORP_ABRASF) AndAlso gridResposta.Columns.Contains("Situacao") AndAlso Not Integracoes.SigCorpAbrasf.UtilizaLayout204 OrElse

@@ -128,6 +128,24 @@ Public Class FrmPrincipalTests
         dialogo.btnConfirmar.PerformClick()
     End Sub
 
+    ''' <summary>Answers the folder or file dialog (Mono's common dialog form) as a user choosing the path does.</summary>
+    Private Shared Sub EscolherNoDialogo(caminho As String)
+        Dim relogio As New Windows.Forms.Timer With {.Interval = 100}
+        AddHandler relogio.Tick,
+            Sub()
+                For Each dialogo In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso f.GetType().Name = "DialogForm").ToList()
+                    Dim dono = dialogo.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialogo)
+                    If TypeOf dono Is FolderBrowserDialog Then
+                        GetType(FolderBrowserDialog).GetField("selectedPath", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(dono, caminho)
+                    Else
+                        GetType(FileDialog).GetField("fileNames", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(dono, {caminho})
+                    End If
+                    dialogo.DialogResult = DialogResult.OK
+                Next
+            End Sub
+        relogio.Start()
+    End Sub
+
     Private Shared Sub Selecionar(janela As FrmPrincipal, Optional linha As Integer = 0)
         janela.listaDados.SelectedItems.Clear()
         janela.listaDados.Items(linha).Selected = True
@@ -280,6 +298,74 @@ Public Class FrmPrincipalTests
         Assert.Contains(nfse, grades("envio"))
         Assert.Contains(nfse, grades("consulta"))
         Assert.Equal("C", Rps(cod, 301, "StatusRps"))
+    End Sub
+
+    ''' <summary>A lot as sending leaves it: EnviosLoteRPS and its RPS (with the NFS-e when it was issued).</summary>
+    Private Shared Sub InserirLote(cod As Integer, lote As Integer, status As String, numeroRps As Integer, Optional nfse As Object = Nothing)
+        InserirNota(cod, numeroRps)
+        BancoTeste.Executar("INSERT INTO EnviosLoteRPS (NumeroLote, CodEnvioLoteRPS, DataRecebimento, Protocolo, CodEmpresa, Status, MensagemErro, LoteProducao) VALUES (@p0, @p0, @p1, @p2, @p3, @p4, '', 0)",
+                            lote, Date.Now, "PROT" & lote, cod, status)
+        BancoTeste.Executar("INSERT INTO RPS (NumeroRPS, SerieRPS, NumeroLote, CodEnvioLoteRPS, NumeroNFSe, CodigoVerificacao, DataEmissaoNFSe, DataCompetencia, StatusRps, RPSProducao, CodEmpresa, EmailEnviado, IssRetido, XmlNfse) " &
+                            "VALUES (@p0, '1', @p1, @p1, @p2, 'CV' + CAST(@p1 AS varchar(20)), @p3, '12/2026', 'A', 0, @p4, 0, 0, @p5)",
+                            numeroRps, lote, nfse, Date.Now, cod, If(nfse Is Nothing, Nothing, "<Nfse><Numero>" & nfse.ToString & "</Numero></Nfse>"))
+    End Sub
+
+    ''' <summary>
+    ''' The lot list and its menu: Pesquisar lists the lots, then on the selected lot Visualizar RPS's,
+    ''' Imprimir RPS's (PDF written), Exportar XML's (folder chosen), Localizar Lote, and
+    ''' Excluir Lote (confirmed) and Excluir Todos os Lotes Permitidos, which keep the lot with NFS-e.
+    ''' </summary>
+    <Fact>
+    Public Sub ListaDeLotesEMenuDoLote()
+        Dim cod = NovaEmpresa(Prestadora.RIO_BRANCO)
+        Dim lote = cod * 100
+        InserirLote(cod, lote + 1, "Processado com Erro", 401)
+        InserirLote(cod, lote + 2, "NFS-e Gerada", 402, 9402)
+        InserirLote(cod, lote + 3, "Processado com Erro", 403)
+        Dim relatorios = Directory.CreateDirectory(Application.StartupPath & "\Reports").FullName
+        Dim inicio = Date.Now.AddSeconds(-1)
+        Dim exportados = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "xmls" & Guid.NewGuid().ToString("N"))).FullName
+        Dim resultado As New Dictionary(Of String, String)
+        Dim mensagens = Janelas.Executar(
+            Sub()
+                EscolherNoDialogo(exportados)
+                Dim janela = Abrir(cod)
+                Pesquisar(janela, "Consultar Lote Rps", lote + 1, lote + 3, porLote:=True)
+                resultado("lista") = janela.lbRegistros.Text
+                Selecionar(janela, 1)
+                janela.mnuVisualizarRPS.PerformClick()
+                resultado("rps") = Grade(janela)
+                Selecionar(janela, 1)
+                janela.mnuImprimirRPS.PerformClick()
+                Selecionar(janela, 1)
+                janela.btnExportarXML.PerformClick()
+
+                janela.mnuLocalizarLote.PerformClick()
+                Dim localizar = Application.OpenForms.OfType(Of FrmLocalizarLote)().Single()
+                localizar.rdbPorRPS.Checked = True
+                localizar.txtNumero.Text = "402"
+                localizar.btnLocalizar.PerformClick()
+                resultado("localizado") = localizar.lbRegistros.Text
+                localizar.Close()
+
+                Selecionar(janela, 0)
+                janela.mnuExcluirLote.PerformClick()
+                resultado("exclusao") = String.Join(",", janela.listaDados.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text))
+                janela.ExcluirLotesComErroToolStripMenuItem.PerformClick()
+                resultado("restantes") = String.Join(",", janela.listaDados.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text))
+                janela.Close()
+            End Sub, DialogResult.Yes)
+
+        Assert.Equal("3 Lote(s) listados.", resultado("lista"))
+        Assert.Contains("9402", resultado("rps"))
+        ' The PDF is written; opening it needs a desktop opener, which Mono lacks here.
+        Assert.Single(Directory.GetFiles(relatorios, "RelRPS_*.pdf").Where(Function(f) File.GetLastWriteTime(f) >= inicio))
+        Assert.Equal("<Nfse><Numero>9402</Numero></Nfse>", File.ReadAllText(Directory.GetFiles(exportados).Single()))
+        Assert.Equal("1 registro(s) encontrado(s).", resultado("localizado"))
+        Assert.Equal($"{lote + 2},{lote + 3}", resultado("exclusao"))
+        Assert.Equal($"{lote + 2}", resultado("restantes"))
+        Assert.Equal(1, CInt(BancoTeste.Executar("SELECT COUNT(*) FROM EnviosLoteRPS WHERE CodEmpresa = @p0", cod)))
+        Assert.Equal(2, CInt(BancoTeste.Executar("SELECT COUNT(*) FROM LogRPS WHERE CodEnvioLoteRPS IN (@p0, @p1)", lote + 1, lote + 3)))
     End Sub
 
 End Class

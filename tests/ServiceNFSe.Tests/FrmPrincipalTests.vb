@@ -368,4 +368,43 @@ Public Class FrmPrincipalTests
         Assert.Equal(2, CInt(BancoTeste.Executar("SELECT COUNT(*) FROM LogRPS WHERE CodEnvioLoteRPS IN (@p0, @p1)", lote + 1, lote + 3)))
     End Sub
 
+    ''' <summary>The error path: a lot the city refuses (provider CNPJ with wrong check digits) shows its error in the grid and stays "Processado com Erro".</summary>
+    <Fact>
+    Public Sub LoteRecusadoMostraErroDaPrefeituraNaGrade()
+        Dim cod = NovaEmpresa(Prestadora.RIO_BRANCO, cnpj:="11222333000100")
+        InserirNota(cod, 501)
+        Dim resposta As String = Nothing
+        Janelas.Executar(Sub()
+                             Dim janela = Abrir(cod)
+                             Pesquisar(janela, "Enviar Lote Rps", 501, 501)
+                             janela.btnGerarLote.PerformClick()
+                             resposta = Grade(janela)
+                             janela.Close()
+                         End Sub, DialogResult.Yes)
+        Assert.Contains("E47", resposta)
+        Assert.Equal("", Rps(cod, 501, "NumeroNfse"))
+        Assert.Equal("Processado com Erro", BancoTeste.Executar("SELECT Status FROM EnviosLoteRPS WHERE CodEmpresa = @p0", cod))
+    End Sub
+
+    ''' <summary>Gerar Arquivo para Exportação (a file-only provider, SAO_PAULO_SP): the lot's file is written and named in the status line; nothing is sent.</summary>
+    <Fact>
+    Public Sub GerarArquivoParaExportacao()
+        Dim cod = NovaEmpresa(Prestadora.SAO_PAULO_SP, "http://127.0.0.1:1/", cidade:="SAO PAULO", uf:="SP", ibge:="3550308")
+        InserirNota(cod, 601)
+        InserirNota(cod, 602)
+        Dim mensagem As String = Nothing
+        Dim mensagens = Janelas.Executar(Sub()
+                                             Dim janela = Abrir(cod)
+                                             Pesquisar(janela, "Gerar Arquivo para Exportação", 601, 602)
+                                             janela.btnGerarLote.PerformClick()
+                                             mensagem = janela.lbMensagem.Text
+                                             janela.Close()
+                                         End Sub, DialogResult.Yes)
+        Assert.Equal("Será gerado 1 Lote RPS. Confirma ?", Assert.Single(mensagens))
+        Assert.StartsWith("Arquivo gerado com sucesso:", mensagem)
+        Dim arquivo = Directory.GetFiles(Path.Combine(Path.GetTempPath(), "frm" & BancoTeste.Catalogo), mensagem.Split(":"c).Last().Trim(), SearchOption.AllDirectories).Single()
+        Assert.Contains("601", File.ReadAllText(arquivo))
+        Assert.Equal(2, CInt(BancoTeste.Executar("SELECT COUNT(*) FROM RPS WHERE CodEmpresa = @p0", cod)))
+    End Sub
+
 End Class

@@ -137,10 +137,11 @@ Public Class FrmPrincipalTests
                     Dim dono = dialogo.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialogo)
                     If TypeOf dono Is FolderBrowserDialog Then
                         GetType(FolderBrowserDialog).GetField("selectedPath", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(dono, caminho)
+                        dialogo.DialogResult = DialogResult.OK
                     Else
-                        GetType(FileDialog).GetField("fileNames", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(dono, {caminho})
+                        DirectCast(GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dono), ComboBox).Text = caminho
+                        DirectCast(GetType(FileDialog).GetField("openSaveButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dono), Button).PerformClick()
                     End If
-                    dialogo.DialogResult = DialogResult.OK
                 Next
             End Sub
         relogio.Start()
@@ -405,6 +406,48 @@ Public Class FrmPrincipalTests
         Dim arquivo = Directory.GetFiles(Path.Combine(Path.GetTempPath(), "frm" & BancoTeste.Catalogo), mensagem.Split(":"c).Last().Trim(), SearchOption.AllDirectories).Single()
         Assert.Contains("601", File.ReadAllText(arquivo))
         Assert.Equal(2, CInt(BancoTeste.Executar("SELECT COUNT(*) FROM RPS WHERE CodEmpresa = @p0", cod)))
+    End Sub
+
+    ''' <summary>
+    ''' A file provider (ERECHIM): the search shows the last lot used, whose new number is saved with
+    ''' the save button; then "Importar Arquivo de Retorno" reads the city's return file chosen with
+    ''' Buscar and Processar links each NFS-e to its RPS.
+    ''' </summary>
+    <Fact>
+    Public Sub UltimoLoteGravadoEArquivoDeRetornoVinculaNfseAoRps()
+        Dim cod = NovaEmpresa(Prestadora.ERECHIM, "http://127.0.0.1:1/", cidade:="ERECHIM", uf:="RS", ibge:="4307005")
+        BancoTeste.Executar("INSERT INTO DadosEntidades (CodEntidade, Codigo, Descreve, Unidade) VALUES (185, '40', 'Último Número de LoteRPS', @p0)", cod.ToString)
+        InserirNota(cod, 702)
+        InserirLote(cod, cod * 100 + 1, "Enviado", 701)
+        Dim retorno = Path.Combine(Path.GetTempPath(), "retorno" & cod & ".xml")
+        File.WriteAllText(retorno, "<ConsultarNfseResposta><ListaNfse><CompNfse><Nfse><InfNfse><Numero>8701</Numero><CodigoVerificacao>ABC123</CodigoVerificacao><DataEmissao>2026-12-01T10:00:00</DataEmissao>" &
+                                   "<DeclaracaoPrestacaoServico><InfDeclaracaoPrestacaoServico><Rps><IdentificacaoRps><Numero>701</Numero><Serie>1</Serie><Tipo>1</Tipo></IdentificacaoRps></Rps><Competencia>2026-12-01</Competencia>" &
+                                   "</InfDeclaracaoPrestacaoServico></DeclaracaoPrestacaoServico></InfNfse></Nfse></CompNfse></ListaNfse></ConsultarNfseResposta>")
+        Dim resultado As New Dictionary(Of String, String)
+        Dim mensagens = Janelas.Executar(
+            Sub()
+                EscolherNoDialogo(retorno)
+                Dim janela = Abrir(cod)
+                Pesquisar(janela, "Gerar Arquivo para Exportação", 702, 702)
+                resultado("ultimo") = janela.txtUltimoLote.Text
+                janela.txtUltimoLote.Text = "77"
+                janela.btnGravarUltimoLote.PerformClick()
+
+                janela.cbxServicos.SelectedIndex = janela.cbxServicos.FindStringExact("Importar Arquivo de Retorno (.xml/.txt)")
+                janela.btnBuscar.PerformClick()
+                resultado("lidos") = janela.lbRegistros.Text
+                janela.btnProcessar.PerformClick()
+                resultado("processo") = janela.lbMensagem.Text
+                janela.Close()
+            End Sub, DialogResult.Yes)
+
+        Assert.Equal("40", resultado("ultimo"))
+        Assert.Equal("Confirma o último lote: 77 ?", Assert.Single(mensagens))
+        Assert.Equal("77", BancoTeste.Executar("SELECT Codigo FROM DadosEntidades WHERE CodEntidade = 185 AND Unidade = @p0", cod.ToString))
+        Assert.Equal("1 RPS's listados.", resultado("lidos"))
+        Assert.Equal("1 NFS-e vinculada(s) aos RPS's.", resultado("processo"))
+        Assert.Equal("8701", Rps(cod, 701, "NumeroNfse"))
+        Assert.Equal("ABC123", Rps(cod, 701, "CodigoVerificacao"))
     End Sub
 
 End Class

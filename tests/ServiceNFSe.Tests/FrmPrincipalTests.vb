@@ -49,8 +49,8 @@ Public Class FrmPrincipalTests
     End Function
 
     Private Shared Sub InserirNota(cod As Integer, numero As Integer, Optional plaSubstituida As Object = Nothing)
-        BancoTeste.Executar("INSERT INTO NotasFiscaisSaída (Empresa, Cliente, NúmeroNota, Série, Planílha, PlaSubstituída, DataEmissão, DataMovimento, ValorNF, ValorNota, BaseISS, ISS, VISS, Status, CodTipoServiço, Operação, TextoNF1, DISS, DPIS, DCOFINS, DCSLL, DINSS, DIRPF) " &
-                            "VALUES (@p0, @p0, @p1, '1', @p1, @p2, @p3, @p3, 150, 150, 150, 5, 7.5, 'A', '0107', 'NF', 'SERVICO DE PROGRAMACAO', 0, 0, 0, 0, 0, 0)", cod, numero.ToString, plaSubstituida, Date.Today)
+        BancoTeste.Executar("INSERT INTO NotasFiscaisSaída (Empresa, Cliente, NomeCliente, NúmeroNota, Série, Planílha, PlaSubstituída, DataEmissão, DataMovimento, ValorNF, ValorNota, BaseISS, ISS, VISS, Status, CodTipoServiço, Operação, TextoNF1, DISS, DPIS, DCOFINS, DCSLL, DINSS, DIRPF) " &
+                            "VALUES (@p0, @p0, 'TOMADOR TESTE SA', @p1, '1', @p1, @p2, @p3, @p3, 150, 150, 150, 5, 7.5, 'A', '0107', 'NF', 'SERVICO DE PROGRAMACAO', 0, 0, 0, 0, 0, 0)", cod, numero.ToString, plaSubstituida, Date.Today)
     End Sub
 
     ''' <summary>
@@ -448,6 +448,40 @@ Public Class FrmPrincipalTests
         Assert.Equal("1 NFS-e vinculada(s) aos RPS's.", resultado("processo"))
         Assert.Equal("8701", Rps(cod, 701, "NumeroNfse"))
         Assert.Equal("ABC123", Rps(cod, 701, "CodigoVerificacao"))
+    End Sub
+
+    ''' <summary>
+    ''' "Importar XML de Substituição" (ERECHIM): the city's XML of an NFS-e that replaced one is
+    ''' previewed against the cancelled note, and Processar records the new NFS-e in a lot of its own
+    ''' and marks the replaced one.
+    ''' </summary>
+    <Fact>
+    Public Sub ImportarXmlDeSubstituicaoGravaANovaNfse()
+        Dim cod = NovaEmpresa(Prestadora.ERECHIM, "http://127.0.0.1:1/", cidade:="ERECHIM", uf:="RS", ibge:="4307005")
+        InserirLote(cod, cod * 100 + 1, "NFS-e Gerada", 703, 9703)
+        BancoTeste.Executar("UPDATE NotasFiscaisSaída SET Status = 'C', PlaSubstituta = '704' WHERE Empresa = @p0 AND NúmeroNota = '703'", cod)
+        InserirNota(cod, 704, 703)
+        Dim xml = Path.Combine(Path.GetTempPath(), "substituicao" & cod & ".xml")
+        File.WriteAllText(xml, "<CompNfse><Nfse><InfNfse><Numero>8704</Numero><CodigoVerificacao>SUB704</CodigoVerificacao><DataEmissao>2026-12-02T09:00:00</DataEmissao><NfseSubstituida>9703</NfseSubstituida>" &
+                               "<ValoresNfse><BaseCalculo>150.00</BaseCalculo></ValoresNfse><DeclaracaoPrestacaoServico><InfDeclaracaoPrestacaoServico><Servico><Valores><ValorServicos>150.00</ValorServicos></Valores></Servico>" &
+                               "<Tomador><RazaoSocial>TOMADOR TESTE SA</RazaoSocial></Tomador></InfDeclaracaoPrestacaoServico></DeclaracaoPrestacaoServico></InfNfse></Nfse></CompNfse>")
+        Dim previa As String = Nothing
+        Dim mensagens = Janelas.Executar(
+            Sub()
+                EscolherNoDialogo(xml)
+                Dim janela = Abrir(cod)
+                janela.cbxServicos.SelectedIndex = janela.cbxServicos.FindStringExact("Importar XML de Substituição")
+                janela.btnBuscar.PerformClick()
+                previa = String.Join(" | ", janela.listaDados.Items(0).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(i) i.Text))
+                janela.btnProcessar.PerformClick()
+                janela.Close()
+            End Sub, DialogResult.Yes)
+
+        Assert.Empty(mensagens)
+        Assert.Equal("8704 / TOMADOR TESTE SA / R$ 150,00 | 9703 / TOMADOR TESTE SA / R$ 150,00", previa)
+        Assert.Equal("8704", Rps(cod, 704, "NumeroNfse"))
+        Assert.Equal("9703", Rps(cod, 704, "NFSeSubstituida"))
+        Assert.Equal("8704", Rps(cod, 703, "NFSeSubstituta"))
     End Sub
 
 End Class

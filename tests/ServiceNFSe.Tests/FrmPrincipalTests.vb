@@ -484,4 +484,32 @@ Public Class FrmPrincipalTests
         Assert.Equal("8704", Rps(cod, 703, "NFSeSubstituta"))
     End Sub
 
+    ''' <summary>
+    ''' An asynchronous ABRASF provider (GINFES): Gerar Lote sends, gets the protocol and follows with
+    ''' the lot's status and the lot query; then "Consultar Situação do Lote Rps" on the listed lot.
+    ''' </summary>
+    <Fact>
+    Public Sub AssincronoEnviaEConsultaSituacaoDoLote()
+        Dim cod = NovaEmpresa(Prestadora.GINFES, cidade:="DIADEMA", uf:="SP", ibge:="3513801")
+        InserirNota(cod, 801)
+        Dim resultado As New Dictionary(Of String, String)
+        Dim mensagens = Janelas.Executar(
+            Sub()
+                Dim janela = Abrir(cod)
+                Pesquisar(janela, "Enviar Lote Rps", 801, 801)
+                janela.btnGerarLote.PerformClick()
+                resultado("envio") = Grade(janela)
+                Dim lote = CInt(Val(Rps(cod, 801, "NumeroLote")))
+                Pesquisar(janela, "Consultar Situação do Lote Rps", lote, lote, porLote:=True)
+                Selecionar(janela)
+                janela.btnTransmitir.PerformClick()
+                resultado("situacao") = Grade(janela)
+                janela.Close()
+            End Sub, DialogResult.Yes)
+        Dim nfse = Rps(cod, 801, "NumeroNfse")
+        Assert.NotEqual("", nfse)
+        Assert.Contains(nfse, resultado("envio"))
+        Assert.Contains("NFS-e Gerada", resultado("situacao"))
+    End Sub
+
 End Class

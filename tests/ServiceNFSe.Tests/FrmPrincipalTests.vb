@@ -512,4 +512,47 @@ Public Class FrmPrincipalTests
         Assert.Contains("NFS-e Gerada", resultado("situacao"))
     End Sub
 
+    ''' <summary>"Importar Arquivo AIDF" (GOVERNA): the city's AIDF lines are previewed and Processar stores the numbering it hands out.</summary>
+    <Fact>
+    Public Sub ImportarArquivoAidfGravaNumeracaoDaPrefeitura()
+        Dim cod = NovaEmpresa(Prestadora.GOVERNA, cidade:="ARAXA", uf:="MG", ibge:="3104007")
+        Dim aidf = Path.Combine(Path.GetTempPath(), "aidf" & cod & ".AIDF")
+        File.WriteAllText(aidf, "AIDF10000010000000901CODVER0901" & vbCrLf & "AIDF10000020000000902CODVER0902" & vbCrLf)
+        Dim lidos As String = Nothing
+        Dim mensagens = Janelas.Executar(
+            Sub()
+                EscolherNoDialogo(aidf)
+                Dim janela = Abrir(cod)
+                janela.cbxServicos.SelectedIndex = janela.cbxServicos.FindStringExact("Importar Arquivo AIDF (.AIDF)")
+                janela.btnBuscar.PerformClick()
+                lidos = janela.lbRegistros.Text
+                janela.btnProcessar.PerformClick()
+                janela.Close()
+            End Sub)
+        Assert.Empty(mensagens)
+        Assert.Equal("2 RPS's listados.", lidos)
+        Assert.Equal("CODVER0902", BancoTeste.Executar("SELECT CodigoVerificacaoPref FROM AIDFGoverna WHERE CodEmpresa = @p0 AND NumeroRpsPref = 902 AND NumeroSequencialPref = 2", cod))
+    End Sub
+
+    ''' <summary>Comandos SQL, shown to ADMIN only: confirmed, it creates again the NFS-e tables the database lacks.</summary>
+    <Fact>
+    Public Sub ComandosSqlDoAdminRecriamTabelasDaNfse()
+        Dim cod = NovaEmpresa(Prestadora.RIO_BRANCO)
+        BancoTeste.Executar("DROP TABLE LogRPS")
+        Dim mensagens = Janelas.Executar(
+            Sub()
+                vNOMEUsuario = "ADMIN"
+                Try
+                    Dim janela = Abrir(cod)
+                    janela.btnSQL.PerformClick()
+                    Assert.Equal("Comandos SQL executados.", janela.lbMensagem.Text)
+                    janela.Close()
+                Finally
+                    vNOMEUsuario = ""
+                End Try
+            End Sub, DialogResult.Yes)
+        Assert.Equal("Executar os comandos SQL de criação/atualização das tabelas da NFS-e?", Assert.Single(mensagens))
+        Assert.Equal(1, CInt(BancoTeste.Executar("SELECT COUNT(*) FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_NAME = 'LogRPS'")))
+    End Sub
+
 End Class

@@ -555,4 +555,36 @@ Public Class FrmPrincipalTests
         Assert.Equal(1, CInt(BancoTeste.Executar("SELECT COUNT(*) FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_NAME = 'LogRPS'")))
     End Sub
 
+    ''' <summary>
+    ''' Choosing the company in the list (its own handler) stops at the municipal registration when
+    ''' the company has none, and otherwise at the release key: a key that is not valid opens the key
+    ''' dialog and, cancelled, closes the window and ends the program.
+    ''' </summary>
+    <Theory>
+    <InlineData("", "Não foi encontrada a inscrição municipal da empresa")>
+    <InlineData("12345", "Chave de liberação inválida")>
+    Public Sub EscolherEmpresaParaNaInscricaoOuNaChaveDeLiberacao(inscricao As String, aviso As String)
+        Dim cod = NovaEmpresa(Prestadora.RIO_BRANCO)
+        BancoTeste.Executar("UPDATE Empresas SET InscriçãoMunicipal = @p1 WHERE CodEmpresa = @p0", cod, inscricao)
+        Dim fechada, finalizar, dialogoDaChave As Boolean
+        Dim mensagens = Janelas.Executar(
+            Sub()
+                Responder(Of FrmChaveLiberacao)(Sub(f)
+                                                    dialogoDaChave = True
+                                                    f.btnCancelar.PerformClick()
+                                                End Sub)
+                BancoDeDados.AtualizarMySettings(BancoTeste.ConfigTeste())
+                Dim janela As New FrmPrincipal
+                janela.Show()
+                janela.cbxEmpresas.SelectedIndex = janela.cbxEmpresas.FindString(cod.ToString("0000"))
+                fechada = janela.IsDisposed
+                finalizar = MDIPrincipal.FinalizarSistema
+                MDIPrincipal.FinalizarSistema = False
+                If Not fechada Then janela.Close()
+            End Sub)
+        Assert.StartsWith(aviso, mensagens.First())
+        Dim recusada = inscricao <> ""
+        Assert.Equal({recusada, recusada, recusada}, {dialogoDaChave, fechada, finalizar})
+    End Sub
+
 End Class

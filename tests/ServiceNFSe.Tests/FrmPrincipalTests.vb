@@ -372,7 +372,7 @@ Public Class FrmPrincipalTests
     ''' <summary>The error path: a lot the city refuses (provider CNPJ with wrong check digits) shows its error in the grid and stays "Processado com Erro".</summary>
     <Fact>
     Public Sub LoteRecusadoMostraErroDaPrefeituraNaGrade()
-        Dim cod = NovaEmpresa(Prestadora.RIO_BRANCO, cnpj:="11222333000100")
+        Dim cod = NovaEmpresa(Prestadora.RIO_BRANCO, cnpj:="11222333000199")
         InserirNota(cod, 501)
         Dim resposta As String = Nothing
         Janelas.Executar(Sub()

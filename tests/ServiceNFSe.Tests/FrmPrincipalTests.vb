@@ -72,8 +72,10 @@ Public Class FrmPrincipalTests
         dadosEmpresa = Empresa.ListarDadosEmpresa(cod)
         dadosConfigurador = ConfiguracaoEmpresa.ListarDadosConfiguracao(cod)
         Assert.True(VerificaPaths(dadosEmpresa))
-        vSERIE = dadosConfigurador.SerieRps
-        vMAXQtdRPSLote = 50
+        janela.ValidadeCertificado()
+        vSERIE = NZ(pesquisa("Codigo", "DadosEntidades", "CodEntidade=15 AND Descreve= " & cod), String.Empty).ToString.Trim.ToUpper
+        If String.IsNullOrWhiteSpace(vSERIE) Then vSERIE = dadosConfigurador.SerieRps
+        vMAXQtdRPSLote = NZ(pesquisa("MaxQtdRPSLote", "ParametrosNFSe", "CodEmpresa = " & cod), "50")
         janela.CarregarComboBox(janela.cbxServicos)
         vUsaCertificado = dadosConfigurador.UsaCertificado
         vAssinarXmlConsulta = dadosConfigurador.AssinarXmlConsulta
@@ -88,12 +90,13 @@ Public Class FrmPrincipalTests
         Return GetType(FrmPrincipal).GetMethod(nome, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance)
     End Function
 
-    ''' <summary>Picks the operation and searches by RPS (or lot) number, as the user does with btnPesquisar.</summary>
-    Private Shared Sub Pesquisar(janela As FrmPrincipal, operacao As String, inicial As Integer, final As Integer, Optional porLote As Boolean = False)
+    ''' <summary>Picks the operation and searches by RPS (or lot) number, or by today's date, as the user does with btnPesquisar.</summary>
+    Private Shared Sub Pesquisar(janela As FrmPrincipal, operacao As String, inicial As Integer, final As Integer, Optional porLote As Boolean = False, Optional porData As Boolean = False)
         With janela
             .cbxServicos.SelectedIndex = .cbxServicos.FindStringExact(operacao)
             Assert.Equal(operacao, .cbxServicos.Text)
             If porLote Then .rdbPorLoteRPS.Checked = True Else .rdbPorRPS.Checked = True
+            If porData Then .rdbPorData.Checked = True
             .txtNotaInicial.Text = inicial.ToString
             .txtNotaFinal.Text = final.ToString
             .txtSerie.Text = "1"
@@ -217,7 +220,7 @@ Public Class FrmPrincipalTests
                 janela.btnTransmitir.PerformClick()
                 grades("rps") = Grade(janela)
 
-                Pesquisar(janela, "Consultar NFS-e", 201, 202)
+                Pesquisar(janela, "Consultar NFS-e", 0, 0, porData:=True)
                 Selecionar(janela)
                 janela.btnTransmitir.PerformClick()
                 grades("periodo") = Grade(janela)

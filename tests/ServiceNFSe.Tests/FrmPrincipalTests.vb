@@ -268,21 +268,25 @@ Public Class FrmPrincipalTests
 
     ''' <summary>
     ''' National standard through the window, with the company's stored certificate: Gerar Lote emits
-    ''' the DPS, Consultar NFS-e reads it back by its access key, Cancelar NFS-e cancels it.
+    ''' each DPS, Consultar NFS-e reads one back by its access key, Cancelar NFS-e cancels it, and
+    ''' Gerar Lote on "Substituir NFS-e" replaces the other one's NFS-e.
     ''' </summary>
     <Fact>
-    Public Sub NacionalEmiteConsultaECancelaPelaJanela()
+    Public Sub NacionalEmiteConsultaCancelaESubstituiPelaJanela()
         Dim cod = NovaEmpresa(Prestadora.PADRAO_NFSE_NACIONAL, "/SefinNacional", cidade:="PORTO VELHO", uf:="RO", ibge:="1100205")
         BancoTeste.Executar("UPDATE ParametrosNFSe SET UsaCertificado = 1, AssinarXmlConsulta = 1, AssinarXmlCancelamento = 1, CertificadoBase64 = @p1, SenhaCertificado = 'x' WHERE CodEmpresa = @p0", cod, CertificadoBase64())
         InserirNota(cod, 301)
+        InserirNota(cod, 302)
         Dim grades As New Dictionary(Of String, String)
         Dim mensagens = Janelas.Executar(
             Sub()
                 Responder(Of FrmMotivoCancela)(AddressOf MotivoErroNaEmissao)
                 Dim janela = Abrir(cod)
-                Pesquisar(janela, "Enviar Lote Rps", 301, 301)
-                janela.btnGerarLote.PerformClick()
-                grades("envio") = Grade(janela)
+                For Each numero In {302, 301}
+                    Pesquisar(janela, "Enviar Lote Rps", numero, numero)
+                    janela.btnGerarLote.PerformClick()
+                    grades("envio") = Grade(janela)
+                Next
 
                 Pesquisar(janela, "Consultar NFS-e", 301, 301)
                 Selecionar(janela)
@@ -292,7 +296,15 @@ Public Class FrmPrincipalTests
                 Pesquisar(janela, "Cancelar NFS-e", 301, 301)
                 Selecionar(janela)
                 janela.btnCancelarNF.PerformClick()
-                grades("cancelamento") = Grade(janela) & " / " & janela.lbMensagem.Text
+                grades("cancelamento") = Grade(janela)
+
+                ' The ERP cancelled note 302 and made 303 to replace it.
+                BancoTeste.Executar("UPDATE NotasFiscaisSaída SET Status = 'C' WHERE Empresa = @p0 AND NúmeroNota = '302'", cod)
+                InserirNota(cod, 303, 302)
+                Pesquisar(janela, "Substituir NFS-e", 303, 303)
+                Selecionar(janela)
+                janela.btnGerarLote.PerformClick()
+                grades("substituicao") = Grade(janela)
                 janela.Close()
             End Sub, DialogResult.Yes)
 
@@ -302,6 +314,10 @@ Public Class FrmPrincipalTests
         Assert.Contains(nfse, grades("envio"))
         Assert.Contains(nfse, grades("consulta"))
         Assert.Equal("C", Rps(cod, 301, "StatusRps"))
+        Dim nfse3 = Rps(cod, 303, "NumeroNfse")
+        Assert.NotEqual("", nfse3)
+        Assert.NotEqual(Rps(cod, 302, "NumeroNfse"), nfse3)
+        Assert.Contains(nfse3, grades("substituicao"))
     End Sub
 
     ''' <summary>A lot as sending leaves it: EnviosLoteRPS and its RPS (with the NFS-e when it was issued).</summary>

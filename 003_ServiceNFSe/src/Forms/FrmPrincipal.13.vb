@@ -642,7 +642,8 @@ Namespace Forms
                 listaTipoRotinas = {"Enviar Lote Rps",
                                         "Consultar NFS-e",
                                         "Consultar Lote Rps",
-                                        "Cancelar NFS-e"
+                                        "Cancelar NFS-e",
+                                        "Substituir NFS-e"
                                        }.ToList()
 
             ElseIf vPrestadora = Enumeradores.Prestadora.ASPEC Then

@@ -206,7 +206,7 @@ Partial Public Class FrmPrincipal
                     Case Enumeradores.Prestadora.RIO_BRANCO : arquivoGerado = Integracoes.RioBranco.SubstituirNfse(listaNotas, notaOriginal, nfseOriginal, Val(notaSubstituta), cancelamento)
                     ' certificado is still Nothing here. The certificate is checked only after the
                     ' XML is generated, so this generator receives no certificate.
-                    Case Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL : arquivoGerado = Integracoes.PadraoNFSeNacional.GerarXml(listaNotas, certificado, chkInformarAliquotaISS.Checked, notaOriginal, Val(notaSubstituta), codigoVerificacao, cancelamento, "")
+                    Case Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL : If VerificarCertificado(certificado, btnGerarLote) Then arquivoGerado = Integracoes.PadraoNFSeNacional.GerarXml(listaNotas, certificado, chkInformarAliquotaISS.Checked, False, notaOriginal, Val(notaSubstituta), codigoVerificacao, cancelamento)
                     Case Enumeradores.Prestadora.UDIGITAL : arquivoGerado = Integracoes.Udigital.SubstituirNfse(listaNotas, nfseOriginal, cancelamento, notaOriginal, notaSubstituta, vSERIE, vCODEMPRESA)
                     Case Enumeradores.Prestadora.SIL_TECNOLOGIA_V204 : arquivoGerado = Integracoes.SilTecnologiaV204.SubstituirNfse(listaNotas, nfseOriginal, cancelamento, notaOriginal, notaSubstituta, vSERIE, vCODEMPRESA)
                     Case Enumeradores.Prestadora.GISSONLINE : arquivoGerado = Integracoes.GissOnline.SubstituirNfse(listaNotas, nfseOriginal, cancelamento, notaOriginal, notaSubstituta, vSERIE, vCODEMPRESA)
@@ -236,7 +236,7 @@ Partial Public Class FrmPrincipal
 
 
                 'VERIFICAR SE NESTE PROVEDOR É OBRIGATÓRIO USAR CERTIFICADO DIGITAL
-                If vUsaCertificado Then
+                If vUsaCertificado AndAlso vPrestadora <> Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL Then
 
                     If Not VerificarCertificado(certificado, btnGerarLote) Then
                         Return False
@@ -340,8 +340,6 @@ Partial Public Class FrmPrincipal
                 'CAPTURAR RESPOSTAS
                 Dim gridRespostasSubstituir As New DataTable
 
-                ' PADRAO_NFSE_NACIONAL has no case here, so its grid shows an empty table even
-                ' after a successful send.
                 Select Case vPrestadora
                     Case Enumeradores.Prestadora.SYSTEM : gridRespostasSubstituir = Integracoes.SystemWs.ProcessarRespostas(Enumeradores.Servicos.SubstituirNfse, arquivoNaPasta, notaSubstituta, Funcoes.vSERIE, "")
                     Case Enumeradores.Prestadora.ISSNET : gridRespostasSubstituir = Integracoes.IssNet.ProcessarRespostas(Enumeradores.Servicos.SubstituirNfse, arquivoNaPasta, notaSubstituta, nfseOriginal)
@@ -370,6 +368,7 @@ Partial Public Class FrmPrincipal
                     Case Enumeradores.Prestadora.UDIGITAL : gridRespostasSubstituir = Integracoes.Udigital.ProcessarResposta(Enumeradores.Servicos.SubstituirNfse, arquivoNaPasta, notaSubstituta, Funcoes.vSERIE, "")
                     Case Enumeradores.Prestadora.SIL_TECNOLOGIA_V204 : gridRespostasSubstituir = Integracoes.SilTecnologiaV204.ProcessarRespostas(Enumeradores.Servicos.SubstituirNfse, arquivoNaPasta, notaOriginal, Funcoes.vSERIE, nfseOriginal)
                     Case Enumeradores.Prestadora.GISSONLINE : gridRespostasSubstituir = Integracoes.GissOnline.ProcessarRespostas(Enumeradores.Servicos.SubstituirNfse, Funcoes.PATHTEMP_Resposta, notaOriginal, Funcoes.vSERIE, nfseOriginal, "")
+                    Case Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL : gridRespostasSubstituir = Integracoes.PadraoNFSeNacional.ProcessarRespostas(Enumeradores.Servicos.GerarNfse, arquivoNaPasta)
 
                 End Select
 

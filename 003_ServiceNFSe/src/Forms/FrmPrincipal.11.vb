@@ -252,7 +252,7 @@ Partial Public Class FrmPrincipal
                     vPrestadora = Enumeradores.Prestadora.DEMMS Or
                     vPrestadora = Enumeradores.Prestadora.DMSE Or
                     vPrestadora = Enumeradores.Prestadora.DEISS Or
-                    Enumeradores.Prestadora.BRASILIA Or
+                    vPrestadora = Enumeradores.Prestadora.BRASILIA Or
                     vPrestadora = Enumeradores.Prestadora.DIGITAL_ISS Or
                     vPrestadora = Enumeradores.Prestadora.ALEGRETE Or
                     vPrestadora = Enumeradores.Prestadora.CONAM Or

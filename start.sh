@@ -8,6 +8,7 @@ ROOT="$(cd "$(dirname "$0")" && pwd)"
 WORK="$(mkdir -p "${1:-$ROOT/.run}" && cd "${1:-$ROOT/.run}" && pwd)"
 PORT="${SQL_PORT:-14330}"
 export MONO_IOMAP=all LANG=pt_BR.UTF-8
+export PATH="$ROOT/stubs/Desktop:$PATH" DESKTOP_ABERTOS="$WORK/desktop-abertos.txt"   # Explorer: stubs/Desktop
 command -v mono >/dev/null || { apt-get update -q && DEBIAN_FRONTEND=noninteractive apt-get install -y -q mono-complete xvfb xauth; }
 
 dotnet build "$ROOT/ServiceNFSe.sln" -c Release -nologo -v q

@@ -279,4 +279,19 @@ Public Class FrmEnvioMensagensTests
         Assert.Equal("Segue o boleto", BancoTeste.Executar("SELECT MensagemEmail FROM ModeloEmailNFSe WHERE CodEmpresa = 71 AND Nome = 'COBRANCA MENSAL' AND Ativo = 1 AND EnviaWhatsapp = 0"))
     End Sub
 
+    ''' <summary>The PDF folder button hands the company's PDF folder to Explorer (the stand-in stubs/Desktop/Explorer on PATH, as .ci/run puts it).</summary>
+    <Fact>
+    Public Sub PastaDosPdfAbreNoExplorer()
+        Preparar()
+        Dim abertos = If(Environment.GetEnvironmentVariable("DESKTOP_ABERTOS"), "/tmp/desktop-abertos.txt")
+        File.Delete(abertos)
+        Dim mensagens = NaJanela(Sub(frm) frm.BtnAbrirDiretorioPDF.PerformClick())
+        For espera = 1 To 100
+            If File.Exists(abertos) Then Exit For
+            Threading.Thread.Sleep(50)
+        Next
+        Assert.Empty(mensagens)
+        Assert.Equal(Path.Combine(Path.GetTempPath(), "envio" & BancoTeste.Catalogo), File.ReadAllText(abertos).TrimEnd())
+    End Sub
+
 End Class

@@ -13,7 +13,8 @@
 //    GET .../nfse/{chave}, POST .../nfse/{chave}/eventos {pedidoRegistroEventoXmlGZipB64},
 //    GET /cnpj/{cnpj} (publica.cnpj.ws MEI lookup), GET .../parametros_municipais/{ibge}/convenio.
 //  * CONAM ws_nfe (PROCESSARPS, CONSULTAPROTOCOLO, CONSULTANOTASPROTOCOLO, CANCELANOTAELETRONICA),
-//    EL ISSONLINE RpsServiceService (session, lot, queries, cancel), IPM multipart form post.
+//    EL ISSONLINE RpsServiceService (session, lot, queries, cancel, and the user's last lot/RPS, company,
+//    taxpayer, CNAE and services, from the lots that user sent), IPM multipart form post.
 // XML signatures are accepted as sent; certificates are not checked.
 // Usage: PrefeituraStub [--port 8085] [--data DIR] [--https-port 443 --https-ip 127.0.0.2 --cert C.crt --key C.key]
 using System.Globalization;
@@ -74,6 +75,7 @@ class Lote
     public int Situacao { get; set; } // ABRASF: 3 processado com erro, 4 processado com sucesso
     public List<Msg> Erros { get; set; } = new();
     public List<long> Notas { get; set; } = new();
+    public string Usuario { get; set; } // EL ISSONLINE: the user whose session sent it
 }
 
 class Nota
@@ -221,7 +223,7 @@ class Servicos
             return new Resposta(200, "text/xml; charset=utf-8", resultado.ToString(SaveOptions.DisableFormatting));
 
         XNamespace s = sns;
-        object conteudo = nomeRetorno == null ? resultado
+        object conteudo = nomeRetorno == null ? (resultado?.Name == "Lista" ? resultado.Elements() : resultado)
             : new XElement(nomeRetorno.EndsWith("Result") ? nsOp + nomeRetorno : nomeRetorno, escapar ? resultado.ToString(SaveOptions.DisableFormatting) : resultado);
         var resposta = new XElement(nsOp + (nomeOp + "Response"), conteudo);
         if (nsOp != XNamespace.None)
@@ -861,6 +863,17 @@ class Servicos
         string A(int i) => i < arg.Length ? arg[i].Trim() : "";
         XElement Ret(params object[] c) => new("return", c);
         XElement Msgs(params string[] m) => Ret(m.Select(x => new XElement("mensagens", x)));
+        // The user's queries answer from the lots that user's session sent (last one last).
+        var lotes = db.Lotes.Where(l => l.Familia == "elissonline" && l.Usuario != null && l.Usuario == A(0)).ToList();
+        var rpsDoUsuario = lotes.SelectMany(l => l.Notas).Select(x => db.Notas.First(n => n.Familia == "elissonline" && n.Numero == x)).Where(n => n.Xml != null).ToList();
+        XElement Prestador() => rpsDoUsuario.Count == 0 ? throw new InvalidOperationException($"EL60 - Nenhum lote recebido do usuário {A(0)}: empresa não identificada.")
+            : D(XElement.Parse(rpsDoUsuario[^1].Xml), "DadosPrestador");
+        IEnumerable<XElement> Campos(XElement p, params (string Nome, string[] Caminho)[] c) => c.Select(x => new XElement(x.Nome, V(p, x.Caminho))).Where(x => x.Value != "");
+        // One servicoMunic per code the user's RPS used (the last RPS with it gives the rest).
+        XElement ServicosUsados(string campo) => new("Lista", rpsDoUsuario.Select(n => XElement.Parse(n.Xml))
+            .SelectMany(r => r.Descendants().Where(x => x.Name.LocalName == "Servico").Select(s => (r, s))).GroupBy(x => Filho(x.s, campo)).Where(g => g.Key != "")
+            .Select(g => new XElement("return", new XElement("aliquota", Filho(g.Last().s, "Aliquota")), new XElement("codigo", g.Key),
+                new XElement("denominacao", Filho(g.Last().s, "Descricao")), new XElement("retencao", Filho(g.Last().r, "IssRetido")))));
         XElement NotaEl(string nome, Nota n) => new(nome, new XElement("dataProcessamento", n.Emissao.ToString("yyyy-MM-ddTHH:mm:ss")),
             n.SubstituidaPor != null || n.Cancelamento != null ? new XElement("idNfseCancelada", n.Cancelamento != null ? n.Codigo : "") : null,
             new XElement("idNota", n.Codigo), new XElement("idRps", n.RpsNumero), new XElement("numero", n.Numero),
@@ -896,7 +909,7 @@ class Servicos
                     foreach (var r in rpsl)
                     {
                         var n = new Nota { Familia = "elissonline", Cnpj = cnpj, RpsNumero = V(r, "IdentificacaoRps", "Numero"), RpsSerie = V(r, "IdentificacaoRps", "Serie"),
-                                           Valor = Dec(V(r, "Valores", "ValorServicos")), Tomador = V(r, "DadosTomador", "RazaoSocial") };
+                                           Valor = Dec(V(r, "Valores", "ValorServicos")), Tomador = V(r, "DadosTomador", "RazaoSocial"), Xml = r.ToString(SaveOptions.DisableFormatting) };
                         if (n.RpsNumero == "") erros.Add("EL20 - Número do RPS não informado.");
                         if (n.Valor <= 0) erros.Add($"EL21 - RPS {n.RpsNumero}: valor dos serviços inválido.");
                         if (V(r, "DadosTomador", "IdentificacaoTomador", "CpfCnpj") == "") erros.Add($"EL22 - RPS {n.RpsNumero}: CPF/CNPJ do tomador não informado.");
@@ -905,7 +918,7 @@ class Servicos
                     }
                     if (erros.Count > 0) return Msgs(erros.ToArray());
                     if (!envio) return Ret();
-                    var lo = new Lote { Familia = "elissonline", Protocolo = NovoProtocolo(), NumeroLote = numeroLote, Cnpj = cnpj, Recebimento = DateTime.Now, Situacao = 4 };
+                    var lo = new Lote { Familia = "elissonline", Protocolo = NovoProtocolo(), NumeroLote = numeroLote, Cnpj = cnpj, Recebimento = DateTime.Now, Situacao = 4, Usuario = A(0) };
                     foreach (var n in notas)
                     {
                         n.Numero = ++db.UltimaNota; n.Codigo = Convert.ToHexString(RandomNumberGenerator.GetBytes(8)); n.Emissao = DateTime.Now; n.Protocolo = lo.Protocolo;
@@ -927,6 +940,32 @@ class Servicos
                     var n = db.Notas.LastOrDefault(x => x.Familia == "elissonline" && x.RpsNumero == A(0));
                     return n == null ? Msgs($"EL40 - RPS {A(0)} não encontrado.") : Ret(NotaEl("nfeRpsNotaFiscal", n));
                 }
+                case "ConsultarUltimoLote":
+                    return Ret(lotes.Count == 0 ? 0 : long.Parse(lotes[^1].NumeroLote));
+                case "ConsultarUltimaRps": // EL's RPS Numero is the year (4) + the sequence (7); the service's int is the sequence
+                    return Ret(rpsDoUsuario.Count == 0 ? 0 : long.Parse(rpsDoUsuario[^1].RpsNumero is var ult && ult.Length == 11 ? ult[4..] : ult));
+                case "verificarEmpresa":
+                {
+                    var p = Prestador();
+                    var xmls = rpsDoUsuario.Select(n => XElement.Parse(n.Xml)).ToList();
+                    return Ret(new XElement("endereco", string.Join(", ", new[] { V(p, "Endereco", "Logradouro"), V(p, "Endereco", "Bairro"), V(p, "Endereco", "Municipio") + "/" + V(p, "Endereco", "Uf"), V(p, "Endereco", "Cep") }.Where(x => x.Trim('/') != ""))),
+                        new XElement("numDiasCoversaoRps", 0), // this stand-in converts each RPS on receipt
+                        new XElement("utilizaIntermediario", xmls.Any(x => D(x, "DadosIntermediario") != null).ToString().ToLower()),
+                        new XElement("utilizaListaCnae", xmls.Any(x => V(x, "CodigoCnae") != "").ToString().ToLower()));
+                }
+                case "verificarContribuinte":
+                    if (A(1) == "") throw new InvalidOperationException("EL01 - Usuário ou senha não informados.");
+                    return Ret(Campos(Prestador(), ("bairro", ["Endereco", "Bairro"]), ("cep", ["Endereco", "Cep"]), ("email", ["Contato", "Email"]),
+                        ("inscMunic", ["IdentificacaoPrestador", "InscricaoMunicipal"]), ("logradouro", ["Endereco", "Logradouro"]), ("municipio", ["Endereco", "Municipio"]),
+                        ("naturezaTributacao", ["NaturezaOperacao"]), ("nomeFantasia", ["NomeFantasia"]), ("numero", ["Endereco", "LogradouroNumero"]),
+                        ("optanteSimples", ["OptanteSimplesNacional"]), ("razaoSocial", ["RazaoSocial"]), ("regimeTributacao", ["RegimeEspecialTributacao"]),
+                        ("siglaEstado", ["Endereco", "Uf"]), ("telefone", ["Contato", "Telefone"])));
+                case "ConsultarCnae":
+                    return new("Lista", rpsDoUsuario.Select(n => V(XElement.Parse(n.Xml), "CodigoCnae")).Where(c => c != "").Distinct().Select(c => new XElement("return", new XElement("codigo", c))));
+                case "ListarServicos116Municipal":
+                    return ServicosUsados("CodigoServico116");
+                case "ListarServicosMunicipaisPrestador":
+                    return ServicosUsados("CodigoServicoMunicipal");
                 case "CancelarNfseEnvio":
                 {
                     var n = db.Notas.FirstOrDefault(x => x.Familia == "elissonline" && (x.Codigo == A(1) || x.Numero.ToString() == A(1)));

@@ -1349,7 +1349,7 @@ Partial Public Class FrmPrincipal
                                 ' For EL_ISSONLINE this call is where the batch is actually sent.
                                 ' It returns the reply table directly, and no separate response
                                 ' file is read.
-                                dtRetorno = Integracoes.ElIssOnline.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, CaminhoXMLenvio, Nothing, "")
+                                dtRetorno = Integracoes.ElIssOnline.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsEnvio, CaminhoXMLenvio, Nothing, "")
                             Case Enumeradores.Prestadora.EQUIPLANO
                                 dtRetorno = Integracoes.Equiplano.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, "", "")
                             Case Enumeradores.Prestadora.ELOTECH_WS

@@ -1,10 +1,11 @@
 Imports System.Reflection
+Imports Inside.Service.Arquivos.Domain.Dtos.Requests
 Imports ServiceNFSe.Forms
 Imports ServiceNFSe.Util
 
 ''' <summary>
 ''' FrmEnvioMensagens ("Envio de E-mail/Whatsapp"): the sending window's jobs through its own controls,
-''' against the SQL Server stand-in and the SMTP sink (stubs/Smtp, port SMTP_PORT, messages in SMTP_DIR).
+''' against the SQL Server stand-in, the SMTP sink (stubs/Smtp, port SMTP_PORT, messages in SMTP_DIR) and the bucket stand-in (stubs/S3, port S3_PORT).
 ''' </summary>
 Public Class FrmEnvioMensagensTests
 
@@ -12,6 +13,7 @@ Public Class FrmEnvioMensagensTests
     Private Shared ReadOnly PortaSmtp As Integer = CInt(If(Environment.GetEnvironmentVariable("SMTP_PORT"), "2525"))
     Private Shared ReadOnly PastaSmtp As String = If(Environment.GetEnvironmentVariable("SMTP_DIR"), "/tmp/smtp-stand-in/mail")
     Private Shared ReadOnly PastaWhats As String = Path.Combine(Path.GetTempPath(), "whats" & BancoTeste.Catalogo)
+    Private Shared ReadOnly EnderecoBucket As String = $"http://127.0.0.1:{If(Environment.GetEnvironmentVariable("S3_PORT"), "4569")}/servicenfse"
     Private Shared _preparado As Boolean
 
     ''' <summary>
@@ -104,6 +106,29 @@ Public Class FrmEnvioMensagensTests
         filtrar.PerformClick()
         Aguardar(frm.BwkFiltrarDocumentos)
     End Sub
+
+    ''' <summary>
+    ''' Runs acao with the Config.ini named by the pointer file naming the bucket stand-in (stubs/S3, port S3_PORT)
+    ''' in its [Bucket] section; then the former pointer file and the local mode come back.
+    ''' </summary>
+    Private Shared Sub ComBucket(acao As Action)
+        Dim anterior = Funcoes.ArquivoConfigServiceNFSe
+        Dim configIni = Path.GetTempFileName()
+        File.WriteAllLines(configIni, {"[Bucket]", "EndPoint=" & EnderecoBucket, "AccessKey=S3RVER", "SecretKey=S3RVER", "Region=us-east-1"})
+        Funcoes.ArquivoConfigServiceNFSe = Path.GetTempFileName()
+        File.WriteAllText(Funcoes.ArquivoConfigServiceNFSe, configIni)
+        Try
+            acao()
+        Finally
+            Funcoes.ArquivoConfigServiceNFSe = anterior
+            Funcoes._utilizaBucket = False
+        End Try
+    End Sub
+
+    Private Shared Function ArquivosNoBucket() As List(Of String)
+        Dim pedido As New BuscarArquivoRequest With {.EndPoint = EnderecoBucket, .AccessKey = "S3RVER", .SecretKey = "S3RVER", .Region = "us-east-1"}
+        Return New RepositorioApi().BuscarArquivosAsync(pedido).GetAwaiter().GetResult().Arquivos.Select(Function(x) x.NomeArquivo).ToList()
+    End Function
 
     <Fact>
     Public Sub EnviarEmailChegaAoServidorComXmlEPdfEGravaHistorico()
@@ -277,6 +302,47 @@ Public Class FrmEnvioMensagensTests
             End Sub)
         Assert.Empty(mensagens)
         Assert.Equal("Segue o boleto", BancoTeste.Executar("SELECT MensagemEmail FROM ModeloEmailNFSe WHERE CodEmpresa = 71 AND Nome = 'COBRANCA MENSAL' AND Ativo = 1 AND EnviaWhatsapp = 0"))
+    End Sub
+
+    <Fact>
+    Public Sub SalvarArquivosComBucketGuardaXmlEPdfNoBucket()
+        Preparar()
+        NovaNota(70)
+        Dim mensagens As List(Of String) = Nothing
+        ComBucket(Sub() mensagens = NaJanela(
+            Sub(frm)
+                frm.CboAcao.SelectedValue = CInt(Enumeradores.AcaoTelaEmail.SalvarArquivos)
+                Filtrar(frm, 170)
+                frm.BtnExecutar.PerformClick()
+                Aguardar(frm.BwkEnviarEmails)
+            End Sub))
+        Assert.Empty(mensagens)
+        Dim arquivos = ArquivosNoBucket()
+        Assert.Contains("Relatórios/Empresa71/NFSe/XML170_CLIENTE ENVIO MENSAGENS.xml", arquivos)
+        Assert.Contains("Relatórios/Empresa71/NFSe/Nota170_CLIENTE ENVIO MENSAGENS.pdf", arquivos)
+        Assert.Empty(Directory.GetFiles(Funcoes.vPastaNFSe, "*170_*"))
+    End Sub
+
+    <Theory>
+    <InlineData("PDF")>
+    <InlineData("XML")>
+    Public Sub PastaComBucketAbreOExploradorComOsArquivosDoBucket(pasta As String)
+        Preparar()
+        Dim listados As List(Of String) = Nothing
+        Dim mensagens As List(Of String) = Nothing
+        ComBucket(Sub()
+                      Funcoes.GravarArquivoBucket(Path.GetTempFileName(), Path.Combine(Application.StartupPath, "Relatórios", pasta & ".txt"))
+                      mensagens = NaJanela(
+                          Sub(frm)
+                              TelasTeste.AoAbrir(Of FrmExplorador)(Sub(dlg)
+                                  listados = dlg.gridArquivos.Rows.Cast(Of DataGridViewRow)().Select(Function(x) CStr(x.Cells("NomeArquivo").Value)).ToList()
+                                  dlg.Close()
+                              End Sub)
+                              Call If(pasta = "PDF", frm.BtnAbrirDiretorioPDF, frm.BtnAbrirDiretorioXML).PerformClick()
+                          End Sub)
+                  End Sub)
+        Assert.Empty(mensagens)
+        Assert.Contains($"Relatórios/{pasta}.txt", listados)
     End Sub
 
 End Class

@@ -83,6 +83,7 @@ Public Class FrmPrincipalTests
         Metodo("PrepararFormularioPorPrestadora").Invoke(janela, Nothing)
         Integracoes.PadraoNFSeNacional._utilizouConsultaMei = False
         janela.gbxGerarLote.Enabled = True
+        janela.BtnAbrirDiretorioXML.Enabled = True
         Return janela
     End Function
 
@@ -554,6 +555,36 @@ Public Class FrmPrincipalTests
     End Sub
 
     ''' <summary>Comandos SQL, shown to ADMIN only: confirmed, it creates again the NFS-e tables the database lacks.</summary>
+    ''' <summary>
+    ''' The XML folder button hands the company's lot folder to Explorer, and a double click on the
+    ''' issued NFS-e in the reply hands its authenticity address to the browser (the stand-ins of
+    ''' stubs/Desktop on PATH record both in DESKTOP_ABERTOS).
+    ''' </summary>
+    <Fact>
+    Public Sub PastaDosXmlEAutenticidadeAbremNoExplorerENoNavegador()
+        Dim abertos = If(Environment.GetEnvironmentVariable("DESKTOP_ABERTOS"), "/tmp/desktop-abertos.txt")
+        File.Delete(abertos)
+        Dim cod = NovaEmpresa(Prestadora.RIO_BRANCO)
+        InserirNota(cod, 211)
+        Dim pasta As String = Nothing
+        Dim mensagens = Janelas.Executar(
+            Sub()
+                Dim janela = Abrir(cod)
+                janela.BtnAbrirDiretorioXML.PerformClick()
+                pasta = PATH_EnviosLoteRps.TrimEnd("\"c).Replace("\", "/")
+                Pesquisar(janela, "Enviar Lote Rps", 211, 211)
+                janela.btnGerarLote.PerformClick()
+                Metodo("gridResposta_CellDoubleClick").Invoke(janela, {janela.gridResposta, New DataGridViewCellEventArgs(0, 0)})
+                janela.Close()
+            End Sub, DialogResult.Yes)
+        Assert.True(mensagens.All(Function(m) m.Contains("Confirma")), String.Join(vbLf, mensagens))
+        For espera = 1 To 100
+            If File.Exists(abertos) AndAlso File.ReadAllLines(abertos).Length >= 2 Then Exit For
+            Threading.Thread.Sleep(50)
+        Next
+        Assert.Equal({pasta, $"http://autenticidade/{Rps(cod, 211, "NumeroNfse")}/{Rps(cod, 211, "CodigoVerificacao")}"}, File.ReadAllLines(abertos))
+    End Sub
+
     <Fact>
     Public Sub ComandosSqlDoAdminRecriamTabelasDaNfse()
         Dim cod = NovaEmpresa(Prestadora.RIO_BRANCO)

@@ -75,7 +75,8 @@ Partial Public Class FrmPrincipal
             MsgBox("Diretório não encontrado: " & pasta, MsgBoxStyle.Information, "Atenção")
             Exit Sub
         End If
-        Process.Start(pasta)
+        ' Quoted, without a closing backslash that would escape the quote.
+        Process.Start("Explorer", """" & pasta.TrimEnd("\"c) & """")
     End Sub
 
     ''' <summary>Comandos SQL (ADMIN): cria ou atualiza as tabelas e colunas da NFS-e no banco.</summary>
@@ -318,7 +319,7 @@ Partial Public Class FrmPrincipal
             MsgBox("Não há endereço de autenticidade para esta NFS-e.", MsgBoxStyle.Information, "Informação")
             Exit Sub
         End If
-        Process.Start(url)
+        Process.Start("IExplore.exe", """" & url & """")
     End Sub
 
     ''' <summary>Valor, na linha da resposta, da primeira coluna com um destes nomes (sem diferenciar maiúsculas).</summary>

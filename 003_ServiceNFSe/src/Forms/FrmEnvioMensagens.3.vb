@@ -382,8 +382,7 @@ Partial Public Class FrmEnvioMensagens
         Try
             If TabControl.SelectedIndex.Equals(0) Then
                 ' Space toggles the checkbox of the first selected row only. The Rows.Count guard
-                ' covers an empty grid, and the same "ChkSelecionado" column name is used in both
-                ' grids.
+                ' covers an empty grid. The WhatsApp grid's column is "ChkSelecionadoWhats".
                 If (DgvDados.Rows.Count > 0) AndAlso e.KeyChar = Chr(Keys.Space) Then
                     DgvDados.Item("ChkSelecionado", DgvDados.SelectedRows(0).Index).Value = Not DgvDados.Item("ChkSelecionado", DgvDados.SelectedRows(0).Index).Value
                 End If

@@ -22,8 +22,8 @@ Partial Public Class FrmEnvioMensagens
 
         ' RowIndex is -1 on the header row, which has no item.
         If row > -1 Then
-            ' The column index is read from the grid of the active tab, so both grids need a
-            ' column named ImgBoletoEnviado.
+            ' The column index is read from the grid of the active tab (ImgBoletoEnviado, or
+            ' ImgBoletoEnviadoWhats in the WhatsApp grid).
             If col = If(TabControl.SelectedIndex.Equals(0),
                         Me.DgvDados.Columns("ImgBoletoEnviado").Index,
                         Me.DgvDadosWhats.Columns("ImgBoletoEnviadoWhats").Index) Then

@@ -204,8 +204,8 @@ Partial Public Class FrmPrincipal
                     Case Enumeradores.Prestadora.FINTEL : arquivoGerado = Integracoes.Fintel.SubstituirNfse(listaNotas, nfseOriginal, cancelamento, notaOriginal, notaSubstituta, vSERIE, vCODEMPRESA)
                     Case Enumeradores.Prestadora.ELOTECH_WS : arquivoGerado = Integracoes.ElotechWs.SubstituirNfse(listaNotas, notaOriginal, nfseOriginal, Val(notaSubstituta), cancelamento)
                     Case Enumeradores.Prestadora.RIO_BRANCO : arquivoGerado = Integracoes.RioBranco.SubstituirNfse(listaNotas, notaOriginal, nfseOriginal, Val(notaSubstituta), cancelamento)
-                    ' certificado is still Nothing here. The certificate is checked only after the
-                    ' XML is generated, so this generator receives no certificate.
+                    ' The national generator can query the city's convention with the certificate, so it
+                    ' is checked here, before the XML is generated; the others receive no certificate.
                     Case Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL : If VerificarCertificado(certificado, btnGerarLote) Then arquivoGerado = Integracoes.PadraoNFSeNacional.GerarXml(listaNotas, certificado, chkInformarAliquotaISS.Checked, False, notaOriginal, Val(notaSubstituta), codigoVerificacao, cancelamento)
                     Case Enumeradores.Prestadora.UDIGITAL : arquivoGerado = Integracoes.Udigital.SubstituirNfse(listaNotas, nfseOriginal, cancelamento, notaOriginal, notaSubstituta, vSERIE, vCODEMPRESA)
                     Case Enumeradores.Prestadora.SIL_TECNOLOGIA_V204 : arquivoGerado = Integracoes.SilTecnologiaV204.SubstituirNfse(listaNotas, nfseOriginal, cancelamento, notaOriginal, notaSubstituta, vSERIE, vCODEMPRESA)
@@ -243,7 +243,7 @@ Partial Public Class FrmPrincipal
                     End If
 
                     xmldoc.Load(arquivoGerado)
-                    ' Only providers flagged with vUsaCertificado are signed. The text is signed
+                    ' Only providers flagged with vUsaCertificado (PADRAO_NFSE_NACIONAL excepted) are signed. The text is signed
                     ' with this provider's rules for the "SubstituirNfse" service after
                     ' RemoverAssinaturas has run on it.
                     xmlAssinado = Assinatura.Assinar(RemoverAssinaturas(xmldoc.OuterXml), certificado, vPrestadora, "SubstituirNfse", 0)

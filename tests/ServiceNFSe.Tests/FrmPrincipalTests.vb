@@ -319,6 +319,10 @@ Public Class FrmPrincipalTests
         Assert.NotEqual("", nfse3)
         Assert.NotEqual(Rps(cod, 302, "NumeroNfse"), nfse3)
         Assert.Contains(nfse3, grades("substituicao"))
+        ' The company signs: each DPS sent carries its signature.
+        Dim dps = Directory.GetFiles(PATH_EnviosLoteRps).Select(AddressOf File.ReadAllText).Where(Function(x) x.Contains("<infDPS")).ToList()
+        Assert.NotEmpty(dps)
+        Assert.All(dps, Sub(x) Assert.Contains("SignatureValue", x))
     End Sub
 
     ''' <summary>A lot as sending leaves it: EnviosLoteRPS and its RPS (with the NFS-e when it was issued).</summary>

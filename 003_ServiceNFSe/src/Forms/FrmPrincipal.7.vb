@@ -912,11 +912,11 @@ Partial Public Class FrmPrincipal
                             If Not VerificarCertificado(objCertificado, btnGerarLote) Then
                                 Exit For
                             End If
-                            ' WEBISS_WS on its non-V202 layout, and PADRAO_NFSE_NACIONAL, are loaded as
-                            ' generated, without signing, even when a certificate is in use. All other providers have
+                            ' WEBISS_WS on its non-V202 layout is loaded as generated, without
+                            ' signing, even when a certificate is in use. All other providers have
                             ' existing signatures removed first and are then signed, with the note
                             ' count passed to Assinar.
-                            If vPrestadora = Enumeradores.Prestadora.WEBISS_WS And Not WebIssWs.UtilizaLayoutV202() OrElse vPrestadora = Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL Then
+                            If vPrestadora = Enumeradores.Prestadora.WEBISS_WS And Not WebIssWs.UtilizaLayoutV202() Then
                                 vXmlDoc.Load(vArquivoGerado)
                                 vXMLInicial = vXmlDoc.OuterXml
                             Else

@@ -236,14 +236,14 @@ Partial Public Class FrmPrincipal
 
 
                 'VERIFICAR SE NESTE PROVEDOR É OBRIGATÓRIO USAR CERTIFICADO DIGITAL
-                If vUsaCertificado AndAlso vPrestadora <> Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL Then
+                If vUsaCertificado Then
 
                     If Not VerificarCertificado(certificado, btnGerarLote) Then
                         Return False
                     End If
 
                     xmldoc.Load(arquivoGerado)
-                    ' Only providers flagged with vUsaCertificado (PADRAO_NFSE_NACIONAL excepted) are signed. The text is signed
+                    ' Only providers flagged with vUsaCertificado are signed. The text is signed
                     ' with this provider's rules for the "SubstituirNfse" service after
                     ' RemoverAssinaturas has run on it.
                     xmlAssinado = Assinatura.Assinar(RemoverAssinaturas(xmldoc.OuterXml), certificado, vPrestadora, "SubstituirNfse", 0)

@@ -18,11 +18,18 @@ Namespace Util
         ''' Assina o XML conforme o serviço: no envio, cada RPS (InfDeclaracaoPrestacaoServico ou
         ''' InfRps) e depois o lote (LoteRps); no cancelamento, o pedido (InfPedidoCancelamento);
         ''' na substituição, o RPS substituto e o pedido (SubstituicaoNfse); nos demais serviços,
-        ''' o documento inteiro.
+        ''' o documento inteiro. No padrão nacional, em qualquer serviço, cada DPS (infDPS).
         ''' </summary>
         Public Shared Function Assinar(ByVal xml As String, ByVal certificado As X509Certificate2, ByVal prestadora As Enumeradores.Prestadora,
                                        ByVal servico As String, ByVal quantidadeNotas As Integer) As String
             Dim documento As XmlDocument = CarregarDocumento(xml)
+
+            If prestadora = Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL Then
+                For Each elemento In ElementosPorNome(documento, "infDPS")
+                    AssinarElemento(documento, elemento, certificado, False)
+                Next
+                Return documento.OuterXml
+            End If
 
             Select Case servico
                 Case "EnviarLoteRps"

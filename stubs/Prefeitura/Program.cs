@@ -112,7 +112,7 @@ class Db
     public List<string> Sessoes { get; set; } = new();
 }
 
-class Servicos
+partial class Servicos
 {
     const string Soap11 = "http://schemas.xmlsoap.org/soap/envelope/";
     static readonly CultureInfo Inv = CultureInfo.InvariantCulture;

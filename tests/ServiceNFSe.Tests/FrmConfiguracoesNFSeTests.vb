@@ -92,13 +92,20 @@ Public Class FrmConfiguracoesNFSeTests
         Assert.Equal("http://127.0.0.1:1/ws", CStr(BancoTeste.Executar("SELECT URLWebService FROM ParametrosNFSe WHERE CodEmpresa = @p0", codEmpresa)))
     End Sub
 
+    ''' <summary>Cadastrar, right after another company was opened and its edit cancelled, saves the new one without the other's boleto advertising image.</summary>
     <Fact>
     Public Sub CadastraConfiguracaoParaEmpresaSemConfiguracao()
         TelasTeste.SemearEmpresa(906, Nothing)
+        TelasTeste.SemearEmpresa(919)
+        Using bmp As New Bitmap(40, 20), imagem As New MemoryStream
+            bmp.Save(imagem, Imaging.ImageFormat.Png)
+            BancoTeste.Executar("UPDATE ParametrosNFSe SET ImagemPublicidadeBoleto = @p0 WHERE CodEmpresa = 919", imagem.ToArray())
+        End Using
         Dim mensagens = ExecutarComPrefeituras(
             Sub()
-                Dim janela As New FrmConfiguracoesNFSe()
-                janela.Show()
+                Dim janela = Abrir(919)
+                Assert.NotNull(janela.pictureBoxPublicidadeBoleto.Image)
+                Clicar(janela.BtnCancelar)
                 janela.btnCadastrarEmpresa.PerformClick()
                 Selecionar(janela, 906)
                 Assert.Equal("Incluindo", janela.lbOperacao.Text)
@@ -115,6 +122,7 @@ Public Class FrmConfiguracoesNFSeTests
         Assert.Contains("Cadastro efetuado com Sucesso!", mensagens)
         Assert.Equal("BETHA", CStr(BancoTeste.Executar("SELECT Prestadora FROM ParametrosNFSe WHERE CodEmpresa = 906")))
         Assert.Equal("CHAVE-906", CStr(BancoTeste.Executar("SELECT Chave FROM ParametrosNFSe WHERE CodEmpresa = 906")))
+        Assert.IsType(Of DBNull)(BancoTeste.Executar("SELECT ImagemPublicidadeBoleto FROM ParametrosNFSe WHERE CodEmpresa = 906"))
     End Sub
 
     <Fact>

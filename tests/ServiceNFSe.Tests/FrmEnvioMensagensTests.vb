@@ -255,6 +255,20 @@ Public Class FrmEnvioMensagensTests
         Assert.Equal(esperada, Assert.Single(mensagens))
     End Sub
 
+    ''' <summary>Choosing a second company loads its own sending defaults, not the first one's.</summary>
+    <Fact>
+    Public Sub SegundaEmpresaEscolhidaTrazSeusPadroesDeEnvio()
+        Preparar()
+        TelasTeste.SemearEmpresa(72, String.Empty)
+        BancoTeste.Executar("UPDATE ParametrosNFSe SET EmailListarEnviados = 1, EmailEnderecoNota = 1 WHERE CodEmpresa = 72")
+        Dim marcados As New List(Of Boolean)
+        NaJanela(Sub(frm)
+                     frm.CboEmpresas.SelectedIndex = frm.CboEmpresas.FindString("0072")
+                     marcados.AddRange({frm.ChkListarDocumentosEnviados.Checked, frm.ChkUsaEmailEnderecoNota.Checked})
+                 End Sub)
+        Assert.Equal({True, True}, marcados)
+    End Sub
+
     <Fact>
     Public Sub AtribuirEnviadoMarcaODocumentoEOTiraDaLista()
         Preparar()

@@ -435,7 +435,8 @@ Public Class FrmPrincipalTests
     ''' <summary>
     ''' A file provider (ERECHIM): the search shows the last lot used, whose new number is saved with
     ''' the save button; then "Importar Arquivo de Retorno" reads the city's return file chosen with
-    ''' Buscar and Processar links each NFS-e to its RPS.
+    ''' Buscar and Processar links each NFS-e to its RPS, and its lot becomes "NFS-e Gerada": Excluir Todos os
+    ''' Lotes Permitidos in the lot list leaves it.
     ''' </summary>
     <Fact>
     Public Sub UltimoLoteGravadoEArquivoDeRetornoVinculaNfseAoRps()
@@ -462,6 +463,9 @@ Public Class FrmPrincipalTests
                 resultado("lidos") = janela.lbRegistros.Text
                 janela.btnProcessar.PerformClick()
                 resultado("processo") = janela.lbMensagem.Text
+                Pesquisar(janela, "Consultar Lotes Gerados", cod * 100 + 1, cod * 100 + 1, porLote:=True)
+                janela.ExcluirLotesComErroToolStripMenuItem.PerformClick()
+                resultado("lotes") = janela.lbRegistros.Text
                 janela.Close()
             End Sub, DialogResult.Yes)
 
@@ -472,6 +476,8 @@ Public Class FrmPrincipalTests
         Assert.Equal("1 NFS-e vinculada(s) aos RPS's.", resultado("processo"))
         Assert.Equal("8701", Rps(cod, 701, "NumeroNfse"))
         Assert.Equal("ABC123", Rps(cod, 701, "CodigoVerificacao"))
+        Assert.Equal("1 Lote(s) listados.", resultado("lotes"))
+        Assert.Equal("NFS-e Gerada", BancoTeste.Executar("SELECT Status FROM EnviosLoteRPS WHERE CodEmpresa = @p0", cod))
     End Sub
 
     ''' <summary>

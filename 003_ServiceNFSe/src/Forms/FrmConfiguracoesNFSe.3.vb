@@ -177,6 +177,7 @@ Partial Public Class FrmConfiguracoesNFSe
         LimparImagem(PictureBoxLogoEmpresa)
         LimparImagem(PictureBoxLogoPrefeitura)
         LimparImagem(PictureBoxLogoDanfe)
+        LimparImagem(pictureBoxPublicidadeBoleto)
 
         ' Everything below resets the screen to its state before a provider is chosen. Fields are
         ' emptied, options unchecked, and provider-specific controls disabled and hidden.

@@ -22,10 +22,6 @@ Partial Public Class FrmEnvioMensagens
 
                 HabitarComponentes(False, CBool(TabControl.SelectedIndex.Equals(0)))
             Else
-                ' Filters are cleared before the new company is loaded so that values from the
-                ' previous company do not carry over.
-                LimparFiltros(Enumeradores.ProcessoEmailWhatsapp.Todos)
-
                 ' The company code is read from the first four characters of the combo text. A
                 ' non-numeric prefix makes CInt throw, and the Catch below reports it as a
                 ' message.
@@ -39,6 +35,10 @@ Partial Public Class FrmEnvioMensagens
                 If _envioEmail IsNot Nothing Then _envioEmail.CodEmpresa = vCODEMPRESA
 
                 dadosConfigurador = Models.ConfiguracaoEmpresa.ListarDadosConfiguracao(vCODEMPRESA)
+
+                ' Filters are reset to the defaults of the company just loaded, so that values from the
+                ' previous company do not carry over.
+                LimparFiltros(Enumeradores.ProcessoEmailWhatsapp.Todos)
 
                 ' When the path check fails, the handler returns before the components are enabled
                 ' and before the certificate and signing settings are copied. The company and

@@ -170,7 +170,7 @@ Partial Public Class FrmPrincipal
 
     ''' <summary>
     ''' Vincula a cada RPS da lista a NFS-e que o arquivo de retorno trouxe (número, código de
-    ''' verificação, emissão e endereço), no lote em que o RPS foi gravado.
+    ''' verificação, emissão e endereço), no lote em que o RPS foi gravado, que passa a "NFS-e Gerada".
     ''' </summary>
     Private Sub VincularRetornoImportado()
         Dim colRps = ColunaDaLista(Function(t) t.Contains("rps") AndAlso t.Contains("numero") OrElse t = "rps")
@@ -206,6 +206,7 @@ Partial Public Class FrmPrincipal
 
             UPDATE_RPS(numeroNfse, If(colCodigo >= 0, item.SubItems(colCodigo).Text.Trim, ""), If(colUrl >= 0, item.SubItems(colUrl).Text.Trim, ""),
                        emissao, Format(emissao, "MM/yyyy"), numeroRps, serie)
+            UPDATE_EnviosLoteRps(vNUMEROLOTE, Now, String.Empty, "NFS-e Gerada", String.Empty, True)
             item.ForeColor = Color.Blue
             vinculados += 1
         Next

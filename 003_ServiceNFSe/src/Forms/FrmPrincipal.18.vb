@@ -48,9 +48,16 @@ Partial Public Class FrmPrincipal
                 Case "Consultar NFS-e"
                     ConsultarNfse()
                 Case Else
-                    ' Consultas próprias do provedor (EL_ISSONLINE: CNAE, serviços, último lote...).
-                    If vPrestadora = Enumeradores.Prestadora.EL_ISSONLINE Then
-                        Dim tabela As DataTable = Integracoes.ElIssOnline.Consultas(servico)
+                    ' Consultas próprias do provedor (EL_ISSONLINE: CNAE, serviços, último lote...; ABASE:
+                    ' contribuinte, protocolo, assinatura; DSF: sequencial do RPS; SIL: atividades).
+                    Dim tabela As DataTable = Nothing
+                    Select Case vPrestadora
+                        Case Enumeradores.Prestadora.EL_ISSONLINE : tabela = Integracoes.ElIssOnline.Consultas(servico)
+                        Case Enumeradores.Prestadora.ABASE : tabela = Integracoes.Abase.Consultas(servico)
+                        Case Enumeradores.Prestadora.DSF, Enumeradores.Prestadora.DSF_NEW : tabela = Integracoes.Dsf.ConsultarSequencialRps()
+                        Case Enumeradores.Prestadora.SIL_TECNOLOGIA : tabela = Integracoes.SilTecnologia.ConsultarAtividades()
+                    End Select
+                    If tabela IsNot Nothing Then
                         gridResposta.DataSource = tabela.DefaultView
                         lbMensagem.Text = If(tabela.Rows.Count > 0, "Processo Concluído!", "Nenhum resultado encontrado!")
                         lbMensagem.ForeColor = If(tabela.Rows.Count > 0, Color.Blue, Color.Red)

@@ -343,7 +343,7 @@ Public Class Abase
                     ElseIf servico = Enumeradores.Servicos.EnviarLoteRps Then
                         respostaWs = sa.RecepcionarLoteRps(cabecMsg, doc.OuterXml).OuterXml
                     ElseIf servico = Enumeradores.Servicos.ConsultarProtocolo Then
-                        Dim retorno = sa.retornaProtocoloco(dadosEmpresa.CNPJ, "", 0)
+                        respostaWs = sa.retornaProtocoloco(dadosEmpresa.CNPJ, "", 0)
                     ElseIf servico = Enumeradores.Servicos.TestarAssinatura Then
 
                         respostaWs = sa.TestSignature().OuterXml
@@ -396,7 +396,7 @@ Public Class Abase
                 ElseIf servico = Enumeradores.Servicos.EnviarLoteRps Then
                     respostaWs = wsHom.RecepcionarLoteRps(cabecMsg, doc.OuterXml).OuterXml
                 ElseIf servico = Enumeradores.Servicos.ConsultarProtocolo Then
-                    Dim retorno = wsHom.retornaProtocoloco(dadosEmpresa.CNPJ, "", 0)
+                    respostaWs = wsHom.retornaProtocoloco(dadosEmpresa.CNPJ, "", 0)
                 ElseIf servico = Enumeradores.Servicos.TestarAssinatura Then
 
                     respostaWs = wsHom.TestSignature().OuterXml
@@ -754,6 +754,18 @@ Public Class Abase
         End Try
 
         Return pathArquivo
+    End Function
+
+    ''' <summary>
+    ''' The provider's own queries of the operation list ("Consultar Contribuinte", "Consultar
+    ''' Protocolo", "Testar Assinatura"): sent by TransmitirServicos, which needs no request file for
+    ''' them, only the name the reply is saved under; the reply comes back as a table.
+    ''' </summary>
+    Public Shared Function Consultas(ByVal servico As String) As DataTable
+        Dim consulta As Enumeradores.Servicos = If(servico = "Consultar Contribuinte", Enumeradores.Servicos.ConsultarContribuinte,
+                                                   If(servico = "Consultar Protocolo", Enumeradores.Servicos.ConsultarProtocolo, Enumeradores.Servicos.TestarAssinatura))
+        Dim path As String = RetornaPathPorServico(consulta, False, vNUMEROLOTE, 0, 0, vSERIE, vCODEMPRESA, "", False)
+        Return RespostaNfse.Registros(path, TransmitirServicos(consulta, path, Nothing))
     End Function
 
 End Class

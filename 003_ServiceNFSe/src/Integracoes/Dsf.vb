@@ -88,6 +88,13 @@ Namespace Integracoes
                          End Sub)
         End Function
 
+        ''' <summary>"Consultar Sequencial RPS": the last RPS number the city has for the series the lot sends (SeriePrestacao 99), as a table.</summary>
+        Public Shared Function ConsultarSequencialRps() As DataTable
+            Dim path As String = Gerar(Enumeradores.Servicos.ConsultarSequencialRps, "ReqConsultaSequencialRps", vNUMEROLOTE, 0, vSERIE, "",
+                                       {{"InscricaoMunicipalPrestador", dadosEmpresa.IM}, {"SeriePrestacao", "99"}})
+            Return RespostaNfse.Registros(path, path <> "" AndAlso TransmitirServicos(Enumeradores.Servicos.ConsultarSequencialRps, path))
+        End Function
+
         Private Shared Function NomeOperacao(servico As Enumeradores.Servicos) As String
             Select Case servico
                 Case Enumeradores.Servicos.EnviarLoteRpsSincrono : Return "enviarSincrono"
@@ -95,6 +102,7 @@ Namespace Integracoes
                 Case Enumeradores.Servicos.ConsultarNfsePorRps : Return "consultarNFSeRps"
                 Case Enumeradores.Servicos.ConsultarNfse : Return "consultarNota"
                 Case Enumeradores.Servicos.CancelarNfse : Return "cancelar"
+                Case Enumeradores.Servicos.ConsultarSequencialRps : Return "consultarSequencialRps"
                 Case Else : Return "enviar"
             End Select
         End Function

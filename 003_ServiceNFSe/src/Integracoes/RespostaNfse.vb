@@ -107,6 +107,28 @@ Namespace Integracoes
             Return dt
         End Function
 
+        ''' <summary>
+        ''' The reply of a provider's own query (saved under PATH_Respostas with the name of the request
+        ''' sent), as the grid shows it: one row per record of the reply (an element whose children are
+        ''' all plain values), their names as the columns; an empty table when nothing was received.
+        ''' </summary>
+        Public Shared Function Registros(arquivoEnviado As String, recebido As Boolean) As DataTable
+            Dim dt As New DataTable
+            If Not recebido Then Return dt
+            Dim xml As New XmlDocument
+            xml.Load(PATH_Respostas & Path.GetFileName(arquivoEnviado))
+            For Each registro As XmlNode In xml.SelectNodes("//*[*][not(*/*)]")
+                Dim filhos = registro.SelectNodes("*").Cast(Of XmlNode)().ToList()
+                For Each filho In filhos.Where(Function(f) Not dt.Columns.Contains(f.LocalName))
+                    dt.Columns.Add(filho.LocalName, GetType(String))
+                Next
+                Dim linha As DataRow = dt.NewRow()
+                filhos.ForEach(Sub(f) linha(f.LocalName) = f.InnerText.Trim())
+                dt.Rows.Add(linha)
+            Next
+            Return dt
+        End Function
+
         ''' <summary>The usual body: the operation's element (namespace ns) with the request as its one text parameter.</summary>
         Public Shared Function EnviarSoap(servico As Enumeradores.Servicos, pathArquivoAssinado As String, certificado As X509Certificate2,
                                           operacao As String, ns As String, parametro As String, Optional acao As String = "") As Boolean

@@ -36,6 +36,26 @@ Namespace Integracoes
             Return True
         End Function
 
+        ''' <summary>"Consultar Atividades" (layout 1.00): the provider's activities the city has (ConsultarAtividadesEnvio with the Prestador block of the 1.00 queries), as a table.</summary>
+        Public Shared Function ConsultarAtividades() As DataTable
+            Dim path As String = Gerar(Enumeradores.Servicos.ConsultarAtividades, vNUMEROLOTE, 0, vSERIE, vCODEMPRESA, "",
+                                       Sub(p)
+                                           Using writer As New Xml.XmlTextWriter(p, New Text.UTF8Encoding(False))
+                                               writer.WriteStartElement("ConsultarAtividadesEnvio")
+                                               writer.WriteStartElement("Prestador")
+                                               writer.WriteElementString("Cnpj", dadosEmpresa.CNPJ)
+                                               writer.WriteElementString("InscricaoMunicipal", dadosEmpresa.IM)
+                                               writer.WriteEndElement()
+                                               writer.WriteEndElement()
+                                           End Using
+                                       End Sub)
+            Return RespostaNfse.Registros(path, path <> "" AndAlso AbrasfWs(Of SilTecnologia).TransmitirServicos(Enumeradores.Servicos.ConsultarAtividades, path))
+        End Function
+
+        Protected Overrides Function NomeOperacao(servico As Enumeradores.Servicos) As String
+            Return If(servico = Enumeradores.Servicos.ConsultarAtividades, "ConsultarAtividades", MyBase.NomeOperacao(servico))
+        End Function
+
         Public Shared Shadows Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, mensagem As String, serieRps As String, numeroNfse As String, numeroRps As String) As DataTable
             If servico = Enumeradores.Servicos.EnviarLoteRps AndAlso UtilizaVersao203() Then servico = Enumeradores.Servicos.EnviarLoteRpsSincrono
             Return AbrasfWs(Of SilTecnologia).ProcessarRespostas(servico, arquivoResposta, numeroRps, serieRps, numeroNfse)

@@ -196,6 +196,8 @@ Namespace Util
             CancelarNfse
             SubstituirNfse
             TestarAssinatura
+            ConsultarSequencialRps
+            ConsultarAtividades
         End Enum
 
         ''' <summary>

@@ -15,6 +15,8 @@
 //  * CONAM ws_nfe (PROCESSARPS, CONSULTAPROTOCOLO, CONSULTANOTASPROTOCOLO, CANCELANOTAELETRONICA),
 //    EL ISSONLINE RpsServiceService (session, lot, queries, cancel, and the user's last lot/RPS, company,
 //    taxpayer, CNAE and services, from the lots that user sent), IPM multipart form post.
+//  * ABASE NFSeWS's own operations (Abase.cs), DSF LoteRpsService lot and sequential query (Dsf.cs),
+//    SIL Tecnologia's ConsultarAtividades (Sil.cs).
 // XML signatures are accepted as sent; certificates are not checked.
 // Usage: PrefeituraStub [--port 8085] [--data DIR] [--https-port 443 --https-ip 127.0.0.2 --cert C.crt --key C.key]
 using System.Globalization;
@@ -155,6 +157,7 @@ partial class Servicos
                 var enc = charset.StartsWith("iso-8859", StringComparison.OrdinalIgnoreCase) ? Encoding.Latin1 : Encoding.UTF8;
                 var corpo = enc.GetString(ms.ToArray()).Trim('\uFEFF', ' ', '\r', '\n', '\t');
                 var ua = req.Headers.UserAgent.ToString();
+                certificadoCliente = ctx.Connection.ClientCertificate; // Abase.cs
                 lock (trava)
                     r = req.Method == "GET" || !corpo.StartsWith('<') ? Nacional(req.Method, req.Path.Value ?? "/", corpo)
                         : Soap(corpo, ua.Contains("RestSharp", StringComparison.OrdinalIgnoreCase));
@@ -198,6 +201,10 @@ partial class Servicos
             resultado = IssOnline(nomeOp, op.Elements().Select(e => e.Value).ToArray());
             nomeRetorno = null; // IssOnline already names its "return" element (or none)
         }
+        else if (nsOp == AbaseWs && nomeOp is "BuscaDadosContribuinte" or "retornaProtocoloco" or "TestSignature")
+            (resultado, nomeRetorno) = (Abase(nomeOp, op.Elements().Select(e => e.Value).ToArray()), null); // Abase.cs: the result element
+        else if (nsOp == DsfWs)
+            (resultado, nomeRetorno) = (Dsf(nomeOp, AcharDados(op).Item1), null); // Dsf.cs: the return element
         else
         {
             var (dados, modo) = AcharDados(op);
@@ -215,6 +222,8 @@ partial class Servicos
                 nomeRetorno = op.Descendants().Any(e => e.Name.LocalName == "nfseDadosMsg") ? "outputXML"
                     : nsOp.NamespaceName.StartsWith("http://tempuri.org") || nsOp.NamespaceName.StartsWith("http://www.e-governeapps2") || nsOp.NamespaceName == "http://www.nfe.com.br/" ? op.Name.LocalName + "Result"
                     : "return";
+                if (nsOp == AbaseWs) // Abase.cs: its proxies read XmlNode results, but ConsultaNfseRps's string
+                    (nomeRetorno, escapar) = (op.Name.LocalName + "Result", nomeOp == "ConsultaNfseRps");
             }
             else
                 return new Resposta(500, tipo, Fault(sns, "soap:Client", $"Documento {dados.Name.LocalName} não reconhecido."));
@@ -348,6 +357,7 @@ partial class Servicos
                 "ConsultarNfseEnvio" or "ConsultarNfseFaixaEnvio" or "ConsultarNfseServicoPrestadoEnvio" => a.ConsultarNfse(req, resp),
                 "CancelarNfseEnvio" => a.Cancelar(req, resp),
                 "SubstituirNfseEnvio" => a.Substituir(req, resp),
+                "ConsultarAtividadesEnvio" => Atividades(req, resp), // Sil.cs
                 _ => throw new InvalidOperationException($"Operação {tipo} não suportada."),
             };
         }

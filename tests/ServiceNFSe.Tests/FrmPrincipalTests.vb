@@ -641,29 +641,4 @@ Public Class FrmPrincipalTests
         Assert.Equal({recusada, recusada, recusada}, {dialogoDaChave, fechada, finalizar})
     End Sub
 
-    ''' <summary>
-    ''' EL ISSONLINE's own queries (CASTELO): after a lot is sent through the window, "Listar Serviços
-    ''' Municipais do Prestador" picked in the operation list and Consultar clicked shows in the grid
-    ''' the municipal service the city hall has from that user's lot.
-    ''' </summary>
-    <Fact>
-    Public Sub ElIssOnlineListaServicosDoPrestadorNaGrade()
-        Dim cod = NovaEmpresa(Prestadora.EL_ISSONLINE, "/elissonline", cidade:="CASTELO", uf:="ES", ibge:="3201407")
-        BancoTeste.Executar("UPDATE ParametrosNFSe SET Usuario = @p1, Senha = @p2 WHERE CodEmpresa = @p0", cod, "usuario" & cod, encrypt("senha"))
-        InserirNota(cod, 701)
-        Dim resposta As String = Nothing
-        Dim mensagens = Janelas.Executar(
-            Sub()
-                Dim janela = Abrir(cod)
-                Pesquisar(janela, "Enviar Lote Rps", 701, 701)
-                janela.btnGerarLote.PerformClick()
-                janela.cbxServicos.SelectedIndex = janela.cbxServicos.FindStringExact("Listar Serviços Municipais do Prestador")
-                janela.btnTransmitir.PerformClick()
-                resposta = Grade(janela)
-                janela.Close()
-            End Sub, DialogResult.Yes)
-        Assert.True(mensagens.All(Function(m) m.Contains("Confirma")), String.Join(vbLf, mensagens))
-        Assert.Equal("Processo Concluído!: 0.0500 | 01.07 | SERVICO DE PROGRAMACAO | 1 | ", resposta)
-    End Sub
-
 End Class

@@ -411,10 +411,17 @@ Public Class FrmPrincipalTests
         Assert.Equal("Processado com Erro", BancoTeste.Executar("SELECT Status FROM EnviosLoteRPS WHERE CodEmpresa = @p0", cod))
     End Sub
 
-    ''' <summary>Gerar Arquivo para Exportação (a file-only provider, SAO_PAULO_SP): the lot's file is written and named in the status line; nothing is sent.</summary>
-    <Fact>
-    Public Sub GerarArquivoParaExportacao()
-        Dim cod = NovaEmpresa(Prestadora.SAO_PAULO_SP, "http://127.0.0.1:1/", cidade:="SAO PAULO", uf:="SP", ibge:="3550308")
+    ''' <summary>
+    ''' Gerar Arquivo para Exportação (the file-only providers, each with its own layout: SAO_PAULO_SP; BARUERI's
+    ''' fixed-width text, a record per RPS and the trailer's record count and total in cents; OSASCO's CSV, a line
+    ''' per RPS): the lot's file is written with the RPS and named in the status line; nothing is sent.
+    ''' </summary>
+    <Theory>
+    <InlineData(Prestadora.SAO_PAULO_SP, "SAO PAULO", "3550308", "601")>
+    <InlineData(Prestadora.BARUERI, "BARUERI", "3505708", "2RPS  1        0000000601", "2RPS  1        0000000602", "90000004000000000030000000000000000000")>
+    <InlineData(Prestadora.OSASCO, "OSASCO", "3534401", "D;1;601;", "D;2;602;")>
+    Public Sub GerarArquivoParaExportacao(prestadora As Prestadora, cidade As String, ibge As String, ParamArray conteudo As String())
+        Dim cod = NovaEmpresa(prestadora, "http://127.0.0.1:1/", cidade:=cidade, uf:="SP", ibge:=ibge)
         InserirNota(cod, 601)
         InserirNota(cod, 602)
         Dim mensagem As String = Nothing
@@ -428,7 +435,7 @@ Public Class FrmPrincipalTests
         Assert.Equal("Será gerado 1 Lote RPS. Confirma ?", Assert.Single(mensagens))
         Assert.StartsWith("Arquivo gerado com sucesso:", mensagem)
         Dim arquivo = Directory.GetFiles(Path.Combine(Path.GetTempPath(), "frm" & BancoTeste.Catalogo), mensagem.Split(":"c).Last().Trim(), SearchOption.AllDirectories).Single()
-        Assert.Contains("601", File.ReadAllText(arquivo))
+        Assert.All(conteudo, Sub(linha) Assert.Contains(linha, File.ReadAllText(arquivo)))
         Assert.Equal(2, CInt(BancoTeste.Executar("SELECT COUNT(*) FROM RPS WHERE CodEmpresa = @p0", cod)))
     End Sub
 

@@ -2548,7 +2548,7 @@ Fallback_0:
                     lbMensagem.Text = "Processo Concluído!"
                     lbMensagem.ForeColor = Color.Blue
                     Me.Refresh()
-                ElseIf vPrestadora = Enumeradores.Prestadora.NFSE_NACIONAL OrElse vPrestadora = Enumeradores.Prestadora.SAO_PAULO_SP OrElse vPrestadora = Enumeradores.Prestadora.GISS OrElse vPrestadora = Enumeradores.Prestadora.ISS OrElse vPrestadora = Enumeradores.Prestadora.ISSWEB OrElse vPrestadora = Enumeradores.Prestadora.ISSINTEL OrElse vPrestadora = Enumeradores.Prestadora.DEMMS OrElse vPrestadora = Enumeradores.Prestadora.DEISS OrElse vPrestadora = Enumeradores.Prestadora.SIAT OrElse vPrestadora = Enumeradores.Prestadora.AWATAR OrElse vPrestadora = Enumeradores.Prestadora.CONAM OrElse vPrestadora = Enumeradores.Prestadora.RLZ OrElse vPrestadora = Enumeradores.Prestadora.GEFISCO OrElse vPrestadora = Enumeradores.Prestadora.MODERNA OrElse vPrestadora = Enumeradores.Prestadora.COLUMBIA OrElse vPrestadora = Enumeradores.Prestadora.DATAPUBLIC OrElse vPrestadora = Enumeradores.Prestadora.PUBLICA_XML OrElse vPrestadora = Enumeradores.Prestadora.SIAPNET OrElse vPrestadora = Enumeradores.Prestadora.DIRETRIZ_XML OrElse vPrestadora = Enumeradores.Prestadora.SIGISS OrElse vPrestadora = Enumeradores.Prestadora.TRIBUTUS Then
+                ElseIf vPrestadora = Enumeradores.Prestadora.NFSE_NACIONAL OrElse vPrestadora = Enumeradores.Prestadora.SAO_PAULO_SP OrElse vPrestadora = Enumeradores.Prestadora.GISS OrElse vPrestadora = Enumeradores.Prestadora.ISS OrElse vPrestadora = Enumeradores.Prestadora.ISSWEB OrElse vPrestadora = Enumeradores.Prestadora.ISSINTEL OrElse vPrestadora = Enumeradores.Prestadora.DEMMS OrElse vPrestadora = Enumeradores.Prestadora.DEISS OrElse vPrestadora = Enumeradores.Prestadora.SIAT OrElse vPrestadora = Enumeradores.Prestadora.AWATAR OrElse vPrestadora = Enumeradores.Prestadora.CONAM OrElse vPrestadora = Enumeradores.Prestadora.RLZ OrElse vPrestadora = Enumeradores.Prestadora.GEFISCO OrElse vPrestadora = Enumeradores.Prestadora.MODERNA OrElse vPrestadora = Enumeradores.Prestadora.COLUMBIA OrElse vPrestadora = Enumeradores.Prestadora.DATAPUBLIC OrElse vPrestadora = Enumeradores.Prestadora.PUBLICA_XML OrElse vPrestadora = Enumeradores.Prestadora.SIAPNET OrElse vPrestadora = Enumeradores.Prestadora.DIRETRIZ_XML OrElse vPrestadora = Enumeradores.Prestadora.SIGISS OrElse vPrestadora = Enumeradores.Prestadora.TRIBUTUS OrElse vPrestadora = Enumeradores.Prestadora.BARUERI OrElse vPrestadora = Enumeradores.Prestadora.OSASCO Then
 
                     ' These providers get one file per batch, text or XML. It is neither signed,
                     ' validated nor sent here, and the batch is confirmed as soon as the file
@@ -2657,6 +2657,10 @@ Fallback_0:
                                 vArquivoGerado = Integracoes.Gefisco.GerarArquivo(NotasComErro)
                             Case Enumeradores.Prestadora.SIGISS
                                 vArquivoGerado = Integracoes.SigIss.GerarArquivo(NotasComErro)
+                            Case Enumeradores.Prestadora.BARUERI
+                                vArquivoGerado = Integracoes.Barueri.GerarArquivo(NotasComErro)
+                            Case Enumeradores.Prestadora.OSASCO
+                                vArquivoGerado = Integracoes.Osasco.GerarArquivoCsv(vSerieLote, vNumNotaI, vNumNotaF)
                             Case Enumeradores.Prestadora.TRIBUTUS
                                 vArquivoGerado = Integracoes.Tributus.GerarArquivo(NotasComErro)
                         End Select

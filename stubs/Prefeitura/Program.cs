@@ -15,6 +15,8 @@
 //  * CONAM ws_nfe (PROCESSARPS, CONSULTAPROTOCOLO, CONSULTANOTASPROTOCOLO, CANCELANOTAELETRONICA),
 //    EL ISSONLINE RpsServiceService (session, lot, queries, cancel, and the user's last lot/RPS, company,
 //    taxpayer, CNAE and services, from the lots that user sent), IPM multipart form post.
+//  * Aspec JSON emission (Aspec.cs), ISSMap/Gemmap encrypted XML emission (Gemmap.cs), Barueri's RPS-file
+//    web service (BarueriWs.cs), Lençóis Paulista's GerarNotaFiscal (LencoisPaulista.cs).
 // XML signatures are accepted as sent; certificates are not checked.
 // Usage: PrefeituraStub [--port 8085] [--data DIR] [--https-port 443 --https-ip 127.0.0.2 --cert C.crt --key C.key]
 using System.Globalization;
@@ -156,7 +158,8 @@ partial class Servicos
                 var corpo = enc.GetString(ms.ToArray()).Trim('\uFEFF', ' ', '\r', '\n', '\t');
                 var ua = req.Headers.UserAgent.ToString();
                 lock (trava)
-                    r = req.Method == "GET" || !corpo.StartsWith('<') ? Nacional(req.Method, req.Path.Value ?? "/", corpo)
+                    r = corpo.StartsWith('[') ? Aspec(corpo) : corpo.StartsWith("<rps>") ? Gemmap(req.Path.Value ?? "/", corpo)
+                        : req.Method == "GET" || !corpo.StartsWith('<') ? Nacional(req.Method, req.Path.Value ?? "/", corpo)
                         : Soap(corpo, ua.Contains("RestSharp", StringComparison.OrdinalIgnoreCase));
             }
         }
@@ -197,6 +200,11 @@ partial class Servicos
         {
             resultado = IssOnline(nomeOp, op.Elements().Select(e => e.Value).ToArray());
             nomeRetorno = null; // IssOnline already names its "return" element (or none)
+        }
+        else if (nsOp == "http://www.barueri.sp.gov.br/nfe" || nsOp == "http://apl2.lencoispaulista.sp.gov.br/")
+        {
+            resultado = nsOp == "http://www.barueri.sp.gov.br/nfe" ? BarueriWs(nomeOp, op) : LencoisPaulista(nomeOp, op);
+            nomeRetorno = null; // each names its own {Op}Result
         }
         else
         {

@@ -1,0 +1,47 @@
+// STAND-IN, not the real service: ISSMap's RPS emission, as Integracoes/Gemmap.vb speaks it. A POST of
+// <rps> to .../{novo|teste}/enviar/{city} carries every text but <key> as AES (ECB, PKCS7) Base64
+// ciphertext; the stand-in decrypts it, checks and issues the NFS-e at once and answers encrypted
+// with the same key: <nfse><resposta>100</resposta><numeroRPS/><numeroNFSE/><dataHoraEmissao/>
+// <codigoVerifica/><servicoPrestado/></nfse>, or the error code alone. Homologation ("teste") answers
+// as <resposta><codigo>...</codigo>...</resposta>, the names the program renames on receipt.
+// The key the stand-in's "city" issued to a user (<key>, ParametrosNFSe.Usuario) is
+// Base64(SHA-256(user)): that is what ParametrosNFSe.EIssNfeChaveAutenticacao must hold.
+using System.Security.Cryptography;
+using System.Text;
+using System.Xml.Linq;
+
+partial class Servicos
+{
+    Resposta Gemmap(string caminho, string corpo)
+    {
+        var teste = caminho.Contains("/teste/");
+        var rps = XElement.Parse(corpo);
+        using var aes = Aes.Create();
+        aes.Key = SHA256.HashData(Encoding.UTF8.GetBytes(Filho(rps, "key")));
+        string Abrir(string t) => t == "" ? "" : Encoding.UTF8.GetString(aes.DecryptEcb(Convert.FromBase64String(t), PaddingMode.PKCS7));
+        XElement Fechado(string nome, object valor) => new(nome, Convert.ToBase64String(aes.EncryptEcb(Encoding.UTF8.GetBytes(valor.ToString()), PaddingMode.PKCS7)));
+        Resposta R(string codigo, params XElement[] campos) =>
+            new(200, "application/xml; charset=utf-8", new XElement(teste ? "resposta" : "nfse", new XElement(teste ? "codigo" : "resposta", codigo), campos).ToString(SaveOptions.DisableFormatting));
+        Dictionary<string, string> c;
+        try { c = rps.Elements().Where(e => e.Name != "key").ToDictionary(e => e.Name.LocalName, e => Abrir(e.Value.Trim())); }
+        catch (Exception ex) when (ex is FormatException or CryptographicException) { return R("202"); }
+        string C(string nome) => c.GetValueOrDefault(nome, "").Trim();
+        var cnpj = Digitos(C("cpfCnpjPrestador"));
+        var erro = C("numero") == "" || db.Notas.Any(x => x.Familia == "gemmap" && x.Cnpj == cnpj && x.RpsNumero == C("numero")) ? "221"
+            : C("descServico") == "" ? "223"
+            : Dec(C("valorNota")) <= 0 ? "230"
+            : !CnpjValido(cnpj) ? "241"
+            : Digitos(C("cpfCnpjTomador")).Length is not (11 or 14) ? "251"
+            : null;
+        try
+        {
+            if (erro != null) return R(erro);
+            var n = new Nota { Familia = "gemmap", Numero = ++db.UltimaNota, Codigo = CodigoVerificacao(), Emissao = DateTime.Now, Cnpj = cnpj, Im = C("imPrestador"),
+                               RpsNumero = C("numero"), Valor = Dec(C("valorNota")), Aliquota = C("aliquota"), Tomador = C("nomeRazaoTomador") };
+            db.Notas.Add(n);
+            return R("100", Fechado("numeroRPS", n.RpsNumero), Fechado("numeroNFSE", n.Numero), Fechado("dataHoraEmissao", n.Emissao.ToString("dd/MM/yyyy HH:mm:ss")),
+                     Fechado("codigoVerifica", n.Codigo), Fechado("servicoPrestado", C("codigoServicoPrestado")));
+        }
+        finally { Gravar(); }
+    }
+}

@@ -484,6 +484,7 @@ Partial Public Class FrmPrincipal
                        vPrestadora = Enumeradores.Prestadora.ELOTECH_WS OrElse vPrestadora = Enumeradores.Prestadora.RIO_BRANCO OrElse vPrestadora = Enumeradores.Prestadora.WEBFISCO OrElse
                        vPrestadora = Enumeradores.Prestadora.FISSLEX OrElse vPrestadora = Enumeradores.Prestadora.GINFES OrElse vPrestadora = Enumeradores.Prestadora.SAO_JOSE_DOS_PINHAIS OrElse
                        vPrestadora = Enumeradores.Prestadora.GNOTA OrElse vPrestadora = Enumeradores.Prestadora.GIAP OrElse vPrestadora = Enumeradores.Prestadora.GEFISCO_WS OrElse
+                       vPrestadora = Enumeradores.Prestadora.ASPEC OrElse vPrestadora = Enumeradores.Prestadora.BARUERI_WS OrElse vPrestadora = Enumeradores.Prestadora.GEMMAP OrElse vPrestadora = Enumeradores.Prestadora.LENCOIS_PAULISTA OrElse
                        vPrestadora = Enumeradores.Prestadora.GOIANIA OrElse vPrestadora = Enumeradores.Prestadora.GOV_DIGITAL OrElse vPrestadora = Enumeradores.Prestadora.SEPRORGS OrElse
                        vPrestadora = Enumeradores.Prestadora.EL OrElse vPrestadora = Enumeradores.Prestadora.VILAVELHA_WS OrElse vPrestadora = Enumeradores.Prestadora.INFISC OrElse
                        vPrestadora = Enumeradores.Prestadora.PORTAL_FACIL OrElse vPrestadora = Enumeradores.Prestadora.CURITIBA OrElse vPrestadora = Enumeradores.Prestadora.ISS_ELETRONICO OrElse
@@ -675,6 +676,10 @@ Partial Public Class FrmPrincipal
                                 vArquivoGerado = Integracoes.Abaco.GerarXml(NotasComErro, "", "")
                             Case Enumeradores.Prestadora.ABASE
                                 vArquivoGerado = Integracoes.Abase.GerarXml(NotasComErro)
+                            Case Enumeradores.Prestadora.ASPEC
+                                vArquivoGerado = Integracoes.Aspec.GerarXml(NotasComErro)
+                            Case Enumeradores.Prestadora.BARUERI_WS
+                                vArquivoGerado = Integracoes.BarueriWs.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.AGILI
                                 vArquivoGerado = Integracoes.Agili.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.BETHA
@@ -721,6 +726,8 @@ Partial Public Class FrmPrincipal
                                 vArquivoGerado = Integracoes.Gnota.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.GEFISCO_WS
                                 vArquivoGerado = Integracoes.GefiscoWs.GerarXml(NotasComErro)
+                            Case Enumeradores.Prestadora.GEMMAP
+                                vArquivoGerado = Integracoes.Gemmap.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.GOIANIA
                                 vArquivoGerado = Integracoes.Goiania.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.GOV_DIGITAL
@@ -747,6 +754,8 @@ Partial Public Class FrmPrincipal
                                 vArquivoGerado = Integracoes.JoaoPessoa.GerarXml(NotasComErro, ChkInformarValorISS.Checked, chkInformarAliquotaISS.Checked)
                             Case Enumeradores.Prestadora.LEXSOM
                                 vArquivoGerado = Integracoes.Lexsom.GerarXml(NotasComErro)
+                            Case Enumeradores.Prestadora.LENCOIS_PAULISTA
+                                vArquivoGerado = Integracoes.LencoisPaulista.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.METROPOLIS_WEB
                                 vArquivoGerado = Integracoes.MetropolisWeb.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.NEA
@@ -1064,6 +1073,10 @@ Partial Public Class FrmPrincipal
                                 End If
                             Case Enumeradores.Prestadora.ABASE
                                 vTransmitirServico = ServiceNFSe.Integracoes.Abase.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, CaminhoXMLenvio, objCertificado)
+                            Case Enumeradores.Prestadora.ASPEC
+                                vTransmitirServico = Integracoes.Aspec.TransmitirServicos(Enumeradores.Servicos.GerarNfse, CaminhoXMLenvio, objCertificado)
+                            Case Enumeradores.Prestadora.BARUERI_WS
+                                vTransmitirServico = Integracoes.BarueriWs.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, CaminhoXMLenvio, objCertificado)
                             Case Enumeradores.Prestadora.AGILI
                                 ' A V100 layout with exactly one note is issued directly with
                                 ' GerarNfse. The same test selects GerarNfse again when the reply
@@ -1117,6 +1130,8 @@ Partial Public Class FrmPrincipal
                                 vTransmitirServico = Integracoes.Giap.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsSincrono, CaminhoXMLenvio)
                             Case Enumeradores.Prestadora.GEFISCO_WS
                                 vTransmitirServico = Integracoes.GefiscoWs.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, CaminhoXMLenvio)
+                            Case Enumeradores.Prestadora.GEMMAP
+                                vTransmitirServico = Integracoes.Gemmap.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, CaminhoXMLenvio)
                             Case Enumeradores.Prestadora.GOIANIA
                                 vTransmitirServico = Integracoes.Goiania.TransmitirServicos(Enumeradores.Servicos.GerarNfse, CaminhoXMLenvio, objCertificado)
                             Case Enumeradores.Prestadora.GOV_DIGITAL
@@ -1148,6 +1163,8 @@ Partial Public Class FrmPrincipal
                                 vTransmitirServico = JoaoPessoa.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, CaminhoXMLenvio, objCertificado)
                             Case Enumeradores.Prestadora.LEXSOM
                                 vTransmitirServico = Lexsom.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, CaminhoXMLenvio, objCertificado)
+                            Case Enumeradores.Prestadora.LENCOIS_PAULISTA
+                                vTransmitirServico = Integracoes.LencoisPaulista.TransmitirServicos(Enumeradores.Servicos.GerarNfse, CaminhoXMLenvio)
                             Case Enumeradores.Prestadora.METROPOLIS_WEB
                                 vTransmitirServico = MetropolisWeb.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, CaminhoXMLenvio, objCertificado)
                             Case Enumeradores.Prestadora.NEA
@@ -1315,6 +1332,10 @@ Partial Public Class FrmPrincipal
                                 dtRetorno = Integracoes.Abaco.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, "", "", "")
                             Case Enumeradores.Prestadora.ABASE
                                 dtRetorno = Integracoes.Abase.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, "", "", "")
+                            Case Enumeradores.Prestadora.ASPEC
+                                dtRetorno = Integracoes.Aspec.ProcessarRespostas(Enumeradores.Servicos.GerarNfse, vCaminhoXMLResposta, vNOTAi)
+                            Case Enumeradores.Prestadora.BARUERI_WS
+                                dtRetorno = Integracoes.BarueriWs.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta)
                             Case Enumeradores.Prestadora.AGILI
                                 If Integracoes.Agili.UtilizaLayoutV100 AndAlso NotasComErro.Count = 1 Then
                                     dtRetorno = Integracoes.Agili.ProcessarRespostas(Enumeradores.Servicos.GerarNfse, vCaminhoXMLResposta, "", "", "")
@@ -1379,6 +1400,8 @@ Partial Public Class FrmPrincipal
                                 dtRetorno = Integracoes.Giap.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, "")
                             Case Enumeradores.Prestadora.GEFISCO_WS
                                 dtRetorno = Integracoes.GefiscoWs.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, vNumLote, "", "")
+                            Case Enumeradores.Prestadora.GEMMAP
+                                dtRetorno = Integracoes.Gemmap.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta)
                             Case Enumeradores.Prestadora.GOIANIA
                                 dtRetorno = Integracoes.Goiania.ProcessarRespostas(Enumeradores.Servicos.GerarNfse, vCaminhoXMLResposta, "", "", "", "")
                             Case Enumeradores.Prestadora.GOV_DIGITAL
@@ -1405,6 +1428,8 @@ Partial Public Class FrmPrincipal
                                 dtRetorno = JoaoPessoa.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, "", 0, 0)
                             Case Enumeradores.Prestadora.LEXSOM
                                 dtRetorno = Lexsom.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, "", 0, 0)
+                            Case Enumeradores.Prestadora.LENCOIS_PAULISTA
+                                dtRetorno = Integracoes.LencoisPaulista.ProcessarRespostas(Enumeradores.Servicos.GerarNfse, vCaminhoXMLResposta, vNOTAi)
                             Case Enumeradores.Prestadora.METROPOLIS_WEB
                                 dtRetorno = MetropolisWeb.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, "", 0, "0")
                             Case Enumeradores.Prestadora.NEA
@@ -1603,7 +1628,7 @@ ProximoLote_1:
                         ' lot query can run without it. The loop stops unless the provider sends
                         ' lots continuously.
                         If String.IsNullOrWhiteSpace(vPROTOCOLO) Then
-                            If vPrestadora = Enumeradores.Prestadora.COPLAN OrElse vPrestadora = Enumeradores.Prestadora.COPLAN_V203 OrElse vPrestadora = Enumeradores.Prestadora.EQUIPLANO OrElse vPrestadora = Enumeradores.Prestadora.INFISC OrElse vPrestadora = Enumeradores.Prestadora.EL OrElse vPrestadora = Enumeradores.Prestadora.VILAVELHA_WS OrElse vPrestadora = Enumeradores.Prestadora.GOV_DIGITAL OrElse vPrestadora = Enumeradores.Prestadora.QUATRO_R OrElse vPrestadora = Enumeradores.Prestadora.AGILI OrElse Integracoes.Agili.UtilizaLayoutV100 OrElse vPrestadora = Enumeradores.Prestadora.ISS_ELETRONICO OrElse vPrestadora = Enumeradores.Prestadora.ISSWEB_WS OrElse vPrestadora = Enumeradores.Prestadora.SAO_PAULO_WS OrElse vPrestadora = Enumeradores.Prestadora.SOFTPLAN OrElse vPrestadora = Enumeradores.Prestadora.SEMFAZ_ONLINE OrElse vPrestadora = Enumeradores.Prestadora.SIGEP OrElse vPrestadora = Enumeradores.Prestadora.GOIANIA OrElse vPrestadora = Enumeradores.Prestadora.SMARAPD OrElse vPrestadora = Enumeradores.Prestadora.RLZ_INFORMATICA OrElse vPrestadora = Enumeradores.Prestadora.SYSTEM OrElse vPrestadora = Enumeradores.Prestadora.SIAPNET_WS OrElse vPrestadora = Enumeradores.Prestadora.GOVERNA OrElse vPrestadora = Enumeradores.Prestadora.MGA OrElse vPrestadora = Enumeradores.Prestadora.INFISC Then
+                            If vPrestadora = Enumeradores.Prestadora.COPLAN OrElse vPrestadora = Enumeradores.Prestadora.COPLAN_V203 OrElse vPrestadora = Enumeradores.Prestadora.EQUIPLANO OrElse vPrestadora = Enumeradores.Prestadora.INFISC OrElse vPrestadora = Enumeradores.Prestadora.EL OrElse vPrestadora = Enumeradores.Prestadora.VILAVELHA_WS OrElse vPrestadora = Enumeradores.Prestadora.GOV_DIGITAL OrElse vPrestadora = Enumeradores.Prestadora.QUATRO_R OrElse vPrestadora = Enumeradores.Prestadora.AGILI OrElse Integracoes.Agili.UtilizaLayoutV100 OrElse vPrestadora = Enumeradores.Prestadora.ISS_ELETRONICO OrElse vPrestadora = Enumeradores.Prestadora.ISSWEB_WS OrElse vPrestadora = Enumeradores.Prestadora.SAO_PAULO_WS OrElse vPrestadora = Enumeradores.Prestadora.SOFTPLAN OrElse vPrestadora = Enumeradores.Prestadora.SEMFAZ_ONLINE OrElse vPrestadora = Enumeradores.Prestadora.SIGEP OrElse vPrestadora = Enumeradores.Prestadora.GOIANIA OrElse vPrestadora = Enumeradores.Prestadora.SMARAPD OrElse vPrestadora = Enumeradores.Prestadora.RLZ_INFORMATICA OrElse vPrestadora = Enumeradores.Prestadora.SYSTEM OrElse vPrestadora = Enumeradores.Prestadora.SIAPNET_WS OrElse vPrestadora = Enumeradores.Prestadora.GOVERNA OrElse vPrestadora = Enumeradores.Prestadora.MGA OrElse vPrestadora = Enumeradores.Prestadora.INFISC OrElse vPrestadora = Enumeradores.Prestadora.ASPEC OrElse vPrestadora = Enumeradores.Prestadora.GEMMAP OrElse vPrestadora = Enumeradores.Prestadora.LENCOIS_PAULISTA Then
                             Else
                                 lbMensagem.Text = "Não é possível consultar sem Protocolo. Processo Cancelado!"
                                 lbMensagem.ForeColor = Color.Red

@@ -366,7 +366,8 @@ Public Class BarueriWs
                                 Dim novaLinha As DataRow = dt.NewRow()
                                 novaLinha("NumeroLote") = vNUMEROLOTE
                                 novaLinha("Situacao") = "Aguardando Processamento"
-                                novaLinha("Protocolo") = retornarCampoXml(ds, "NFeLoteEnviarArquivoResult", 0, "ProtocoloRemessa")
+                                vPROTOCOLO = retornarCampoXml(ds, "NFeLoteEnviarArquivoResult", 0, "ProtocoloRemessa")
+                                novaLinha("Protocolo") = vPROTOCOLO
                                 UPDATE_EnviosLoteRps(novaLinha("NumeroLote"), Now, novaLinha("Protocolo"), novaLinha("Situacao"), String.Empty)
                                 dt.Rows.Add(novaLinha)
                             Case Servicos.ConsultarSituacao

@@ -17,6 +17,8 @@
 //    taxpayer, CNAE and services, from the lots that user sent), IPM multipart form post.
 //  * ABASE NFSeWS's own operations (Abase.cs), DSF LoteRpsService lot and sequential query (Dsf.cs),
 //    SIL Tecnologia's ConsultarAtividades (Sil.cs).
+//  * Aspec JSON emission (Aspec.cs), ISSMap/Gemmap encrypted XML emission (Gemmap.cs), Barueri's RPS-file
+//    web service (BarueriWs.cs), Lençóis Paulista's GerarNotaFiscal (LencoisPaulista.cs).
 // XML signatures are accepted as sent; certificates are not checked.
 // Usage: PrefeituraStub [--port 8085] [--data DIR] [--https-port 443 --https-ip 127.0.0.2 --cert C.crt --key C.key]
 using System.Globalization;
@@ -159,7 +161,8 @@ partial class Servicos
                 var ua = req.Headers.UserAgent.ToString();
                 certificadoCliente = ctx.Connection.ClientCertificate; // Abase.cs
                 lock (trava)
-                    r = req.Method == "GET" || !corpo.StartsWith('<') ? Nacional(req.Method, req.Path.Value ?? "/", corpo)
+                    r = corpo.StartsWith('[') ? Aspec(corpo) : corpo.StartsWith("<rps>") ? Gemmap(req.Path.Value ?? "/", corpo)
+                        : req.Method == "GET" || !corpo.StartsWith('<') ? Nacional(req.Method, req.Path.Value ?? "/", corpo)
                         : Soap(corpo, ua.Contains("RestSharp", StringComparison.OrdinalIgnoreCase));
             }
         }
@@ -205,6 +208,11 @@ partial class Servicos
             (resultado, nomeRetorno) = (Abase(nomeOp, op.Elements().Select(e => e.Value).ToArray()), null); // Abase.cs: the result element
         else if (nsOp == DsfWs)
             (resultado, nomeRetorno) = (Dsf(nomeOp, AcharDados(op).Item1), null); // Dsf.cs: the return element
+        else if (nsOp == "http://www.barueri.sp.gov.br/nfe" || nsOp == "http://apl2.lencoispaulista.sp.gov.br/")
+        {
+            resultado = nsOp == "http://www.barueri.sp.gov.br/nfe" ? BarueriWs(nomeOp, op) : LencoisPaulista(nomeOp, op);
+            nomeRetorno = null; // each names its own {Op}Result
+        }
         else
         {
             var (dados, modo) = AcharDados(op);

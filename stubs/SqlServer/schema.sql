@@ -565,7 +565,11 @@ CREATE TABLE [TabelaAcspServiços] (
 CREATE TABLE [MunicípiosIBGE] (
     [Uf] nvarchar(255),
     [Munic] nvarchar(255),
-    [NomeMunic] nvarchar(255)
+    [NomeMunic] nvarchar(255),
+    [CodigoTOM] nvarchar(255),
+    [CodigoSIAFI] nvarchar(255),
+    [CodigoGOIANIA] nvarchar(255),
+    [CodigoMODERNA] nvarchar(255)
 );
 CREATE TABLE [Unidades] (
     [CodUnidade] int,

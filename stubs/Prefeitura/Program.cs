@@ -14,7 +14,8 @@
 //    GET /cnpj/{cnpj} (publica.cnpj.ws MEI lookup), GET .../parametros_municipais/{ibge}/convenio.
 //  * CONAM ws_nfe (PROCESSARPS, CONSULTAPROTOCOLO, CONSULTANOTASPROTOCOLO, CANCELANOTAELETRONICA),
 //    EL ISSONLINE RpsServiceService (session, lot, queries, cancel, and the user's last lot/RPS, company,
-//    taxpayer, CNAE and services, from the lots that user sent), IPM multipart form post.
+//    taxpayer, CNAE and services, from the lots that user sent), IPM multipart form post (Ipm, AtendeNet:
+//    login/senha/cidade and file f1; IpmSistemas: Basic authorization and file arquivo).
 // XML signatures are accepted as sent; certificates are not checked.
 // Usage: PrefeituraStub [--port 8085] [--data DIR] [--https-port 443 --https-ip 127.0.0.2 --cert C.crt --key C.key]
 using System.Globalization;
@@ -138,14 +139,20 @@ partial class Servicos
         Resposta r;
         try
         {
+            // AtendeNet names its multipart body "text-xml" (with the boundary): it is read as the form it is.
+            if (!req.HasFormContentType && req.ContentType?.Contains("boundary=") == true)
+                req.ContentType = "multipart/form-data" + req.ContentType[req.ContentType.IndexOf(';')..];
             if (req.HasFormContentType)
             {
                 var form = await req.ReadFormAsync();
-                var f1 = form.Files.GetFile("f1");
+                // IpmSistemas posts the file as "arquivo" with its login in Basic authorization, and no city field.
+                var f1 = form.Files.GetFile("f1") ?? form.Files.GetFile("arquivo");
                 string xml = null;
                 if (f1 != null)
                     using (var s = new StreamReader(f1.OpenReadStream(), Encoding.Latin1)) xml = await s.ReadToEndAsync();
-                lock (trava) r = Ipm(form["login"], form["senha"], form["cidade"], xml);
+                var basica = Regex.Match(req.Headers.Authorization.ToString(), "^Basic (.+)$");
+                var par = basica.Success ? Encoding.Latin1.GetString(Convert.FromBase64String(basica.Groups[1].Value)).Split(':', 2) : new string[] { form["login"], form["senha"] };
+                lock (trava) r = Ipm(par[0], par.ElementAtOrDefault(1), basica.Success ? null : form["cidade"].ToString(), xml);
             }
             else
             {
@@ -990,7 +997,8 @@ partial class Servicos
             new XElement("hora_nfse", n.Emissao.ToString("HH:mm:ss")), new XElement("situacao_codigo_nfse", n.Cancelamento != null ? "2" : "1"),
             new XElement("cod_verificador_autenticidade", n.Codigo));
         if (string.IsNullOrWhiteSpace(login) || string.IsNullOrWhiteSpace(senha)) return R(Ret("00100 - Login ou senha nao informados."));
-        if (string.IsNullOrWhiteSpace(cidade)) return R(Ret("00101 - Codigo TOM da cidade nao informado."));
+        // cidade null: a Basic login, whose user already names the city.
+        if (cidade != null && string.IsNullOrWhiteSpace(cidade)) return R(Ret("00101 - Codigo TOM da cidade nao informado."));
         XElement nfse;
         try { nfse = XDocument.Parse(xml ?? "").Root; } catch (Exception ex) { return R(Ret("00102 - Arquivo f1 ausente ou XML invalido: " + ex.Message)); }
         try

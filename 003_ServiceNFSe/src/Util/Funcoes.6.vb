@@ -410,7 +410,7 @@ Partial Module Funcoes
     Public Function RetornaCodTomLocalPrestacao(ByVal nota As NotaDados) As String
         If Not String.IsNullOrWhiteSpace(nota.CodTomPrestacaoServico) Then Return nota.CodTomPrestacaoServico
         If Not String.IsNullOrWhiteSpace(nota.CodTomIncidenciaIss) Then Return nota.CodTomIncidenciaIss
-        Return nota.ClienteCodigoTom
+        Return nota.CodTomNotaFiscal
     End Function
 
     ''' <summary>

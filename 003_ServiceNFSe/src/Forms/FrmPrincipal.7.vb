@@ -508,6 +508,7 @@ Partial Public Class FrmPrincipal
                        vPrestadora = Enumeradores.Prestadora.PREFEITURA_RAPIDA OrElse vPrestadora = Enumeradores.Prestadora.ISANETO OrElse vPrestadora = Enumeradores.Prestadora.SIMPLISS_ABRASF OrElse
                        vPrestadora = Enumeradores.Prestadora.PORTAL_TRIBUTARIO OrElse vPrestadora = Enumeradores.Prestadora.SINTESE OrElse vPrestadora = Enumeradores.Prestadora.SIL_TECNOLOGIA_V204 OrElse
                        vPrestadora = Enumeradores.Prestadora.IPM_SISTEMAS_ABRASF OrElse vPrestadora = Enumeradores.Prestadora.FISCO OrElse vPrestadora = Enumeradores.Prestadora.EL_NFSE OrElse
+                       vPrestadora = Enumeradores.Prestadora.IPM OrElse vPrestadora = Enumeradores.Prestadora.ATENDE_NET OrElse vPrestadora = Enumeradores.Prestadora.IPM_SISTEMAS OrElse
                        vPrestadora = Enumeradores.Prestadora.E_NOTAFISCAL_WS OrElse vPrestadora = Enumeradores.Prestadora.LIBRE OrElse vPrestadora = Enumeradores.Prestadora.GESTAO_ISS OrElse
                        vPrestadora = Enumeradores.Prestadora.SIG_ISS_WEB_WS OrElse vPrestadora = Enumeradores.Prestadora.PRIMAX OrElse vPrestadora = Enumeradores.Prestadora.UDIGITAL OrElse
                        vPrestadora = Enumeradores.Prestadora.TCHE_INFORMATICA OrElse vPrestadora = Enumeradores.Prestadora.GISSONLINE OrElse vPrestadora = Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL Then
@@ -860,6 +861,12 @@ Partial Public Class FrmPrincipal
                                 vArquivoGerado = Integracoes.SilTecnologiaV204.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.IPM_SISTEMAS_ABRASF
                                 vArquivoGerado = Integracoes.IpmSistemasAbrasf.GerarXml(NotasComErro)
+                            Case Enumeradores.Prestadora.IPM
+                                vArquivoGerado = Integracoes.Ipm.GerarXml(NotasComErro(0))
+                            Case Enumeradores.Prestadora.ATENDE_NET
+                                vArquivoGerado = Integracoes.AtendeNet.GerarXml(NotasComErro)
+                            Case Enumeradores.Prestadora.IPM_SISTEMAS
+                                vArquivoGerado = Integracoes.IpmSistemas.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.FISCO
                                 vArquivoGerado = Integracoes.Fisco.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.EL_NFSE
@@ -1009,6 +1016,9 @@ Partial Public Class FrmPrincipal
                         txtValidacao.SendToBack()
 
                         Dim vTransmitirServico As Boolean = False
+                        ' A reply that ATENDE_NET cannot read as XML comes back here, for its
+                        ' response step to show (IPM takes the same argument).
+                        Dim vMsgErro As String = String.Empty
                         ' vPROTOCOLO is cleared before each send. The checks after the reply treat
                         ' an empty value as "no protocol for this batch", so a protocol from a
                         ' previous batch cannot be taken for this one.
@@ -1258,6 +1268,12 @@ Partial Public Class FrmPrincipal
                                 vTransmitirServico = Integracoes.SilTecnologiaV204.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsSincrono, CaminhoXMLenvio, objCertificado)
                             Case Enumeradores.Prestadora.IPM_SISTEMAS_ABRASF
                                 vTransmitirServico = Integracoes.IpmSistemasAbrasf.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsSincrono, CaminhoXMLenvio, objCertificado)
+                            Case Enumeradores.Prestadora.IPM
+                                vTransmitirServico = Integracoes.Ipm.TransmitirServicos(Enumeradores.Servicos.GerarNfse, CaminhoXMLenvio, vMsgErro)
+                            Case Enumeradores.Prestadora.ATENDE_NET
+                                vTransmitirServico = Integracoes.AtendeNet.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, CaminhoXMLenvio, vMsgErro)
+                            Case Enumeradores.Prestadora.IPM_SISTEMAS
+                                vTransmitirServico = Integracoes.IpmSistemas.TransmitirServicos(CaminhoXMLenvio, objCertificado)
                             Case Enumeradores.Prestadora.FISCO
                                 vTransmitirServico = Integracoes.Fisco.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, CaminhoXMLenvio, objCertificado)
                             Case Enumeradores.Prestadora.EL_NFSE
@@ -1517,6 +1533,15 @@ Partial Public Class FrmPrincipal
                                 dtRetorno = Integracoes.SilTecnologiaV204.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, "", "", "")
                             Case Enumeradores.Prestadora.IPM_SISTEMAS_ABRASF
                                 dtRetorno = Integracoes.IpmSistemasAbrasf.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, vNOTAi, "", "")
+                            Case Enumeradores.Prestadora.IPM
+                                dtRetorno = Integracoes.Ipm.ProcessarRespostas(Enumeradores.Servicos.GerarNfse, vCaminhoXMLResposta, vMsgErro, vSERIE, vNOTAi, RetornaCodTomLocalPrestacao(NotasComErro(0)))
+                            Case Enumeradores.Prestadora.ATENDE_NET
+                                ' The RPS keeps the local TOM code its XML was sent with.
+                                Dim situacaoTributaria As String = String.Empty, tributaMunicipioPrestador As String = String.Empty, codTomLocalPrestacao As String = String.Empty
+                                Integracoes.AtendeNet.ObtemInformacoesTributarias(NotasComErro(0), situacaoTributaria, tributaMunicipioPrestador, codTomLocalPrestacao)
+                                dtRetorno = Integracoes.AtendeNet.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, vMsgErro, codTomLocalPrestacao)
+                            Case Enumeradores.Prestadora.IPM_SISTEMAS
+                                dtRetorno = Integracoes.IpmSistemas.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, vNOTAi, vSERIE, "", RetornaCodTomLocalPrestacao(NotasComErro(0)))
                             Case Enumeradores.Prestadora.FISCO
                                 dtRetorno = Integracoes.Fisco.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, "", "", "")
                             Case Enumeradores.Prestadora.EL_NFSE
@@ -1556,11 +1581,11 @@ Partial Public Class FrmPrincipal
                         ' TECNOS then goes on to the protocol handling at ProximoLote_1. The
                         ' others wait two seconds and move to the next batch, skipping every
                         ' situation and lot query.
-                        If vPrestadora = Enumeradores.Prestadora.GOIANIA OrElse vPrestadora = Enumeradores.Prestadora.SAATRI OrElse vPrestadora = Enumeradores.Prestadora.SIAPPA OrElse vPrestadora = Enumeradores.Prestadora.LONDRINA OrElse vPrestadora = Enumeradores.Prestadora.TECNOS OrElse vPrestadora = Enumeradores.Prestadora.SYSTEM OrElse vPrestadora = Enumeradores.Prestadora.ISSWEB_WS Then
+                        If vPrestadora = Enumeradores.Prestadora.GOIANIA OrElse vPrestadora = Enumeradores.Prestadora.SAATRI OrElse vPrestadora = Enumeradores.Prestadora.SIAPPA OrElse vPrestadora = Enumeradores.Prestadora.LONDRINA OrElse vPrestadora = Enumeradores.Prestadora.TECNOS OrElse vPrestadora = Enumeradores.Prestadora.SYSTEM OrElse vPrestadora = Enumeradores.Prestadora.ISSWEB_WS OrElse vPrestadora = Enumeradores.Prestadora.IPM OrElse vPrestadora = Enumeradores.Prestadora.ATENDE_NET OrElse vPrestadora = Enumeradores.Prestadora.IPM_SISTEMAS Then
                             gridResposta.DataSource = dtRetorno.DefaultView
                             Me.Refresh()
 
-                            If vPrestadora = Enumeradores.Prestadora.SAATRI OrElse vPrestadora = Enumeradores.Prestadora.SIAPPA OrElse vPrestadora = Enumeradores.Prestadora.LONDRINA OrElse vPrestadora = Enumeradores.Prestadora.TECNOS OrElse vPrestadora = Enumeradores.Prestadora.SYSTEM OrElse vPrestadora = Enumeradores.Prestadora.ISSWEB_WS Then
+                            If vPrestadora = Enumeradores.Prestadora.SAATRI OrElse vPrestadora = Enumeradores.Prestadora.SIAPPA OrElse vPrestadora = Enumeradores.Prestadora.LONDRINA OrElse vPrestadora = Enumeradores.Prestadora.TECNOS OrElse vPrestadora = Enumeradores.Prestadora.SYSTEM OrElse vPrestadora = Enumeradores.Prestadora.ISSWEB_WS OrElse vPrestadora = Enumeradores.Prestadora.IPM OrElse vPrestadora = Enumeradores.Prestadora.ATENDE_NET OrElse vPrestadora = Enumeradores.Prestadora.IPM_SISTEMAS Then
                                 If gridResposta.Columns.Contains("Mensagem") Then
                                     Dim vEnviaLoteContinuamente As Boolean = dadosConfigurador.PrestadoraEnviaLoteContinuamente
 

@@ -47,4 +47,18 @@ Partial Public Class FrmPrincipalTests
         Assert.Equal("0139", Rps(cod, 702, "CodTomLocalPrestacao"))
     End Sub
 
+    ''' <summary>
+    ''' The ABRASF providers on AbrasfWs through Gerar Lote: a lot of two RPS sent synchronously
+    ''' (MEGASOFT; IIBRASIL and SINSOFT differ only in version) or asynchronously (EISSNFE, whose
+    ''' NFS-e come from the lot query that follows the send).
+    ''' </summary>
+    <Theory>
+    <InlineData(Prestadora.MEGASOFT)>
+    <InlineData(Prestadora.EISSNFE)>
+    Public Sub AbrasfWsEnviaLotePelaJanela(prestadora As Prestadora)
+        Dim cod = NovaEmpresa(prestadora)
+        EnviarDuasRpsPelaJanela(cod, 801, "Será gerado 1 Lote RPS. Confirma ?")
+        Assert.Equal(Rps(cod, 801, "NumeroLote"), Rps(cod, 802, "NumeroLote"))
+    End Sub
+
 End Class

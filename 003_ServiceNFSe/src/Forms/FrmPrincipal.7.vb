@@ -509,6 +509,7 @@ Partial Public Class FrmPrincipal
                        vPrestadora = Enumeradores.Prestadora.PORTAL_TRIBUTARIO OrElse vPrestadora = Enumeradores.Prestadora.SINTESE OrElse vPrestadora = Enumeradores.Prestadora.SIL_TECNOLOGIA_V204 OrElse
                        vPrestadora = Enumeradores.Prestadora.IPM_SISTEMAS_ABRASF OrElse vPrestadora = Enumeradores.Prestadora.FISCO OrElse vPrestadora = Enumeradores.Prestadora.EL_NFSE OrElse
                        vPrestadora = Enumeradores.Prestadora.IPM OrElse vPrestadora = Enumeradores.Prestadora.ATENDE_NET OrElse vPrestadora = Enumeradores.Prestadora.IPM_SISTEMAS OrElse
+                       vPrestadora = Enumeradores.Prestadora.EISSNFE OrElse vPrestadora = Enumeradores.Prestadora.IIBRASIL OrElse vPrestadora = Enumeradores.Prestadora.MEGASOFT OrElse vPrestadora = Enumeradores.Prestadora.SINSOFT OrElse
                        vPrestadora = Enumeradores.Prestadora.E_NOTAFISCAL_WS OrElse vPrestadora = Enumeradores.Prestadora.LIBRE OrElse vPrestadora = Enumeradores.Prestadora.GESTAO_ISS OrElse
                        vPrestadora = Enumeradores.Prestadora.SIG_ISS_WEB_WS OrElse vPrestadora = Enumeradores.Prestadora.PRIMAX OrElse vPrestadora = Enumeradores.Prestadora.UDIGITAL OrElse
                        vPrestadora = Enumeradores.Prestadora.TCHE_INFORMATICA OrElse vPrestadora = Enumeradores.Prestadora.GISSONLINE OrElse vPrestadora = Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL Then
@@ -867,6 +868,14 @@ Partial Public Class FrmPrincipal
                                 vArquivoGerado = Integracoes.AtendeNet.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.IPM_SISTEMAS
                                 vArquivoGerado = Integracoes.IpmSistemas.GerarXml(NotasComErro)
+                            Case Enumeradores.Prestadora.EISSNFE
+                                vArquivoGerado = Integracoes.EIssNfe.GerarXml(NotasComErro)
+                            Case Enumeradores.Prestadora.IIBRASIL
+                                vArquivoGerado = Integracoes.IIBrasil.GerarXml(NotasComErro)
+                            Case Enumeradores.Prestadora.MEGASOFT
+                                vArquivoGerado = Integracoes.Megasoft.GerarXml(NotasComErro)
+                            Case Enumeradores.Prestadora.SINSOFT
+                                vArquivoGerado = Integracoes.Sinsoft.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.FISCO
                                 vArquivoGerado = Integracoes.Fisco.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.EL_NFSE
@@ -1274,6 +1283,14 @@ Partial Public Class FrmPrincipal
                                 vTransmitirServico = Integracoes.AtendeNet.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, CaminhoXMLenvio, vMsgErro)
                             Case Enumeradores.Prestadora.IPM_SISTEMAS
                                 vTransmitirServico = Integracoes.IpmSistemas.TransmitirServicos(CaminhoXMLenvio, objCertificado)
+                            Case Enumeradores.Prestadora.EISSNFE
+                                vTransmitirServico = Integracoes.EIssNfe.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, CaminhoXMLenvio, objCertificado)
+                            Case Enumeradores.Prestadora.IIBRASIL
+                                vTransmitirServico = Integracoes.IIBrasil.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsSincrono, CaminhoXMLenvio, objCertificado)
+                            Case Enumeradores.Prestadora.MEGASOFT
+                                vTransmitirServico = Integracoes.Megasoft.TransmitirServico(Enumeradores.Servicos.EnviarLoteRpsSincrono, CaminhoXMLenvio, objCertificado)
+                            Case Enumeradores.Prestadora.SINSOFT
+                                vTransmitirServico = Integracoes.Sinsoft.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsSincrono, CaminhoXMLenvio)
                             Case Enumeradores.Prestadora.FISCO
                                 vTransmitirServico = Integracoes.Fisco.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, CaminhoXMLenvio, objCertificado)
                             Case Enumeradores.Prestadora.EL_NFSE
@@ -1542,6 +1559,14 @@ Partial Public Class FrmPrincipal
                                 dtRetorno = Integracoes.AtendeNet.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, vMsgErro, codTomLocalPrestacao)
                             Case Enumeradores.Prestadora.IPM_SISTEMAS
                                 dtRetorno = Integracoes.IpmSistemas.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, vNOTAi, vSERIE, "", RetornaCodTomLocalPrestacao(NotasComErro(0)))
+                            Case Enumeradores.Prestadora.EISSNFE
+                                dtRetorno = Integracoes.EIssNfe.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, "", "", "")
+                            Case Enumeradores.Prestadora.IIBRASIL
+                                dtRetorno = Integracoes.IIBrasil.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, "", "", "")
+                            Case Enumeradores.Prestadora.MEGASOFT
+                                dtRetorno = Integracoes.Megasoft.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, "", "", "")
+                            Case Enumeradores.Prestadora.SINSOFT
+                                dtRetorno = Integracoes.Sinsoft.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, "", "", "")
                             Case Enumeradores.Prestadora.FISCO
                                 dtRetorno = Integracoes.Fisco.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, "", "", "")
                             Case Enumeradores.Prestadora.EL_NFSE
@@ -1765,6 +1790,9 @@ Fallback_0:
                                     Enumeradores.Prestadora.SIL_TECNOLOGIA_V204,
                                     Enumeradores.Prestadora.SIGCORP_ABRASF,
                                     Enumeradores.Prestadora.IPM_SISTEMAS_ABRASF,
+                                    Enumeradores.Prestadora.IIBRASIL,
+                                    Enumeradores.Prestadora.MEGASOFT,
+                                    Enumeradores.Prestadora.SINSOFT,
                                     Enumeradores.Prestadora.ISSNET,
                                     Enumeradores.Prestadora.COPLAN_V203,
                                     Enumeradores.Prestadora.UDIGITAL,

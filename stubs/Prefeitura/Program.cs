@@ -14,8 +14,7 @@
 //    GET /cnpj/{cnpj} (publica.cnpj.ws MEI lookup), GET .../parametros_municipais/{ibge}/convenio.
 //  * CONAM ws_nfe (PROCESSARPS, CONSULTAPROTOCOLO, CONSULTANOTASPROTOCOLO, CANCELANOTAELETRONICA),
 //    EL ISSONLINE RpsServiceService (session, lot, queries, cancel, and the user's last lot/RPS, company,
-//    taxpayer, CNAE and services, from the lots that user sent), IPM multipart form post (Ipm, AtendeNet:
-//    login/senha/cidade and file f1; IpmSistemas: Basic authorization and file arquivo).
+//    taxpayer, CNAE and services, from the lots that user sent), IPM multipart form post.
 // XML signatures are accepted as sent; certificates are not checked.
 // Usage: PrefeituraStub [--port 8085] [--data DIR] [--https-port 443 --https-ip 127.0.0.2 --cert C.crt --key C.key]
 using System.Globalization;

@@ -142,14 +142,20 @@ partial class Servicos
         Resposta r;
         try
         {
+            // AtendeNet names its multipart body "text-xml" (with the boundary): it is read as the form it is.
+            if (!req.HasFormContentType && req.ContentType?.Contains("boundary=") == true)
+                req.ContentType = "multipart/form-data" + req.ContentType[req.ContentType.IndexOf(';')..];
             if (req.HasFormContentType)
             {
                 var form = await req.ReadFormAsync();
-                var f1 = form.Files.GetFile("f1");
+                // IpmSistemas posts the file as "arquivo" with its login in Basic authorization, and no city field.
+                var f1 = form.Files.GetFile("f1") ?? form.Files.GetFile("arquivo");
                 string xml = null;
                 if (f1 != null)
                     using (var s = new StreamReader(f1.OpenReadStream(), Encoding.Latin1)) xml = await s.ReadToEndAsync();
-                lock (trava) r = Ipm(form["login"], form["senha"], form["cidade"], xml);
+                var basica = Regex.Match(req.Headers.Authorization.ToString(), "^Basic (.+)$");
+                var par = basica.Success ? Encoding.Latin1.GetString(Convert.FromBase64String(basica.Groups[1].Value)).Split(':', 2) : new string[] { form["login"], form["senha"] };
+                lock (trava) r = Ipm(par[0], par.ElementAtOrDefault(1), basica.Success ? null : form["cidade"].ToString(), xml);
             }
             else
             {
@@ -1008,7 +1014,8 @@ partial class Servicos
             new XElement("hora_nfse", n.Emissao.ToString("HH:mm:ss")), new XElement("situacao_codigo_nfse", n.Cancelamento != null ? "2" : "1"),
             new XElement("cod_verificador_autenticidade", n.Codigo));
         if (string.IsNullOrWhiteSpace(login) || string.IsNullOrWhiteSpace(senha)) return R(Ret("00100 - Login ou senha nao informados."));
-        if (string.IsNullOrWhiteSpace(cidade)) return R(Ret("00101 - Codigo TOM da cidade nao informado."));
+        // cidade null: a Basic login, whose user already names the city.
+        if (cidade != null && string.IsNullOrWhiteSpace(cidade)) return R(Ret("00101 - Codigo TOM da cidade nao informado."));
         XElement nfse;
         try { nfse = XDocument.Parse(xml ?? "").Root; } catch (Exception ex) { return R(Ret("00102 - Arquivo f1 ausente ou XML invalido: " + ex.Message)); }
         try

@@ -19,10 +19,6 @@ Partial Public Class FrmPrincipalTests
     <InlineData(Prestadora.SIL_TECNOLOGIA, "Consultar Atividades", "0107 | 6201501 | 010701 | 0.0500")>
     Public Sub ConsultasDoProvedorMostramNaGradeOQueAPrefeituraTem(prestadora As Prestadora, operacao As String, esperado As String)
         Dim cod = NovaEmpresa(prestadora, cidade:="CASTELO", uf:="ES", ibge:="3201407")
-        ' DSF reads the city's SIAFI code, which the ERP schema of the SQL stand-in lacks until issue 18 lands.
-        If CInt(BancoTeste.Executar("SELECT COUNT(*) FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = 'MunicípiosIBGE' AND COLUMN_NAME = 'CodigoSIAFI'")) = 0 Then
-            BancoTeste.Executar("ALTER TABLE MunicípiosIBGE ADD CodigoSIAFI nvarchar(255)")
-        End If
         BancoTeste.Executar("UPDATE ParametrosNFSe SET Usuario = (SELECT CGC FROM Empresas WHERE CodEmpresa = @p0), Senha = @p1 WHERE CodEmpresa = @p0", cod, encrypt("senha"))
         InserirNota(cod, 901)
         Dim resposta As String = Nothing

@@ -455,6 +455,7 @@ public class Translator
             case "LEFT": return ($"substr({A(0)}, 1, {A(1)})", T(0));
             case "RIGHT": return ($"tright({A(0)}, {A(1)})", T(0));
             case "REPLACE": return ($"replace({A(0)}, {A(1)}, {A(2)})", T(0)?.Kind == 's' ? new SqlType("nvarchar", Math.Max(T(0).Len, 4000)) : SqlType.NVarChar);
+            case "CHAR": return ($"char({A(0)})", new SqlType("char", 1));
             case "CHARINDEX": return ($"instr({A(1)}, {A(0)})", SqlType.Int);
             case "STR": return ($"tstr({A(0)}, {(a.Count > 1 ? A(1) : "10")}, {(a.Count > 2 ? A(2) : "0")})", new SqlType("varchar", 10));
             case "SPACE": return ($"tspace({A(0)})", new SqlType("varchar", 8000));

@@ -312,6 +312,7 @@ CREATE TABLE [ContasReceber] (
     [Vencimento] datetime,
     [VencimentoOriginal] datetime,
     [Pago] bit,
+    [BoletoImpresso] bit,
     [BoletoCodigoBarras] nvarchar(255),
     [BoletoLinhaDigitavel] nvarchar(255),
     [Letra] nvarchar(255),
@@ -320,7 +321,8 @@ CREATE TABLE [ContasReceber] (
     [PixTxId] nvarchar(255),
     [PixUrl] nvarchar(255),
     [Série] nvarchar(20),
-    [PixEmv] nvarchar(max)
+    [PixEmv] nvarchar(max),
+    [Observações] ntext
 );
 CREATE TABLE [ContasReceberAgrupadas] (
     [Cliente] int,
@@ -374,10 +376,10 @@ CREATE TABLE [Bancos] (
     [Banco] nvarchar(255)
 );
 CREATE TABLE [FormasPagto] (
-    [Bloqueto] int,
     [CodFormaPagto] int,
     [DébitoAutomático] bit,
-    [FormaPagto] nvarchar(255)
+    [FormaPagto] nvarchar(255),
+    [Bloqueto] nvarchar(3)
 );
 CREATE TABLE [OSs] (
     [Cliente] int,
@@ -565,7 +567,11 @@ CREATE TABLE [TabelaAcspServiços] (
 CREATE TABLE [MunicípiosIBGE] (
     [Uf] nvarchar(255),
     [Munic] nvarchar(255),
-    [NomeMunic] nvarchar(255)
+    [NomeMunic] nvarchar(255),
+    [CodigoTOM] nvarchar(255),
+    [CodigoSIAFI] nvarchar(255),
+    [CodigoGOIANIA] nvarchar(255),
+    [CodigoMODERNA] nvarchar(255)
 );
 CREATE TABLE [Unidades] (
     [CodUnidade] int,

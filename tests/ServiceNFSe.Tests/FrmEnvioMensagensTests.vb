@@ -94,14 +94,15 @@ Public Class FrmEnvioMensagensTests
         controle.GetType().GetMethod("On" & evento, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {argumentos.GetType()}, Nothing).Invoke(controle, {argumentos})
     End Sub
 
-    ''' <summary>Filters the open tab by NFS-e number (the default numbering option) and waits for the list.</summary>
-    Private Shared Sub Filtrar(frm As FrmEnvioMensagens, numeroNfse As Integer)
+    ''' <summary>Filters the open tab by NFS-e number (the default numbering option), up to numeroFinal when given, and waits for the list.</summary>
+    Private Shared Sub Filtrar(frm As FrmEnvioMensagens, numeroNfse As Integer, Optional numeroFinal As Integer = 0)
         Dim email = frm.TabControl.SelectedIndex = 0
         Dim numero As RadioButton = If(email, frm.rdbNumero, frm.rdbNumeroWhats)
         numero.Checked = True
         For Each caixa As TextBox In If(email, {frm.TxtNumeroInicial, frm.TxtNumeroFinal}, {frm.TxtNumeroInicialWhats, frm.TxtNumeroFinalWhats})
             caixa.Text = CStr(numeroNfse)
         Next
+        If numeroFinal > 0 Then CType(If(email, frm.TxtNumeroFinal, frm.TxtNumeroFinalWhats), TextBox).Text = CStr(numeroFinal)
         Dim filtrar As Button = If(email, frm.BtnFiltrar, frm.BtnFiltrarWhats)
         filtrar.PerformClick()
         Aguardar(frm.BwkFiltrarDocumentos)
@@ -150,6 +151,37 @@ Public Class FrmEnvioMensagensTests
         Assert.Contains("filename=""Nota110_CLIENTE ENVIO MENSAGENS.pdf""", email)
         Assert.True(CBool(BancoTeste.Executar("SELECT EmailEnviado FROM RPS WHERE CodEmpresa = @p0 AND NumeroRPS = 10", Empresa)))
         Assert.True(CBool(BancoTeste.Executar("SELECT ProcessoFinalizado FROM HistoricoEmailNFSe WHERE CodEmpresa = 71 AND NumeroNFSe = 110")))
+    End Sub
+
+    ''' <summary>
+    ''' Two NFS-e sent by e-mail with the boleto layout chosen, the first with a Banco do Brasil boleto (bank "001"):
+    ''' both are sent, the boleto is marked printed with its note in Observações, and each gets its history row.
+    ''' </summary>
+    <Fact>
+    Public Sub EnviarEmailComBoletoDoBancoDoBrasilMarcaOBoletoEEnviaOsDois()
+        Preparar()
+        NovaNota(80)
+        NovaNota(81)
+        BancoTeste.Executar("INSERT INTO FormasPagto (CodFormaPagto, FormaPagto, Bloqueto, DébitoAutomático) VALUES (12, 'BOLETO BB', '001', 0)")
+        BancoTeste.Executar("INSERT INTO BancosEmpresa (Empresa, CodBanco, FormaPagamento, Agência, DígitoAgência, Conta, DígitoConta, CódigoEmpresa, TipoConvênio, TipoCobrança, Cobradora) VALUES (@p0, 1, 12, '1234', '5', '12345678', '9', '1234567', 7, '17', '019')", Empresa)
+        BancoTeste.Executar("INSERT INTO ContasReceber (CodInterno, Empresa, Cliente, Planílha, FormaPagamento, NotaFiscal, Série, Número, Letra, DataEmissão, Vencimento, VencimentoOriginal, ValorDuplicata, Saldo, NossoNumero, Pago) VALUES (7180, @p0, 7101, 7180, 12, 80, 'A', 80, 'A', @p1, @p2, @p2, 100, 100, '12345670000000080', 0)", Empresa, Date.Today, Date.Today.AddDays(10))
+        Dim antes = If(Directory.Exists(PastaSmtp), Directory.GetFiles(PastaSmtp, "*.eml"), {})
+        Dim mensagens = NaJanela(
+            Sub(frm)
+                frm.CboBoleto.SelectedValue = CInt(Enumeradores.TipoBoleto.Envelope)
+                Filtrar(frm, 180, 181)
+                Assert.Equal("2 - E-mails listados", frm.lbListados.Text)
+                frm.BtnExecutar.PerformClick()
+                Aguardar(frm.BwkEnviarEmails)
+            End Sub)
+        Assert.Empty(mensagens)
+        Dim emails = Directory.GetFiles(PastaSmtp, "*.eml").Except(antes).Select(Function(x) File.ReadAllText(x)).ToList()
+        Assert.Equal(2, emails.Count)
+        Assert.Contains(emails, Function(x) x.Contains("filename=""Nota180_") AndAlso x.Contains("filename=""Boleto80 - A (RPS 80)_CLIENTE ENVIO MENSAGENS_E71.pdf"""))
+        Assert.Contains(emails, Function(x) x.Contains("filename=""Nota181_"))
+        Assert.True(CBool(BancoTeste.Executar("SELECT BoletoImpresso FROM ContasReceber WHERE CodInterno = 7180")))
+        Assert.Contains("Duplicata enviada para cliente@um.test pelo Service NFS-e", CStr(BancoTeste.Executar("SELECT Observações FROM ContasReceber WHERE CodInterno = 7180")))
+        Assert.Equal(2, CInt(BancoTeste.Executar("SELECT COUNT(*) FROM HistoricoEmailNFSe WHERE CodEmpresa = 71 AND NumeroNFSe IN (180, 181) AND ProcessoFinalizado = 1")))
     End Sub
 
     <Fact>

@@ -291,7 +291,10 @@ CREATE TABLE [ClientesEndereços] (
 );
 CREATE TABLE [ClientesServiçosAdicionais] (
     [CodCliente] int,
-    [CodServiço] int
+    [CodServiço] int,
+    [Quantidade] decimal(18,2),
+    [ValorServiço] decimal(18,2),
+    [DescontoTotal] decimal(18,2)
 );
 CREATE TABLE [ClientesBonificações] (
     [PlanílhaNota] int,
@@ -311,6 +314,7 @@ CREATE TABLE [ContasReceber] (
     [DataEmissão] datetime,
     [Vencimento] datetime,
     [VencimentoOriginal] datetime,
+    [EntradaConfirmada] datetime,
     [Pago] bit,
     [BoletoImpresso] bit,
     [BoletoCodigoBarras] nvarchar(255),
@@ -333,6 +337,7 @@ CREATE TABLE [ContasReceberAgrupadas] (
     [Planílha] int,
     [DataEmissão] datetime,
     [Vencimento] datetime,
+    [EntradaConfirmada] datetime,
     [Série] nvarchar(20)
 );
 CREATE TABLE [BancosEmpresa] (

@@ -21,7 +21,7 @@ Partial Public Class FrmPrincipalTests
                 janela.Close()
             End Sub)
         Assert.Empty(mensagens)
-        Assert.Equal("6291", If(prestadora = Prestadora.IPM, Funcoes.dadosEmpresa.CodigoTOM, Funcoes.dadosEmpresa.CodigoSiafi))
+        Assert.Equal("6291", If(prestadora = Prestadora.IPM, dadosEmpresa.CodigoTOM, dadosEmpresa.CodigoSiafi))
         Assert.Contains("Enviar Lote Rps", janela.cbxServicos.Items.Cast(Of Object).Select(Function(x) x.ToString))
     End Sub
 

@@ -291,7 +291,10 @@ CREATE TABLE [ClientesEndereços] (
 );
 CREATE TABLE [ClientesServiçosAdicionais] (
     [CodCliente] int,
-    [CodServiço] int
+    [CodServiço] int,
+    [Quantidade] decimal(18,2),
+    [ValorServiço] decimal(18,2),
+    [DescontoTotal] decimal(18,2)
 );
 CREATE TABLE [ClientesBonificações] (
     [PlanílhaNota] int,
@@ -311,7 +314,9 @@ CREATE TABLE [ContasReceber] (
     [DataEmissão] datetime,
     [Vencimento] datetime,
     [VencimentoOriginal] datetime,
+    [EntradaConfirmada] datetime,
     [Pago] bit,
+    [BoletoImpresso] bit,
     [BoletoCodigoBarras] nvarchar(255),
     [BoletoLinhaDigitavel] nvarchar(255),
     [Letra] nvarchar(255),
@@ -320,7 +325,8 @@ CREATE TABLE [ContasReceber] (
     [PixTxId] nvarchar(255),
     [PixUrl] nvarchar(255),
     [Série] nvarchar(20),
-    [PixEmv] nvarchar(max)
+    [PixEmv] nvarchar(max),
+    [Observações] ntext
 );
 CREATE TABLE [ContasReceberAgrupadas] (
     [Cliente] int,
@@ -331,6 +337,7 @@ CREATE TABLE [ContasReceberAgrupadas] (
     [Planílha] int,
     [DataEmissão] datetime,
     [Vencimento] datetime,
+    [EntradaConfirmada] datetime,
     [Série] nvarchar(20)
 );
 CREATE TABLE [BancosEmpresa] (
@@ -374,10 +381,10 @@ CREATE TABLE [Bancos] (
     [Banco] nvarchar(255)
 );
 CREATE TABLE [FormasPagto] (
-    [Bloqueto] int,
     [CodFormaPagto] int,
     [DébitoAutomático] bit,
-    [FormaPagto] nvarchar(255)
+    [FormaPagto] nvarchar(255),
+    [Bloqueto] nvarchar(3)
 );
 CREATE TABLE [OSs] (
     [Cliente] int,

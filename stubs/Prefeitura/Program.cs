@@ -15,6 +15,7 @@
 //  * CONAM ws_nfe (PROCESSARPS, CONSULTAPROTOCOLO, CONSULTANOTASPROTOCOLO, CANCELANOTAELETRONICA),
 //    EL ISSONLINE RpsServiceService (session, lot, queries, cancel, and the user's last lot/RPS, company,
 //    taxpayer, CNAE and services, from the lots that user sent), IPM multipart form post.
+//  * Sigcorp (Sigcorp.cs), Belsavik Informatica (Belsavik.cs), Bauhaus REST/JSON (Bauhaus.cs).
 // XML signatures are accepted as sent; certificates are not checked.
 // Usage: PrefeituraStub [--port 8085] [--data DIR] [--https-port 443 --https-ip 127.0.0.2 --cert C.crt --key C.key]
 using System.Globalization;
@@ -155,8 +156,10 @@ partial class Servicos
                 var enc = charset.StartsWith("iso-8859", StringComparison.OrdinalIgnoreCase) ? Encoding.Latin1 : Encoding.UTF8;
                 var corpo = enc.GetString(ms.ToArray()).Trim('\uFEFF', ' ', '\r', '\n', '\t');
                 var ua = req.Headers.UserAgent.ToString();
+                var basico = req.Headers.Authorization.ToString();
                 lock (trava)
-                    r = req.Method == "GET" || !corpo.StartsWith('<') ? Nacional(req.Method, req.Path.Value ?? "/", corpo)
+                    r = basico.StartsWith("Basic ") && !corpo.StartsWith('<') ? Bauhaus(req.Method, req.Path.Value ?? "/", req.Query, basico, corpo)
+                        : req.Method == "GET" || !corpo.StartsWith('<') ? Nacional(req.Method, req.Path.Value ?? "/", corpo)
                         : Soap(corpo, ua.Contains("RestSharp", StringComparison.OrdinalIgnoreCase));
             }
         }
@@ -197,6 +200,11 @@ partial class Servicos
         {
             resultado = IssOnline(nomeOp, op.Elements().Select(e => e.Value).ToArray());
             nomeRetorno = null; // IssOnline already names its "return" element (or none)
+        }
+        else if (nsOp == "urn:sigiss_ws" || op.Elements().Any(e => e.Name.LocalName == "json"))
+        {
+            resultado = nsOp == "urn:sigiss_ws" ? Sigcorp(nomeOp, op) : Belsavik(nomeOp, op);
+            nomeRetorno = null; // both name their own result elements
         }
         else
         {

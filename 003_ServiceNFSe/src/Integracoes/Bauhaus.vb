@@ -1,7 +1,9 @@
 Imports System.IO
 Imports System.Net
 Imports System.Security.Cryptography.X509Certificates
+Imports System.Globalization
 Imports Newtonsoft.Json
+Imports Newtonsoft.Json.Linq
 Imports RestSharp
 Imports ServiceNFSe.Models.Bauhaus
 Imports ServiceNFSe.Util
@@ -10,7 +12,8 @@ Imports ServiceNFSe.Util.Funcoes
 Namespace Integracoes
     ''' <summary>
     ''' Bauhaus' REST service (JSON, the settings' user and password as basic authentication):
-    ''' one note at a time. The request files hold the JSON the operation sends; the reply is
+    ''' one note at a time, but for the send, which takes the lot's RPS as a list and answers one
+    ''' item (note or message) for each. The request files hold the JSON the operation sends; the reply is
     ''' saved as it comes and read into DadosNFSeBauhaus. A cancellation is made by substituting
     ''' the note with another one the user picks (CancelarSubstituirNfse).
     ''' </summary>
@@ -20,6 +23,17 @@ Namespace Integracoes
             Dim path As String = RetornaPathPorServico(servico, False, vNUMEROLOTE, notaI, 0, vSERIE, vCODEMPRESA, extra, False)
             File.WriteAllText(path, JsonConvert.SerializeObject(dados))
             Return path
+        End Function
+
+        ''' <summary>The lot's RPS, each with what the city needs to issue its note.</summary>
+        Public Shared Function GerarXml(listaNotas As List(Of ServiceNFSe.Models.NotaDados)) As String
+            Return Gerar(Enumeradores.Servicos.EnviarLoteRpsSincrono, vNOTAi, "", listaNotas.Select(
+                Function(nota) New With {.InscricaoMunicipal = dadosEmpresa.IM, .NumeroRps = nota.NumeroRps, .SerieRps = nota.SerieRps,
+                                         .DataEmissao = CDate(nota.DataEmissao).ToString("yyyy-MM-dd"), .ItemListaServico = nota.ItemListaServico,
+                                         .Discriminacao = nota.DiscriminacaoServico, .ValorServicos = nota.ValorServicos.ToString("0.00", CultureInfo.InvariantCulture),
+                                         .Aliquota = (nota.AliquotaISS * 100).ToString("0.00", CultureInfo.InvariantCulture), .IssRetido = nota.DeduzISS,
+                                         .CpfCnpjTomador = nota.CnpjCpf.Replace("Cpf", "").Replace("Cnpj", ""), .RazaoSocialTomador = nota.ClienteRazao,
+                                         .EmailTomador = nota.ClienteEmailNotaDigital}).ToList())
         End Function
 
         Public Shared Function ConsultarNfsePorRps(numeroRps As String) As String
@@ -37,15 +51,16 @@ Namespace Integracoes
 
         ''' <summary>
         ''' GET nfse/rps/{RPS}?serie= (by RPS; numero is the RPS, serie its series), GET nfse/{NFS-e}
-        ''' (query; numero is the NFS-e) or POST nfse/{NFS-e}/cancelamento|substituicao with the
-        ''' request's JSON.
+        ''' (query; numero is the NFS-e), POST nfse (the send) or POST
+        ''' nfse/{NFS-e}/cancelamento|substituicao with the request's JSON.
         ''' </summary>
         Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, pathArquivo As String, certificado As X509Certificate2, serie As String, numero As String) As Boolean
             Dim dados As String = File.ReadAllText(pathArquivo)
-            Dim pedido = JsonConvert.DeserializeObject(Of Dictionary(Of String, String))(dados)
+            Dim pedido As JToken = JToken.Parse(dados)
             Dim recurso As String
             Select Case servico
                 Case Enumeradores.Servicos.ConsultarNfsePorRps : recurso = $"nfse/rps/{numero}?serie={serie}"
+                Case Enumeradores.Servicos.EnviarLoteRpsSincrono : recurso = "nfse"
                 Case Enumeradores.Servicos.ConsultarNfse : recurso = $"nfse/{pedido("NumeroNfse")}?inscricaoMunicipal={pedido("InscricaoMunicipal")}"
                 Case Else : recurso = $"nfse/{pedido("NumeroNfse")}/{If(servico = Enumeradores.Servicos.SubstituirNfse, "substituicao", "cancelamento")}"
             End Select
@@ -66,19 +81,23 @@ Namespace Integracoes
             End Try
         End Function
 
-        ''' <summary>Message of kind Error/Fatal is the error; DadosNfse the note (cancelled when it has DataCancelamento).</summary>
+        ''' <summary>
+        ''' Message of kind Error/Fatal is the error; DadosNfse the note (cancelled when it has
+        ''' DataCancelamento). The send's reply is a list of such items.
+        ''' </summary>
         Public Shared Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional serieRps As String = "", Optional numeroNfse As String = "") As DataTable
             Return RespostaNfse.Ler(servico, arquivoResposta, numeroRps, numeroNfse,
                 Sub(xml, resposta)
-                    Dim dados As DadosNFSeBauhaus = JsonConvert.DeserializeObject(Of DadosNFSeBauhaus)(resposta.Texto)
-                    If dados.Message IsNot Nothing AndAlso {"Error", "Fatal"}.Contains(dados.Message.Kind) Then
-                        resposta.Erros.Add({dados.Message.Code, $"{dados.Message.axf} {dados.Message.Detail} {String.Join(" ", If(dados.Message.DetailError, New List(Of String)))}".Trim()})
-                    ElseIf dados.DadosNfse IsNot Nothing Then
-                        Dim nota As DadosNfse = dados.DadosNfse
-                        resposta.Cancelada = Not String.IsNullOrWhiteSpace(nota.DataCancelamento)
-                        resposta.Notas.Add({nota.NumeroNfse, nota.CodigoValidacao, If(String.IsNullOrWhiteSpace(nota.Numero), numeroRps, nota.Numero), serieRps, nota.DataEmissao, nota.LinkNfse})
-                        resposta.Situacao = nota.SituacaoNfse
-                    End If
+                    For Each dados As DadosNFSeBauhaus In JsonConvert.DeserializeObject(Of List(Of DadosNFSeBauhaus))(If(resposta.Texto.StartsWith("["), resposta.Texto, $"[{resposta.Texto}]"))
+                        If dados.Message IsNot Nothing AndAlso {"Error", "Fatal"}.Contains(dados.Message.Kind) Then
+                            resposta.Erros.Add({dados.Message.Code, $"{dados.Message.axf} {dados.Message.Detail} {String.Join(" ", If(dados.Message.DetailError, New List(Of String)))}".Trim()})
+                        ElseIf dados.DadosNfse IsNot Nothing Then
+                            Dim nota As DadosNfse = dados.DadosNfse
+                            resposta.Cancelada = Not String.IsNullOrWhiteSpace(nota.DataCancelamento)
+                            resposta.Notas.Add({nota.NumeroNfse, nota.CodigoValidacao, If(String.IsNullOrWhiteSpace(nota.Numero), numeroRps, nota.Numero), serieRps, nota.DataEmissao, nota.LinkNfse})
+                            resposta.Situacao = nota.SituacaoNfse
+                        End If
+                    Next
                 End Sub)
         End Function
     End Class

@@ -501,6 +501,7 @@ Partial Public Class FrmPrincipal
                        vPrestadora = Enumeradores.Prestadora.RLZ_INFORMATICA OrElse vPrestadora = Enumeradores.Prestadora.RECIFE OrElse vPrestadora = Enumeradores.Prestadora.NFSD OrElse
                        vPrestadora = Enumeradores.Prestadora.SUPERNOVA OrElse vPrestadora = Enumeradores.Prestadora.SIAPSISTEMAS OrElse vPrestadora = Enumeradores.Prestadora.SIAPNET_WS OrElse
                        vPrestadora = Enumeradores.Prestadora.INFISC_NEW OrElse vPrestadora = Enumeradores.Prestadora.DIGIFRED OrElse vPrestadora = Enumeradores.Prestadora.SIGCORP_ABRASF OrElse
+                       vPrestadora = Enumeradores.Prestadora.SIGCORP OrElse vPrestadora = Enumeradores.Prestadora.BAUHAUS OrElse vPrestadora = Enumeradores.Prestadora.BELSAVIK_INFORMATICA OrElse
                        vPrestadora = Enumeradores.Prestadora.ETHERIUMTECH OrElse vPrestadora = Enumeradores.Prestadora.MGA OrElse vPrestadora = Enumeradores.Prestadora.ACESSOR_PUBLICO OrElse
                        vPrestadora = Enumeradores.Prestadora.ISSINTEL_WS OrElse vPrestadora = Enumeradores.Prestadora.GOVERNA OrElse vPrestadora = Enumeradores.Prestadora.OBARATEC OrElse
                        vPrestadora = Enumeradores.Prestadora.INFOGOV OrElse vPrestadora = Enumeradores.Prestadora.ERECEITA OrElse vPrestadora = Enumeradores.Prestadora.DSF_ABRASF OrElse
@@ -822,6 +823,12 @@ Partial Public Class FrmPrincipal
                                 vArquivoGerado = Integracoes.Digifred.GerarXml(NotasComErro, chkInformarAliquotaISS.Checked)
                             Case Enumeradores.Prestadora.SIGCORP_ABRASF
                                 vArquivoGerado = Integracoes.SigCorpAbrasf.GerarXml(NotasComErro)
+                            Case Enumeradores.Prestadora.SIGCORP
+                                vArquivoGerado = Integracoes.Sigcorp.GerarXml(NotasComErro)
+                            Case Enumeradores.Prestadora.BAUHAUS
+                                vArquivoGerado = Integracoes.Bauhaus.GerarXml(NotasComErro)
+                            Case Enumeradores.Prestadora.BELSAVIK_INFORMATICA
+                                vArquivoGerado = Integracoes.BelsavikInformatica.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.ETHERIUMTECH
                                 vArquivoGerado = Integracoes.Etheriumtech.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.MGA
@@ -907,8 +914,14 @@ Partial Public Class FrmPrincipal
                         CaminhoCompletoXML = Path.GetFileName(vArquivoGerado)
 
                         ' A certificate check that fails stops the loop. Batches sent before it
-                        ' are kept.
-                        If vUsaCertificado Then
+                        ' are kept. BAUHAUS and BELSAVIK_INFORMATICA send JSON, taken as generated
+                        ' and unsigned (the certificate, when used, only opens the connection).
+                        If vPrestadora = Enumeradores.Prestadora.BAUHAUS OrElse vPrestadora = Enumeradores.Prestadora.BELSAVIK_INFORMATICA Then
+                            If vUsaCertificado AndAlso Not VerificarCertificado(objCertificado, btnGerarLote) Then
+                                Exit For
+                            End If
+                            vXMLInicial = File.ReadAllText(vArquivoGerado)
+                        ElseIf vUsaCertificado Then
                             If Not VerificarCertificado(objCertificado, btnGerarLote) Then
                                 Exit For
                             End If
@@ -937,6 +950,7 @@ Partial Public Class FrmPrincipal
                              Enumeradores.Prestadora.ISSONLINE,
                              Enumeradores.Prestadora.ISSWEB_WS,
                              Enumeradores.Prestadora.NEA,
+                             Enumeradores.Prestadora.BAUHAUS, Enumeradores.Prestadora.BELSAVIK_INFORMATICA,
                              Enumeradores.Prestadora.VITORIA_WS,
                              Enumeradores.Prestadora.WEBISS_WS
                                 ' These providers get the text exactly as produced, not the
@@ -1220,6 +1234,12 @@ Partial Public Class FrmPrincipal
                                 vTransmitirServico = Digifred.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsSincrono, CaminhoXMLenvio, objCertificado)
                             Case Enumeradores.Prestadora.SIGCORP_ABRASF
                                 vTransmitirServico = Integracoes.SigCorpAbrasf.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsSincrono, CaminhoXMLenvio, objCertificado)
+                            Case Enumeradores.Prestadora.SIGCORP
+                                vTransmitirServico = Integracoes.Sigcorp.TransmitirServicos(Enumeradores.Servicos.GerarNfse, CaminhoXMLenvio)
+                            Case Enumeradores.Prestadora.BAUHAUS
+                                vTransmitirServico = Integracoes.Bauhaus.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsSincrono, CaminhoXMLenvio, objCertificado, "", "")
+                            Case Enumeradores.Prestadora.BELSAVIK_INFORMATICA
+                                vTransmitirServico = Integracoes.BelsavikInformatica.TransmitirServicos(Enumeradores.Servicos.GerarNfse, CaminhoXMLenvio)
                             Case Enumeradores.Prestadora.ETHERIUMTECH
                                 vTransmitirServico = Integracoes.Etheriumtech.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsSincrono, CaminhoXMLenvio, objCertificado)
                             Case Enumeradores.Prestadora.MGA
@@ -1477,6 +1497,12 @@ Partial Public Class FrmPrincipal
                                 dtRetorno = Integracoes.Digifred.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, "", "", "")
                             Case Enumeradores.Prestadora.SIGCORP_ABRASF
                                 dtRetorno = Integracoes.SigCorpAbrasf.ProcessarResposta(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, "", "", "")
+                            Case Enumeradores.Prestadora.SIGCORP
+                                dtRetorno = Integracoes.Sigcorp.ProcessarRespostas(Enumeradores.Servicos.GerarNfse, vCaminhoXMLResposta, vSERIE, 0, 0)
+                            Case Enumeradores.Prestadora.BAUHAUS
+                                dtRetorno = Integracoes.Bauhaus.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, "", vSERIE, "")
+                            Case Enumeradores.Prestadora.BELSAVIK_INFORMATICA
+                                dtRetorno = Integracoes.BelsavikInformatica.ProcessarResposta(Enumeradores.Servicos.GerarNfse, vCaminhoXMLResposta, vNOTAi, "", "")
                             Case Enumeradores.Prestadora.ETHERIUMTECH
                                 dtRetorno = Integracoes.Etheriumtech.ProcessarResposta(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, "", "", "")
                             Case Enumeradores.Prestadora.MGA
@@ -1552,15 +1578,18 @@ Partial Public Class FrmPrincipal
                         End If
 
                         ' These providers issue the NFSe per RPS, so the reply is final. For all
-                        ' of them except GOIANIA, a Mensagem column in the grid stops the loop.
+                        ' of them except GOIANIA and SIGCORP (whose errors have no such column), a
+                        ' Mensagem column in the grid stops the loop.
                         ' TECNOS then goes on to the protocol handling at ProximoLote_1. The
                         ' others wait two seconds and move to the next batch, skipping every
                         ' situation and lot query.
-                        If vPrestadora = Enumeradores.Prestadora.GOIANIA OrElse vPrestadora = Enumeradores.Prestadora.SAATRI OrElse vPrestadora = Enumeradores.Prestadora.SIAPPA OrElse vPrestadora = Enumeradores.Prestadora.LONDRINA OrElse vPrestadora = Enumeradores.Prestadora.TECNOS OrElse vPrestadora = Enumeradores.Prestadora.SYSTEM OrElse vPrestadora = Enumeradores.Prestadora.ISSWEB_WS Then
+                        If vPrestadora = Enumeradores.Prestadora.GOIANIA OrElse vPrestadora = Enumeradores.Prestadora.SAATRI OrElse vPrestadora = Enumeradores.Prestadora.SIAPPA OrElse vPrestadora = Enumeradores.Prestadora.LONDRINA OrElse vPrestadora = Enumeradores.Prestadora.TECNOS OrElse vPrestadora = Enumeradores.Prestadora.SYSTEM OrElse vPrestadora = Enumeradores.Prestadora.ISSWEB_WS OrElse
+                           vPrestadora = Enumeradores.Prestadora.SIGCORP OrElse vPrestadora = Enumeradores.Prestadora.BAUHAUS OrElse vPrestadora = Enumeradores.Prestadora.BELSAVIK_INFORMATICA Then
                             gridResposta.DataSource = dtRetorno.DefaultView
                             Me.Refresh()
 
-                            If vPrestadora = Enumeradores.Prestadora.SAATRI OrElse vPrestadora = Enumeradores.Prestadora.SIAPPA OrElse vPrestadora = Enumeradores.Prestadora.LONDRINA OrElse vPrestadora = Enumeradores.Prestadora.TECNOS OrElse vPrestadora = Enumeradores.Prestadora.SYSTEM OrElse vPrestadora = Enumeradores.Prestadora.ISSWEB_WS Then
+                            If vPrestadora = Enumeradores.Prestadora.SAATRI OrElse vPrestadora = Enumeradores.Prestadora.SIAPPA OrElse vPrestadora = Enumeradores.Prestadora.LONDRINA OrElse vPrestadora = Enumeradores.Prestadora.TECNOS OrElse vPrestadora = Enumeradores.Prestadora.SYSTEM OrElse vPrestadora = Enumeradores.Prestadora.ISSWEB_WS OrElse
+                               vPrestadora = Enumeradores.Prestadora.BAUHAUS OrElse vPrestadora = Enumeradores.Prestadora.BELSAVIK_INFORMATICA Then
                                 If gridResposta.Columns.Contains("Mensagem") Then
                                     Dim vEnviaLoteContinuamente As Boolean = dadosConfigurador.PrestadoraEnviaLoteContinuamente
 

@@ -1,7 +1,7 @@
+Imports System.Globalization
 Imports System.IO
 Imports System.Net
 Imports System.Security.Cryptography.X509Certificates
-Imports System.Globalization
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 Imports RestSharp
@@ -13,8 +13,8 @@ Namespace Integracoes
     ''' <summary>
     ''' Bauhaus' REST service (JSON, the settings' user and password as basic authentication):
     ''' one note at a time, but for the send, which takes the lot's RPS as a list and answers one
-    ''' item (note or message) for each. The request files hold the JSON the operation sends; the reply is
-    ''' saved as it comes and read into DadosNFSeBauhaus. A cancellation is made by substituting
+    ''' item (note or message) for each. The request files hold the JSON the operation sends; the
+    ''' reply is saved as it comes and read into DadosNFSeBauhaus. A cancellation is made by substituting
     ''' the note with another one the user picks (CancelarSubstituirNfse).
     ''' </summary>
     Public Class Bauhaus

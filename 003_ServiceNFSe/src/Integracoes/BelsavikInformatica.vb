@@ -49,7 +49,6 @@ Namespace Integracoes
                 .baseCalculo = valor(nota.BaseISS), .valorIss = valor(nota.ValorISS), .valorTotalNota = valor(nota.ValorServicos),
                 .INSS = valor(nota.ValorINSS), .IRPJ = valor(nota.ValorIR), .CSLL = valor(nota.ValorCSLL), .COFINS = valor(nota.ValorCOFINS),
                 .PISPASEP = valor(nota.ValorPIS), .tipoEnquadramento = dadosConfigurador.TipoEnquadramento, .tipoIss = dadosConfigurador.TipoRecolhimentoISS}))
-            GravarXmlRps(path, dadosEmpresa.CodEmpresa, vNUMEROLOTE, nota.NumeroRps, nota.SerieRps)
             Return path
         End Function
 

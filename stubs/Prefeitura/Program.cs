@@ -19,6 +19,7 @@
 //    SIL Tecnologia's ConsultarAtividades (Sil.cs).
 //  * Aspec JSON emission (Aspec.cs), ISSMap/Gemmap encrypted XML emission (Gemmap.cs), Barueri's RPS-file
 //    web service (BarueriWs.cs), Lençóis Paulista's GerarNotaFiscal (LencoisPaulista.cs).
+//  * Sigcorp (Sigcorp.cs), Belsavik Informatica (Belsavik.cs), Bauhaus REST/JSON (Bauhaus.cs).
 // XML signatures are accepted as sent; certificates are not checked.
 // Usage: PrefeituraStub [--port 8085] [--data DIR] [--https-port 443 --https-ip 127.0.0.2 --cert C.crt --key C.key]
 using System.Globalization;
@@ -166,8 +167,10 @@ partial class Servicos
                 var corpo = enc.GetString(ms.ToArray()).Trim('\uFEFF', ' ', '\r', '\n', '\t');
                 var ua = req.Headers.UserAgent.ToString();
                 certificadoCliente = ctx.Connection.ClientCertificate; // Abase.cs
+                var basico = req.Headers.Authorization.ToString();
                 lock (trava)
-                    r = corpo.StartsWith('[') ? Aspec(corpo) : corpo.StartsWith("<rps>") ? Gemmap(req.Path.Value ?? "/", corpo)
+                    r = basico.StartsWith("Basic ") && !corpo.StartsWith('<') ? Bauhaus(req.Method, req.Path.Value ?? "/", req.Query, basico, corpo)
+                        : corpo.StartsWith('[') ? Aspec(corpo) : corpo.StartsWith("<rps>") ? Gemmap(req.Path.Value ?? "/", corpo)
                         : req.Method == "GET" || !corpo.StartsWith('<') ? Nacional(req.Method, req.Path.Value ?? "/", corpo)
                         : Soap(corpo, ua.Contains("RestSharp", StringComparison.OrdinalIgnoreCase));
             }
@@ -218,6 +221,11 @@ partial class Servicos
         {
             resultado = nsOp == "http://www.barueri.sp.gov.br/nfe" ? BarueriWs(nomeOp, op) : LencoisPaulista(nomeOp, op);
             nomeRetorno = null; // each names its own {Op}Result
+        }
+        else if (nsOp == "urn:sigiss_ws" || op.Elements().Any(e => e.Name.LocalName == "json"))
+        {
+            resultado = nsOp == "urn:sigiss_ws" ? Sigcorp(nomeOp, op) : Belsavik(nomeOp, op);
+            nomeRetorno = null; // both name their own result elements
         }
         else
         {

@@ -67,7 +67,7 @@ Namespace Integracoes
             Try
                 Dim client As New RestClient(dadosConfigurador.UrlWebService.TrimEnd("/"c) & "/" & recurso)
                 If certificado IsNot Nothing Then client.ClientCertificates = New X509CertificateCollection From {certificado}
-                client.Authenticator = New Authenticators.HttpBasicAuthenticator(dadosConfigurador.Usuario, dadosConfigurador.Senha)
+                client.Authenticator = New Authenticators.HttpBasicAuthenticator(dadosConfigurador.Usuario, decrypt(dadosConfigurador.Senha))
                 Dim consulta As Boolean = servico = Enumeradores.Servicos.ConsultarNfsePorRps OrElse servico = Enumeradores.Servicos.ConsultarNfse
                 Dim request As New RestRequest(If(consulta, Method.GET, Method.POST))
                 If Not consulta Then request.AddParameter("application/json", dados, ParameterType.RequestBody)

@@ -62,7 +62,7 @@ Namespace Integracoes
         Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, pathArquivo As String) As Boolean
             Dim operacao As String = If(servico = Enumeradores.Servicos.CancelarNfse, "SetCancelNfeOnly", "SetInvoice")
             Return RespostaNfse.EnviarSoap(servico, pathArquivo, Nothing, True,
-                                           Function(json) $"<{operacao} xmlns=""http://tempuri.org/""><login>{Security.SecurityElement.Escape(dadosConfigurador.Usuario)}</login><senha>{Security.SecurityElement.Escape(dadosConfigurador.Senha)}</senha><json><![CDATA[{json}]]></json></{operacao}>",
+                                           Function(json) $"<{operacao} xmlns=""http://tempuri.org/""><login>{Security.SecurityElement.Escape(dadosConfigurador.Usuario)}</login><senha>{Security.SecurityElement.Escape(decrypt(dadosConfigurador.Senha))}</senha><json><![CDATA[{json}]]></json></{operacao}>",
                                            Function() "http://tempuri.org/" & operacao)
         End Function
 

@@ -614,17 +614,11 @@ Partial Class FrmPrincipal
                     If Not String.IsNullOrWhiteSpace(Str) Then
 
                         xmlCanc = New XmlDocument
+                        xmlCanc.Load(Str)
                         ' In this group the XML always passes through RemoverAssinaturas, even
                         ' when it is sent unsigned. In the first and last groups, an unsigned
-                        ' request is sent exactly as the file was loaded. BAUHAUS and
-                        ' BELSAVIK_INFORMATICA write JSON, which is sent as written and never signed.
-                        Dim json As Boolean = vPrestadora = Enumeradores.Prestadora.BAUHAUS OrElse vPrestadora = Enumeradores.Prestadora.BELSAVIK_INFORMATICA
-                        If json Then
-                            xmlSubstituta = File.ReadAllText(Str)
-                        Else
-                            xmlCanc.Load(Str)
-                            xmlSubstituta = Util.Assinatura.RemoverAssinaturas(xmlCanc.OuterXml)
-                        End If
+                        ' request is sent exactly as the file was loaded.
+                        xmlSubstituta = Util.Assinatura.RemoverAssinaturas(xmlCanc.OuterXml)
 
                         If vUsaCertificado Then
 
@@ -634,7 +628,7 @@ Partial Class FrmPrincipal
                             ' names below must match the element in the generated request exactly,
                             ' including case and any namespace prefix, or the signing call has no
                             ' element to sign.
-                            If vAssinarXmlCancelamento AndAlso Not json Then
+                            If vAssinarXmlCancelamento Then
                                 If (vPrestadora = Enumeradores.Prestadora.BETHA) Then
                                     StrCanc = Util.Assinatura.AssinarXMLPorElemento(xmlSubstituta,
                                                                                     certificado,
@@ -689,7 +683,7 @@ Partial Class FrmPrincipal
 
                         caminhoResposta = PATH_Respostas & nomeArquivoCanc
 
-                        If Not json Then xmlCanc.LoadXml(StrCanc)
+                        xmlCanc.LoadXml(StrCanc)
                         Try
                             Dim codificacao As Encoding = Nothing
                             ' IPM_SISTEMAS and SIG_ISS_WEB_WS are written as ISO-8859-1, all other
@@ -702,7 +696,7 @@ Partial Class FrmPrincipal
                                 codificacao = New UTF8Encoding(False)
                             End If
                             Using writer As TextWriter = New StreamWriter(caminho, False, codificacao)
-                                If json Then writer.Write(StrCanc) Else xmlCanc.Save(writer)
+                                xmlCanc.Save(writer)
                             End Using
                         Catch
                         End Try

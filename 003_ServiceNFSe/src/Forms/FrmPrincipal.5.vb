@@ -197,9 +197,9 @@ Partial Public Class FrmPrincipal
             ' Only EL_ISSONLINE can reach this test with an empty or blank path, and it then
             ' returns False without a message.
             If Not String.IsNullOrWhiteSpace(vRetorno) Then
-                ' For EL_ISSONLINE, GIAP and BAUHAUS (JSON) the file is neither loaded, signed nor
-                ' rewritten here. XMLEnvio is passed on exactly as the builder left it.
-                If vPrestadora <> Prestadora.EL_ISSONLINE AndAlso Not vPrestadora = Prestadora.GIAP AndAlso Not vPrestadora = Prestadora.BAUHAUS Then
+                ' For EL_ISSONLINE and GIAP the file is neither loaded, signed nor rewritten here.
+                ' XMLEnvio is passed on exactly as the builder left it.
+                If vPrestadora <> Prestadora.EL_ISSONLINE AndAlso Not vPrestadora = Prestadora.GIAP Then
                     'Le o conteudo do arquivo de envio, remove as assinaturas e valida o XMl do lote
                     xmlRetorno.Load(vRetorno)
 

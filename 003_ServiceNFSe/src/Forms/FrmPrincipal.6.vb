@@ -456,10 +456,9 @@ Partial Public Class FrmPrincipal
 
             If Not String.IsNullOrWhiteSpace(arquivoRetorno) Then
 
-                ' EL_ISSONLINE, GEFISCO_WS, GIAP and BAUHAUS (JSON) skip loading, signature
-                ' stripping, signing and rewriting. Their request goes out exactly as the builder
-                ' left it.
-                If Not vPrestadora = Prestadora.EL_ISSONLINE AndAlso Not vPrestadora = Prestadora.GEFISCO_WS AndAlso Not vPrestadora = Prestadora.GIAP AndAlso Not vPrestadora = Prestadora.BAUHAUS Then
+                ' EL_ISSONLINE, GEFISCO_WS and GIAP skip loading, signature stripping, signing and
+                ' rewriting. Their request goes out exactly as the builder left it.
+                If Not vPrestadora = Prestadora.EL_ISSONLINE AndAlso Not vPrestadora = Prestadora.GEFISCO_WS AndAlso Not vPrestadora = Prestadora.GIAP Then
                     xmldoc.Load(arquivoRetorno)
                     ' The request is always passed through RemoverAssinaturas, even when no
                     ' signing follows. On the unsigned branch it is this stripped text, not the

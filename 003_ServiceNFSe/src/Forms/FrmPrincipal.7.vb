@@ -939,14 +939,8 @@ Partial Public Class FrmPrincipal
                         CaminhoCompletoXML = Path.GetFileName(vArquivoGerado)
 
                         ' A certificate check that fails stops the loop. Batches sent before it
-                        ' are kept. BAUHAUS and BELSAVIK_INFORMATICA send JSON, taken as generated
-                        ' and unsigned (the certificate, when used, only opens the connection).
-                        If vPrestadora = Enumeradores.Prestadora.BAUHAUS OrElse vPrestadora = Enumeradores.Prestadora.BELSAVIK_INFORMATICA Then
-                            If vUsaCertificado AndAlso Not VerificarCertificado(objCertificado, btnGerarLote) Then
-                                Exit For
-                            End If
-                            vXMLInicial = File.ReadAllText(vArquivoGerado)
-                        ElseIf vUsaCertificado Then
+                        ' are kept.
+                        If vUsaCertificado Then
                             If Not VerificarCertificado(objCertificado, btnGerarLote) Then
                                 Exit For
                             End If
@@ -975,7 +969,6 @@ Partial Public Class FrmPrincipal
                              Enumeradores.Prestadora.ISSONLINE,
                              Enumeradores.Prestadora.ISSWEB_WS,
                              Enumeradores.Prestadora.NEA,
-                             Enumeradores.Prestadora.BAUHAUS, Enumeradores.Prestadora.BELSAVIK_INFORMATICA,
                              Enumeradores.Prestadora.VITORIA_WS,
                              Enumeradores.Prestadora.WEBISS_WS
                                 ' These providers get the text exactly as produced, not the

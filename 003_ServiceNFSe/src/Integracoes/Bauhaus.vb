@@ -2,6 +2,7 @@ Imports System.Globalization
 Imports System.IO
 Imports System.Net
 Imports System.Security.Cryptography.X509Certificates
+Imports System.Xml
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 Imports RestSharp
@@ -13,27 +14,28 @@ Namespace Integracoes
     ''' <summary>
     ''' Bauhaus' REST service (JSON, the settings' user and password as basic authentication):
     ''' one note at a time, but for the send, which takes the lot's RPS as a list and answers one
-    ''' item (note or message) for each. The request files hold the JSON the operation sends; the
-    ''' reply is saved as it comes and read into DadosNFSeBauhaus. A cancellation is made by substituting
+    ''' item (note or message) for each. The request files hold, as XML, the JSON the operation
+    ''' sends (the send's list as repeated Rps elements); the reply is saved as it comes and read
+    ''' into DadosNFSeBauhaus. A cancellation is made by substituting
     ''' the note with another one the user picks (CancelarSubstituirNfse).
     ''' </summary>
     Public Class Bauhaus
 
         Private Shared Function Gerar(servico As Enumeradores.Servicos, notaI As String, extra As String, dados As Object) As String
             Dim path As String = RetornaPathPorServico(servico, False, vNUMEROLOTE, notaI, 0, vSERIE, vCODEMPRESA, extra, False)
-            File.WriteAllText(path, JsonConvert.SerializeObject(dados))
+            JsonConvert.DeserializeXmlNode(JsonConvert.SerializeObject(dados), "Bauhaus", True).Save(path)
             Return path
         End Function
 
         ''' <summary>The lot's RPS, each with what the city needs to issue its note.</summary>
         Public Shared Function GerarXml(listaNotas As List(Of ServiceNFSe.Models.NotaDados)) As String
-            Return Gerar(Enumeradores.Servicos.EnviarLoteRpsSincrono, vNOTAi, "", listaNotas.Select(
+            Return Gerar(Enumeradores.Servicos.EnviarLoteRpsSincrono, vNOTAi, "", New With {.Rps = listaNotas.Select(
                 Function(nota) New With {.InscricaoMunicipal = dadosEmpresa.IM, .NumeroRps = nota.NumeroRps, .SerieRps = nota.SerieRps,
                                          .DataEmissao = CDate(nota.DataEmissao).ToString("yyyy-MM-dd"), .ItemListaServico = nota.ItemListaServico,
                                          .Discriminacao = nota.DiscriminacaoServico, .ValorServicos = nota.ValorServicos.ToString("0.00", CultureInfo.InvariantCulture),
                                          .Aliquota = (nota.AliquotaISS * 100).ToString("0.00", CultureInfo.InvariantCulture), .IssRetido = nota.DeduzISS,
                                          .CpfCnpjTomador = nota.CnpjCpf.Replace("Cpf", "").Replace("Cnpj", ""), .RazaoSocialTomador = nota.ClienteRazao,
-                                         .EmailTomador = nota.ClienteEmailNotaDigital}).ToList())
+                                         .EmailTomador = nota.ClienteEmailNotaDigital}).ToList()})
         End Function
 
         Public Shared Function ConsultarNfsePorRps(numeroRps As String) As String
@@ -52,15 +54,20 @@ Namespace Integracoes
         ''' <summary>
         ''' GET nfse/rps/{RPS}?serie= (by RPS; numero is the RPS, serie its series), GET nfse/{NFS-e}
         ''' (query; numero is the NFS-e), POST nfse (the send) or POST
-        ''' nfse/{NFS-e}/cancelamento|substituicao with the request's JSON.
+        ''' nfse/{NFS-e}/cancelamento|substituicao with the request's JSON (for the send, the list of
+        ''' its Rps, IssRetido back as a boolean).
         ''' </summary>
         Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, pathArquivo As String, certificado As X509Certificate2, serie As String, numero As String) As Boolean
-            Dim dados As String = File.ReadAllText(pathArquivo)
-            Dim pedido As JToken = JToken.Parse(dados)
+            Dim xml As New XmlDocument
+            xml.Load(pathArquivo)
+            Dim pedido As JToken = JObject.Parse(JsonConvert.SerializeXmlNode(xml.DocumentElement, Newtonsoft.Json.Formatting.None, True))
             Dim recurso As String
             Select Case servico
                 Case Enumeradores.Servicos.ConsultarNfsePorRps : recurso = $"nfse/rps/{numero}?serie={serie}"
-                Case Enumeradores.Servicos.EnviarLoteRpsSincrono : recurso = "nfse"
+                Case Enumeradores.Servicos.EnviarLoteRpsSincrono
+                    recurso = "nfse"
+                    pedido = pedido("Rps")
+                    For Each rps As JToken In pedido : rps("IssRetido") = CBool(rps("IssRetido")) : Next
                 Case Enumeradores.Servicos.ConsultarNfse : recurso = $"nfse/{pedido("NumeroNfse")}?inscricaoMunicipal={pedido("InscricaoMunicipal")}"
                 Case Else : recurso = $"nfse/{pedido("NumeroNfse")}/{If(servico = Enumeradores.Servicos.SubstituirNfse, "substituicao", "cancelamento")}"
             End Select
@@ -70,7 +77,7 @@ Namespace Integracoes
                 client.Authenticator = New Authenticators.HttpBasicAuthenticator(dadosConfigurador.Usuario, decrypt(dadosConfigurador.Senha))
                 Dim consulta As Boolean = servico = Enumeradores.Servicos.ConsultarNfsePorRps OrElse servico = Enumeradores.Servicos.ConsultarNfse
                 Dim request As New RestRequest(If(consulta, Method.GET, Method.POST))
-                If Not consulta Then request.AddParameter("application/json", dados, ParameterType.RequestBody)
+                If Not consulta Then request.AddParameter("application/json", pedido.ToString(Newtonsoft.Json.Formatting.None), ParameterType.RequestBody)
                 Dim response As IRestResponse = client.Execute(request)
                 If String.IsNullOrWhiteSpace(response.Content) Then Throw New Exception(If(response.ErrorMessage, "Não houve resposta do Web Service."))
                 File.WriteAllText(PATH_Respostas & Path.GetFileName(pathArquivo), response.Content)

@@ -1,5 +1,5 @@
 Imports System.Globalization
-Imports System.IO
+Imports System.Xml
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 Imports ServiceNFSe.Integracoes_BelsavikInformatica
@@ -11,8 +11,8 @@ Namespace Integracoes
     ''' <summary>
     ''' Belsavik Informática's NFS-e service: each operation takes the settings' user and password
     ''' and one of the JSON documents of Integracoes_BelsavikInformatica (SetInvoice for the send,
-    ''' one note at a time; SetCancelNfeOnly for the cancellation), and answers with a JSON status
-    ''' and message.
+    ''' one note at a time; SetCancelNfeOnly for the cancellation; the request file holds it as XML),
+    ''' and answers with a JSON status and message.
     ''' </summary>
     Public Class BelsavikInformatica
 
@@ -38,7 +38,7 @@ Namespace Integracoes
             Dim nota As NotaDados = listaNotas(0)
             Dim valor = Function(d As Double) d.ToString("0.00", CultureInfo.InvariantCulture)
             Dim path As String = RetornaPathPorServico(Enumeradores.Servicos.GerarNfse, False, vNUMEROLOTE, nota.NumeroRps, nota.NumeroRps, nota.SerieRps, vCODEMPRESA)
-            File.WriteAllText(path, JsonConvert.SerializeObject(New SetInvoice With {
+            JsonConvert.DeserializeXmlNode(JsonConvert.SerializeObject(New SetInvoice With {
                 .im = dadosEmpresa.IM, .NumeroNota = nota.NumeroRps, .DataEmissao = CDate(nota.DataEmissao).ToString("dd/MM/yyyy"),
                 .NomeTomador = nota.ClienteRazao, .tipoDocTomador = If(nota.CnpjCpf.Contains("Cpf"), "1", "2"),
                 .documentoTomador = nota.CnpjCpf.Replace("Cpf", "").Replace("Cnpj", ""), .InscricaoEstadualTomador = nota.ClienteInscricaoEstadual,
@@ -48,21 +48,24 @@ Namespace Integracoes
                 .atividade = nota.CodigoTributacaoMunicipio, .valor = valor(nota.ValorServicos), .aliquota = valor(nota.AliquotaISS * 100),
                 .baseCalculo = valor(nota.BaseISS), .valorIss = valor(nota.ValorISS), .valorTotalNota = valor(nota.ValorServicos),
                 .INSS = valor(nota.ValorINSS), .IRPJ = valor(nota.ValorIR), .CSLL = valor(nota.ValorCSLL), .COFINS = valor(nota.ValorCOFINS),
-                .PISPASEP = valor(nota.ValorPIS), .tipoEnquadramento = dadosConfigurador.TipoEnquadramento, .tipoIss = dadosConfigurador.TipoRecolhimentoISS}))
+                .PISPASEP = valor(nota.ValorPIS), .tipoEnquadramento = dadosConfigurador.TipoEnquadramento, .tipoIss = dadosConfigurador.TipoRecolhimentoISS}), "SetInvoice").Save(path)
             Return path
         End Function
 
         Public Shared Function CancelarNfse(codEmpresa As Integer, numeroNfse As String, motivoCancelamento As String) As String
             Dim path As String = RetornaPathPorServico(Enumeradores.Servicos.CancelarNfse, False, 0, 0, 0, String.Empty, codEmpresa, numeroNfse, False)
-            File.WriteAllText(path, JsonConvert.SerializeObject(New SetCancelNfeOnly With {.im = dadosEmpresa.IM, .numeroNota = numeroNfse, .motivoCancelamento = motivoCancelamento}))
+            JsonConvert.DeserializeXmlNode(JsonConvert.SerializeObject(New SetCancelNfeOnly With {.im = dadosEmpresa.IM, .numeroNota = numeroNfse, .motivoCancelamento = motivoCancelamento}), "SetCancelNfeOnly").Save(path)
             Return path
         End Function
 
-        ''' <summary>SetInvoice for the send (GerarNfse), SetCancelNfeOnly for the cancellation.</summary>
+        ''' <summary>SetInvoice for the send (GerarNfse), SetCancelNfeOnly for the cancellation, with the request's JSON.</summary>
         Public Shared Function TransmitirServicos(servico As Enumeradores.Servicos, pathArquivo As String) As Boolean
             Dim operacao As String = If(servico = Enumeradores.Servicos.CancelarNfse, "SetCancelNfeOnly", "SetInvoice")
+            Dim pedido As New XmlDocument
+            pedido.Load(pathArquivo)
+            Dim json As String = JsonConvert.SerializeXmlNode(pedido.DocumentElement, Newtonsoft.Json.Formatting.None, True)
             Return RespostaNfse.EnviarSoap(servico, pathArquivo, Nothing, True,
-                                           Function(json) $"<{operacao} xmlns=""http://tempuri.org/""><login>{Security.SecurityElement.Escape(dadosConfigurador.Usuario)}</login><senha>{Security.SecurityElement.Escape(decrypt(dadosConfigurador.Senha))}</senha><json><![CDATA[{json}]]></json></{operacao}>",
+                                           Function(xml) $"<{operacao} xmlns=""http://tempuri.org/""><login>{Security.SecurityElement.Escape(dadosConfigurador.Usuario)}</login><senha>{Security.SecurityElement.Escape(decrypt(dadosConfigurador.Senha))}</senha><json><![CDATA[{json}]]></json></{operacao}>",
                                            Function() "http://tempuri.org/" & operacao)
         End Function
 

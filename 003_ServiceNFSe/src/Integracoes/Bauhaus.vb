@@ -89,8 +89,8 @@ Namespace Integracoes
         End Function
 
         ''' <summary>
-        ''' Message of kind Error/Fatal is the error; DadosNfse the note (cancelled when it has
-        ''' DataCancelamento). The send's reply is a list of such items.
+        ''' Message of kind Error/Fatal is the error; DadosNfse the note, or the cancellation when it
+        ''' has DataCancelamento (as the substitution answers). The send's reply is a list of such items.
         ''' </summary>
         Public Shared Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional serieRps As String = "", Optional numeroNfse As String = "") As DataTable
             Return RespostaNfse.Ler(servico, arquivoResposta, numeroRps, numeroNfse,
@@ -101,7 +101,7 @@ Namespace Integracoes
                         ElseIf dados.DadosNfse IsNot Nothing Then
                             Dim nota As DadosNfse = dados.DadosNfse
                             resposta.Cancelada = Not String.IsNullOrWhiteSpace(nota.DataCancelamento)
-                            resposta.Notas.Add({nota.NumeroNfse, nota.CodigoValidacao, If(String.IsNullOrWhiteSpace(nota.Numero), numeroRps, nota.Numero), serieRps, nota.DataEmissao, nota.LinkNfse})
+                            If Not resposta.Cancelada Then resposta.Notas.Add({nota.NumeroNfse, nota.CodigoValidacao, If(String.IsNullOrWhiteSpace(nota.Numero), numeroRps, nota.Numero), serieRps, nota.DataEmissao, nota.LinkNfse})
                             resposta.Situacao = nota.SituacaoNfse
                         End If
                     Next

@@ -92,11 +92,12 @@ Partial Public Class FrmPrincipalTests
 
     ''' <summary>
     ''' Gerar Lote on "Enviar Lote Rps" for the providers with their own protocols (SIGCORP's SOAP
-    ''' GerarNota, Bauhaus' REST/JSON list, Belsavik's SetInvoice JSON over SOAP): both RPS get their
-    ''' NFS-e from the city stand-in. SIGCORP and Belsavik send one RPS per lot, as their settings
-    ''' fix the lot size at 1.
+    ''' GerarNota, Bauhaus' REST/JSON list, Belsavik's SetInvoice JSON over SOAP, DSF's lot, whose RPS
+    ''' of series "1" go as series "NF"): both RPS get their NFS-e from the city stand-in. SIGCORP and
+    ''' Belsavik send one RPS per lot, as their settings fix the lot size at 1.
     ''' </summary>
     <Theory>
+    <InlineData(Prestadora.DSF, "/abrasf", "CAMPINAS", "SP", "3509502", 50)>
     <InlineData(Prestadora.SIGCORP, "/sigcorp", "MARILIA", "SP", "3529005", 1)>
     <InlineData(Prestadora.BAUHAUS, "/bauhaus", "ITAPEMA", "SC", "4208302", 50)>
     <InlineData(Prestadora.BELSAVIK_INFORMATICA, "/belsavik", "CAMPOS DO JORDAO", "SP", "3509700", 1)>

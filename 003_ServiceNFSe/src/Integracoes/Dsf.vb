@@ -113,7 +113,8 @@ Namespace Integracoes
 
         ''' <summary>
         ''' Reads a Ret* reply: Erro (Codigo, Descricao) and Alerta, the NFS-e of ChaveNFSeRPS or
-        ''' ConsultaNFSe/Nota, NotasCanceladas, or the Cabecalho's NumeroLote of a lot received.
+        ''' ConsultaNFSe/Nota (RPS of the lot's series: DsfXml sends every RPS as series "NF"),
+        ''' NotasCanceladas, or the Cabecalho's NumeroLote of a lot received.
         ''' </summary>
         Public Shared Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional serieRps As String = "", Optional numeroNfse As String = "") As DataTable
             Return RespostaNfse.Ler(servico, arquivoResposta, numeroRps, numeroNfse,
@@ -123,7 +124,7 @@ Namespace Integracoes
                     Next
                     For Each n As XmlNode In RespostaNfse.Elementos(xml, "ChaveNFSeRPS").Cast(Of XmlNode).Concat(RespostaNfse.Elementos(xml, "ConsultaNFSe").Cast(Of XmlNode))
                         resposta.Notas.Add({RespostaNfse.Campo(n, "NumeroNFe", "NumeroNota"), RespostaNfse.Campo(n, "CodigoVerificacao"), RespostaNfse.Campo(n, "NumeroRPS"),
-                                            RespostaNfse.Campo(n, "SerieRPS", "SeriePrestacao"), RespostaNfse.Campo(n, "DataEmissaoNFe", "DataEmissaoRPS"), String.Empty})
+                                            vSERIE, RespostaNfse.Campo(n, "DataEmissaoNFe", "DataEmissaoRPS"), String.Empty})
                     Next
                     resposta.Cancelada = RespostaNfse.Elementos(xml, "NotasCanceladas").Count > 0 AndAlso RespostaNfse.Campo(xml.DocumentElement, "Sucesso") = "true"
                     If servico = Enumeradores.Servicos.EnviarLoteRps Then resposta.Protocolo = RespostaNfse.Campo(xml.DocumentElement, "NumeroLote")

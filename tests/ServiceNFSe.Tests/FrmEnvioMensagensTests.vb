@@ -153,6 +153,27 @@ Public Class FrmEnvioMensagensTests
         Assert.True(CBool(BancoTeste.Executar("SELECT ProcessoFinalizado FROM HistoricoEmailNFSe WHERE CodEmpresa = 71 AND NumeroNFSe = 110")))
     End Sub
 
+    ''' <summary>E-mailing an NFS-e whose client has no address: its row shows the window's own message and nothing is sent.</summary>
+    <Fact>
+    Public Sub EnviarEmailDeClienteSemEnderecoAvisaNaLinhaENaoEnvia()
+        Preparar()
+        NovaNota(90)
+        BancoTeste.Executar("INSERT INTO Clientes (CodCliente, Nome, Fantasia, Email) VALUES (7102, 'CLIENTE SEM EMAIL', 'SEM EMAIL', '')")
+        BancoTeste.Executar("UPDATE NotasFiscaisSaída SET Cliente = 7102 WHERE CodInterno = 7190")
+        Dim antes = If(Directory.Exists(PastaSmtp), Directory.GetFiles(PastaSmtp, "*.eml").Length, 0)
+        Dim linha As String = Nothing
+        Dim mensagens = NaJanela(
+            Sub(frm)
+                Filtrar(frm, 190)
+                frm.BtnExecutar.PerformClick()
+                Aguardar(frm.BwkEnviarEmails)
+                linha = DirectCast(frm.DgvDados.DataSource, List(Of Controladores.Emails.InfoEnvioEmail)).Single().Mensagem
+            End Sub)
+        Assert.Empty(mensagens)
+        Assert.Equal("Cliente não possui email cadastrado.", linha)
+        Assert.Equal(antes, If(Directory.Exists(PastaSmtp), Directory.GetFiles(PastaSmtp, "*.eml").Length, 0))
+    End Sub
+
     ''' <summary>
     ''' Two NFS-e sent by e-mail with the boleto layout chosen, the first with a Banco do Brasil boleto (bank "001"):
     ''' both are sent, the boleto is marked printed with its note in Observações, and each gets its history row.

@@ -36,7 +36,7 @@ Namespace Controladores.Emails
         Dim listaEmailInvalido As New List(Of String)
         listaEmailsTomador.AddRange(Me.EmailTomador.Split(CChar(";")))
 
-        If Not listaEmailsTomador.Any Then
+        If Not listaEmailsTomador.Max > "" Then
           infoEnvio.TipoInformacao = Enumeradores.TipoInfoEnvioEmail.Erro
           infoEnvio.Mensagem = "Cliente não possui email cadastrado."
           permiteEnviarEmail = False

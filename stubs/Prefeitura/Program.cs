@@ -17,8 +17,8 @@
 //    taxpayer, CNAE and services, from the lots that user sent), IPM multipart form post.
 //  * ABASE NFSeWS's own operations (Abase.cs), DSF LoteRpsService lot and sequential query (Dsf.cs),
 //    SIL Tecnologia's ConsultarAtividades (Sil.cs).
-//  * Aspec JSON emission (Aspec.cs), ISSMap/Gemmap encrypted XML emission (Gemmap.cs), Barueri's RPS-file
-//    web service (BarueriWs.cs), Lençóis Paulista's GerarNotaFiscal (LencoisPaulista.cs).
+//  * Aspec JSON emission (Aspec.cs), ISSMap/Gemmap encrypted XML emission and query by RPS (Gemmap.cs), Barueri's
+//    RPS-file web service (BarueriWs.cs), Lençóis Paulista's GerarNotaFiscal and CancelarNotaFiscal (LencoisPaulista.cs).
 //  * Sigcorp (Sigcorp.cs), Belsavik Informatica (Belsavik.cs), Bauhaus REST/JSON (Bauhaus.cs).
 // XML signatures are accepted as sent; certificates are not checked.
 // Usage: PrefeituraStub [--port 8085] [--data DIR] [--https-port 443 --https-ip 127.0.0.2 --cert C.crt --key C.key]
@@ -170,7 +170,7 @@ partial class Servicos
                 var basico = req.Headers.Authorization.ToString();
                 lock (trava)
                     r = basico.StartsWith("Basic ") && !corpo.StartsWith('<') ? Bauhaus(req.Method, req.Path.Value ?? "/", req.Query, basico, corpo)
-                        : corpo.StartsWith('[') ? Aspec(corpo) : corpo.StartsWith("<rps>") ? Gemmap(req.Path.Value ?? "/", corpo)
+                        : corpo.StartsWith('[') ? Aspec(corpo) : EGemmap(req.Method, req.Path.Value ?? "/", corpo) ? Gemmap(req.Path.Value ?? "/", corpo)
                         : req.Method == "GET" || !corpo.StartsWith('<') ? Nacional(req.Method, req.Path.Value ?? "/", corpo)
                         : Soap(corpo, ua.Contains("RestSharp", StringComparison.OrdinalIgnoreCase));
             }

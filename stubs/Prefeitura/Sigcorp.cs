@@ -1,7 +1,9 @@
 // STAND-IN, not the real service: the Sigcorp (SIGISS, "urn:sigiss_ws", rpc/encoded SOAP) operations
 // that ServiceNFSe's Sigcorp class calls, answered from the notes this stand-in keeps:
 //  * GerarNota (DescricaoRps: one RPS, id_sis_legado its key) issues the NFS-e at once;
-//  * CancelarNota (DadosCancelaNota: cnpj, nota, motivo) cancels one of the provider's notes.
+//  * CancelarNota (DadosCancelaNota: cnpj, nota, motivo) cancels one of the provider's notes;
+//  * ConsultarNotaPrestador (DadosPrestador: ccm, cnpj; Nota: its number) answers that note of the provider
+//    as DadosNota {nota, serie, autenticidade, dt_conversao, LinkImpressao, valor, tomador_razao, situacao}.
 // Reply: RetornoNota {Resultado 1|0, Nota, autenticidade, LinkImpressao, dt_conversao} and
 // DescricaoErros/item {id, DescricaoProcesso, DescricaoErro}, the process's messages (texts
 // without accents: the program reads the reply as ISO-8859-1).
@@ -14,7 +16,7 @@ partial class Servicos
         var cnpj = Digitos(V(op, "cnpj"));
         var mensagens = new List<string>();
         Nota nota = null;
-        var processo = metodo == "CancelarNota" ? "Cancelamento de nota" : "Conversao de RPS";
+        var processo = metodo == "CancelarNota" ? "Cancelamento de nota" : metodo == "ConsultarNotaPrestador" ? "Consulta de nota" : "Conversao de RPS";
         try
         {
             if (metodo == "GerarNota")
@@ -55,6 +57,17 @@ partial class Servicos
                     mensagens.Add($"Nota {numero} cancelada em {alvo.Cancelamento:dd/MM/yyyy HH:mm}");
                 }
             }
+            else if (metodo == "ConsultarNotaPrestador")
+            {
+                long.TryParse(Filho(op, "Nota"), out var numero);
+                var achada = db.Notas.FirstOrDefault(n => n.Familia == "sigcorp" && n.Cnpj == cnpj && n.Im == V(op, "ccm") && n.Numero == numero);
+                if (achada == null) mensagens.Add($"Nota {numero} nao encontrada para o prestador {cnpj}");
+                else
+                    return new XElement("Lista", new XElement("DadosNota", new XElement("nota", achada.Numero), new XElement("serie", achada.RpsSerie),
+                        new XElement("autenticidade", achada.Codigo), new XElement("dt_conversao", achada.Emissao.ToString("yyyy-MM-dd HH:mm:ss")), Link(achada),
+                        new XElement("valor", F2(achada.Valor)), new XElement("tomador_razao", achada.Tomador), new XElement("situacao", achada.Cancelamento == null ? "Ativa" : "Cancelada")),
+                        new XElement("DescricaoErros"));
+            }
             else
                 mensagens.Add($"Operacao {metodo} nao suportada");
         }
@@ -62,8 +75,10 @@ partial class Servicos
         return new XElement("Lista",
             new XElement("RetornoNota", new XElement("Resultado", nota != null ? 1 : 0), new XElement("Nota", nota?.Numero),
                 new XElement("autenticidade", nota?.Codigo), new XElement("dt_conversao", nota?.Emissao.ToString("yyyy-MM-dd HH:mm:ss")),
-                new XElement("LinkImpressao", nota == null ? "" : $"http://nfse.sigiss.stand-in/imprimir?nota={nota.Numero}&autenticidade={nota.Codigo}")),
+                nota == null ? new XElement("LinkImpressao", "") : Link(nota)),
             new XElement("DescricaoErros", mensagens.Select((m, i) => new XElement("item", new XElement("id", i + 1),
                 new XElement("DescricaoProcesso", processo), new XElement("DescricaoErro", m)))));
     }
+
+    static XElement Link(Nota nota) => new("LinkImpressao", $"http://nfse.sigiss.stand-in/imprimir?nota={nota.Numero}&autenticidade={nota.Codigo}");
 }

@@ -579,7 +579,7 @@ Partial Class FrmPrincipal
                             Case Enumeradores.Prestadora.FISCO
                                 Str = Integracoes.Fisco.CancelarNfse(vCODEMPRESA, vNumeroNF, vMotivoCancelamentoNfse)
                             Case Enumeradores.Prestadora.LENCOIS_PAULISTA
-                                Str = Integracoes.LencoisPaulista.CancelarNfse(vCODEMPRESA, vNumeroNF, vMotivoCancelamentoNfse, descricaoDoMotivoCancelamento, vSerieNfse, anoCompetencia, cnpjPrestadora)
+                                Str = Integracoes.LencoisPaulista.CancelarNfse(vCODEMPRESA, vNumeroNF, vMotivoCancelamentoNfse, descricaoDoMotivoCancelamento, vSerieNfse, anoCompetencia, listaDados.SelectedItems(0).SubItems(10).Text)
                             Case Enumeradores.Prestadora.EL_NFSE
                                 Str = Integracoes.ElNfse.CancelarNfse(vCODEMPRESA, vNumeroNF, vMotivoCancelamentoNfse)
                             Case Enumeradores.Prestadora.BAUHAUS

@@ -167,6 +167,8 @@ Partial Public Class FrmPrincipal
                     vRetorno = Integracoes.CoplanV203.ConsultarNfseFaixa(vCODEMPRESA, vVersao)
                 Case Prestadora.UDIGITAL
                     vRetorno = Integracoes.Udigital.ConsultarNfseFaixa(vCODEMPRESA, vVersao)
+                Case Prestadora.SIGCORP
+                    vRetorno = Sigcorp.ConsultarNotaPrestador(vCODEMPRESA, vNUMEROLOTE, vInscricaoMunicipal, vVersao, vSERIE)
 
             End Select
 
@@ -348,6 +350,8 @@ Partial Public Class FrmPrincipal
                     vSucesso = ServiceNFSe.Integracoes.CoplanV203.TransmitirServicos(Servicos.ConsultarNfse, XMLEnvio, certificado)
                 Case Prestadora.UDIGITAL
                     vSucesso = ServiceNFSe.Integracoes.Udigital.TransmitirServicos(Servicos.ConsultarNfse, XMLEnvio, certificado)
+                Case Prestadora.SIGCORP
+                    vSucesso = Sigcorp.TransmitirServicos(Servicos.ConsultarNfse, XMLEnvio, vVersao, vInscricaoMunicipal)
 
             End Select
 
@@ -456,6 +460,8 @@ Partial Public Class FrmPrincipal
                     vDtRespostas = ServiceNFSe.Integracoes.CoplanV203.ProcessarRespostas(Servicos.ConsultarNfse, TempEnvio, vInscricaoMunicipal, vSERIE, vVersao)
                 Case Prestadora.UDIGITAL
                     vDtRespostas = ServiceNFSe.Integracoes.Udigital.ProcessarResposta(Servicos.ConsultarNfse, TempEnvio, vInscricaoMunicipal, vSERIE, vVersao)
+                Case Prestadora.SIGCORP
+                    vDtRespostas = Sigcorp.ProcessarRespostas(Servicos.ConsultarNfse, TempEnvio)
 
             End Select
 

@@ -183,17 +183,18 @@ Namespace Util
             EnviarLoteRps
             EnviarLoteRpsSincrono
             EnviarLoteRpsEnvio
-            TesteEnviarLoteRps
-            GerarNfse
-            ConsultarSituacao
+            ' 0 and 3 to 8 as the first commit passes them by number (to Gemmap, SilTecnologia and Fisslex).
+            ConsultarSituacao = 3
             ConsultarLoteRps
             ConsultarNfsePorRps
             ConsultarNfse
             ConsultarNfseFaixa
+            CancelarNfse = 8
+            TesteEnviarLoteRps
+            GerarNfse
             ConsultarProtocolo
             ConsultarContribuinte
             ConsultarUrlNfse
-            CancelarNfse
             SubstituirNfse
             TestarAssinatura
             ConsultarSequencialRps

@@ -8,7 +8,7 @@
 // Base64(SHA-256(user)): that is what ParametrosNFSe.EIssNfeChaveAutenticacao must hold.
 // The query by RPS, GET .../consulta/{city}/{provider CNPJ}/{customer CPF/CNPJ, may be empty}/{RPS}, answers
 // <rps> {numero, numeroNfse, dataHoraEmissao, codigoVerifica, codigoServicoPrestado, cancelada} encrypted with
-// the key of the user who sent that RPS (kept with the RPS as sent), or <nfse><resposta>206</resposta></nfse>.
+// the key of the user who sent that RPS (kept with the RPS as sent, but its pass), or <nfse><resposta>206</resposta></nfse>.
 using System.Security.Cryptography;
 using System.Text;
 using System.Text.RegularExpressions;
@@ -51,7 +51,7 @@ partial class Servicos
             if (erro != null) return R(erro);
             var n = new Nota { Familia = "gemmap", Numero = ++db.UltimaNota, Codigo = CodigoVerificacao(), Emissao = DateTime.Now, Cnpj = cnpj, Im = C("imPrestador"),
                                RpsNumero = C("numero"), Valor = Dec(C("valorNota")), Aliquota = C("aliquota"), Tomador = C("nomeRazaoTomador"), Municipio = caminho.Split('/').Last(),
-                               Xml = new XElement("rps", c.Select(x => new XElement(x.Key, x.Value)), new XElement("key", Filho(rps, "key"))).ToString(SaveOptions.DisableFormatting) };
+                               Xml = new XElement("rps", c.Where(x => x.Key != "pass").Select(x => new XElement(x.Key, x.Value)), new XElement("key", Filho(rps, "key"))).ToString(SaveOptions.DisableFormatting) };
             db.Notas.Add(n);
             return R("100", Fechado("numeroRPS", n.RpsNumero), Fechado("numeroNFSE", n.Numero), Fechado("dataHoraEmissao", n.Emissao.ToString("dd/MM/yyyy HH:mm:ss")),
                      Fechado("codigoVerifica", n.Codigo), Fechado("servicoPrestado", C("codigoServicoPrestado")));

@@ -36,7 +36,7 @@ Namespace Controladores.Emails
         Dim listaEmailInvalido As New List(Of String)
         listaEmailsTomador.AddRange(Me.EmailTomador.Split(CChar(";")))
 
-        If Not listaEmailsTomador.Max > "" Then
+        If Not listaEmailsTomador.Any(Function(x) x <> "") Then
           infoEnvio.TipoInformacao = Enumeradores.TipoInfoEnvioEmail.Erro
           infoEnvio.Mensagem = "Cliente não possui email cadastrado."
           permiteEnviarEmail = False

@@ -20,6 +20,8 @@
 //  * Aspec JSON emission (Aspec.cs), ISSMap/Gemmap encrypted XML emission (Gemmap.cs), Barueri's RPS-file
 //    web service (BarueriWs.cs), Lençóis Paulista's GerarNotaFiscal (LencoisPaulista.cs).
 //  * Sigcorp (Sigcorp.cs), Belsavik Informatica (Belsavik.cs), Bauhaus REST/JSON (Bauhaus.cs).
+//  * Families whose SOAP carries their own document: ISS Online / Assessor Público's NFSE (AssessorPublico.cs),
+//    Infisc (Infisc.cs), ISS Eletrônico (IssEletronico.cs), Governa (Governa.cs).
 // XML signatures are accepted as sent; certificates are not checked.
 // Usage: PrefeituraStub [--port 8085] [--data DIR] [--https-port 443 --https-ip 127.0.0.2 --cert C.crt --key C.key]
 using System.Globalization;
@@ -247,6 +249,15 @@ partial class Servicos
                 if (nsOp == AbaseWs) // Abase.cs: its proxies read XmlNode results, but ConsultaNfseRps's string
                     (nomeRetorno, escapar) = (op.Name.LocalName + "Result", nomeOp == "ConsultaNfseRps");
             }
+            else if ((dados.Name.LocalName switch // each family's own document: AssessorPublico.cs, Infisc.cs, IssEletronico.cs, Governa.cs
+                     {
+                         "NFSE" => AssessorPublico(op, dados),
+                         "envioLote" or "pedidoStatusLote" or "pedidoLoteNFSe" or "pedCancelaNFSe" => Infisc(op, dados),
+                         "NFEEletronica" or "ISSECancelaNFe" => IssEletronico(nomeOp, op, dados),
+                         "tcLoteNota" or "tcConsultaRPS" or "tcCancelamentoNota" => Governa(nomeOp, op, dados),
+                         _ => null,
+                     }) is XElement proprio)
+                (resultado, nomeRetorno) = (proprio, null);
             else
                 return new Resposta(500, tipo, Fault(sns, "soap:Client", $"Documento {dados.Name.LocalName} não reconhecido."));
         }

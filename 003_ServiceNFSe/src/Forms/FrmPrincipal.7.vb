@@ -1468,6 +1468,8 @@ Partial Public Class FrmPrincipal
                                 dtRetorno = Integracoes.IssEletronico.ProcessarRespostas(Enumeradores.Servicos.GerarNfse, vCaminhoXMLResposta, vNOTAi, "", "")
                             Case Enumeradores.Prestadora.CURITIBA
                                 dtRetorno = Integracoes.Curitiba.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, vNumLote, "", "")
+                            Case Enumeradores.Prestadora.ISSONLINE
+                                dtRetorno = Integracoes.IssOnline.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta)
                             Case Enumeradores.Prestadora.ISSWEB_WS
                                 dtRetorno = IssWebWs.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, "", "", "")
                             Case Enumeradores.Prestadora.JOAO_PESSOA

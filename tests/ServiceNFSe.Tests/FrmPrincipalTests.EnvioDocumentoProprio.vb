@@ -25,4 +25,27 @@ Partial Public Class FrmPrincipalTests
         EnviarDuasRpsPelaJanela(cod, 751, "Será gerado 1 Lote RPS. Confirma ?")
     End Sub
 
+    ''' <summary>Cancelar NFS-e (ISSONLINE cancels the note's lot, INFISC the note): the cancelled note's RPS is marked cancelled.</summary>
+    <Theory>
+    <InlineData(Prestadora.ISSONLINE, "/issonline", "BOTUCATU", "SP", "3507506")>
+    <InlineData(Prestadora.INFISC, "/infisc", "CAXIAS DO SUL", "RS", "4305108")>
+    Public Sub CancelarNfseDeDocumentoProprioMarcaORps(prestadora As Prestadora, url As String, cidade As String, uf As String, ibge As String)
+        Dim cod = NovaEmpresa(prestadora, url, cidade:=cidade, uf:=uf, ibge:=ibge)
+        BancoTeste.Executar("UPDATE ParametrosNFSe SET Usuario = (SELECT CGC FROM Empresas WHERE CodEmpresa = @p0), Senha = @p1 WHERE CodEmpresa = @p0", cod, encrypt("segredo"))
+        InserirNota(cod, 761)
+        Dim mensagens = Janelas.Executar(
+            Sub()
+                Responder(Of Forms.FrmMotivoCancela)(AddressOf MotivoErroNaEmissao)
+                Dim janela = Abrir(cod)
+                Pesquisar(janela, "Enviar Lote Rps", 761, 761)
+                janela.btnGerarLote.PerformClick()
+                Pesquisar(janela, "Cancelar NFS-e", 761, 761)
+                Selecionar(janela)
+                janela.btnCancelarNF.PerformClick()
+                janela.Close()
+            End Sub, DialogResult.Yes)
+        Assert.True(mensagens.All(Function(m) m.Contains("Confirma")), String.Join(vbLf, mensagens))
+        Assert.Equal("C", Rps(cod, 761, "StatusRps"))
+    End Sub
+
 End Class

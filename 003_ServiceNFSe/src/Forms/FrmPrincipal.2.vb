@@ -363,11 +363,11 @@ Partial Class FrmPrincipal
                         Case Enumeradores.Prestadora.GEFISCO_WS
                             vTabelaRetorno = Integracoes.GefiscoWs.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, vSerieNfse, VMES, vNumeroNF)
                         Case Enumeradores.Prestadora.ISSONLINE
-                            ' Integrations do not agree on parameter order. SAO_PAULO_WS
-                            ' takes VMES before vSerieNfse, the others the reverse.
+                            ' Integrations do not agree on parameter order. ISSONLINE and
+                            ' SAO_PAULO_WS take VMES before vSerieNfse, the others the reverse.
                             ' Match each integration's signature rather than copying a
                             ' neighbouring line.
-                            vTabelaRetorno = Integracoes.IssOnline.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, vSerieNfse, VMES, vNumeroNF)
+                            vTabelaRetorno = Integracoes.IssOnline.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, VMES, vSerieNfse, vNumeroNF)
                         Case Enumeradores.Prestadora.PRONIM_WS
                             vTabelaRetorno = Integracoes.PronimWs.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, vSerieNfse, VMES, vNumeroNF)
                         Case Enumeradores.Prestadora.RESENDE
@@ -1611,7 +1611,7 @@ CONTEXTO:
                         Case Enumeradores.Prestadora.WEBFISCO
                             vTabelaRetorno = Integracoes.WebFisco.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, vSerieNfse, VMES, vNumeroNF)
                         Case Enumeradores.Prestadora.INFISC
-                            vTabelaRetorno = Integracoes.Infisc.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, vSerieNfse, VMES, vNumeroNF)
+                            vTabelaRetorno = Integracoes.Infisc.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, VMES, vSerieNfse, vNumeroNF)
                         Case Enumeradores.Prestadora.ISSWEB_WS
                             vTabelaRetorno = Integracoes.IssWebWs.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, vSerieNfse, VMES, vNumeroNF)
                         Case Enumeradores.Prestadora.JOAO_PESSOA

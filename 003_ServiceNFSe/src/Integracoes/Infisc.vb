@@ -49,7 +49,7 @@ Namespace Integracoes
         ''' (or 217 for a cancellation) is success; otherwise the mot texts are the errors. The
         ''' NFS-e come as NFS-e elements; a received lot gives its cLote.
         ''' </summary>
-        Public Shared Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional serieRps As String = "", Optional numeroNfse As String = "") As DataTable
+        Public Shared Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional serieRps As String = "", Optional numeroRps As String = "", Optional numeroNfse As String = "") As DataTable
             Return RespostaNfse.Ler(servico, arquivoResposta, numeroRps, numeroNfse,
                 Sub(xml, resposta)
                     Dim sit As String = RespostaNfse.Campo(xml.DocumentElement, "sit")

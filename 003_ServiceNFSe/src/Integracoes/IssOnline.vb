@@ -86,7 +86,7 @@ Namespace Integracoes
         ''' Reads the RETORNO: ERRO (or MENSAGEM with ERRO) texts, each NOTA with its NUMERO, COD
         ''' (verification), SEQUENCIA (RPS) and LINK, a cancellation's STATUS C, or the lot's SITUACAO.
         ''' </summary>
-        Public Shared Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional serieRps As String = "", Optional numeroNfse As String = "") As DataTable
+        Public Shared Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional serieRps As String = "", Optional numeroRps As String = "", Optional numeroNfse As String = "") As DataTable
             Return RespostaNfse.Ler(servico, arquivoResposta, numeroRps, numeroNfse,
                 Sub(xml, resposta)
                     For Each e As XmlNode In RespostaNfse.Elementos(xml, "ERRO")

@@ -142,7 +142,7 @@ Partial Public Class FrmPrincipal
                         Else
                             extras = {"CNPJ Prestador|120", "Cód. Verificação|120", "Status|0", "Dt Cancelamento|0", "Município|120", "UF|40", "UF Cliente|0", "Cód. TOM|0", "IBGE|0", "Série Nota|0"}
                         End If
-                        colunas = {"Empresa|60", "Número Rps|85", "Competência|80", "Cliente|300", "Valor NF|70", "Lote|60", "Série|50", "NFS-e|80", "Dt Emissão NFS-e|110"}.Concat(extras).ToArray
+                        colunas = {"Empresa|60", "Número Rps|85", If(TipoServico = "Cancelar NFS-e", "Série Rps|50", "Competência|80"), "Cliente|300", "Valor NF|70", "Lote|60", "Série|50", "NFS-e|80", "Dt Emissão NFS-e|110"}.Concat(extras).ToArray
                         oCmd.CommandText = "SELECT R.CodEmpresa, R.NumeroRPS, R.SerieRPS, R.NumeroLote, R.NumeroNFSe, R.CodigoVerificacao, R.DataEmissaoNFSe, R.DataCompetencia, R.StatusRps, R.DataCancelamento," &
                                            " R.CodTomLocalPrestacao, R.IbgeLocalPrestacao, R.CodigoIdentificacao, NFS.ValorNF, NFS.Série, CLI.Nome AS NomeCliente, CLI.CGCCPF," &
                                            " ISNULL(CLI.MunicípioPrestação, CLI.Cidade) AS MunicipioPrestacao, ISNULL(CLI.EstadoPrestação, CLI.Estado) AS EstadoPrestacao, CLI.Estado" &
@@ -159,7 +159,8 @@ Partial Public Class FrmPrincipal
                                 Dim emissao As String = If(IsDBNull(oDr("DataEmissaoNFSe")), "", Format(oDr("DataEmissaoNFSe"), "dd/MM/yyyy"))
                                 With Lista.Items.Add(Format(oDr("CodEmpresa"), "0000"))
                                     .SubItems.Add(oDr("NumeroRPS").ToString)
-                                    .SubItems.Add(oDr("DataCompetencia").ToString)
+                                    ' CancelarNFSe reads the RPS series from column 2 (its VMES).
+                                    .SubItems.Add(If(TipoServico = "Cancelar NFS-e", oDr("SerieRPS"), oDr("DataCompetencia")).ToString)
                                     .SubItems.Add(oDr("NomeCliente").ToString)
                                     .SubItems.Add(Format(NZ(oDr("ValorNF"), 0), "0.00"))
                                     .SubItems.Add(oDr("NumeroLote").ToString)

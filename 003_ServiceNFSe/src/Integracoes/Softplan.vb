@@ -82,10 +82,10 @@ Namespace Integracoes
             Return Salvar(doc, Funcoes.RetornaPathPorServico(Enumeradores.Servicos.ConsultarNfsePorRps, False, numeroLote, "", "", Funcoes.vSERIE, codEmpresa, "", False))
         End Function
 
-        Public Shared Function CancelarNfse(numeroNfse As String, cnpjPrestador As String, competencia As String, motivo As String) As String
+        Public Shared Function CancelarNfse(numeroNfse As String, cnpjPrestador As String, serieRps As String, motivo As String) As String
             Dim doc = NovoPedido("cancelamento")
             Campo(doc.DocumentElement, "numeroNfse", numeroNfse)
-            Campo(doc.DocumentElement, "competencia", competencia)
+            Campo(doc.DocumentElement, "serieRps", serieRps)
             Campo(doc.DocumentElement, "motivo", Left(motivo, 255))
             Return Salvar(doc, Funcoes.RetornaPathPorServico(Enumeradores.Servicos.CancelarNfse, False, "", "", "", "", Funcoes.vCODEMPRESA, numeroNfse, False))
         End Function

@@ -21,6 +21,11 @@ Namespace Integracoes
             Return AbrasfWs(Of EReceita).SubstituirNfse(listaNotas, numeroNfse, codigoCancelamento, String.Empty, rpsSubstituto, serie, codEmpresa)
         End Function
 
+        ''' <summary>Its callers pass the lot first, then the RPS's number and the NFS-e's; the series is the one in use.</summary>
+        Public Shared Shadows Function ProcessarResposta(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroLote As String = "", Optional numeroRps As String = "", Optional numeroNfse As String = "") As DataTable
+            Return ProcessarRespostas(servico, arquivoResposta, numeroRps, Util.Funcoes.vSERIE, numeroNfse)
+        End Function
+
         ''' <summary>Its callers pass the lot's globals again; the lot is the same.</summary>
         Public Shared Shadows Function GerarXml(listaNotas As List(Of NotaDados), numeroLote As String, notaInicial As String, notaFinal As String, serie As String, codEmpresa As Integer) As String
             Return AbrasfWs(Of EReceita).GerarXml(listaNotas)

@@ -19,8 +19,8 @@ Namespace Integracoes
             Return AbrasfWs(Of Fisslex).TransmitirServicos(servico, pathArquivoAssinado, certificado)
         End Function
 
-        ''' <summary>0 send, 3 situation, 4 lot, 5 by RPS, 6 NFS-e query, 8 cancel.</summary>
-        Public Shared Function ProcessarRespostas1(servicoFisslex As Integer, arquivoResposta As String, numeroRps As String, serieRps As String, numeroNfse As String) As DataTable
+        ''' <summary>0 send, 3 situation, 4 lot, 5 by RPS, 6 NFS-e query, 8 cancel; the RPS's series comes before its number.</summary>
+        Public Shared Function ProcessarRespostas1(servicoFisslex As Integer, arquivoResposta As String, serieRps As String, numeroRps As String, numeroNfse As String) As DataTable
             Dim servicos = New Dictionary(Of Integer, Enumeradores.Servicos) From {
                 {0, Enumeradores.Servicos.EnviarLoteRps}, {3, Enumeradores.Servicos.ConsultarSituacao}, {4, Enumeradores.Servicos.ConsultarLoteRps},
                 {5, Enumeradores.Servicos.ConsultarNfsePorRps}, {6, Enumeradores.Servicos.ConsultarNfse}, {8, Enumeradores.Servicos.CancelarNfse}}

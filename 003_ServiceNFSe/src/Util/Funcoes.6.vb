@@ -249,14 +249,15 @@ Partial Module Funcoes
 
     ''' <summary>
     ''' Marca como cancelado (StatusRps "C") o RPS da NFS-e, com a data e o usuário do cancelamento.
-    ''' Sem número de NFS-e, o RPS é achado pelo número (e pelo lote, quando informado).
+    ''' Sem número de NFS-e, o RPS é achado pelo número (e pelo lote, quando informado); com ele, o
+    ''' número do RPS também confere, salvo quando o chamador repete a NFS-e no lugar do RPS (PronimWs).
     ''' </summary>
     Public Sub AtualizarRpsCancelado(ByVal dataCancelamento As DateTime, ByVal numeroRps As String, ByVal numeroNfse As String,
                                      Optional ByVal usuario As String = "", Optional ByVal numeroLote As String = "")
         Try
             Using comando As New SqlCommand(String.Empty, strConn1)
                 Dim filtro As String = If(Val(numeroNfse) > 0, "NumeroNFSe = @NumeroNFSe", "NumeroRPS = @NumeroRPS")
-                If Val(numeroNfse) > 0 AndAlso Val(numeroRps) > 0 Then filtro &= " AND NumeroRPS = @NumeroRPS"
+                If Val(numeroNfse) > 0 AndAlso Val(numeroRps) > 0 AndAlso Val(numeroRps) <> Val(numeroNfse) Then filtro &= " AND NumeroRPS = @NumeroRPS"
                 If Val(numeroLote) > 0 Then filtro &= " AND NumeroLote = @NumeroLote"
 
                 comando.CommandText = "UPDATE RPS SET StatusRps = 'C', DataCancelamento = @DataCancelamento" &

@@ -240,6 +240,7 @@ partial class Servicos
             else if (dados.Name.LocalName.EndsWith("Envio"))
             {
                 resultado = Abrasf(dados);
+                if (op.Elements().Any(e => e.Name.LocalName == "mensagemXML")) Vitoria(resultado); // Vitoria.cs
                 escapar = modo == "texto" && !restSharp;
                 nomeRetorno = op.Descendants().Any(e => e.Name.LocalName == "nfseDadosMsg") ? "outputXML"
                     : nsOp.NamespaceName.StartsWith("http://tempuri.org") || nsOp.NamespaceName.StartsWith("http://www.e-governeapps2") || nsOp.NamespaceName == "http://www.nfe.com.br/" ? op.Name.LocalName + "Result"

@@ -571,7 +571,7 @@ Namespace Integracoes
                                 currentXmlValue = reader.Value.Trim
                                 If currentXmlElemento = "Numero" Then numeroNota = currentXmlValue
 
-                                If currentXmlElemento = "DataHora" Then dataHora = currentXmlValue.ToString.Replace("T", " ")
+                                If currentXmlElemento = "DataHoraCancelamento" Then dataHora = currentXmlValue.ToString.Replace("T", " ")
                         End Select
                     End While
 
@@ -582,7 +582,7 @@ Namespace Integracoes
                             ' vNUMEROLOTE.
                             cmdUpdate.CommandText = "UPDATE RPS SET DataCancelamento=@DataCancelamento, StatusRps=@Status WHERE NumeroLote=@NumeroLote AND NumeroRPS=@NumeroRPS AND NumeroNFSe=@NumeroNFSe AND CodEmpresa=@CodEmpresa AND RPSProducao=@Ambiente"
                             cmdUpdate.Connection = strConn1
-                            ' CDate throws when the reply carried no DataHora. The Catch then
+                            ' CDate throws when the reply carried no DataHoraCancelamento. The Catch then
                             ' shows the error and an empty table is returned.
                             cmdUpdate.Parameters.AddWithValue("@DataCancelamento", Format(CDate(dataHora), "yyyy/MM/dd HH:mm:ss"))
                             cmdUpdate.Parameters.AddWithValue("@Status", "C")

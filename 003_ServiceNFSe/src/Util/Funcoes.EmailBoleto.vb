@@ -118,7 +118,8 @@ Partial Module Funcoes
             Case Enumeradores.Servicos.EnviarLoteRps
                 colunas.Add("DataRecebimento")
             Case Enumeradores.Servicos.CancelarNfse
-                colunas.AddRange({"NumeroNfse", "Status", "DataCancelamento", "Mensagem"})
+                ' No Mensagem column: CancelarNFSe takes one as the city's refusal.
+                colunas.AddRange({"NumeroNfse", "Status", "DataCancelamento"})
             Case Enumeradores.Servicos.ConsultarSituacao
             Case Else
                 If Not colunasSituacao Then colunas.RemoveRange(1, 2)

@@ -390,6 +390,7 @@ Namespace Forms
                     Case Enumeradores.Prestadora.TCHE_INFORMATICA : arquivoGerado = TcheInformatica.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta, certificado)
                     Case Enumeradores.Prestadora.BARUERI_WS : arquivoGerado = BarueriWs.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta, certificado)
                     Case Enumeradores.Prestadora.GISSONLINE : arquivoGerado = GissOnline.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta, certificado)
+                    Case Enumeradores.Prestadora.GESTAO_ISS : arquivoGerado = GestaoIss.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta, certificado)
                 End Select
 
                 ' arquivoGerado is never set for EL_ISSONLINE, so it is excluded from this check.
@@ -521,6 +522,7 @@ Namespace Forms
                     Case Enumeradores.Prestadora.TCHE_INFORMATICA : dt = TcheInformatica.ProcessarRespostas(Enumeradores.Servicos.ConsultarLoteRps, respostaXml, "", "", "", "")
                     Case Enumeradores.Prestadora.BARUERI_WS : dt = BarueriWs.ProcessarRespostas(Enumeradores.Servicos.ConsultarLoteRps, respostaXml, numeroRps, vSERIE)
                     Case Enumeradores.Prestadora.GISSONLINE : dt = GissOnline.ProcessarRespostas(Enumeradores.Servicos.ConsultarLoteRps, PATHTEMP_Resposta, "", "", "", "")
+                    Case Enumeradores.Prestadora.GESTAO_ISS : dt = GestaoIss.ProcessarRespostas(Enumeradores.Servicos.ConsultarLoteRps, respostaXml, "", "", "")
                 End Select
 
                 ' For EL_ISSONLINE, a Nothing or empty table fails with a message. A table that

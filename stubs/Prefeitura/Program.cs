@@ -325,7 +325,8 @@ partial class Servicos
         return Dv(12) == c[12] - '0' && Dv(13) == c[13] - '0';
     }
 
-    string NovoProtocolo() => DateTime.Now.ToString("yyyyMMdd") + (++db.UltimoProtocolo).ToString("D8");
+    // The second of issue and a counter: unique across lots, and across a restart on a fresh data file.
+    string NovoProtocolo() => DateTime.Now.ToString("yyyyMMddHHmmss") + (++db.UltimoProtocolo % 100).ToString("D2");
 
     static XElement SemAssinatura(XElement e)
     {

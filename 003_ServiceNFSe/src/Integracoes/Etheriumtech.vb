@@ -214,8 +214,9 @@ Public Class Etheriumtech
                                            newRowNota.Item("NumeroRPS"), newRowNota.Item("SerieRPS"), newRowNota.Item("NumeroLote"),
                                            servCodTrib, servCodCnae, servExigIss, servItemListaServico,
                                            servCodigoMunicipioPrestacao, arquivoZip, "")
-                                ' The batch status is set once, after the last note.
-                                If i = (contNFSe - 1) Then UPDATE_EnviosLoteRps(newRowNota.Item("NumeroLote"), Now, vPROTOCOLO, "NFS-e Gerada", String.Empty, False)
+                                ' The batch status is set once, after the last note; a query leaves the lot's protocol
+                                ' and date as the send stored them (vPROTOCOLO may be another lot's).
+                                If i = (contNFSe - 1) Then UPDATE_EnviosLoteRps(newRowNota.Item("NumeroLote"), Now, vPROTOCOLO, "NFS-e Gerada", String.Empty, servico <> Servicos.EnviarLoteRpsSincrono)
 
                                 Dim OS As String = String.Empty
                                 ' Notes whose RPS came from a service order also get an emission

@@ -1,0 +1,87 @@
+Imports ServiceNFSe.Forms
+Imports ServiceNFSe.Util.Enumeradores
+
+Partial Public Class FrmPrincipalTests
+
+    ''' <summary>
+    ''' Cancelar NFS-e after a lot of two RPS, the reason dialog answered: the city confirms the cancel
+    ''' of the first NFS-e, its RPS is marked "C" with its date and the window says so. Each row a fault
+    ''' of issue 25: the list's column 2 is the RPS series (WEB_GOVERNO matches the RPS by it); readers
+    ''' in their callers' form (DB_SELLER); the NFS-e repeated in the RPS place (PRONIM_WS); replies
+    ''' read as sent (PORTO_ALEGRE's DataHoraCancelamento, VITORIA_WS's ConfirmacaoCancelamento) and no
+    ''' Mensagem column taken as a refusal (SIGEP).
+    ''' </summary>
+    <Theory>
+    <InlineData(Prestadora.WEB_GOVERNO, "CATALAO", "GO", "5205109")>
+    <InlineData(Prestadora.DB_SELLER, "RIO BRANCO", "AC", "1200401")>
+    <InlineData(Prestadora.PRONIM_WS, "RIO BRANCO", "AC", "1200401")>
+    <InlineData(Prestadora.PORTO_ALEGRE, "RIO BRANCO", "AC", "1200401")>
+    <InlineData(Prestadora.VITORIA_WS, "RIO BRANCO", "AC", "1200401")>
+    <InlineData(Prestadora.SIGEP, "RIO BRANCO", "AC", "1200401")>
+    Public Sub CancelarMarcaORpsCancelado(prestadora As Prestadora, cidade As String, uf As String, ibge As String)
+        Dim cod = NovaEmpresa(prestadora, cidade:=cidade, uf:=uf, ibge:=ibge)
+        ' WEB_GOVERNO serves production only.
+        BancoTeste.Executar("UPDATE ParametrosNFSe SET Producao = @p1 WHERE CodEmpresa = @p0", cod, prestadora = Prestadora.WEB_GOVERNO)
+        Assert.Contains("Confirma", Assert.Single(EnviarDuasRps(cod, 401).Avisos))
+        Dim resposta As String = Nothing
+        Dim mensagens = Janelas.Executar(
+            Sub()
+                Responder(Of FrmMotivoCancela)(AddressOf MotivoErroNaEmissao)
+                Dim janela = Abrir(cod)
+                Pesquisar(janela, "Cancelar NFS-e", 401, 401)
+                Selecionar(janela)
+                janela.btnCancelarNF.PerformClick()
+                resposta = Grade(janela)
+                janela.Close()
+            End Sub, DialogResult.Yes)
+        Assert.Equal("Confirma cancelamento da Nfs-e N°:   " & Rps(cod, 401, "NumeroNfse") & " ?", Assert.Single(mensagens))
+        Assert.StartsWith("Processo Concluído!: ", resposta)
+        Assert.Equal({"C", Date.Today.ToString("d")}, {Rps(cod, 401, "StatusRps"), CDate(Rps(cod, 401, "DataCancelamento")).ToString("d")})
+        Assert.Equal("A", Rps(cod, 402, "StatusRps"))
+    End Sub
+
+    ''' <summary>Consultar Lote Rps for GESTAO_ISS: the query built for the lot is sent and the grid shows its two NFS-e.</summary>
+    <Fact>
+    Public Sub GestaoIssConsultaLoteMostraSuasNotas()
+        Dim cod = NovaEmpresa(Prestadora.GESTAO_ISS)
+        EnviarDuasRps(cod, 401)
+        Dim lote = CInt(Rps(cod, 401, "NumeroLote"))
+        Dim resposta As String = Nothing
+        Dim mensagens = Janelas.Executar(
+            Sub()
+                Dim janela = Abrir(cod)
+                Pesquisar(janela, "Consultar Lote Rps", lote, lote, porLote:=True)
+                Selecionar(janela)
+                janela.btnTransmitir.PerformClick()
+                resposta = Grade(janela)
+                janela.Close()
+            End Sub)
+        Assert.Empty(mensagens)
+        Assert.Contains($"| {Rps(cod, 401, "NumeroNfse")} | {Rps(cod, 401, "CodigoVerificacao")} | 1 | 401 |", resposta)
+        Assert.Contains($"| {Rps(cod, 402, "NumeroNfse")} | {Rps(cod, 402, "CodigoVerificacao")} | 1 | 402 |", resposta)
+    End Sub
+
+    ''' <summary>
+    ''' ETHERIUMTECH: a query by RPS, after another company's lot left its protocol in the window's
+    ''' globals, leaves the RPS's lot with the protocol the city gave it.
+    ''' </summary>
+    <Fact>
+    Public Sub EtheriumtechConsultaPorRpsMantemOProtocoloDoLote()
+        Dim cod = NovaEmpresa(Prestadora.ETHERIUMTECH), outra = NovaEmpresa(Prestadora.ETHERIUMTECH)
+        EnviarDuasRps(cod, 401)
+        Dim protocolo = Convert.ToString(BancoTeste.Executar("SELECT Protocolo FROM EnviosLoteRPS WHERE CodEmpresa = @p0", cod))
+        EnviarDuasRps(outra, 401)
+        Assert.NotEqual(protocolo, Convert.ToString(BancoTeste.Executar("SELECT Protocolo FROM EnviosLoteRPS WHERE CodEmpresa = @p0", outra)))
+        Dim mensagens = Janelas.Executar(
+            Sub()
+                Dim janela = Abrir(cod)
+                Pesquisar(janela, "Consultar NFS-e por Rps", 402, 402)
+                Selecionar(janela)
+                janela.btnTransmitir.PerformClick()
+                janela.Close()
+            End Sub)
+        Assert.Empty(mensagens)
+        Assert.Equal(protocolo, BancoTeste.Executar("SELECT Protocolo FROM EnviosLoteRPS WHERE CodEmpresa = @p0", cod))
+    End Sub
+
+End Class

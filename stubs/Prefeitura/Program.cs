@@ -242,6 +242,7 @@ partial class Servicos
             else if (dados.Name.LocalName.EndsWith("Envio"))
             {
                 resultado = Abrasf(dados);
+                if (op.Elements().Any(e => e.Name.LocalName == "mensagemXML")) Vitoria(resultado); // Vitoria.cs
                 escapar = modo == "texto" && !restSharp;
                 nomeRetorno = op.Descendants().Any(e => e.Name.LocalName == "nfseDadosMsg") ? "outputXML"
                     : nsOp.NamespaceName.StartsWith("http://tempuri.org") || nsOp.NamespaceName.StartsWith("http://www.e-governeapps2") || nsOp.NamespaceName == "http://www.nfe.com.br/" ? op.Name.LocalName + "Result"
@@ -335,7 +336,8 @@ partial class Servicos
         return Dv(12) == c[12] - '0' && Dv(13) == c[13] - '0';
     }
 
-    string NovoProtocolo() => DateTime.Now.ToString("yyyyMMdd") + (++db.UltimoProtocolo).ToString("D8");
+    // The second of issue and a counter: unique across lots, and across a restart on a fresh data file.
+    string NovoProtocolo() => DateTime.Now.ToString("yyyyMMddHHmmss") + (++db.UltimoProtocolo % 100).ToString("D2");
 
     static XElement SemAssinatura(XElement e)
     {

@@ -169,7 +169,8 @@ partial class Servicos
                 certificadoCliente = ctx.Connection.ClientCertificate; // Abase.cs
                 var basico = req.Headers.Authorization.ToString();
                 lock (trava)
-                    r = basico.StartsWith("Basic ") && !corpo.StartsWith('<') ? Bauhaus(req.Method, req.Path.Value ?? "/", req.Query, basico, corpo)
+                    r = basico.StartsWith("Basic ") && corpo.Contains("\"cnpjPrestador\"") ? Softplan(req.Path.Value ?? "/", basico, corpo) // Softplan.cs
+                        : basico.StartsWith("Basic ") && !corpo.StartsWith('<') ? Bauhaus(req.Method, req.Path.Value ?? "/", req.Query, basico, corpo)
                         : corpo.StartsWith('[') ? Aspec(corpo) : corpo.StartsWith("<rps>") ? Gemmap(req.Path.Value ?? "/", corpo)
                         : req.Method == "GET" || !corpo.StartsWith('<') ? Nacional(req.Method, req.Path.Value ?? "/", corpo)
                         : Soap(corpo, ua.Contains("RestSharp", StringComparison.OrdinalIgnoreCase));
@@ -217,6 +218,8 @@ partial class Servicos
             (resultado, nomeRetorno) = (Abase(nomeOp, op.Elements().Select(e => e.Value).ToArray()), null); // Abase.cs: the result element
         else if (nsOp == DsfWs)
             (resultado, nomeRetorno) = (Dsf(nomeOp, AcharDados(op).Item1), null); // Dsf.cs: the return element
+        else if (nsOp == SaoPauloWs || nsOp == EquiplanoWs) // SaoPaulo.cs, Equiplano.cs: each its reply element
+            (resultado, nomeRetorno) = (nsOp == SaoPauloWs ? SaoPaulo(nomeOp, AcharDados(op).Item1) : Equiplano(nomeOp, AcharDados(op).Item1), null);
         else if (nsOp == "http://www.barueri.sp.gov.br/nfe" || nsOp == "http://apl2.lencoispaulista.sp.gov.br/")
         {
             resultado = nsOp == "http://www.barueri.sp.gov.br/nfe" ? BarueriWs(nomeOp, op) : LencoisPaulista(nomeOp, op);

@@ -125,9 +125,9 @@ Public Class FrmPrincipalTests
         relogio.Start()
     End Sub
 
-    ''' <summary>The reason dialog answered as a user does: code 1 picked, its description typed.</summary>
+    ''' <summary>The reason dialog answered as a user does: code 1 picked (where codes are offered), its description typed.</summary>
     Private Shared Sub MotivoErroNaEmissao(dialogo As FrmMotivoCancela)
-        dialogo.cbxMotivo.SelectedIndex = 0
+        If dialogo.cbxMotivo.Visible Then dialogo.cbxMotivo.SelectedIndex = 0
         dialogo.txtDescricao.Text = "Erro na emissão da nota"
         dialogo.btnConfirmar.PerformClick()
     End Sub

@@ -17,7 +17,7 @@ Namespace Integracoes
                 If File.Exists(pathRetorno) Then File.Delete(pathRetorno)
                 File.Copy(pathArquivo, ELOTECH_pathEnviado & Path.GetFileName(pathArquivo), True)
                 Dim inicio As New ProcessStartInfo(ELOTECH_pathEmpresa & "enviar.bat", $"{PadraoAbrasf.ObtemNomeMetodoWebServiceV200(servico)} ""{pathArquivo}"" ""{pathRetorno}""") With {
-                    .WorkingDirectory = ELOTECH_pathEmpresa, .UseShellExecute = False, .CreateNoWindow = True}
+                    .WorkingDirectory = ELOTECH_pathEmpresa.Replace("\"c, Path.DirectorySeparatorChar), .UseShellExecute = False, .CreateNoWindow = True}
                 Using processo As Process = Process.Start(inicio)
                     If Not processo.WaitForExit(dadosConfigurador.Timeout) Then processo.Kill()
                 End Using

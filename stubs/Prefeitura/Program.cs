@@ -15,7 +15,7 @@
 //  * CONAM ws_nfe (PROCESSARPS, CONSULTAPROTOCOLO, CONSULTANOTASPROTOCOLO, CANCELANOTAELETRONICA),
 //    EL ISSONLINE RpsServiceService (session, lot, queries, cancel, and the user's last lot/RPS, company,
 //    taxpayer, CNAE and services, from the lots that user sent), IPM multipart form post.
-//  * ABASE NFSeWS's own operations (Abase.cs), DSF LoteRpsService lot and sequential query (Dsf.cs),
+//  * ABASE NFSeWS's own operations (Abase.cs), DSF LoteRpsService (Dsf.cs: lot, queries, cancellation),
 //    SIL Tecnologia's ConsultarAtividades (Sil.cs).
 //  * Aspec JSON emission (Aspec.cs), ISSMap/Gemmap encrypted XML emission (Gemmap.cs), Barueri's RPS-file
 //    web service (BarueriWs.cs), Lençóis Paulista's GerarNotaFiscal (LencoisPaulista.cs).

@@ -64,7 +64,7 @@ Namespace Integracoes
                              w.WriteAttributeString("Id", "rps:" & numeroRps)
                              w.WriteElementString("InscricaoMunicipalPrestador", dadosEmpresa.IM)
                              w.WriteElementString("NumeroRPS", numeroRps)
-                             w.WriteElementString("SeriePrestacao", If(String.IsNullOrWhiteSpace(serie), "99", serie))
+                             w.WriteElementString("SeriePrestacao", "99")
                              w.WriteEndElement()
                              w.WriteEndElement()
                          End Sub)
@@ -121,7 +121,7 @@ Namespace Integracoes
                     For Each e As XmlNode In RespostaNfse.Elementos(xml, "Erro")
                         resposta.Erros.Add({RespostaNfse.Campo(e, "Codigo"), RespostaNfse.Campo(e, "Descricao")})
                     Next
-                    For Each n As XmlNode In RespostaNfse.Elementos(xml, "ChaveNFSeRPS").Cast(Of XmlNode).Concat(RespostaNfse.Elementos(xml, "ConsultaNFSe").Cast(Of XmlNode))
+                    For Each n As XmlNode In RespostaNfse.Elementos(xml, "ChaveNFSeRPS").Cast(Of XmlNode).Concat(RespostaNfse.Elementos(xml, "ConsultaNFSe").Cast(Of XmlNode)).Concat(RespostaNfse.Elementos(xml, "Nota").Cast(Of XmlNode))
                         resposta.Notas.Add({RespostaNfse.Campo(n, "NumeroNFe", "NumeroNota"), RespostaNfse.Campo(n, "CodigoVerificacao"), RespostaNfse.Campo(n, "NumeroRPS"),
                                             RespostaNfse.Campo(n, "SerieRPS", "SeriePrestacao"), RespostaNfse.Campo(n, "DataEmissaoNFe", "DataEmissaoRPS"), String.Empty})
                     Next

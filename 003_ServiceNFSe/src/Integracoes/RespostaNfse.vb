@@ -86,7 +86,7 @@ Namespace Integracoes
                     dt.Rows.Add(vNUMEROLOTE, "NFS-e Gerada", n(0), n(1), serie, n(2), emissao.ToString("dd/MM/yyyy"), n(5))
                     UPDATE_RPS(n(0), n(1), n(5), emissao, emissao.ToString("MM-yyyy"), n(2), serie, vNUMEROLOTE, "", xmlTexto, xmlOriginal)
                 Next
-                UPDATE_EnviosLoteRps(vNUMEROLOTE, Date.Now, vPROTOCOLO, "NFS-e Gerada", String.Empty, servico <> Enumeradores.Servicos.EnviarLoteRpsSincrono)
+                UPDATE_EnviosLoteRps(vNUMEROLOTE, Date.Now, If(Protocolo = String.Empty, vPROTOCOLO, Protocolo), "NFS-e Gerada", String.Empty, servico <> Enumeradores.Servicos.EnviarLoteRpsSincrono AndAlso servico <> Enumeradores.Servicos.EnviarLoteRps)
             ElseIf Cancelada Then
                 For Each coluna In {"NumeroLote", "NumeroRPS", "NumeroNFSe", "DataHoraCancelamento"}
                     dt.Columns.Add(coluna, GetType(String))

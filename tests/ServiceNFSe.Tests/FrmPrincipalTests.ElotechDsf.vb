@@ -45,9 +45,6 @@ Partial Public Class FrmPrincipalTests
                 Pesquisar(janela, "Enviar Lote Rps", 611, 611)
                 janela.btnGerarLote.PerformClick()
                 envio = Grade(janela)
-                ' The send's reply names the RPS by DSF's series "NF", which the reader takes for the RPS's
-                ' own series (mended apart): the RPS row gets the NFS-e the grid shows, as it will then.
-                BancoTeste.Executar("UPDATE RPS SET NumeroNfse = @p1, DataEmissaoNFSe = @p2 WHERE CodEmpresa = @p0 AND NumeroRps = 611", cod, envio.Split("|"c)(2).Trim(), Date.Now)
                 Dim numero = If(operacao.Contains("Lote"), CInt(Rps(cod, 611, "NumeroLote")), 611)
                 Pesquisar(janela, operacao, numero, numero, porLote:=operacao.Contains("Lote"), porData:=operacao = "Consultar NFS-e")
                 Selecionar(janela)
@@ -59,6 +56,7 @@ Partial Public Class FrmPrincipalTests
         Assert.True(mensagens.All(Function(m) m.Contains("Confirma")), String.Join(vbLf, mensagens))
         Assert.Contains($" | {envio.Split("|"c)(2).Trim()} | ", resposta)
         Assert.DoesNotContain("Erro", resposta)
+        Assert.Equal(If(operacao.StartsWith("Cancelar"), "C", "A"), Rps(cod, 611, "StatusRps"))
     End Sub
 
 End Class

@@ -116,7 +116,7 @@ Namespace Integracoes
         ''' ConsultaNFSe/Nota (RPS of the lot's series: DsfXml sends every RPS as series "NF"),
         ''' NotasCanceladas, or the Cabecalho's NumeroLote of a lot received.
         ''' </summary>
-        Public Shared Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional serieRps As String = "", Optional numeroNfse As String = "") As DataTable
+        Public Shared Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional serieRps As String = "", Optional numeroRps As String = "", Optional numeroNfse As String = "") As DataTable
             Return RespostaNfse.Ler(servico, arquivoResposta, numeroRps, numeroNfse,
                 Sub(xml, resposta)
                     For Each e As XmlNode In RespostaNfse.Elementos(xml, "Erro")

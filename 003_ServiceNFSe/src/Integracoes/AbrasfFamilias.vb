@@ -20,6 +20,15 @@ Namespace Integracoes
         End Function
     End Class
 
+    ''' <summary>ABRASF 1.00 as above, for the callers that pass the RPS series before its number.</summary>
+    Public Class AbrasfV100SerieNumero
+        Inherits AbrasfV100
+
+        Public Shared Shadows Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional serieRps As String = "", Optional numeroRps As String = "", Optional numeroNfse As String = "") As DataTable
+            Return AbrasfV100.ProcessarRespostas(servico, arquivoResposta, numeroRps, serieRps, numeroNfse)
+        End Function
+    End Class
+
     ''' <summary>ABRASF 2.00, synchronous batch.</summary>
     Public Class AbrasfV200Sincrono
         Inherits AbrasfWs(Of AbrasfV200Sincrono)

@@ -44,5 +44,10 @@ Namespace Integracoes
         Public Shared Shadows Function CancelarNfseEnvio(numeroNfse As String, codEmpresa As Integer, codigoCancelamento As String, descricaoCancelamento As String) As String
             Return CancelarNfse(codEmpresa, numeroNfse, codigoCancelamento, descricaoCancelamento)
         End Function
+
+        ''' <summary>The callers pass the RPS and the NFS-e, no series.</summary>
+        Public Shared Shadows Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional numeroNfse As String = "") As DataTable
+            Return AbrasfWs(Of IssNet).ProcessarRespostas(servico, arquivoResposta, numeroRps, String.Empty, numeroNfse)
+        End Function
     End Class
 End Namespace

@@ -1,6 +1,6 @@
 Namespace Integracoes
     ''' <summary>Salvador: ABRASF 1.00, asynchronous batch with situation query.</summary>
     Public Class Salvador
-        Inherits AbrasfV100
+        Inherits AbrasfV100SerieNumero
     End Class
 End Namespace

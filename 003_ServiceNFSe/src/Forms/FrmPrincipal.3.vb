@@ -101,6 +101,7 @@ Namespace Forms
                     Case Enumeradores.Prestadora.FISSLEX : isso = Fisslex.ConsultarLoteRps(vCODEMPRESA, vPROTOCOLO, vNUMEROLOTE) : xmlConsultar = ServiceNFSe.Util.Funcoes.RetornaPathPorServico(Enumeradores.Servicos.ConsultarLoteRps, False, CInt(vNUMEROLOTE), 0, 0, vSERIE, vCODEMPRESA, "", False)
                     Case Enumeradores.Prestadora.ELOTECH : xmlConsultar = Elotech.ConsultarLoteRps(vCODEMPRESA, vNUMEROLOTE)
                     Case Enumeradores.Prestadora.ELOTECH_WS : xmlConsultar = ElotechWs.ConsultarLoteRps(vCODEMPRESA, vNUMEROLOTE)
+                    Case Enumeradores.Prestadora.CENTI : xmlConsultar = Centi.ConsultarLoteRps(vCODEMPRESA, vPROTOCOLO, vNUMEROLOTE)
                     Case Enumeradores.Prestadora.RIO_BRANCO : xmlConsultar = RioBranco.ConsultarLoteRps(vCODEMPRESA, vNUMEROLOTE)
                     Case Enumeradores.Prestadora.EQUIPLANO : xmlConsultar = Equiplano.ConsultarLoteRps(vCODEMPRESA, vNUMEROLOTE, vPROTOCOLO)
                     Case Enumeradores.Prestadora.GINFES : xmlConsultar = Ginfes.ConsultarLoteRps(vCODEMPRESA, vPROTOCOLO, vNUMEROLOTE)
@@ -316,6 +317,7 @@ Namespace Forms
                     Case Enumeradores.Prestadora.DSF, Enumeradores.Prestadora.DSF_NEW : arquivoGerado = DSF.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta, certificado)
                     Case Enumeradores.Prestadora.ELOTECH : arquivoGerado = Elotech.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta)
                     Case Enumeradores.Prestadora.ELOTECH_WS : arquivoGerado = ElotechWs.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta, certificado)
+                    Case Enumeradores.Prestadora.CENTI : arquivoGerado = Centi.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta, certificado)
                     Case Enumeradores.Prestadora.RIO_BRANCO : arquivoGerado = RioBranco.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta, certificado)
                     Case Enumeradores.Prestadora.EQUIPLANO : arquivoGerado = Equiplano.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta, certificado)
                     Case Enumeradores.Prestadora.FISSLEX : arquivoGerado = Fisslex.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta, certificado, isso)
@@ -433,6 +435,7 @@ Namespace Forms
                     Case Enumeradores.Prestadora.EL_ISSONLINE : dt = ElIssOnline.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta, Nothing, "")
                     Case Enumeradores.Prestadora.ELOTECH : dt = Elotech.ProcessarRespostas(Enumeradores.Servicos.ConsultarLoteRps, respostaXml, "", "", "")
                     Case Enumeradores.Prestadora.ELOTECH_WS : dt = ElotechWs.ProcessarRespostas(Enumeradores.Servicos.ConsultarLoteRps, respostaXml, "", "", "")
+                    Case Enumeradores.Prestadora.CENTI : dt = Centi.ProcessarRespostas(Enumeradores.Servicos.ConsultarLoteRps, respostaXml, "", "", "")
                     Case Enumeradores.Prestadora.RIO_BRANCO : dt = RioBranco.ProcessarRespostas(Enumeradores.Servicos.ConsultarLoteRps, respostaXml, "", "", "")
                     Case Enumeradores.Prestadora.EQUIPLANO : dt = Equiplano.ProcessarRespostas(Enumeradores.Servicos.ConsultarLoteRps, respostaXml, "", "")
                     Case Enumeradores.Prestadora.FISSLEX

@@ -691,6 +691,8 @@ Partial Public Class FrmPrincipal
                                 vArquivoGerado = Integracoes.Libre.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.BH_WS
                                 vArquivoGerado = Integracoes.BhWs.GerarXml(NotasComErro)
+                            Case Enumeradores.Prestadora.CENTI
+                                vArquivoGerado = Integracoes.Centi.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.CONAM_WS
                                 vArquivoGerado = Integracoes.ConamWs.GerarXml(NotasComErro, ChkMonitoramentoPrestadoNoEnderecoPrestador.Checked)
                             Case Enumeradores.Prestadora.COPLAN
@@ -834,7 +836,7 @@ Partial Public Class FrmPrincipal
                                 vArquivoGerado = Integracoes.Digifred.GerarXml(NotasComErro, chkInformarAliquotaISS.Checked)
                             Case Enumeradores.Prestadora.SIGCORP_ABRASF
                                 vArquivoGerado = Integracoes.SigCorpAbrasf.GerarXml(NotasComErro)
-                            Case Enumeradores.Prestadora.SIGCORP
+                            Case Enumeradores.Prestadora.SIGCORP, Enumeradores.Prestadora.LONDRINA
                                 vArquivoGerado = Integracoes.Sigcorp.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.BAUHAUS
                                 vArquivoGerado = Integracoes.Bauhaus.GerarXml(NotasComErro)
@@ -896,6 +898,8 @@ Partial Public Class FrmPrincipal
                                 vArquivoGerado = Integracoes.Fisco.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.EL_NFSE
                                 vArquivoGerado = Integracoes.ElNfse.GerarXml(NotasComErro)
+                            Case Enumeradores.Prestadora.E_NOTAFISCAL_WS
+                                vArquivoGerado = Integracoes.ENotaFiscalWs.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.GESTAO_ISS
                                 vArquivoGerado = Integracoes.GestaoIss.GerarXml(NotasComErro)
                             Case Enumeradores.Prestadora.PRIMAX
@@ -1122,6 +1126,8 @@ Partial Public Class FrmPrincipal
                                 vTransmitirServico = Integracoes.BhWs.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, CaminhoXMLenvio, objCertificado)
                             Case Enumeradores.Prestadora.LIBRE
                                 vTransmitirServico = Libre.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, CaminhoXMLenvio, objCertificado, True)
+                            Case Enumeradores.Prestadora.CENTI
+                                vTransmitirServico = Integracoes.Centi.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, CaminhoXMLenvio, objCertificado)
                             Case Enumeradores.Prestadora.CONAM_WS
                                 vTransmitirServico = Integracoes.ConamWs.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, CaminhoXMLenvio, objCertificado, 0)
                             Case Enumeradores.Prestadora.COPLAN
@@ -1263,7 +1269,7 @@ Partial Public Class FrmPrincipal
                                 vTransmitirServico = Digifred.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsSincrono, CaminhoXMLenvio, objCertificado)
                             Case Enumeradores.Prestadora.SIGCORP_ABRASF
                                 vTransmitirServico = Integracoes.SigCorpAbrasf.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsSincrono, CaminhoXMLenvio, objCertificado)
-                            Case Enumeradores.Prestadora.SIGCORP
+                            Case Enumeradores.Prestadora.SIGCORP, Enumeradores.Prestadora.LONDRINA
                                 vTransmitirServico = Integracoes.Sigcorp.TransmitirServicos(Enumeradores.Servicos.GerarNfse, CaminhoXMLenvio)
                             Case Enumeradores.Prestadora.BAUHAUS
                                 vTransmitirServico = Integracoes.Bauhaus.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsSincrono, CaminhoXMLenvio, objCertificado, "", "")
@@ -1325,6 +1331,8 @@ Partial Public Class FrmPrincipal
                                 vTransmitirServico = Integracoes.Fisco.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRps, CaminhoXMLenvio, objCertificado)
                             Case Enumeradores.Prestadora.EL_NFSE
                                 vTransmitirServico = Integracoes.ElNfse.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsSincrono, CaminhoXMLenvio, objCertificado)
+                            Case Enumeradores.Prestadora.E_NOTAFISCAL_WS
+                                vTransmitirServico = Integracoes.ENotaFiscalWs.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsSincrono, CaminhoXMLenvio, objCertificado)
                             Case Enumeradores.Prestadora.GESTAO_ISS
                                 vTransmitirServico = Integracoes.GestaoIss.TransmitirServicos(Enumeradores.Servicos.EnviarLoteRpsSincrono, CaminhoXMLenvio, objCertificado, True)
                             Case Enumeradores.Prestadora.PRIMAX
@@ -1398,6 +1406,8 @@ Partial Public Class FrmPrincipal
                                 dtRetorno = Integracoes.BhWs.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, "", "", "")
                             Case Enumeradores.Prestadora.LIBRE
                                 dtRetorno = Libre.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, "", "", "")
+                            Case Enumeradores.Prestadora.CENTI
+                                dtRetorno = Integracoes.Centi.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, "", "", "")
                             Case Enumeradores.Prestadora.CONAM_WS
                                 dtRetorno = Integracoes.ConamWs.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, "", 0L, 0L)
                             Case Enumeradores.Prestadora.COPLAN
@@ -1548,7 +1558,7 @@ Partial Public Class FrmPrincipal
                                 dtRetorno = Integracoes.Digifred.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, "", "", "")
                             Case Enumeradores.Prestadora.SIGCORP_ABRASF
                                 dtRetorno = Integracoes.SigCorpAbrasf.ProcessarResposta(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, "", "", "")
-                            Case Enumeradores.Prestadora.SIGCORP
+                            Case Enumeradores.Prestadora.SIGCORP, Enumeradores.Prestadora.LONDRINA
                                 dtRetorno = Integracoes.Sigcorp.ProcessarRespostas(Enumeradores.Servicos.GerarNfse, vCaminhoXMLResposta, vSERIE, 0, 0)
                             Case Enumeradores.Prestadora.BAUHAUS
                                 dtRetorno = Integracoes.Bauhaus.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, "", vSERIE, "")
@@ -1615,6 +1625,8 @@ Partial Public Class FrmPrincipal
                                 dtRetorno = Integracoes.Fisco.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, "", "", "")
                             Case Enumeradores.Prestadora.EL_NFSE
                                 dtRetorno = Integracoes.ElNfse.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, "", "", "")
+                            Case Enumeradores.Prestadora.E_NOTAFISCAL_WS
+                                dtRetorno = Integracoes.ENotaFiscalWs.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, "", "", "")
                             Case Enumeradores.Prestadora.GESTAO_ISS
                                 dtRetorno = Integracoes.GestaoIss.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, vCaminhoXMLResposta, "", "", "")
                             Case Enumeradores.Prestadora.PRIMAX

@@ -20,7 +20,7 @@ Public Class Sigcorp
     Const TipoNotaLocacao As Integer = 2
 
     ''' <summary>
-    ''' Writes one DescricaoRps request per note to path for the six listed cities. If any note
+    ''' Writes one DescricaoRps request per note to path for the seven listed cities. If any note
     ''' fails, a message is shown and False is returned. For any other city no file is written and
     ''' True is still returned. It also appends to nota.DiscriminacaoServico, so the notes leave
     ''' changed.
@@ -241,7 +241,7 @@ Public Class Sigcorp
                 ElseIf vEmpCidade.Equals("ITAPIRA") _
                 OrElse vEmpCidade.Equals("ACAILANDIA") _
                 OrElse vEmpCidade.Equals("GOVERNADOR VALADARES") _
-                OrElse vEmpCidade.Equals("MARILIA") Then
+                OrElse vEmpCidade.Equals("MARILIA") OrElse vEmpCidade.Equals("LONDRINA") Then
 
                     Dim xmlString As String = String.Empty
                     xmlString += "<DescricaoRps xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xsi:type=""urn:tcDescricaoRps"">"
@@ -626,7 +626,7 @@ Public Class Sigcorp
                      "MARILIA",
                      "ITAPIRA",
                      "ACAILANDIA",
-                     "GOVERNADOR VALADARES"
+                     "GOVERNADOR VALADARES", "LONDRINA"
 
                     Dim xmlParametroString As String = String.Empty
 
@@ -720,7 +720,7 @@ Public Class Sigcorp
             dadosEmpresa.Cidade = "MARILIA" OrElse
             dadosEmpresa.Cidade = "ITAPIRA" OrElse
             dadosEmpresa.Cidade = "ACAILANDIA" OrElse
-            dadosEmpresa.Cidade = "GOVERNADOR VALADARES" Then
+            dadosEmpresa.Cidade = "GOVERNADOR VALADARES" OrElse dadosEmpresa.Cidade = "LONDRINA" Then
                 Select Case servico
                     Case Enumeradores.Servicos.GerarNfse
                         Dim tipoResposta As String = If(data.Tables.Contains("RetornoNota"), "RetornoNota", "tcRetornoNota")

@@ -280,6 +280,10 @@ Namespace Integracoes
         ''' </summary>
         Public Class ListaNota
 
+            ''' <summary>For XmlSerializer, which builds the list when it reads one back.</summary>
+            Public Sub New()
+            End Sub
+
             Public Sub New(notas As GEFISCO_Camboriu_P.Nota())
                 Me.Notas = notas
             End Sub

@@ -20,6 +20,7 @@
 //  * Aspec JSON emission (Aspec.cs), ISSMap/Gemmap encrypted XML emission (Gemmap.cs), Barueri's RPS-file
 //    web service (BarueriWs.cs), Lençóis Paulista's GerarNotaFiscal (LencoisPaulista.cs).
 //  * Sigcorp (Sigcorp.cs), Belsavik Informatica (Belsavik.cs), Bauhaus REST/JSON (Bauhaus.cs).
+//  * Gefisco's NFSePrefeituraCamboriu (Gefisco.cs), D2TI's XML post (D2ti.cs).
 // XML signatures are accepted as sent; certificates are not checked.
 // Usage: PrefeituraStub [--port 8085] [--data DIR] [--https-port 443 --https-ip 127.0.0.2 --cert C.crt --key C.key]
 using System.Globalization;
@@ -222,6 +223,8 @@ partial class Servicos
             resultado = nsOp == "http://www.barueri.sp.gov.br/nfe" ? BarueriWs(nomeOp, op) : LencoisPaulista(nomeOp, op);
             nomeRetorno = null; // each names its own {Op}Result
         }
+        else if (nsOp == Tempuri && nomeOp is "LeRPSeGravaNota" or "ConsultaNotaporRPS" or "CancelarNota" || nsOp == "http://www.ctaconsult.com/nfse")
+            (resultado, nomeRetorno) = (nsOp == Tempuri ? Gefisco(nomeOp, op) : D2ti(op), null); // Gefisco.cs: {Op}Result; D2ti.cs: a bare document
         else if (nsOp == "urn:sigiss_ws" || op.Elements().Any(e => e.Name.LocalName == "json"))
         {
             resultado = nsOp == "urn:sigiss_ws" ? Sigcorp(nomeOp, op) : Belsavik(nomeOp, op);

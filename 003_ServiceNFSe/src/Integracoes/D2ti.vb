@@ -236,6 +236,8 @@ Namespace Integracoes
 
             Try
                 xml.Load(pathArquivoAssinado)
+                ' The document is posted as it is (its token authenticates it); the reply is the retorno document.
+                RequisicaoWebServiceRestSharp(servico, Nothing, url, xml.OuterXml, resposta, certificado)
 
                 'Tratamento para resposta null ou vazio
                 If String.IsNullOrWhiteSpace(resposta) Then

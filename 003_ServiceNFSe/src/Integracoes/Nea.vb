@@ -363,6 +363,11 @@ Namespace Integracoes
 
             Try
                 xmlDoc.Load(pathArquivoAssinado)
+                ' ABRASF 2.01 SOAP: the document in nfseDadosMsg, the user and password as HTTP Basic authorization.
+                Dim operacao As String = PadraoAbrasf.ObtemNomeMetodoWebServiceV200(servico)
+                Dim envelope As String = $"<soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body><{operacao}Request xmlns=""http://nfse.abrasf.org.br""><nfseCabecMsg><![CDATA[{PadraoAbrasf.RetornarCabecalho("2.01")}]]></nfseCabecMsg><nfseDadosMsg><![CDATA[{xmlDoc.DocumentElement.OuterXml}]]></nfseDadosMsg></{operacao}Request></soap:Body></soap:Envelope>"
+                funcoes.RequisicaoWebServiceRestSharp(servico, $"http://nfse.abrasf.org.br/{operacao}", URL, envelope, respostaXml, certificado,
+                                                      cabecalhos:=New Dictionary(Of String, String) From {{"Authorization", "Basic " & Convert.ToBase64String(EncodePadrao.GetBytes($"{usuario}:{senha}"))}})
 
                 If String.IsNullOrWhiteSpace(respostaXml) Then
                     MsgBox("Não houve resposta do Web Service, possíveis problemas:" & vbCrLf &

@@ -2,7 +2,7 @@ Imports ServiceNFSe.Models
 Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
-    ''' <summary>Elotech's web service: ABRASF 2.03 (synchronous lot, substitution) where the configured URL names 2.03; 1.00 otherwise.</summary>
+    ''' <summary>Elotech's web service: ABRASF 2.03 (synchronous lot, substitution) where the configured URL names 2.03; 2.02 (synchronous lot) otherwise, as the window sends and reads it.</summary>
     Public Class ElotechWs
         Inherits AbrasfWs(Of ElotechWs)
 
@@ -19,7 +19,7 @@ Namespace Integracoes
         End Function
 
         Protected Overrides Function VersaoAtual() As String
-            Return If(UtilizaLayout203(), "2.03", "1.00")
+            Return If(UtilizaLayout203(), "2.03", Versao)
         End Function
 
         Public Shared Shadows Function ConsultarLoteRps(codEmpresa As Integer, numeroLote As String) As String

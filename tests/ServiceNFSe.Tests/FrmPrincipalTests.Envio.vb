@@ -54,13 +54,19 @@ Partial Public Class FrmPrincipalTests
     End Sub
 
     ''' <summary>
-    ''' The ABRASF providers on AbrasfWs through Gerar Lote: a lot of two RPS sent synchronously
-    ''' (MEGASOFT; IIBRASIL and SINSOFT differ only in version) or asynchronously (EISSNFE, whose
-    ''' NFS-e come from the lot query that follows the send).
+    ''' The ABRASF providers through Gerar Lote: a lot of two RPS sent synchronously (MEGASOFT; IIBRASIL
+    ''' and SINSOFT differ only in version; ELOTECH_WS without 2.03 in its URL) or asynchronously
+    ''' (EISSNFE, CENTI and NEA, whose NFS-e come from the lot query that follows the send; ISSNET and
+    ''' SALVADOR, whose readers take the series from the reply, not from the window's placeholders).
     ''' </summary>
     <Theory>
     <InlineData(Prestadora.MEGASOFT)>
     <InlineData(Prestadora.EISSNFE)>
+    <InlineData(Prestadora.ISSNET)>
+    <InlineData(Prestadora.SALVADOR)>
+    <InlineData(Prestadora.CENTI)>
+    <InlineData(Prestadora.NEA)>
+    <InlineData(Prestadora.ELOTECH_WS)>
     Public Sub AbrasfWsEnviaLotePelaJanela(prestadora As Prestadora)
         Dim cod = NovaEmpresa(prestadora)
         EnviarDuasRpsPelaJanela(cod, 801, "Será gerado 1 Lote RPS. Confirma ?")
@@ -92,12 +98,14 @@ Partial Public Class FrmPrincipalTests
 
     ''' <summary>
     ''' Gerar Lote on "Enviar Lote Rps" for the providers with their own protocols (SIGCORP's SOAP
-    ''' GerarNota, Bauhaus' REST/JSON list, Belsavik's SetInvoice JSON over SOAP): both RPS get their
-    ''' NFS-e from the city stand-in. SIGCORP and Belsavik send one RPS per lot, as their settings
-    ''' fix the lot size at 1.
+    ''' GerarNota, also LONDRINA's, Bauhaus' REST/JSON list, Belsavik's SetInvoice JSON over SOAP, D2TI's
+    ''' XML post): both RPS get their NFS-e from the city stand-in. SIGCORP, LONDRINA, Belsavik and D2TI
+    ''' send one RPS per lot, as their settings fix the lot size at 1.
     ''' </summary>
     <Theory>
     <InlineData(Prestadora.SIGCORP, "/sigcorp", "MARILIA", "SP", "3529005", 1)>
+    <InlineData(Prestadora.LONDRINA, "/sigcorp", "LONDRINA", "PR", "4113700", 1)>
+    <InlineData(Prestadora.D2TI, "/d2ti", "RIO BRANCO", "AC", "1200401", 1)>
     <InlineData(Prestadora.BAUHAUS, "/bauhaus", "ITAPEMA", "SC", "4208302", 50)>
     <InlineData(Prestadora.BELSAVIK_INFORMATICA, "/belsavik", "CAMPOS DO JORDAO", "SP", "3509700", 1)>
     Public Sub EnvioDeFamiliaPropriaPelaJanela(prestadora As Prestadora, url As String, cidade As String, uf As String, ibge As String, rpsPorLote As Integer)

@@ -20,6 +20,9 @@
 //  * Aspec JSON emission (Aspec.cs), ISSMap/Gemmap encrypted XML emission (Gemmap.cs), Barueri's RPS-file
 //    web service (BarueriWs.cs), Lençóis Paulista's GerarNotaFiscal (LencoisPaulista.cs).
 //  * Sigcorp (Sigcorp.cs), Belsavik Informatica (Belsavik.cs), Bauhaus REST/JSON (Bauhaus.cs).
+//  * SIAPPA's GeneXus services (Siappa.cs), lots answered at once (Tinus.cs: Tinus, lots sent to ...Sincrono),
+//    Saturno's Nota (Saturno.cs), RLZ's Votuporanga layout (RlzInformatica.cs), the SIAP validation page
+//    (SiapNetWs.cs), Abaco's one URL per operation (Abaco.cs).
 // XML signatures are accepted as sent; certificates are not checked.
 // Usage: PrefeituraStub [--port 8085] [--data DIR] [--https-port 443 --https-ip 127.0.0.2 --cert C.crt --key C.key]
 using System.Globalization;
@@ -146,7 +149,12 @@ partial class Servicos
             // AtendeNet names its multipart body "text-xml" (with the boundary): it is read as the form it is.
             if (!req.HasFormContentType && req.ContentType?.Contains("boundary=") == true)
                 req.ContentType = "multipart/form-data" + req.ContentType[req.ContentType.IndexOf(';')..];
-            if (req.HasFormContentType)
+            if (req.Path.Value?.EndsWith("/validar.nfse.php") == true)
+            {
+                var validar = await req.ReadFormAsync();
+                lock (trava) r = SiapNetValidar(validar); // SiapNetWs.cs
+            }
+            else if (req.HasFormContentType)
             {
                 var form = await req.ReadFormAsync();
                 // IpmSistemas posts the file as "arquivo" with its login in Basic authorization, and no city field.
@@ -167,6 +175,7 @@ partial class Servicos
                 var corpo = enc.GetString(ms.ToArray()).Trim('\uFEFF', ' ', '\r', '\n', '\t');
                 var ua = req.Headers.UserAgent.ToString();
                 certificadoCliente = ctx.Connection.ClientCertificate; // Abase.cs
+                urlPedido = $"{req.Scheme}://{req.Host}{req.PathBase}{req.Path}"; // Tinus.cs, Saturno.cs, Siappa.cs, Abaco.cs
                 var basico = req.Headers.Authorization.ToString();
                 lock (trava)
                     r = basico.StartsWith("Basic ") && !corpo.StartsWith('<') ? Bauhaus(req.Method, req.Path.Value ?? "/", req.Query, basico, corpo)
@@ -213,6 +222,8 @@ partial class Servicos
             resultado = IssOnline(nomeOp, op.Elements().Select(e => e.Value).ToArray());
             nomeRetorno = null; // IssOnline already names its "return" element (or none)
         }
+        else if (nsOp == SiappaWs || nsOp == RlzIssqnWs || nsOp == AbacoWs) // Siappa.cs, RlzInformatica.cs, Abaco.cs: the result element
+            (resultado, nomeRetorno) = (nsOp == SiappaWs ? Siappa(nomeOp, op) : nsOp == RlzIssqnWs ? RlzIssqn(nomeOp, op) : Abaco(nomeOp, op), null);
         else if (nsOp == AbaseWs && nomeOp is "BuscaDadosContribuinte" or "retornaProtocoloco" or "TestSignature")
             (resultado, nomeRetorno) = (Abase(nomeOp, op.Elements().Select(e => e.Value).ToArray()), null); // Abase.cs: the result element
         else if (nsOp == DsfWs)
@@ -239,7 +250,8 @@ partial class Servicos
             }
             else if (dados.Name.LocalName.EndsWith("Envio"))
             {
-                resultado = Abrasf(dados);
+                resultado = LoteAtendidoNaHora(nomeOp, dados); // Tinus.cs
+                resultado = Saturno(dados, resultado); // Saturno.cs
                 escapar = modo == "texto" && !restSharp;
                 nomeRetorno = op.Descendants().Any(e => e.Name.LocalName == "nfseDadosMsg") ? "outputXML"
                     : nsOp.NamespaceName.StartsWith("http://tempuri.org") || nsOp.NamespaceName.StartsWith("http://www.e-governeapps2") || nsOp.NamespaceName == "http://www.nfe.com.br/" ? op.Name.LocalName + "Result"

@@ -513,7 +513,7 @@ Partial Class FrmPrincipal
                             Case Enumeradores.Prestadora.PUBLICA
                                 Str = Integracoes.Publica.CancelarNfse(vNumeroNF, vCODEMPRESA, vMotivoCancelamentoNfse)
                             Case Enumeradores.Prestadora.SIAPPA
-                                Str = Integracoes.Siappa.CancelarNota(vNumeroNF, vCODEMPRESA, cnpjPrestadora, vMotivoCancelamentoNfse)
+                                Str = Integracoes.Siappa.CancelarNota(vNumeroNF, vCODEMPRESA, listaDados.SelectedItems(0).SubItems(10).Text, vMotivoCancelamentoNfse)
                             Case Enumeradores.Prestadora.SIGCORP
                                 Str = Integracoes.Sigcorp.CancelarNota(vNumeroNF, vCODEMPRESA, vMotivoCancelamentoNfse)
                             Case Enumeradores.Prestadora.SIGEP
@@ -862,7 +862,7 @@ Partial Class FrmPrincipal
                             Case Enumeradores.Prestadora.PUBLICA
                                 vTabelaRetorno = Integracoes.Publica.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, vSerieNfse, VMES, vNumeroNF)
                             Case Enumeradores.Prestadora.SIAPPA
-                                vTabelaRetorno = Integracoes.Siappa.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, VMES, vSerieNfse, vNumeroNF)
+                                vTabelaRetorno = Integracoes.Siappa.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, vSERIE, vSerieNfse, vNumeroNF)
                             Case Enumeradores.Prestadora.SIGCORP
                                 vTabelaRetorno = Integracoes.Sigcorp.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, VMES, vSerieNfse, vNumeroNF)
                             Case Enumeradores.Prestadora.SIGEP

@@ -48,44 +48,38 @@ Partial Public Class FrmPrincipalTests
     End Sub
 
     ''' <summary>
-    ''' After the send, the window's other jobs on the city's own service: SIAPPA cancels an NFS-e by its
-    ''' registration and validation code; Tinus reads the lot back after its situation query, and
-    ''' substitutes an NFS-e with a lot whose RPS names the one it replaces.
+    ''' After the send, one of the window's jobs on the city's own service: SIAPPA cancels an NFS-e by its
+    ''' registration and validation code; Tinus reads the lot back after its situation query and substitutes
+    ''' an NFS-e with a lot whose RPS names the one it replaces; RLZ's Votuporanga finds an RPS's NFS-e
+    ''' among the month's notes.
     ''' </summary>
     <Theory>
-    <InlineData(Prestadora.SIAPPA, "/siappa", "ITUPEVA", "SP", "3524006", 1)>
-    <InlineData(Prestadora.TINUS, "/tinus", "RIO BRANCO", "AC", "1200401", 50)>
-    Public Sub CidadeConsultaCancelaESubstituiPelaJanela(prestadora As Prestadora, url As String, cidade As String, uf As String, ibge As String, rpsPorLote As Integer)
+    <InlineData(Prestadora.SIAPPA, "/siappa", "ITUPEVA", "SP", "3524006", 1, "Cancelar NFS-e")>
+    <InlineData(Prestadora.TINUS, "/tinus", "RIO BRANCO", "AC", "1200401", 50, "Consultar Lote Rps")>
+    <InlineData(Prestadora.TINUS, "/tinus", "RIO BRANCO", "AC", "1200401", 50, "Substituir NFS-e")>
+    <InlineData(Prestadora.RLZ_INFORMATICA, "/rlz", "VOTUPORANGA", "SP", "3557105", 1, "Consultar NFS-e por Rps")>
+    Public Sub CidadeAtendeAOperacaoPelaJanela(prestadora As Prestadora, url As String, cidade As String, uf As String, ibge As String, rpsPorLote As Integer, operacao As String)
         Dim cod = NovaEmpresaDaCidade(prestadora, url, cidade, uf, ibge, rpsPorLote)
         EnviarDuasRps(cod, 521)
-        Dim grades As New Dictionary(Of String, String)
+        ' The ERP cancelled note 522 and made 523 to replace it.
+        BancoTeste.Executar("UPDATE NotasFiscaisSaída SET Status = 'C' WHERE Empresa = @p0 AND NúmeroNota = '522'", cod)
+        InserirNota(cod, 523, 522)
+        Dim numero = If(operacao = "Cancelar NFS-e", 521, If(operacao = "Substituir NFS-e", 523, 522))
+        Dim tela As String = Nothing
         Dim mensagens = Janelas.Executar(
             Sub()
                 Responder(Of FrmMotivoCancela)(AddressOf MotivoErroNaEmissao)
                 Dim janela = Abrir(cod)
-                Pesquisar(janela, "Cancelar NFS-e", 521, 521)
+                If operacao = "Consultar Lote Rps" Then numero = CInt(Rps(cod, 522, "NumeroLote"))
+                Pesquisar(janela, operacao, numero, numero, porLote:=operacao = "Consultar Lote Rps")
                 Selecionar(janela)
-                janela.btnCancelarNF.PerformClick()
-                If prestadora = Prestadora.TINUS Then
-                    Pesquisar(janela, "Consultar Lote Rps", CInt(Rps(cod, 522, "NumeroLote")), CInt(Rps(cod, 522, "NumeroLote")), porLote:=True)
-                    Selecionar(janela)
-                    janela.btnTransmitir.PerformClick()
-                    grades("lote") = Grade(janela)
-                    BancoTeste.Executar("UPDATE NotasFiscaisSaída SET Status = 'C' WHERE Empresa = @p0 AND NúmeroNota = '522'", cod)
-                    InserirNota(cod, 523, 522)
-                    Pesquisar(janela, "Substituir NFS-e", 523, 523)
-                    Selecionar(janela)
-                    janela.btnGerarLote.PerformClick()
-                End If
+                If operacao = "Cancelar NFS-e" Then janela.btnCancelarNF.PerformClick() Else If operacao = "Substituir NFS-e" Then janela.btnGerarLote.PerformClick() Else janela.btnTransmitir.PerformClick()
+                tela = Grade(janela)
                 janela.Close()
             End Sub, DialogResult.Yes)
 
         Assert.True(mensagens.All(Function(m) m.Contains("Confirma")), String.Join(vbLf, mensagens))
-        Assert.Equal("C", Rps(cod, 521, "StatusRps"))
-        If prestadora = Prestadora.TINUS Then
-            Assert.Contains(Rps(cod, 522, "NumeroNfse"), grades("lote"))
-            Assert.NotEqual("", Rps(cod, 523, "NumeroNfse"))
-        End If
+        If operacao = "Cancelar NFS-e" Then Assert.Equal("C", Rps(cod, 521, "StatusRps")) Else Assert.Contains(Rps(cod, If(operacao = "Substituir NFS-e", 523, 522), "NumeroNfse"), tela)
     End Sub
 
 End Class

@@ -1025,7 +1025,7 @@ Partial Public Class FrmPrincipal
                     data = SmaraPd.ProcessarRespostas(Servicos.ConsultarNfsePorRps, caminhoArquivoRetornoNome, numeroRps, vSERIE, "")
 
                 Case Enumeradores.Prestadora.RLZ_INFORMATICA
-                    data = RlzInformatica.ProcessarRespostas(Servicos.ConsultarNfsePorRps, caminhoArquivoRetornoNome, numeroRps, vSERIE, serieRPS, numeroDocumento, chaveAcessoNf)
+                    data = RlzInformatica.ProcessarRespostas(Servicos.ConsultarNfsePorRps, caminhoArquivoRetornoNome, numeroRps, vSERIE, If(listaDados.SelectedItems.Count > 0, listaDados.SelectedItems(0).SubItems(7).Text, ""), numeroDocumento, chaveAcessoNf)
 
                 Case Enumeradores.Prestadora.NFSD
                     data = NFSd.ProcessarRespostas(Servicos.ConsultarNfsePorRps, caminhoArquivoRetornoNome, numeroRps, vSERIE, "")
@@ -1133,9 +1133,9 @@ Partial Public Class FrmPrincipal
                     data = Udigital.ProcessarResposta(Servicos.ConsultarNfsePorRps, caminhoArquivoRetornoNome, "", "", "")
 
                 Case Enumeradores.Prestadora.TCHE_INFORMATICA
-                    ' TCHE_INFORMATICA and RLZ_INFORMATICA are the readers that receive serieRPS
-                    ' and chaveAcessoNf taken from the selected row. Both are empty when no row
-                    ' was selected.
+                    ' TCHE_INFORMATICA and RLZ_INFORMATICA (with the row's NFS-e number in place of
+                    ' serieRPS) are the readers that receive serieRPS and chaveAcessoNf taken from
+                    ' the selected row. Both are empty when no row was selected.
                     data = TcheInformatica.ProcessarRespostas(Servicos.ConsultarNfsePorRps, caminhoArquivoRetornoNome, numeroRps, vSERIE, serieRPS, chaveAcessoNf)
 
                 Case Enumeradores.Prestadora.GISSONLINE

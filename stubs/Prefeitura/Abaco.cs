@@ -20,6 +20,6 @@ partial class Servicos
             throw new InvalidOperationException($"O serviço {token.Groups[1].Value} não tem a operação {operacao}.");
         var (dados, _) = AcharDados(op);
         if (dados == null) throw new InvalidOperationException("Nenhum XML de dados encontrado em Nfsedadosmsg.");
-        return new XElement(XNamespace.Get(AbacoWs) + "Outputxml", Abrasf(dados).ToString(SaveOptions.DisableFormatting));
+        return new XElement(XNamespace.Get(AbacoWs) + "Outputxml", LoteAtendidoNaHora(nome, dados).ToString(SaveOptions.DisableFormatting)); // Tinus.cs: its substitution lots
     }
 }

@@ -20,6 +20,8 @@
 //  * Aspec JSON emission (Aspec.cs), ISSMap/Gemmap encrypted XML emission (Gemmap.cs), Barueri's RPS-file
 //    web service (BarueriWs.cs), Lençóis Paulista's GerarNotaFiscal (LencoisPaulista.cs).
 //  * Sigcorp (Sigcorp.cs), Belsavik Informatica (Belsavik.cs), Bauhaus REST/JSON (Bauhaus.cs).
+//  * GIAP's REST XML (Giap.cs), WebFisco's PHP SOAP (WebFisco.cs); ABRASF clients' wrappers, renamed
+//    documents and Goiânia's layout, and ConsultarNfseServicoTomado (AbrasfVariantes.cs).
 // XML signatures are accepted as sent; certificates are not checked.
 // Usage: PrefeituraStub [--port 8085] [--data DIR] [--https-port 443 --https-ip 127.0.0.2 --cert C.crt --key C.key]
 using System.Globalization;
@@ -171,6 +173,7 @@ partial class Servicos
                 lock (trava)
                     r = basico.StartsWith("Basic ") && !corpo.StartsWith('<') ? Bauhaus(req.Method, req.Path.Value ?? "/", req.Query, basico, corpo)
                         : corpo.StartsWith('[') ? Aspec(corpo) : corpo.StartsWith("<rps>") ? Gemmap(req.Path.Value ?? "/", corpo)
+                        : EhGiap(corpo) ? Giap(basico, corpo) // Giap.cs
                         : req.Method == "GET" || !corpo.StartsWith('<') ? Nacional(req.Method, req.Path.Value ?? "/", corpo)
                         : Soap(corpo, ua.Contains("RestSharp", StringComparison.OrdinalIgnoreCase));
             }
@@ -217,6 +220,10 @@ partial class Servicos
             (resultado, nomeRetorno) = (Abase(nomeOp, op.Elements().Select(e => e.Value).ToArray()), null); // Abase.cs: the result element
         else if (nsOp == DsfWs)
             (resultado, nomeRetorno) = (Dsf(nomeOp, AcharDados(op).Item1), null); // Dsf.cs: the return element
+        else if (EhWebFisco(nsOp))
+            (resultado, nomeRetorno) = (WebFisco(nomeOp, op), null); // WebFisco.cs: the return element
+        else if (DocumentoRenomeado(op) is { } renomeado) // AbrasfVariantes.cs: the reply's content straight in the response
+            (resultado, nomeRetorno) = (new XElement("Lista", Abrasf(renomeado).Elements()), null);
         else if (nsOp == "http://www.barueri.sp.gov.br/nfe" || nsOp == "http://apl2.lencoispaulista.sp.gov.br/")
         {
             resultado = nsOp == "http://www.barueri.sp.gov.br/nfe" ? BarueriWs(nomeOp, op) : LencoisPaulista(nomeOp, op);
@@ -242,7 +249,7 @@ partial class Servicos
                 resultado = Abrasf(dados);
                 escapar = modo == "texto" && !restSharp;
                 nomeRetorno = op.Descendants().Any(e => e.Name.LocalName == "nfseDadosMsg") ? "outputXML"
-                    : nsOp.NamespaceName.StartsWith("http://tempuri.org") || nsOp.NamespaceName.StartsWith("http://www.e-governeapps2") || nsOp.NamespaceName == "http://www.nfe.com.br/" ? op.Name.LocalName + "Result"
+                    : nsOp.NamespaceName.StartsWith("http://tempuri.org") || nsOp.NamespaceName.StartsWith("http://www.e-governeapps2") || nsOp.NamespaceName == "http://www.nfe.com.br/" || RespondeResult(nsOp) ? op.Name.LocalName + "Result"
                     : "return";
                 if (nsOp == AbaseWs) // Abase.cs: its proxies read XmlNode results, but ConsultaNfseRps's string
                     (nomeRetorno, escapar) = (op.Name.LocalName + "Result", nomeOp == "ConsultaNfseRps");
@@ -270,7 +277,7 @@ partial class Servicos
         foreach (var e in op.DescendantsAndSelf())
         {
             var nome = e.Name.LocalName;
-            if (e.HasElements && (nome.EndsWith("Envio") || nome.StartsWith("sdt_", StringComparison.OrdinalIgnoreCase)))
+            if (e.HasElements && (nome.EndsWith("Envio") && !Envoltorio(e) || nome.StartsWith("sdt_", StringComparison.OrdinalIgnoreCase))) // AbrasfVariantes.cs
                 return (e, "aninhado");
             if (!e.HasElements && e.Value.TrimStart().StartsWith('<'))
             {
@@ -380,6 +387,7 @@ partial class Servicos
                 "CancelarNfseEnvio" => a.Cancelar(req, resp),
                 "SubstituirNfseEnvio" => a.Substituir(req, resp),
                 "ConsultarAtividadesEnvio" => Atividades(req, resp), // Sil.cs
+                "ConsultarNfseServicoTomadoEnvio" => a.ConsultarTomado(req, resp), // AbrasfVariantes.cs
                 _ => throw new InvalidOperationException($"Operação {tipo} não suportada."),
             };
         }
@@ -387,7 +395,7 @@ partial class Servicos
     }
 
     // One ABRASF request, answered in the namespace of the request's document.
-    class Abr(Servicos s, XNamespace ns)
+    partial class Abr(Servicos s, XNamespace ns)
     {
         XElement E(string nome, params object[] c) => new(ns + nome, c);
 
@@ -426,7 +434,7 @@ partial class Servicos
             else if (!CnpjValido(n.Cnpj)) erros.Add(Erro("E47", rotulo));
             else if (cnpjLote != null && n.Cnpj != cnpjLote) erros.Add(Erro("E74", rotulo));
             if (n.Valor <= 0) erros.Add(Erro("E18", rotulo));
-            if (V(inf, "ItemListaServico") == "") erros.Add(Erro("E23", rotulo));
+            if (!ServicoInformado(inf)) erros.Add(Erro("E23", rotulo)); // AbrasfVariantes.cs
             if (V(inf, "Discriminacao") == "") erros.Add(Erro("E41", rotulo));
             var idToma = D(toma, "CpfCnpj");
             if (idToma != null && !(Digitos(V(idToma, "Cnpj")).Length == 14 || Digitos(V(idToma, "Cpf")).Length == 11))
@@ -463,7 +471,8 @@ partial class Servicos
                 if (numeroLote == "") erros.Add(Erro("E71"));
                 if (cnpj == "") erros.Add(Erro("E46"));
                 else if (!CnpjValido(cnpj)) erros.Add(Erro("E47"));
-                if (Filho(ident, "InscricaoMunicipal") == "") erros.Add(Erro("E50"));
+                // The lot's InscricaoMunicipal is required by 1.00 (Cnpj) only; 2.0x (CpfCnpj) makes it optional.
+                if (Filho(ident, "InscricaoMunicipal") == "" && !ident.Elements().Any(x => x.Name.LocalName == "CpfCnpj")) erros.Add(Erro("E50"));
                 if (rpsList.Count == 0) erros.Add(Erro("E70"));
                 else if (Filho(lote, "QuantidadeRps") != rpsList.Count.ToString()) erros.Add(Erro("E69"));
                 if (s.db.Lotes.Any(l => l.Familia == "abrasf" && l.Cnpj == cnpj && l.NumeroLote == numeroLote && l.Situacao == 4))
@@ -518,7 +527,8 @@ partial class Servicos
         {
             var id = D(req, "IdentificacaoRps");
             var cnpj = CnpjPrestador(req);
-            var n = s.db.Notas.LastOrDefault(x => x.Familia == "abrasf" && x.RpsNumero == Filho(id, "Numero") && x.RpsSerie == Filho(id, "Serie")
+            // Sigep's layout leaves the Serie out, as it does the Tipo elsewhere: the RPS of any series.
+            var n = s.db.Notas.LastOrDefault(x => x.Familia == "abrasf" && x.RpsNumero == Filho(id, "Numero") && (Filho(id, "Serie") == "" || x.RpsSerie == Filho(id, "Serie"))
                                                    && (Filho(id, "Tipo") == "" || x.RpsTipo == Filho(id, "Tipo")) && (cnpj == "" || x.Cnpj == cnpj));
             return n == null ? Falha(resp, [Erro("E4", $"(RPS {Filho(id, "Numero")}/{Filho(id, "Serie")})")]) : E(resp, CompNfse(n));
         }

@@ -516,7 +516,7 @@ Namespace Integracoes
                             xmlReader = Nothing
 
 
-                        Case Enumeradores.Servicos.GerarNfse, Enumeradores.Servicos.SubstituirNfse
+                        Case Enumeradores.Servicos.GerarNfse, Enumeradores.Servicos.SubstituirNfse, Enumeradores.Servicos.ConsultarLoteRps, Enumeradores.Servicos.ConsultarNfsePorRps
 
                             If Not dataTable.Columns.Contains("NumeroLote") Then dataTable.Columns.Add("NumeroLote")
                             If Not dataTable.Columns.Contains("NumeroNFSe") Then dataTable.Columns.Add("NumeroNFSe")

@@ -29,11 +29,12 @@ Partial Module Funcoes
 
     ''' <summary>
     ''' First column of the first row of "SELECT campo FROM tabela [WHERE criterio]" on strConn1;
-    ''' DBNull.Value when no row comes back, so ToString gives "" like a NULL column.
+    ''' DBNull.Value when no row comes back, so ToString gives ""; a NULL column gives "", so the
+    ''' callers' comparisons with a text (pesquisa(...) = "...") hold.
     ''' </summary>
     Public Function pesquisa(campo As String, tabela As String, criterio As String, Optional parametros As Dictionary(Of String, Object) = Nothing) As Object
         Dim linhas As DataRowCollection = retornarResultadoSELECT(MontarSelect(campo, tabela, criterio), parametros)
-        Return If(linhas.Count = 0, DBNull.Value, linhas(0)(0))
+        Return If(linhas.Count = 0, DBNull.Value, If(IsDBNull(linhas(0)(0)), "", linhas(0)(0)))
     End Function
 
     Private Function MontarSelect(campo As String, tabela As String, criterio As String) As String

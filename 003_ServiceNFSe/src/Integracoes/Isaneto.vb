@@ -517,10 +517,11 @@ Namespace Integracoes
                                 Next
                             Case Servicos.CancelarNfse
                                 Dim dtRow As DataRow = dtRetorno.NewRow
-                                dtRow.Item("NumeroNfse") = retornarCampoXml(dsRetorno, "", 0, "")
+                                dtRow.Item("NumeroNfse") = retornarCampoXml(dsRetorno, "IdentificacaoNfse", 0, "Numero")
                                 dtRow.Item("Status") = retornarCampoXml(dsRetorno, "", 0, "")
-                                dtRow.Item("DataCancelamento") = retornarCampoXml(dsRetorno, "", 0, "")
+                                dtRow.Item("DataCancelamento") = retornarCampoXml(dsRetorno, "Confirmacao", 0, "DataHora")
                                 dtRetorno.Rows.Add(dtRow)
+                                AtualizarRpsCancelado(Now, numeroRps, numeroNfse)
                         End Select
                     End If
 

@@ -491,7 +491,7 @@ Public Class WebFisco
                     If servico = Enumeradores.Servicos.CancelarNfse Then
                         ' A cancellation is recorded locally only when the reply carried no
                         ' message.
-                        If String.IsNullOrWhiteSpace(msg) Then Funcoes.AtualizarRpsCancelado(DateTime.Now, numeroRps, serieRps, "", "")
+                        If String.IsNullOrWhiteSpace(msg) Then Funcoes.AtualizarRpsCancelado(DateTime.Now, numeroRps, numeroNfse, "", "")
                     Else
                         ' For a query, the RPS is updated even when no link came back, with an
                         ' empty URL and the current month as MM-yyyy.

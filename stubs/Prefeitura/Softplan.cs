@@ -5,7 +5,7 @@
 //  * POST .../rps with the RPS ("rps": one object or a list, "@numero"/"@serie" and their fields)
 //    issues one NFS-e per RPS, or none when any RPS is refused;
 //  * POST .../rps/consulta ("rps": the RPS asked) answers their notes, in the order asked;
-//  * POST .../nfse/cancelamento {numeroNfse, competencia, motivo} cancels one of the notes.
+//  * POST .../nfse/cancelamento {numeroNfse, serieRps, motivo} cancels one of the notes.
 // Replies: {notas: [{numero, cdVerificacao, dataProcessamento, situacao, numeroRps, serieRps}]},
 // the cancellation {numeroNfse, situacao, dataCancelamento}, or, refused, {erros: [{codigo,
 // mensagem}]} (only refusals carry the text "erro": the program looks for it).

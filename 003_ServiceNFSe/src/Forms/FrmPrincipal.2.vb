@@ -862,7 +862,7 @@ Partial Class FrmPrincipal
                             Case Enumeradores.Prestadora.PUBLICA
                                 vTabelaRetorno = Integracoes.Publica.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, vSerieNfse, VMES, vNumeroNF)
                             Case Enumeradores.Prestadora.SIAPPA
-                                vTabelaRetorno = Integracoes.Siappa.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, vSERIE, vSerieNfse, vNumeroNF)
+                                vTabelaRetorno = Integracoes.Siappa.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, VMES, vSerieNfse, vNumeroNF)
                             Case Enumeradores.Prestadora.SIGCORP
                                 vTabelaRetorno = Integracoes.Sigcorp.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, VMES, vSerieNfse, vNumeroNF)
                             Case Enumeradores.Prestadora.SIGEP

@@ -77,10 +77,7 @@ Partial Public Class FrmPrincipalTests
         InserirNota(cod, 322)
         Dim mensagens = Janelas.Executar(
             Sub()
-                Responder(Of FrmMotivoCancela)(Sub(dialogo)
-                                                   dialogo.txtDescricao.Text = "Erro na emissão da nota"
-                                                   dialogo.btnConfirmar.PerformClick()
-                                               End Sub)
+                Responder(Of FrmMotivoCancela)(AddressOf MotivoErroNaEmissao)
                 Dim janela = Abrir(cod)
                 Pesquisar(janela, "Enviar Lote Rps", 321, 322)
                 janela.btnGerarLote.PerformClick()

@@ -1,4 +1,5 @@
 Imports ServiceNFSe.Forms
+Imports ServiceNFSe.Util
 Imports ServiceNFSe.Util.Enumeradores
 
 Partial Public Class FrmPrincipalTests
@@ -9,7 +10,8 @@ Partial Public Class FrmPrincipalTests
     ''' of issue 25: the list's column 2 is the RPS series (WEB_GOVERNO matches the RPS by it); readers
     ''' in their callers' form (DB_SELLER); the NFS-e repeated in the RPS place (PRONIM_WS); replies
     ''' read as sent (PORTO_ALEGRE's DataHoraCancelamento, VITORIA_WS's ConfirmacaoCancelamento) and no
-    ''' Mensagem column taken as a refusal (SIGEP).
+    ''' Mensagem column taken as a refusal (SIGEP). Of issue 28: D2TI sends the verification code as its
+    ''' security key, and LONDRINA's cancel goes through SIGCORP's CancelarNota; both send one RPS per lot.
     ''' </summary>
     <Theory>
     <InlineData(Prestadora.WEB_GOVERNO, "CATALAO", "GO", "5205109")>
@@ -18,10 +20,12 @@ Partial Public Class FrmPrincipalTests
     <InlineData(Prestadora.PORTO_ALEGRE, "RIO BRANCO", "AC", "1200401")>
     <InlineData(Prestadora.VITORIA_WS, "RIO BRANCO", "AC", "1200401")>
     <InlineData(Prestadora.SIGEP, "RIO BRANCO", "AC", "1200401")>
-    Public Sub CancelarMarcaORpsCancelado(prestadora As Prestadora, cidade As String, uf As String, ibge As String)
-        Dim cod = NovaEmpresa(prestadora, cidade:=cidade, uf:=uf, ibge:=ibge)
-        ' WEB_GOVERNO serves production only.
-        BancoTeste.Executar("UPDATE ParametrosNFSe SET Producao = @p1 WHERE CodEmpresa = @p0", cod, prestadora = Prestadora.WEB_GOVERNO)
+    <InlineData(Prestadora.D2TI, "RIO BRANCO", "AC", "1200401", "/d2ti")>
+    <InlineData(Prestadora.LONDRINA, "LONDRINA", "PR", "4113700", "/sigcorp")>
+    Public Sub CancelarMarcaORpsCancelado(prestadora As Prestadora, cidade As String, uf As String, ibge As String, Optional url As String = "/abrasf")
+        Dim cod = NovaEmpresa(prestadora, url, cidade:=cidade, uf:=uf, ibge:=ibge)
+        ' WEB_GOVERNO serves production only; SIGISS asks for the password.
+        BancoTeste.Executar("UPDATE ParametrosNFSe SET Producao = @p1, MaxQtdRPSLote = @p2, Senha = @p3 WHERE CodEmpresa = @p0", cod, prestadora = Prestadora.WEB_GOVERNO, If(url = "/abrasf", 50, 1), Funcoes.encrypt("segredo"))
         Assert.Contains("Confirma", Assert.Single(EnviarDuasRps(cod, 401).Avisos))
         Dim resposta As String = Nothing
         Dim mensagens = Janelas.Executar(

@@ -49,14 +49,15 @@ Partial Public Class FrmPrincipalTests
 
     ''' <summary>
     ''' After the send, one of the window's jobs on the city's own service: SIAPPA cancels an NFS-e by its
-    ''' registration and validation code; Tinus reads the lot back after its situation query and substitutes
-    ''' an NFS-e with a lot whose RPS names the one it replaces; RLZ's Votuporanga finds an RPS's NFS-e
-    ''' among the month's notes.
+    ''' registration and validation code, and finds the selected RPS's NFS-e by its registration; Tinus
+    ''' reads the lot back after its situation query and substitutes an NFS-e with a lot whose RPS names
+    ''' the one it replaces; RLZ's Votuporanga finds an RPS's NFS-e among the month's notes.
     ''' </summary>
     <Theory>
     <InlineData(Prestadora.SIAPPA, "/siappa", "ITUPEVA", "SP", "3524006", 1, "Cancelar NFS-e")>
     <InlineData(Prestadora.TINUS, "/tinus", "RIO BRANCO", "AC", "1200401", 50, "Consultar Lote Rps")>
     <InlineData(Prestadora.TINUS, "/tinus", "RIO BRANCO", "AC", "1200401", 50, "Substituir NFS-e")>
+    <InlineData(Prestadora.SIAPPA, "/siappa", "ITUPEVA", "SP", "3524006", 1, "Consultar NFS-e por Rps")>
     <InlineData(Prestadora.RLZ_INFORMATICA, "/rlz", "VOTUPORANGA", "SP", "3557105", 1, "Consultar NFS-e por Rps")>
     Public Sub CidadeAtendeAOperacaoPelaJanela(prestadora As Prestadora, url As String, cidade As String, uf As String, ibge As String, rpsPorLote As Integer, operacao As String)
         Dim cod = NovaEmpresaDaCidade(prestadora, url, cidade, uf, ibge, rpsPorLote)
@@ -65,6 +66,8 @@ Partial Public Class FrmPrincipalTests
         BancoTeste.Executar("UPDATE NotasFiscaisSaída SET Status = 'C' WHERE Empresa = @p0 AND NúmeroNota = '522'", cod)
         InserirNota(cod, 523, 522)
         Dim numero = If(operacao = "Cancelar NFS-e", 521, If(operacao = "Substituir NFS-e", 523, 522))
+        ' As on a fresh start: no send names the RPS being worked on.
+        Funcoes.vNOTAi = ""
         Dim tela As String = Nothing
         Dim mensagens = Janelas.Executar(
             Sub()
@@ -80,6 +83,7 @@ Partial Public Class FrmPrincipalTests
 
         Assert.True(mensagens.All(Function(m) m.Contains("Confirma")), String.Join(vbLf, mensagens))
         If operacao = "Cancelar NFS-e" Then Assert.Equal("C", Rps(cod, 521, "StatusRps")) Else Assert.Contains(Rps(cod, If(operacao = "Substituir NFS-e", 523, 522), "NumeroNfse"), tela)
+        If operacao = "Consultar NFS-e por Rps" Then Assert.Contains("| 522 |", tela)
     End Sub
 
 End Class

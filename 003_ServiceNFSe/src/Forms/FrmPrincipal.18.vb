@@ -43,6 +43,7 @@ Partial Public Class FrmPrincipal
                     End With
                 Case "Consultar NFS-e por Rps"
                     With listaDados.SelectedItems(0)
+                        vNOTAi = .SubItems(1).Text
                         ConsultarNfsePorRps(.SubItems(1).Text, .SubItems(5).Text, .SubItems(6).Text)
                     End With
                 Case "Consultar NFS-e"

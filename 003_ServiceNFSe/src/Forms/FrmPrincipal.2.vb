@@ -224,7 +224,7 @@ Partial Class FrmPrincipal
                         Case Enumeradores.Prestadora.EISSNFE
                             Str = Integracoes.EIssNfe.CancelarNfse(vCODEMPRESA, vNumeroNF)
                         Case Enumeradores.Prestadora.D2TI
-                            Str = Integracoes.D2ti.CancelarNfse(vCODEMPRESA, vNumeroNF, cnpjPrestadora, subcritividade)
+                            Str = Integracoes.D2ti.CancelarNfse(vCODEMPRESA, vNumeroNF, listaDados.SelectedItems(0).SubItems(10).Text, subcritividade)
                         Case Enumeradores.Prestadora.MEMORY
                             Str = Integracoes.Memory.CancelarNfse(vCODEMPRESA, vNumeroNF)
                         Case Enumeradores.Prestadora.BAUHAUS
@@ -514,7 +514,7 @@ Partial Class FrmPrincipal
                                 Str = Integracoes.Publica.CancelarNfse(vNumeroNF, vCODEMPRESA, vMotivoCancelamentoNfse)
                             Case Enumeradores.Prestadora.SIAPPA
                                 Str = Integracoes.Siappa.CancelarNota(vNumeroNF, vCODEMPRESA, listaDados.SelectedItems(0).SubItems(10).Text, vMotivoCancelamentoNfse)
-                            Case Enumeradores.Prestadora.SIGCORP
+                            Case Enumeradores.Prestadora.SIGCORP, Enumeradores.Prestadora.LONDRINA
                                 Str = Integracoes.Sigcorp.CancelarNota(vNumeroNF, vCODEMPRESA, vMotivoCancelamentoNfse)
                             Case Enumeradores.Prestadora.SIGEP
                                 Str = Integracoes.Sigep.CancelarNfse(vNumeroNF, vCODEMPRESA, vMotivoCancelamentoNfse, cnpjPrestadora)
@@ -733,7 +733,7 @@ Partial Class FrmPrincipal
                                 retorno = Integracoes.Publica.TransmitirServicos(Enumeradores.Servicos.CancelarNfse, caminho, certificado)
                             Case Enumeradores.Prestadora.SIAPPA
                                 retorno = Integracoes.Siappa.TransmitirServicos(Enumeradores.Servicos.CancelarNfse, caminho)
-                            Case Enumeradores.Prestadora.SIGCORP
+                            Case Enumeradores.Prestadora.SIGCORP, Enumeradores.Prestadora.LONDRINA
                                 retorno = Integracoes.Sigcorp.TransmitirServicos(Enumeradores.Servicos.CancelarNfse, caminho, "", "")
                             Case Enumeradores.Prestadora.SIGEP
                                 retorno = Integracoes.Sigep.TransmitirServicos(Enumeradores.Servicos.CancelarNfse, caminho, certificado)
@@ -863,7 +863,7 @@ Partial Class FrmPrincipal
                                 vTabelaRetorno = Integracoes.Publica.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, vSerieNfse, VMES, vNumeroNF)
                             Case Enumeradores.Prestadora.SIAPPA
                                 vTabelaRetorno = Integracoes.Siappa.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, VMES, vSerieNfse, vNumeroNF)
-                            Case Enumeradores.Prestadora.SIGCORP
+                            Case Enumeradores.Prestadora.SIGCORP, Enumeradores.Prestadora.LONDRINA
                                 vTabelaRetorno = Integracoes.Sigcorp.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, VMES, vSerieNfse, vNumeroNF)
                             Case Enumeradores.Prestadora.SIGEP
                                 vTabelaRetorno = Integracoes.Sigep.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, vSerieNfse, VMES, vNumeroNF)

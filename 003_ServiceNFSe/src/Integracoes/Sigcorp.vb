@@ -516,7 +516,7 @@ Public Class Sigcorp
                      "MARILIA",
                      "ITAPIRA",
                      "ACAILANDIA",
-                     "GOVERNADOR VALADARES"
+                     "GOVERNADOR VALADARES", "LONDRINA"
 
                     Dim xmlString As String = String.Empty
 
@@ -630,7 +630,7 @@ Public Class Sigcorp
 
                     Dim xmlParametroString As String = String.Empty
 
-                    ' Only MARILIA and GOVERNADOR VALADARES accept cancellation; for the others
+                    ' Only MARILIA, GOVERNADOR VALADARES and LONDRINA accept cancellation; for the others
                     ' the throw lands in the catch and False is returned.
                     If servico = Enumeradores.Servicos.GerarNfse Then
                         vWsdlAcao = "GerarNota"
@@ -638,7 +638,7 @@ Public Class Sigcorp
 
                         'Somente as cidades que tem os webservices estão implementadas
                         If dadosEmpresa.Cidade.Equals("MARILIA") _
-                        OrElse dadosEmpresa.Cidade.Equals("GOVERNADOR VALADARES") Then
+                        OrElse dadosEmpresa.Cidade.Equals("GOVERNADOR VALADARES") OrElse dadosEmpresa.Cidade.Equals("LONDRINA") Then
                             vWsdlAcao = "CancelarNota"
                         Else : Throw New Exception("Este município não permite o cancelamento por integração. Acesse o portal NFS-e do município para realizar o cancelamento.")
                         End If

@@ -45,6 +45,14 @@ namespace IntegraDocs.Tests
         }
 
         [Fact]
+        public void GerarLink_EncurtadorRecusaLancaErroEmVezDeDarOCorpo()
+        {
+            // A relative IntegraService address makes no absolute URL: the shortener answers 400.
+            var ex = Assert.Throws<InvalidOperationException>(() => new Lib().GerarLink("A1B", "NF-1", "integra"));
+            Assert.Equal("Não foi possível obter a URL curta (status 400).", ex.Message);
+        }
+
+        [Fact]
         public void CotacaoDigital_ConsultaRecusadaDaMensagemDaUnidade()
         {
             var ex = Assert.Throws<Exception>(() => new Lib().CotacaoDigital(123, 45, "7"));

@@ -1,3 +1,4 @@
+using System;
 using RestSharp;
 
 namespace Inside.IntegraDocs.Services
@@ -8,8 +9,11 @@ namespace Inside.IntegraDocs.Services
 
         public static string ObterUrlCurta(string originalUrl)
         {
-            // The shortener's response is read as returned, whatever its status code.
+            // The shortener's response is read only when its status code reports success.
             var short_url = new RestClient(URL).Execute(ObterRequest(originalUrl));
+
+            if (!short_url.IsSuccessful)
+                throw new InvalidOperationException("Não foi possível obter a URL curta (status " + (int)short_url.StatusCode + ").", short_url.ErrorException);
 
             // The body is a JSON string, so stripping quotes leaves the bare link.
             return short_url.Content.Replace("\"", "");

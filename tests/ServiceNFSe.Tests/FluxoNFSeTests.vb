@@ -6,7 +6,7 @@ Imports ServiceNFSe.Util
 Imports ServiceNFSe.Util.Enumeradores
 
 ''' <summary>
-''' End to end (issue 10): the lot jobs of the NFS-e window, driven through the program's own
+''' End to end: the lot jobs of the NFS-e window, driven through the program's own
 ''' classes in the order FrmPrincipal's dispatch calls them (listarNotas builds the lot and writes
 ''' EnviosLoteRPS/RPS in strConn2's transaction, then the provider's GerarXml → TransmitirServicos →
 ''' ProcessarRespostas), against the city-hall stand-in on PREF_PORT (stubs/Prefeitura) and, for the

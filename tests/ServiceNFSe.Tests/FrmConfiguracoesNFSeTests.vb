@@ -2,7 +2,7 @@ Imports System.Drawing
 Imports ServiceNFSe.Forms
 Imports ServiceNFSe.Util
 
-''' <summary>FrmConfiguracoesNFSe: a company's NFS-e settings, through the window's own handlers (issue 12).</summary>
+''' <summary>FrmConfiguracoesNFSe: a company's NFS-e settings, through the window's own handlers.</summary>
 Public Class FrmConfiguracoesNFSeTests
 
     Private Shared ReadOnly PastaSmtp As String = If(Environment.GetEnvironmentVariable("SMTP_DIR"), "/tmp/smtp-stand-in/mail")

@@ -6,11 +6,11 @@ Partial Public Class FrmPrincipalTests
 
     ''' <summary>
     ''' Cancelar NFS-e after a lot of two RPS, the reason dialog answered: the city confirms the cancel
-    ''' of the first NFS-e, its RPS is marked "C" with its date and the window says so. Each row a fault
-    ''' of issue 25: the list's column 2 is the RPS series (WEB_GOVERNO matches the RPS by it); readers
+    ''' of the first NFS-e, its RPS is marked "C" with its date and the window says so. Each row a fault:
+    ''' the list's column 2 is the RPS series (WEB_GOVERNO matches the RPS by it); readers
     ''' in their callers' form (DB_SELLER); the NFS-e repeated in the RPS place (PRONIM_WS); replies
     ''' read as sent (PORTO_ALEGRE's DataHoraCancelamento, VITORIA_WS's ConfirmacaoCancelamento) and no
-    ''' Mensagem column taken as a refusal (SIGEP). Of issue 28: D2TI sends the verification code as its
+    ''' Mensagem column taken as a refusal (SIGEP); D2TI sends the verification code as its
     ''' security key, and LONDRINA's cancel goes through SIGCORP's CancelarNota; both send one RPS per lot.
     ''' </summary>
     <Theory>

@@ -5,7 +5,7 @@ Imports ServiceNFSe.Util
 Imports ServiceNFSe.Util.Enumeradores
 
 ''' <summary>
-''' The jobs of the NFS-e window (issue 11), each through the window's own controls: the window is
+''' The jobs of the NFS-e window, each through the window's own controls: the window is
 ''' opened, the state that choosing the company leaves is set up behind the licence check (the
 ''' company picked in the list with the selection handler held off, then the globals and the steps
 ''' that handler runs after the check), the operation picked, the filter filled and the job's

@@ -1,7 +1,7 @@
 Imports System.Reflection
 Imports ServiceNFSe.Util
 
-''' <summary>FrmVincularNFSeRPS: links an NFS-e XML to the RPS of an invoice (issue 14).</summary>
+''' <summary>FrmVincularNFSeRPS: links an NFS-e XML to the RPS of an invoice.</summary>
 Public Class FrmVincularNFSeRPSTests
 
     Private Shared Sub Semear(codEmpresa As Integer)

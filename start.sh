@@ -17,7 +17,7 @@ if ! (exec 3<>/dev/tcp/127.0.0.1/$PORT) 2>/dev/null; then
   for _ in $(seq 1 100); do (exec 3<>/dev/tcp/127.0.0.1/$PORT) 2>/dev/null && break; sleep 0.2; done
 fi
 
-BIN="$ROOT/003_ServiceNFSe/src/bin/Release/net48"
+BIN="$ROOT/src/ServiceNFSe/bin/Release/net48"
 printf '[Banco de Dados]\r\nServidor=127.0.0.1,%s\r\nBanco=ERP\r\nUsuário=sa\r\nSenha=sa\r\n' "$PORT" | iconv -f utf-8 -t cp1252 > "$WORK/Config.ini"
 printf '%s' "$WORK/Config.ini" > "$BIN/ServiceNFSe.cfg"
 

@@ -1,5 +1,5 @@
 // STAND-IN, not the real services: one small HTTP server for the two hosts that
-// 001_InsideIntegraDocs names.
+// Inside.IntegraDocs names.
 //  * shortlink.example (RequestShortUrl.URL, https): a real link shortener. POST /api/item {"url": ...}
 //    stores the long URL under a new short code in a file and answers with the short link as a
 //    JSON string; GET /{code} redirects (302) to the stored long URL.

@@ -1,6 +1,6 @@
 #!/bin/bash
 # Setup for the IntegraDocs stand-in (not part of the product): points the two host names that
-# 001_InsideIntegraDocs names at this machine and makes Mono trust a test certificate for
+# Inside.IntegraDocs names at this machine and makes Mono trust a test certificate for
 # https://shortlink.example. Idempotent. Usage: setup-hosts.sh [CERT_DIR]   (default /tmp/integradocs-certs)
 # Run as root: it edits /etc/hosts and the machine's CA store.
 set -euo pipefail

@@ -77,7 +77,7 @@ namespace Inside.IntegraDocs
 		{
 			try
 			{
-				var teste = Convert.ToInt32(texto);
+				Convert.ToInt32(texto);
 				return true;
 			}
 			catch (Exception)

@@ -225,9 +225,9 @@ Namespace Controladores.Emails
                         ' uses the ContasReceber row whose Número is the RPS number. When that is
                         ' empty, the fallback finds the row whose Planílha is the grouped
                         ' duplicate of that number.
-                        Dim _planilha = Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("codinterno", "ContasReceber", String.Format("Número = Convert(varchar, (select NumeroRPS from RPS where NumeroRPS = {0}))", itemEnvioEmail.NumeroRPS)).ToString.Trim)
+                        Dim _planilha = Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("codinterno", "ContasReceber", String.Format("Número = Convert(varchar, (select NumeroRPS from RPS where NumeroRPS = {0} and CodEmpresa = {1}))", laco.NumeroRPS, Me.CodEmpresa)).ToString.Trim)
 
-                        _planilha = If(Not String.IsNullOrEmpty(_planilha), _planilha, Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("CodInterno", "ContasReceber", String.Format("Planílha in (Select DuplAgrupada From ContasReceberAgrupadas Where Número = (Select NumeroRPS From RPS Where NumeroRPS = {0}))", itemEnvioEmail.NumeroRPS)).ToString.Trim))
+                        _planilha = If(Not String.IsNullOrEmpty(_planilha), _planilha, Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("CodInterno", "ContasReceber", String.Format("Planílha in (Select DuplAgrupada From ContasReceberAgrupadas Where Número = (Select NumeroRPS From RPS Where NumeroRPS = {0} and CodEmpresa = {1}))", laco.NumeroRPS, Me.CodEmpresa)).ToString.Trim))
 
                         ' Everything from here down to SemPasta runs once for each distinct
                         ' number. If the client has two different numbers, two SMSControle rows
@@ -361,22 +361,22 @@ SemPasta:
                             'Separado aqui o objetivo é localizar nos dados já baixados e entao processar as informações
                             Dim itemListaNotasSelecionadas = Me._listaNotas.Where(Function(dadosNota) dadosNota.Sequencia = itemEnvioEmail.SequeciaDocumento).FirstOrDefault()
 
-                            Dim numeroArquivos = If(Funcoes.dadosConfigurador.EmailRps AndAlso String.IsNullOrWhiteSpace(itemListaNotasSelecionadas.NumeroNFSe), itemListaNotasSelecionadas.NumeroNota, itemListaNotasSelecionadas.NumeroNFSe)
-
-                            Select Case Funcoes.dadosConfigurador.NomenclaturaDosArquivos
-                                Case Enumeradores.NomenclaturaDosArquivos.NumeroNota : numeroArquivos += String.Format("_{0}", Strings.Left(Funcoes.CorrigeNomeArquivo(itemListaNotasSelecionadas.ClienteRazaoSocial), 100))
-                                Case Enumeradores.NomenclaturaDosArquivos.NumeroNotaNomeFantasiaCliente : numeroArquivos += String.Format("_{0}", Strings.Left(Funcoes.CorrigeNomeArquivo(itemListaNotasSelecionadas.ClienteNomeFantasia), 100))
-                            End Select
-
                             cont = cont + 1
                             Me._msgProgresso = String.Format("{0}/{1}", cont, quantRegistros)
-                            Me.AtualizarWorkerProcessamentoNotas(String.Format("Processando documentos.{0}{1}{2}", vbCrLf, vbCrLf, itemListaNotasSelecionadas.ToString))
+                            Me.AtualizarWorkerProcessamentoNotas(String.Format("Processando documentos.{0}{1}{2}", vbCrLf, vbCrLf, itemListaNotasSelecionadas))
 
                             ' itemListaNotasSelecionadas is Nothing when the Sequencia is not in
                             ' _listaNotas.
                             If itemListaNotasSelecionadas Is Nothing Then
                                 itemEnvioEmail.AdicionarMensagem(Enumeradores.TipoInfoEnvioEmail.Alerta, "O registro não foi encontrado na lista.")
                             Else
+                                Dim numeroArquivos = If(Funcoes.dadosConfigurador.EmailRps AndAlso String.IsNullOrWhiteSpace(itemListaNotasSelecionadas.NumeroNFSe), itemListaNotasSelecionadas.NumeroNota, itemListaNotasSelecionadas.NumeroNFSe)
+
+                                Select Case Funcoes.dadosConfigurador.NomenclaturaDosArquivos
+                                    Case Enumeradores.NomenclaturaDosArquivos.NumeroNota : numeroArquivos += String.Format("_{0}", Strings.Left(Funcoes.CorrigeNomeArquivo(itemListaNotasSelecionadas.ClienteRazaoSocial), 100))
+                                    Case Enumeradores.NomenclaturaDosArquivos.NumeroNotaNomeFantasiaCliente : numeroArquivos += String.Format("_{0}", Strings.Left(Funcoes.CorrigeNomeArquivo(itemListaNotasSelecionadas.ClienteNomeFantasia), 100))
+                                End Select
+
                                 Dim listaCelulares As New List(Of String)
 
                                 If Me.UsaContatoDadosGerais Then
@@ -524,17 +524,18 @@ SemPasta:
             ' -1 means there is no template, and the column is then left out of the insert.
             If Not CodInternoModelo = -1 Then colunasValores.Add("@CodInternoModelo", CodInternoModelo)
 
-            ' Blank numbers are left out of the insert. Grouped items store the joined text, such
-            ' as "10, 11".
-            If Not String.IsNullOrWhiteSpace(infoEmail.NumeroLote) Then colunasValores.Add("@NumeroLote", infoEmail.NumeroLote)
+            ' Blank numbers are left out of the insert. Joined numbers of a grouped item, such as
+            ' "10, 11", go to the text columns ending in Agrupado.
+            Dim coluna = Function(nome As String, valor As String) If(valor.Contains(","), $"@{nome}Agrupado", $"@{nome}")
+            If Not String.IsNullOrWhiteSpace(infoEmail.NumeroLote) Then colunasValores.Add(coluna("NumeroLote", infoEmail.NumeroLote), infoEmail.NumeroLote)
 
-            If Not String.IsNullOrWhiteSpace(infoEmail.NumeroRPS) Then colunasValores.Add("@NumeroRPS", infoEmail.NumeroRPS)
+            If Not String.IsNullOrWhiteSpace(infoEmail.NumeroRPS) Then colunasValores.Add(coluna("NumeroRPS", infoEmail.NumeroRPS), infoEmail.NumeroRPS)
 
             If Not String.IsNullOrWhiteSpace(infoEmail.SerieRPS) Then colunasValores.Add("@SerieRPS", infoEmail.SerieRPS)
 
-            If Not String.IsNullOrWhiteSpace(infoEmail.NumeroNFSe) Then colunasValores.Add("@NumeroNFSe", infoEmail.NumeroNFSe)
+            If Not String.IsNullOrWhiteSpace(infoEmail.NumeroNFSe) Then colunasValores.Add(coluna("NumeroNFSe", infoEmail.NumeroNFSe), infoEmail.NumeroNFSe)
 
-            If Not String.IsNullOrWhiteSpace(infoEmail.NumeroReciboLocacao) Then colunasValores.Add("@NumeroReciboLocacao", infoEmail.NumeroReciboLocacao)
+            If Not String.IsNullOrWhiteSpace(infoEmail.NumeroReciboLocacao) Then colunasValores.Add(coluna("NumeroReciboLocacao", infoEmail.NumeroReciboLocacao), infoEmail.NumeroReciboLocacao)
 
             Try
                 Funcoes.InsereValoresTabela(colunasValores, "HistoricoEmailNFSe", Funcoes.strConn1)
@@ -558,6 +559,10 @@ SemPasta:
                     ' NumeroRPS and NumeroLote must be plain integer text here, because CInt
                     ' throws where the Val used elsewhere in this class returns 0.
                     ServiceNFSe.Util.Funcoes.AtualizarStatusEmailEnviado(codEmpresa, CInt(emailValido.NumeroRPS), emailValido.SerieRPS, CInt(emailValido.NumeroLote), True, ServiceNFSe.Util.Funcoes.dadosConfigurador.AmbienteProducao)
+                ElseIf processo.Equals(Enumeradores.ProcessoEmailWhatsapp.DocumentoBoletosAgrupados) Then
+                    For Each notaServico In Me._listaContasReceberAgrupadas.Find(Function(x) x.Sequencia = emailValido.SequeciaDocumento).NotasServico
+                        ServiceNFSe.Util.Funcoes.AtualizarStatusEmailEnviadoNotaFiscalSaida(codEmpresa, CStr(notaServico.NumeroRPS), notaServico.Serie, True)
+                    Next
                 Else
                     ServiceNFSe.Util.Funcoes.AtualizarStatusEmailEnviadoNotaFiscalSaida(codEmpresa, emailValido.NumeroRPS, emailValido.SerieRPS, True)
                 End If

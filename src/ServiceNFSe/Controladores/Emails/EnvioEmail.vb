@@ -363,10 +363,10 @@ Namespace Controladores.Emails
 
             Dim layoutPDF As String = String.Empty
 
-            ' The action is not considered here: link-only NFS-e sending suppresses the PDF for
-            ' every action.
+            ' Link-only NFS-e sending suppresses the PDF only for plain e-mail, as in
+            ' ProcessarEspelhoNFSe.
             If New Enumeradores.ProcessoEmailWhatsapp() {Enumeradores.ProcessoEmailWhatsapp.DocumentoNFSe, Enumeradores.ProcessoEmailWhatsapp.DocumentoBoletosAgrupados}.Contains(Processo) AndAlso
-                Not Util.Funcoes.dadosConfigurador.EnviarSomenteLinkNfse Then
+                (Not Util.Funcoes.dadosConfigurador.EnviarSomenteLinkNfse OrElse Not Acao = Enumeradores.AcaoTelaEmail.EnviarEmail) Then
 
                 AtualizarWorkerProcessamentoNotas($"Gerando arquivo PDF do espelho da nota.{vbCrLf}{vbCrLf}{nota}")
 
@@ -579,7 +579,7 @@ Namespace Controladores.Emails
                     sql = sql.Replace("[COLUNAS]", colunas)
 
                     Using consulta = New SqlClient.SqlCommand(sql, Util.Funcoes.strConn1)
-                        Dim reader = consulta.ExecuteReader()
+                        Using reader = consulta.ExecuteReader()
 
                         If reader.HasRows Then
 
@@ -670,6 +670,7 @@ Namespace Controladores.Emails
 
                         End If
                         reader.Close()
+                        End Using
 
                     End Using
 
@@ -858,7 +859,7 @@ Namespace Controladores.Emails
 
                         ' Second attempt: AcroRd32 with /t /h prints the file silently to the
                         ' default printer.
-                        proc.StartInfo = New ProcessStartInfo("AcroRd32.exe", $"/t /h ""{arquivoPDF}"" {printDoc.PrinterName}") With {.WindowStyle = ProcessWindowStyle.Hidden, .UseShellExecute = True, .CreateNoWindow = True}
+                        proc.StartInfo = New ProcessStartInfo("AcroRd32.exe", $"/t /h ""{arquivoPDF}"" ""{printDoc.PrinterName}""") With {.WindowStyle = ProcessWindowStyle.Hidden, .UseShellExecute = True, .CreateNoWindow = True}
                         proc.Start()
                         proc.WaitForInputIdle()
                         Threading.Thread.Sleep(10000)

@@ -428,7 +428,7 @@ Public Class EnvioEmailBoletoAgrupado
         Dim filtroSQL = $"CRA.Planílha IN ({filtroPlanilhas})"
 
         Dim contagemPlanilhas = Funcoes.dCount("NúmeroNota", "NotasFiscaisSaída AS NFS", $"NFS.Planílha IN ({filtroPlanilhas})")
-        If filtroPlanilhas.Count = 1 AndAlso contagemPlanilhas > 1 Then
+        If notasServico.Count = 1 AndAlso contagemPlanilhas > 1 Then
             filtroSQL &= $" AND NFS.NúmeroNota = {notasServico(0).NumeroNota}"
         End If
 

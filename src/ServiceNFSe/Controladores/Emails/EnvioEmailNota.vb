@@ -104,7 +104,7 @@ Namespace Controladores.Emails
                     qtdeProgresso += 1
                     ' Progress text is shown as done/total, e.g. "3/10".
                     _msgProgresso = String.Format("{0}/{1}", qtdeProgresso, totalNotas)
-                    AtualizarWorkerProcessamentoNotas($"Processando documentos.{vbNewLine}{vbNewLine}{RPS.ToString()}")
+                    AtualizarWorkerProcessamentoNotas($"Processando documentos.{vbNewLine}{vbNewLine}{RPS?.ToString()}")
                     ' True for both email actions. Print-only and save-only runs skip the email
                     ' checks and the send.
                     Dim envioEmail = Acao.Equals(Enumeradores.AcaoTelaEmail.EnviarEmail) OrElse Acao.Equals(Enumeradores.AcaoTelaEmail.EnviarEmailImprimirArquivoPDF)

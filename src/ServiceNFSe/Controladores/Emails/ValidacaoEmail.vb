@@ -94,8 +94,10 @@ Namespace Controladores.Emails
         ' A configuration value outside these three cases leaves permiteEnviarEmail as it was.
         Select Case dadosConfigurador.AcaoEnvioEmailBoletoNaoGerado
           Case Enumeradores.AcaoEnvioEmailBoletoNaoGerado.Ignorar
-            infoEnvio.Mensagem = "O Boleto não gerado."
-            permiteEnviarEmail = True
+            If permiteEnviarEmail Then
+              infoEnvio.Mensagem = "O Boleto não gerado."
+              permiteEnviarEmail = True
+            End If
           Case Enumeradores.AcaoEnvioEmailBoletoNaoGerado.Perguntar
             infoEnvio.TipoInformacao = Enumeradores.TipoInfoEnvioEmail.Alerta
             ' Each pipe in the accumulated message becomes its own bulleted line. For example,

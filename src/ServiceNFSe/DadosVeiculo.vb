@@ -60,7 +60,7 @@ Public Class DadosVeiculo
                         dados.DataExclusao = Funcoes.NZ(dr("Exclusão"), DateTime.MinValue)
                         dados.ValorVeiculo = Funcoes.NZ(dr("ValorVeículo"), 0)
                         dados.ValorFaturado = Funcoes.NZ(dr("ValorFaturado"), 0)
-                        dados.DiasUtilizados = dr("DiasFaturados").ToString()
+                        dados.DiasUtilizados = Funcoes.NZ(dr("DiasFaturados"), 0)
                         ' A vehicle is part-month when its days billed differ from the day count
                         ' of periodoInicial's month. For a 31-day month, 31 days counts as full
                         ' and 15 as part-month.

@@ -170,6 +170,7 @@ Partial Public Class FrmConfiguracoesNFSe
                 End If
             Next
         End With
+        grInfoDraw.Dispose()
         AutoAjustarLarguraListaComboBox = nLarguraListaDrop
     End Function
 

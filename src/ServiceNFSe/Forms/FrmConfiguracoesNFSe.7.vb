@@ -57,6 +57,8 @@ Partial Public Class FrmConfiguracoesNFSe
         lbTipoRps.Text = "Tipo de Rps:"
         lbCodServico.Text = "Código Serviço (Padrão):"
         lbSerieRps.Text = "Série do Rps:"
+        lbUsuario.Text = "Usuário:"
+        Label6.Text = "Chave de Autenticação:"
         ' This reset runs after the lists are loaded, so the -1 clears any item the data binding
         ' selected when each list was assigned.
         cbxNaturezaOperacao.SelectedIndex = -1
@@ -218,7 +220,7 @@ Partial Public Class FrmConfiguracoesNFSe
                  Prestadora.PRIMAX, Prestadora.PRONIM_WS, Prestadora.PUBLICA, Prestadora.PUBLICA_XML, Prestadora.QUATRO_R,
                  Prestadora.RECIFE, Prestadora.RESENDE, Prestadora.RIO_BRANCO,
                  Prestadora.RIO_DE_JANEIRO, Prestadora.RLZ_INFORMATICA,
-                 Prestadora.SAATRI, Prestadora.SALVADOR, Prestadora.SAO_JOSE_DOS_PINHAIS, Prestadora.SAO_PAULO_WS, Prestadora.SATURNO, Prestadora.SEMFAZ_ONLINE,
+                 Prestadora.SAATRI, Prestadora.SALVADOR, Prestadora.SAO_JOSE_DOS_PINHAIS, Prestadora.SAO_PAULO_SP, Prestadora.SAO_PAULO_WS, Prestadora.SATURNO, Prestadora.SEMFAZ_ONLINE,
                  Prestadora.SEMUT_WS, Prestadora.SEPRORGS, Prestadora.SIAPNET_WS, Prestadora.SIAPPA, Prestadora.SIAPSISTEMAS,
                  Prestadora.SIGCORP, Prestadora.SIGCORP_ABRASF, Prestadora.SIGEP, Prestadora.SIG_ISS_WEB_WS, Prestadora.SIL_TECNOLOGIA, Prestadora.SIL_TECNOLOGIA_V204,
                  Prestadora.SIMPLISS, Prestadora.SIMPLISS_ABRASF,
@@ -241,6 +243,7 @@ Partial Public Class FrmConfiguracoesNFSe
                 txtUrlWebService.Enabled = True
 
                 lbUrlAutenticidade.Enabled = True
+                txtUrlAutenticidade.Enabled = True
 
                 lbUsuario.Enabled = True
                 txtUsuarioCnpj.Enabled = True

@@ -85,8 +85,7 @@ Partial Public Class FrmConfiguracoesNFSe
                          Enumeradores.Prestadora.WEBISS,
                           Enumeradores.Prestadora.ISSINTEL,
                            Enumeradores.Prestadora.LINHARES,
-                           Enumeradores.Prestadora.ATENDE_NET,
-                           CInt(Util.Funcoes.dadosEmpresa.Cidade <> "CASCAVEL"),
+                           If(Util.Funcoes.dadosEmpresa.Cidade <> "CASCAVEL", Enumeradores.Prestadora.ATENDE_NET, Enumeradores.Prestadora.SIAT),
                            Enumeradores.Prestadora.SIGISS,
                            Enumeradores.Prestadora.BHISSDIGITAL,
                            Enumeradores.Prestadora.TRIBUTUS
@@ -139,7 +138,7 @@ Partial Public Class FrmConfiguracoesNFSe
     ''' </summary>
     Private Sub ProcuraPasta(pastaXml As Boolean, Optional salvarPastaBackup As Boolean = False)
         Try
-            SelecionaDiretorio.ShowDialog()
+            If SelecionaDiretorio.ShowDialog() <> DialogResult.OK Then Exit Sub
 
             If Not String.IsNullOrWhiteSpace(SelecionaDiretorio.SelectedPath) Then
                 ' A folder that fails the write test is applied to neither text box nor the
@@ -445,7 +444,7 @@ Partial Public Class FrmConfiguracoesNFSe
 
     Private Sub btnNovoLayoutDevExpress_Click(sender As Object, e As EventArgs) Handles btnNovoLayoutDevExpress.Click
         Try
-            If MsgBox("Deseja criar um novo layout?", vbQuestion + vbCritical Or vbYesNo, "Atenção") = vbNo Then
+            If MsgBox("Deseja criar um novo layout?", vbQuestion Or vbYesNo, "Atenção") = vbNo Then
                 Exit Sub
             End If
 

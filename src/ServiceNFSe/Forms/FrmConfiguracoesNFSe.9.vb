@@ -31,7 +31,7 @@ Partial Public Class FrmConfiguracoesNFSe
             ' handler again, but then both values match, so no prompt repeats.
             If informaAliquotaISSEmValorPercentual <> chkInformaAliquotaISSEmValorPercentual.Checked Then
                 Dim liberado As Boolean = False
-                Dim valor As Boolean = Not chkInformaAliquotaISSEmValorPercentual.Checked
+                Dim valor As Boolean = chkInformaAliquotaISSEmValorPercentual.Checked
                 Dim dadosEmpresa As String = String.Format("{0} - {1}", Funcoes.dadosConfigurador.CodEmpresa, Funcoes.dadosConfigurador.Fantasia)
                 Dim tituloLiberacao As String = String.Format("Alterar o formato de envio da alíqutoa de ISS, da prestadora BETHA, para {0} na empresa {1}", If(valor, "percentual", "centesimal"), dadosEmpresa)
 

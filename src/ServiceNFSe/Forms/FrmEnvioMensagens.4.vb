@@ -117,8 +117,8 @@ Partial Public Class FrmEnvioMensagens
         ElseIf _listaEmails.Count = 0 Then
             MsgBox($"Nenhum resultado encontrado.{vbNewLine}Verifique os filtros utilizados e tente novamente.", MsgBoxStyle.Information, "Atenção")
         Else
-            ' The result goes to whichever tab is active when the search finishes, not when it
-            ' started. Both tabs share the one _listaEmails.
+            ' The tab cannot change while the search runs, so the active tab is the one it
+            ' started on. Both tabs share the one _listaEmails.
             If TabControl.SelectedIndex.Equals(0) Then
                 DgvDados.DataSource = _listaEmails
                 lbListados.Text = String.Format("{0} - E-mails listados", _listaEmails.Count)
@@ -147,6 +147,11 @@ Partial Public Class FrmEnvioMensagens
                 lbSelecionadosWhats.Text = String.Format("{0} - Documentos selecionados", _listaEmails.ToList().FindAll(Function(x) x.Selecionado.Equals(True)).Count)
             End If
         End If
+    End Sub
+
+    Private Sub TabControl_SelectingBuscaDocumentos(sender As Object, e As TabControlCancelEventArgs) Handles TabControl.Selecting
+        ' The search result is bound to the active tab, so the tab stays fixed until it ends.
+        If BwkFiltrarDocumentos.IsBusy Then e.Cancel = True
     End Sub
 
 #End Region

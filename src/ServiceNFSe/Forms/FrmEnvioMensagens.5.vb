@@ -120,10 +120,10 @@ Partial Public Class FrmEnvioMensagens
 
             DgvDados.DataSource = _listaEmails
 
-            ' The Ascending glyph is shown only after a descending sort. After an ascending sort
-            ' no glyph is shown. Glyphs on other columns are not cleared.
+            ' The glyph follows the direction of the sort just applied. Glyphs on other columns
+            ' are not cleared.
             DgvDados.Columns(e.ColumnIndex).HeaderCell.SortGlyphDirection =
-                    If(_sentidoCrescente, SortOrder.None, SortOrder.Ascending)
+                    If(_sentidoCrescente, SortOrder.Ascending, SortOrder.Descending)
         Else
 
             DgvDadosWhats.DataSource = Nothing
@@ -131,7 +131,7 @@ Partial Public Class FrmEnvioMensagens
             DgvDadosWhats.DataSource = _listaEmails
 
             DgvDadosWhats.Columns(e.ColumnIndex).HeaderCell.SortGlyphDirection =
-                    If(_sentidoCrescente, SortOrder.None, SortOrder.Ascending)
+                    If(_sentidoCrescente, SortOrder.Ascending, SortOrder.Descending)
         End If
 
         Refresh()

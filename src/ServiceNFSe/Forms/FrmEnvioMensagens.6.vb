@@ -154,7 +154,7 @@ Partial Public Class FrmEnvioMensagens
                 ' After a deletion the combo goes to the default template for the current process,
                 ' with -1 as the process when none is selected.
                 If FrmCadModeloEmail._eliminarRegistro Then
-                    Dim cod = RetornaCodigoModelo(vCODEMPRESA, False, If(If(TabControl.SelectedIndex.Equals(0), CboProcesso.SelectedValue, CboProcessoWhats.SelectedValue), -1))
+                    Dim cod = RetornaCodigoModelo(vCODEMPRESA, TabControl.SelectedIndex.Equals(1), If(If(TabControl.SelectedIndex.Equals(0), CboProcesso.SelectedValue, CboProcessoWhats.SelectedValue), -1))
                     CarregarComboBox(If(TabControl.SelectedIndex.Equals(0), CboModelo, CboModeloWhats), If(cod.Equals("0"), 0, cod))
 
                 ElseIf NovoCad.ChkAtivo.Checked OrElse NovoCad.ChkAtivoWhats.Checked Then
@@ -186,7 +186,7 @@ Partial Public Class FrmEnvioMensagens
         'Nova cadastro de modelo, enviar qual o novo codigo
         Dim NovoCodigo = NZ(Funcoes.pesquisa("CodModelo", "ModeloEmailNFSe",
                                              String.Format("CodEmpresa = {0} And EnviaWhatsapp = {1} Order by CodModelo Desc",
-                                                           vCODEMPRESA, If(FrmCadModeloEmail._tipoEmail, "0", "1"))), 0) + 1
+                                                           vCODEMPRESA, If(TabControl.SelectedIndex.Equals(0), "0", "1"))), 0) + 1
 
         Forms.FrmCadModeloEmail._tipoEmail = TabControl.SelectedIndex.Equals(0)
         Forms.FrmCadModeloEmail._novoCadastro = True

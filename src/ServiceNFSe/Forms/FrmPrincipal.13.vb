@@ -63,7 +63,7 @@ Namespace Forms
             If vPrestadora = Enumeradores.Prestadora.COPLAN OrElse vPrestadora = Enumeradores.Prestadora.EQUIPLANO OrElse vPrestadora = Enumeradores.Prestadora.RESENDE OrElse
                vPrestadora = Enumeradores.Prestadora.RIO_DE_JANEIRO OrElse vPrestadora = Enumeradores.Prestadora.VITORIA_WS OrElse vPrestadora = Enumeradores.Prestadora.WEB_GOVERNO OrElse
                vPrestadora = Enumeradores.Prestadora.GOV_DIGITAL OrElse vPrestadora = Enumeradores.Prestadora.SEPRORGS OrElse vPrestadora = Enumeradores.Prestadora.SEMUT_WS OrElse
-               vPrestadora = Enumeradores.Prestadora.SMARAPD OrElse vPrestadora = Enumeradores.Prestadora.RECIFE OrElse vPrestadora = Enumeradores.Prestadora.SIAPNET_WS OrElse
+               vPrestadora = Enumeradores.Prestadora.SMARAPD OrElse vPrestadora = Enumeradores.Prestadora.RECIFE OrElse
                vPrestadora = Enumeradores.Prestadora.SIGCORP_ABRASF OrElse vPrestadora = Enumeradores.Prestadora.ETHERIUMTECH Then
 
                 ' Shared list for this group of providers. It includes "Consultar NFS-e", so
@@ -396,7 +396,7 @@ Namespace Forms
 
 
             ElseIf vPrestadora = Enumeradores.Prestadora.ABACO OrElse vPrestadora = Enumeradores.Prestadora.DIGIFRED OrElse vPrestadora = Enumeradores.Prestadora.MGA OrElse
-                 vPrestadora = Enumeradores.Prestadora.DSF_ABRASF OrElse vPrestadora = Enumeradores.Prestadora.FINTEL OrElse vPrestadora = Enumeradores.Prestadora.DB_SELLER OrElse
+                 vPrestadora = Enumeradores.Prestadora.FINTEL OrElse vPrestadora = Enumeradores.Prestadora.DB_SELLER OrElse
                  vPrestadora = Enumeradores.Prestadora.LIBRE Then
                 listaTipoRotinas = {"Enviar Lote Rps",
                                     "Consultar Lote Rps",
@@ -738,7 +738,7 @@ Namespace Forms
                                     "Cancelar NFS-e"
                                    }.ToList()
 
-            ElseIf vPrestadora = Enumeradores.Prestadora.LONDRINA OrElse vPrestadora = Enumeradores.Prestadora.ISS_ELETRONICO OrElse vPrestadora = Enumeradores.Prestadora.ISSONLINE Then
+            ElseIf vPrestadora = Enumeradores.Prestadora.LONDRINA OrElse vPrestadora = Enumeradores.Prestadora.ISSONLINE Then
                 listaTipoRotinas = {"Enviar Lote Rps",
                                     "Consultar Lote Rps",
                                     "Consultar NFS-e",

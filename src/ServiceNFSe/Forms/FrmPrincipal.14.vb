@@ -77,9 +77,9 @@ Partial Public Class FrmPrincipal
                     'LEITURA DO XML 
                     For xc = 0 To arquivos.Length - 1
 
-                        ' Every file is read into the same DataSet, so rows accumulate across
-                        ' files. Row xc of "retorno" belongs to file xc only if each file adds
-                        ' exactly one retorno row.
+                        ' Each file is read into a fresh DataSet, so row 0 of "retorno" belongs
+                        ' to the current file.
+                        ds = New DataSet
                         ds.ReadXml(arquivos(xc))
 
                         Dim xNomeArquivo() As String = arquivos(xc).ToString.Split("_")
@@ -94,10 +94,10 @@ Partial Public Class FrmPrincipal
                         ' SQL literal. The RPS number is already numeric from Val.
                         vNumeroLote = pesquisa("NumeroLote", "RPS", "NumeroRps=" & vNumeroRPS & " AND SerieRps='" & vSerieRps.Replace("'", "''") & "' AND CodEmpresa=" & vCODEMPRESA)
 
-                        vNumeroNFSe = retornarCampoXml(ds, "retorno", xc, "numero_nfse")
-                        vDataEmissao = retornarCampoXml(ds, "retorno", xc, "data_nfse") & " " & retornarCampoXml(ds, "retorno", xc, "hora_nfse")
-                        vCodigoVerificacao = retornarCampoXml(ds, "retorno", xc, "cod_verificador_autenticidade")
-                        Dim vUrlNFSe As String = retornarCampoXml(ds, "retorno", xc, "link_nfse")
+                        vNumeroNFSe = retornarCampoXml(ds, "retorno", 0, "numero_nfse")
+                        vDataEmissao = retornarCampoXml(ds, "retorno", 0, "data_nfse") & " " & retornarCampoXml(ds, "retorno", 0, "hora_nfse")
+                        vCodigoVerificacao = retornarCampoXml(ds, "retorno", 0, "cod_verificador_autenticidade")
+                        Dim vUrlNFSe As String = retornarCampoXml(ds, "retorno", 0, "link_nfse")
 
                         ' A VB string comparison treats Nothing as "", so a missing lot or field
                         ' also fails this test. Such files are read but not listed and not
@@ -273,7 +273,7 @@ Partial Public Class FrmPrincipal
                 End With
 
 
-                Dim xmlDoc As New XmlTextReader(txtArquivo.Text.Trim)
+                Using xmlDoc As New XmlTextReader(txtArquivo.Text.Trim)
                 ' With no resolver, DTDs and external entities named in the file are not fetched.
                 xmlDoc.XmlResolver = Nothing
                 xmlDoc.WhitespaceHandling = WhitespaceHandling.None
@@ -336,6 +336,7 @@ Partial Public Class FrmPrincipal
                     End Select
 
                 End While
+                End Using
 
                 Me.Refresh()
 
@@ -403,6 +404,7 @@ Partial Public Class FrmPrincipal
                     lbMensagem.Refresh()
                     Me.Refresh()
                 End If
+                fsArq.Close()
 
             ElseIf vPrestadora = Enumeradores.Prestadora.ISS Then
 
@@ -471,6 +473,7 @@ Partial Public Class FrmPrincipal
                     lbMensagem.Refresh()
                     Me.Refresh()
                 End If
+                fsArq.Close()
 
             ElseIf vPrestadora = Enumeradores.Prestadora.DEISS Then
 
@@ -545,6 +548,7 @@ Partial Public Class FrmPrincipal
                     Me.Refresh()
 
                 End If
+                fsArq.Close()
 
             ElseIf vPrestadora = Enumeradores.Prestadora.WEBISS OrElse vPrestadora = Enumeradores.Prestadora.TINUS_XML OrElse vPrestadora = Enumeradores.Prestadora.SOLUCAO_PUBLICA Then
 
@@ -745,6 +749,7 @@ Partial Public Class FrmPrincipal
                     lbMensagem.Refresh()
                     Me.Refresh()
                 End If
+                fsArq.Close()
 
             ElseIf vPrestadora = Enumeradores.Prestadora.BARUERI Then
 
@@ -810,6 +815,7 @@ Partial Public Class FrmPrincipal
                     lbMensagem.Refresh()
                     Me.Refresh()
                 End If
+                fsArq.Close()
             ElseIf vPrestadora = Enumeradores.Prestadora.SIAT Then
                 With listaDados
 
@@ -830,9 +836,8 @@ Partial Public Class FrmPrincipal
 
                 End With
 
-                ' The comparison is case-sensitive, so ".XML" or ".Xml" files go to the
-                ' fixed-width text branch below.
-                If System.IO.Path.GetExtension(arquivo).Equals(".xml") Then
+                ' The comparison ignores case, so ".XML" or ".Xml" files are read as XML too.
+                If System.IO.Path.GetExtension(arquivo).Equals(".xml", StringComparison.OrdinalIgnoreCase) Then
 
                     Using dttSIAT = New DataSet
 
@@ -903,6 +908,7 @@ Partial Public Class FrmPrincipal
                         End While
                         fsArq.Close()
                     End If
+                    fsArq.Close()
 
                 End If
 
@@ -1047,6 +1053,7 @@ Partial Public Class FrmPrincipal
                     lbMensagem.Refresh()
                     Me.Refresh()
                 End If
+                fsArq.Close()
 
             ElseIf vPrestadora = Enumeradores.Prestadora.ACTCON Then
                 With listaDados
@@ -1697,9 +1704,9 @@ Partial Public Class FrmPrincipal
                 End If
             End If
 
-            ' A folder path fails File.Exists below, so the ATENDE_NET folder input enables the
-            ' buttons here.
-            If vPrestadora = Enumeradores.Prestadora.ATENDE_NET AndAlso Directory.Exists(txtArquivo.Text.Trim) Then
+            ' A folder path fails File.Exists below, so the ATENDE_NET and IPM folder input
+            ' enables the buttons here.
+            If (vPrestadora = Enumeradores.Prestadora.ATENDE_NET OrElse vPrestadora = Enumeradores.Prestadora.IPM) AndAlso Directory.Exists(txtArquivo.Text.Trim) Then
                 btnProcessar.Enabled = True
                 btnCancelar.Enabled = True
                 Me.Refresh()

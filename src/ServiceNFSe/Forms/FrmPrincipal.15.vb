@@ -89,13 +89,14 @@ Partial Public Class FrmPrincipal
 
                     conteudoXml = doc.OuterXml
 
-                    ' The chosen file is overwritten in place with the rewritten XML, because
-                    ' ReadXml below reads it back from disk rather than from the string.
-                    If File.Exists(txtArquivo.Text.Trim) = True Then
-                        File.Delete(txtArquivo.Text.Trim)
+                    ' The rewritten XML goes to a temporary file, because ReadXml below reads it
+                    ' back from disk rather than from the string. The chosen file is left as is.
+                    Dim arquivoTemporario As String = Path.GetTempFileName()
+                    If File.Exists(arquivoTemporario) = True Then
+                        File.Delete(arquivoTemporario)
                     End If
 
-                    Dim objWr As New StreamWriter(txtArquivo.Text.Trim)
+                    Dim objWr As New StreamWriter(arquivoTemporario)
 
                     ' These string replacements rename the inner Endereco, which sits inside an
                     ' element of the same name, to Rua so the DataSet never has to infer a table
@@ -114,7 +115,11 @@ Partial Public Class FrmPrincipal
                     objWr.Flush()
                     objWr.Close()
 
-                    Xml.ReadXml(txtArquivo.Text.Trim)
+                    Try
+                        Xml.ReadXml(arquivoTemporario)
+                    Finally
+                        File.Delete(arquivoTemporario)
+                    End Try
 
 
                     'REALIZAR LEITURA DO XML DE SUBSTITUIÇÃO
@@ -297,12 +302,13 @@ Partial Public Class FrmPrincipal
                     ds.Close()
                 End Using
 
-                ' This compares text, not numbers. The stored value is formatted "0.00" in the
-                ' current culture, and the XML value only has its dot swapped for a comma. For
-                ' example, 1500 stored and "1500.00" in the XML both give "1500,00". "1500.5"
-                ' would give "1500,5" and fail, and so would a culture whose decimal separator is
-                ' a dot.
-                If Not ValorNotaExiste.Equals(ValorNota.Replace(".", ",")) Then
+                ' This compares text. The stored value is formatted "0.00" in the current
+                ' culture, and the XML value, read with a dot as decimal separator, is formatted
+                ' the same way. For example, 1500 stored and "1500", "1500.0" or "1500.00" in the
+                ' XML all give the same text. An XML value that does not parse only has its dot
+                ' swapped for a comma.
+                Dim valorXml As Decimal
+                If Not ValorNotaExiste.Equals(If(Decimal.TryParse(ValorNota, System.Globalization.NumberStyles.AllowDecimalPoint, System.Globalization.CultureInfo.InvariantCulture, valorXml), Format(valorXml, "0.00"), ValorNota.Replace(".", ","))) Then
                     avisoConsulta = String.Format("O valor R${0} da RPS Substituta {1} não confere com o valor R${2} informado no xml!", ValorNotaExiste, NumeroNota, ValorNota.Replace(".", ","))
                 End If
 

@@ -283,6 +283,7 @@ Namespace Forms
                             End Using
 
                         Catch
+                            Throw
                         End Try
                     End If
                 Else

@@ -110,7 +110,7 @@ Partial Public Class FrmPrincipal
                 Case Prestadora.LEXSOM
                     vRetorno = Lexsom.ConsultarNfse(vCODEMPRESA, vDataInicial, vDataFinal, vCPFCNPJPrestador, vVersao)
                 Case Prestadora.PORTO_ALEGRE
-                    vRetorno = PortoAlegre.ConsultarNfse(vCODEMPRESA, vDataFinal, vDataFinal, vCPFCNPJPrestador, vVersao)
+                    vRetorno = PortoAlegre.ConsultarNfse(vCODEMPRESA, vDataInicial, vDataFinal, vCPFCNPJPrestador, vVersao)
                 Case Prestadora.PRONIM_WS
                     vRetorno = PronimWs.ConsultarNfse(vCODEMPRESA, vDataInicial, vDataFinal, vCPFCNPJPrestador, vVersao)
                 Case Prestadora.RESENDE
@@ -134,7 +134,7 @@ Partial Public Class FrmPrincipal
                 Case Prestadora.RIO_BRANCO
                     vRetorno = RioBranco.ConsultarNfse(vCODEMPRESA, vDataInicial, vDataFinal, vSerieNota, vCPFCNPJPrestador, vVersao)
                 Case Prestadora.TIPLAN
-                    vRetorno = Tiplan.ConsultarNfse(vCODEMPRESA, vDataFinal, vDataFinal, vCPFCNPJPrestador, vVersao)
+                    vRetorno = Tiplan.ConsultarNfse(vCODEMPRESA, vDataInicial, vDataFinal, vCPFCNPJPrestador, vVersao)
                 Case Prestadora.WEBISS_WS
                     vRetorno = WebIssWs.ConsultarNfse(vCODEMPRESA, vDataInicial, vDataFinal, vCPFCNPJPrestador, vVersao)
                 Case Prestadora.SEMUT_WS
@@ -234,8 +234,8 @@ Partial Public Class FrmPrincipal
                     ' file matches what was checked above.
                     xmlRetorno.LoadXml(XMLAssinado)
 
-                    ' An error while writing the send file is swallowed, and transmission
-                    ' continues with whatever file is at XMLEnvio.
+                    ' An error while writing the send file is passed on to the outer handler,
+                    ' which cancels the query.
                     Try
                         Dim vEncoding As System.Text.Encoding = Nothing
 
@@ -253,6 +253,7 @@ Partial Public Class FrmPrincipal
                             xmlRetorno.Save(writer)
                         End Using
                     Catch
+                        Throw
                     End Try
                 End If
             Else

@@ -505,12 +505,12 @@ Partial Public Class FrmPrincipal
                         ' The file is written as UTF-8 without a byte-order mark and overwrites
                         ' any existing file. With MunicipiosAjustadosBucket set, the send path
                         ' equals arquivoRetorno, so the built file itself is replaced. A write
-                        ' error is swallowed here and sending still goes ahead with whatever is at
-                        ' caminhoArquivoEnviar.
+                        ' error is passed on to the outer handler, and nothing is sent.
                         Using writer As IO.TextWriter = New IO.StreamWriter(caminhoArquivoEnviar, False, New UTF8Encoding(False))
                             xmldoc.Save(writer)
                         End Using
                     Catch
+                        Throw
                     End Try
                 End If
 

@@ -163,7 +163,7 @@ Partial Public Class FrmPrincipal
                         ' form a pattern. Shell is called with Wait = False and returns at once.
                         ' The one-second sleep gives the move time to run but does not guarantee
                         ' it has finished. Errors in this step are ignored.
-                        Shell("CMD.EXE /C MOVE " & PATH_EnviosLoteRps & "*.* " & PATH_Copias, AppWinStyle.Hide, False, -1)
+                        Shell("CMD.EXE /C MOVE """ & PATH_EnviosLoteRps & "*.*"" """ & PATH_Copias & """", AppWinStyle.Hide, False, -1)
                         Threading.Thread.Sleep(1000)
                     Catch ex As Exception
 
@@ -287,9 +287,9 @@ Partial Public Class FrmPrincipal
                         If Not rdbPorLoteRPS.Checked Then
                             If vRPSi <> "" Then
                                 vNumNotaI = vRPSi
+                            Else
+                                vNumNotaI = listaDados.Items(i * CInt(vMAXQtdRPSLote)).SubItems(2).Text
                             End If
-
-                            vNumNotaI = listaDados.Items(i * CInt(vMAXQtdRPSLote)).SubItems(2).Text
 
                             If vRPSf <> "" Then
                                 vNumNotaF = vRPSf
@@ -402,13 +402,13 @@ Partial Public Class FrmPrincipal
                         vXmlDoc.LoadXml(vXMLInicial)
 
                         ' The document is written as UTF-8 without a byte-order mark. A failed
-                        ' write is not reported here; the send below uses whatever file is then at
-                        ' vCaminhoXMLenvio.
+                        ' write is passed on to the outer handler, and nothing is sent.
                         Try
                             Using writer As TextWriter = New StreamWriter(vCaminhoXMLenvio, False, New UTF8Encoding(False))
                                 vXmlDoc.Save(writer)
                             End Using
                         Catch
+                            Throw
                         End Try
 
                         txtValidacao.Visible = False
@@ -527,9 +527,9 @@ Partial Public Class FrmPrincipal
                         If Not rdbPorLoteRPS.Checked Then
                             If Not String.IsNullOrWhiteSpace(vRPSi) Then
                                 vNumNotaI = vRPSi
+                            Else
+                                vNumNotaI = listaDados.Items(i * CInt(vMAXQtdRPSLote)).SubItems(2).Text
                             End If
-
-                            vNumNotaI = listaDados.Items(i * CInt(vMAXQtdRPSLote)).SubItems(2).Text
 
                             If Not String.IsNullOrWhiteSpace(vRPSf) Then
                                 vNumNotaF = vRPSf
@@ -1024,13 +1024,13 @@ Partial Public Class FrmPrincipal
                                     ' UTF-8 encoding without a byte-order mark. Because
                                     ' PreserveWhitespace is left False, it writes the document
                                     ' indented, so the file on disk differs in layout from
-                                    ' vXMLInicial. A failed write is not reported here; the schema
-                                    ' check and the send use whatever file is then at
-                                    ' CaminhoXMLenvio.
+                                    ' vXMLInicial. A failed write is passed on to the outer
+                                    ' handler, and nothing is sent.
                                     Using writer As TextWriter = New StreamWriter(CaminhoXMLenvio, False, New UTF8Encoding(False))
                                         vXmlDoc.Save(writer)
                                     End Using
                                 Catch
+                                    Throw
                                 End Try
 
                         End Select
@@ -1779,7 +1779,7 @@ ProximoLote_1:
                                 ' vQtdeConsultas = 0 no retry is made and the loop over batches
                                 ' stops.
                                 If Not dadosConfigurador.PrestadoraEnviaLoteContinuamente Then
-                                    If possuiColunaSituacao OrElse possuiColunaMensagem Then
+                                    If possuiColunaSituacao Then
                                         If gridResposta.Item("Situacao", 0).Value.ToString = "Não Processado" AndAlso vQtdeConsultas > 0 Then
                                             For tentativa As Integer = 0 To vQtdeConsultas - 1
                                                 lbMensagem.Text = "Aguarde, consultando a situação do lote Não Processado... (Tentativa: " & tentativa + 1 & ")"
@@ -1984,9 +1984,9 @@ Fallback_0:
                         If Not rdbPorLoteRPS.Checked Then
                             If vRPSi <> "" Then
                                 vNumNotaI = vRPSi
+                            Else
+                                vNumNotaI = listaDados.Items(i * CInt(vMAXQtdRPSLote)).SubItems(2).Text
                             End If
-
-                            vNumNotaI = listaDados.Items(i * CInt(vMAXQtdRPSLote)).SubItems(2).Text
 
                             If vRPSf <> "" Then
                                 vNumNotaF = vRPSf
@@ -2116,6 +2116,7 @@ Fallback_0:
                                         vXmlDoc.Save(writer)
                                     End Using
                                 Catch
+                                    Throw
                                 End Try
 
                         End Select
@@ -2463,6 +2464,7 @@ Fallback_0:
                                                 vXmlDoc.Save(writer)
                                             End Using
                                         Catch
+                                            Throw
                                         End Try
                                     End If
                                 End If
@@ -2606,6 +2608,7 @@ Fallback_0:
                                 vXmlDoc.Save(writer)
                             End Using
                         Catch
+                            Throw
                         End Try
 
                         If Not VerificarSchemas(vCaminhoXMLenvio, vCaminhoSchema, btnGerarLote) Then

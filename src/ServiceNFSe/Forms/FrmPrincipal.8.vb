@@ -102,7 +102,7 @@ Partial Public Class FrmPrincipal
                     ' The reader is closed before any other command runs on strConn1. A
                     ' SqlConnection allows one open reader unless multiple active result sets are
                     ' enabled.
-                    dataReader.Close()
+                    If dataReader IsNot Nothing Then dataReader.Close()
                 End Try
             End Using
 
@@ -272,6 +272,7 @@ Partial Public Class FrmPrincipal
                         xmldoc.Save(writer)
                     End Using
                 Catch
+                    Throw
                 End Try
                 txtValidacao.Refresh()
                 txtValidacao.Visible = False

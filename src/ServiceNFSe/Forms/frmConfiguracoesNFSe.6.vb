@@ -581,11 +581,11 @@ Partial Public Class FrmConfiguracoesNFSe
                     ' across companies.
                     strUltLote = txtNumeroLote.Text
 
-                    If MsgBox("Deseja verificar o maior número do lote entre as empresas com mesmo CNPJ?", 32 & vbYesNo, "Atenção") = vbYes Then
+                    If MsgBox("Deseja verificar o maior número do lote entre as empresas com mesmo CNPJ?", MsgBoxStyle.Question Or vbYesNo, "Atenção") = vbYes Then
                         ' The hyphens become commas for the IN list, so "3-7-12" gives IN
-                        ' (3,7,12). This relies on Empresas holding at least one code. With no
-                        ' batch sent yet, NZ yields 0.
-                        strUltLote = NZ(pesquisa("MAX(NumeroLote)", "EnviosLoteRps", "CodEmpresa IN (" & Empresas.Replace("-", ",") & ")"), 0)
+                        ' (3,7,12). When Empresas is empty, only this company's code is used. With
+                        ' no batch sent yet, NZ yields 0.
+                        strUltLote = NZ(pesquisa("MAX(NumeroLote)", "EnviosLoteRps", "CodEmpresa IN (" & If(String.IsNullOrEmpty(Empresas), CStr(Empresa), Empresas.Replace("-", ",")) & ")"), 0)
 
                         ' The larger of the typed and the stored number is kept, compared as
                         ' integers. Typed 150 against a stored maximum of 120 keeps 150. Typed 100

@@ -144,8 +144,8 @@ Partial Public Class FrmVincularNFSeRPS
         Dim Identificacao = If(Not ds.Tables.Contains("IdentificacaoPrestador"), "Prestador", "IdentificacaoPrestador")
         ' CpfCnpj rows follow the order of the identification tables. If the provider table comes
         ' first, the provider is row 0 and the taker is row 1. If IdentificacaoTomador is missing,
-        ' IndexOf gives -1, so the provider becomes row 1 and the taker row 0.
-        Dim indicePrestador = If(ds.Tables.IndexOf(Identificacao) < ds.Tables.IndexOf("IdentificacaoTomador"), 0, 1)
+        ' the provider is row 0.
+        Dim indicePrestador = If(ds.Tables.IndexOf("IdentificacaoTomador") < 0 OrElse ds.Tables.IndexOf(Identificacao) < ds.Tables.IndexOf("IdentificacaoTomador"), 0, 1)
         Dim indiceTomador = If(indicePrestador = 1, 0, 1)
 
         Dim cpfCnpj As String = String.Empty

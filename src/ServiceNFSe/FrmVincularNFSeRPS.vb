@@ -88,6 +88,9 @@ Partial Public Class FrmVincularNFSeRPS
                 Funcoes.vPrestadora = RetornarPrestadora(Funcoes.vCODEMPRESA)
 
                 If PrestadoraHabilitada() = True Then
+                    dadosEmpresa = Models.Empresa.ListarDadosEmpresa(vCODEMPRESA)
+                    dadosConfigurador = Models.ConfiguracaoEmpresa.ListarDadosConfiguracao(vCODEMPRESA)
+
                     ' A null or blank SerieRPS in ParametrosNFSe falls back to the configurator's
                     ' series. The result is upper-cased so it matches the upper-cased series used
                     ' in the queries.
@@ -95,9 +98,6 @@ Partial Public Class FrmVincularNFSeRPS
                     If String.IsNullOrWhiteSpace(vSERIE) Then
                         vSERIE = dadosConfigurador.SerieRps
                     End If
-
-                    dadosEmpresa = Models.Empresa.ListarDadosEmpresa(vCODEMPRESA)
-                    dadosConfigurador = Models.ConfiguracaoEmpresa.ListarDadosConfiguracao(vCODEMPRESA)
 
                     lblPrestadoraAmbiente.Text = $"{Funcoes.vPrestadora} | Unidade {Funcoes.dadosEmpresa.Unidade} | CNPJ {Funcoes.dadosEmpresa.CNPJ} | IM {Funcoes.dadosEmpresa.IM} | {Funcoes.dadosEmpresa.Cidade}-{Funcoes.dadosEmpresa.Estado.ToUpper()}"
 

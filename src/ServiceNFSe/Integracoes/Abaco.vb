@@ -231,7 +231,8 @@ Public Class Abaco
 
                     ' ADD Vencimento NA DISCRIMINAÇÃO
                     If (dadosConfigurador.ExibeVencimentoNota) Then
-                        If Not String.IsNullOrWhiteSpace(RPS.DataVencimento) Then
+                        If Not String.IsNullOrWhiteSpace(RPS.DataVencimento) AndAlso
+                            Not If(RPS.DiscriminacaoServico, String.Empty).EndsWith("Vencimento: " & RPS.DataVencimento) Then
                             If (dadosConfigurador.SeparaServicos) Then
                                 ' With SeparaServicos the text already ends in "#BR#", so no extra
                                 ' marker is added before the due date.
@@ -249,10 +250,10 @@ Public Class Abaco
                     If (RPS.usaTransparenciaImpostos = "1") Then
                         If (RPS.tipoIndiceUtilizado = "0") Then
                             Dim pdecimal As String = CStr(pesquisa("Descreve", "dadosEntidades", "CodEntidade='227' AND Codigo='" & Val(vCODEMPRESA) & "'"))
-                            ' The stored percentage is turned into comma form before CDec, which
-                            ' parses with the current culture. Under a comma-decimal culture,
-                            ' "16.5" becomes 16.5 and is shown as "16,50".
-                            pdecimal = Format(CDec(pdecimal.Replace(".", ",")), "0.00")
+                            ' The stored percentage is turned into dot form and parsed with the
+                            ' invariant culture. Under a comma-decimal culture, "16.5" becomes
+                            ' 16.5 and is shown as "16,50".
+                            pdecimal = Format(Decimal.Parse(pdecimal.Replace(",", "."), NumberStyles.Number, CultureInfo.InvariantCulture), "0.00")
                             ' The 2000-character cut is applied after the tax sentence is
                             ' appended, so a long description can lose part or all of that
                             ' sentence.
@@ -481,7 +482,7 @@ Public Class Abaco
     End Function
 
     Public Shared Function ConsultarLoteRps(codEmpresa As Integer, numeroLote As String, protocolo As String) As String
-        Dim pathArquivo As String = RetornaPathPorServico(Enumeradores.Servicos.ConsultarLoteRps, False, numeroLote, 0, 0, vSERIE, vCODEMPRESA)
+        Dim pathArquivo As String = RetornaPathPorServico(Enumeradores.Servicos.ConsultarLoteRps, False, numeroLote, 0, 0, vSERIE, codEmpresa)
         Dim xmlWt As XmlTextWriter = Nothing
         Try
             xmlWt = New XmlTextWriter(pathArquivo, Encoding.UTF8)
@@ -717,6 +718,7 @@ Public Class Abaco
             ' The signed XML travels as escaped text inside Nfsedadosmsg, not as child elements.
             ' Because the declaration is removed after escaping, it must be matched in its escaped
             ' form, and only the exact lowercase utf-8 double-quoted declaration is removed.
+            strXml = strXml.Replace("&", "&amp;")
             strXml = strXml.Replace("<", "&lt;")
             strXml = strXml.Replace(">", "&gt;")
             strXml = strXml.Replace("&lt;?xml version=""1.0"" encoding=""utf-8""?&gt;", "")

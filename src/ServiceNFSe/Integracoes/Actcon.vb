@@ -103,34 +103,35 @@ Public Class Actcon
                         End If
                     End If
 
+                    Dim discriminacao As String = notaDados.DiscriminacaoServico
                     If dadosConfigurador.ExibeVencimentoNota And notaDados.DataVencimento <> String.Empty Then
                         If dadosConfigurador.SeparaServicos Then
                             ' No separator is added here because the item loops above end the text
                             ' with "#BR#".
-                            notaDados.DiscriminacaoServico = notaDados.DiscriminacaoServico & "Vencimento: " & notaDados.DataVencimento
+                            discriminacao = discriminacao & "Vencimento: " & notaDados.DataVencimento
                         Else
-                            notaDados.DiscriminacaoServico = notaDados.DiscriminacaoServico & "#BR#Vencimento: " & notaDados.DataVencimento
+                            discriminacao = discriminacao & "#BR#Vencimento: " & notaDados.DataVencimento
                         End If
                     End If
 
                     ' Removes one trailing "#BR#" (4 characters) so the text does not end with an
                     ' empty line break.
-                    If notaDados.DiscriminacaoServico.EndsWith("#BR#") Then
-                        notaDados.DiscriminacaoServico = Mid(notaDados.DiscriminacaoServico, 1, notaDados.DiscriminacaoServico.Length - 4)
+                    If discriminacao.EndsWith("#BR#") Then
+                        discriminacao = Mid(discriminacao, 1, discriminacao.Length - 4)
                     Else
-                        notaDados.DiscriminacaoServico = notaDados.DiscriminacaoServico
+                        discriminacao = discriminacao
                     End If
 
                     If notaDados.usaTransparenciaImpostos = "1" Then
                         If notaDados.tipoIndiceUtilizado = "0" Then
                             ' The 2000-character cap applies after the tax text is appended, so a
                             ' long description can cut off that suffix.
-                            .WriteElementString("Discriminacao", Left(removerCaracteresEspeciais(notaDados.DiscriminacaoServico) & " Valor aproximado dos tributos: R$ " & notaDados.percentualPadrao.ToString, 2000))
+                            .WriteElementString("Discriminacao", Left(removerCaracteresEspeciais(discriminacao) & " Valor aproximado dos tributos: R$ " & notaDados.percentualPadrao.ToString, 2000))
                         Else
-                            .WriteElementString("Discriminacao", Left(removerCaracteresEspeciais(notaDados.DiscriminacaoServico) & " Valor aproximado dos tributos: R$ " & notaDados.percentualServico.ToString & " Fonte IBPT", 2000))
+                            .WriteElementString("Discriminacao", Left(removerCaracteresEspeciais(discriminacao) & " Valor aproximado dos tributos: R$ " & notaDados.percentualServico.ToString & " Fonte IBPT", 2000))
                         End If
                     Else
-                        .WriteElementString("Discriminacao", Left(removerCaracteresEspeciais(notaDados.DiscriminacaoServico), 2000))
+                        .WriteElementString("Discriminacao", Left(removerCaracteresEspeciais(discriminacao), 2000))
                     End If
 
                     ' Falls back to the invoice's IBGE code when the service-location code is

@@ -79,11 +79,11 @@ Namespace Integracoes
                         ' The rate goes out with four decimals, so 5 becomes "5.0000".
                         .WriteElementString("Aliquota", nota.AliquotaISS.ToString("F4", Globalization.CultureInfo.InvariantCulture))
                         ' The net value uses ValorLiquido only when ISS is withheld; otherwise it
-                        ' equals ValorServicos, even if other taxes were withheld.
+                        ' is ValorServicos less the federal taxes that were withheld.
                         If nota.DeduzISS Then
                             .WriteElementString("ValorLiquidoNfse", nota.ValorLiquido.ToString("F2", Globalization.CultureInfo.InvariantCulture))
                         Else
-                            .WriteElementString("ValorLiquidoNfse", nota.ValorServicos.ToString("F2", Globalization.CultureInfo.InvariantCulture))
+                            .WriteElementString("ValorLiquidoNfse", (nota.ValorServicos - If(nota.DeduzPIS, nota.ValorPIS, 0) - If(nota.DeduzCOFINS, nota.ValorCOFINS, 0) - If(nota.DeduzINSS, nota.ValorINSS, 0) - If(nota.DeduzIR, nota.ValorIR, 0) - If(nota.DeduzCSLL, nota.ValorCSLL, 0)).ToString("F2", Globalization.CultureInfo.InvariantCulture))
                         End If
                         .WriteElementString("DescontoIncondicionado", "0.00")
                         .WriteElementString("DescontoCondicionado", "0.00")
@@ -130,7 +130,7 @@ Namespace Integracoes
 
                         ' After the item loops the text already ends in "#BR#", so no separator is
                         ' added here. Without SeparaServicos, one is added first.
-                        If dadosConfigurador.ExibeVencimentoNota And nota.DataVencimento <> String.Empty Then
+                        If dadosConfigurador.ExibeVencimentoNota And nota.DataVencimento <> String.Empty AndAlso Not nota.DiscriminacaoServico.EndsWith("Vencimento: " & nota.DataVencimento) Then
                             If dadosConfigurador.SeparaServicos Then
                                 nota.DiscriminacaoServico += "Vencimento: " & nota.DataVencimento
                             Else

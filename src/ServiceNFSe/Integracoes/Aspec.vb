@@ -36,15 +36,15 @@ Public Class Aspec
             Dim json As String = $"[{{
                          ""cnpjPessoaPrestador"": ""{dadosEmpresa.CNPJ}"",
                          {SelecionaPFouPJ(listaNotas)}
-                         ""bairroEnderecoTomador"":""{dadosNota.ClienteBairro}"",
-                         ""logradouroEnderecoTomador"":""{dadosNota.ClienteEndereco}"",
+                         ""bairroEnderecoTomador"":""{EscaparJson(dadosNota.ClienteBairro)}"",
+                         ""logradouroEnderecoTomador"":""{EscaparJson(dadosNota.ClienteEndereco)}"",
                          ""numeroEnderecoTomador"":""{dadosNota.ClienteEnderecoNumero}"",
-                         ""complementoEnderecoTomador"":""{dadosNota.ClienteComplementoEndereco}"",
+                         ""complementoEnderecoTomador"":""{EscaparJson(dadosNota.ClienteComplementoEndereco)}"",
                          ""inscricaoEstadualTomador"":""{dadosNota.ClienteInscricaoEstadual}"",
                          ""inscricaoMunicipalTomador"":""{If(Not String.IsNullOrEmpty(dadosNota.ClienteInscricaoMunicipal), dadosNota.ClienteInscricaoMunicipal, "")}"",
                          ""dddFixoTomador"":""{Left(dadosNota.ClienteTelefone, 2)}"",
                          ""telefoneFixoTomador"":""{dadosNota.ClienteTelefone}"",
-                         ""emailTomador"":""{dadosNota.ClienteEmailNotaDigital}"",
+                         ""emailTomador"":""{EscaparJson(dadosNota.ClienteEmailNotaDigital)}"",
                          ""paisLocalPrestacaoServico"":
                                             {{
                                              ""codigoBacen"": 1058
@@ -61,7 +61,7 @@ Public Class Aspec
 
                          ""aliquota"": {Format((CDec(dadosNota.AliquotaISS.ToString("F4", CultureInfo.InvariantCulture)) / 100), "0.00").Replace(",", ".")},
                          ""issRetidoPeloTomador"": ""{If(dadosNota.DeduzISS = True, "SIM", "NAO")}"",
-                         ""discriminacaoServico"": ""{dadosNota.DiscriminacaoServico}"",
+                         ""discriminacaoServico"": ""{EscaparJson(dadosNota.DiscriminacaoServico)}"",
                          ""valorTotal"":{dadosNota.ValorLiquido.ToString("F2", CultureInfo.InvariantCulture)},
                          ""valorDeducoes"": {"0.00"},
                          ""descontoCondicionado"": {"0.00"},
@@ -123,7 +123,9 @@ Public Class Aspec
                                    Dim pathTempGerarNFSe As String = String.Format("{0}\TempBauhaus{1}_{2}.xml", Application.StartupPath, x.NumeroRps, x.SerieRps)
 
                                    'monta arquivo temporário com uma nota específica
-                                   MontarXml(New List(Of ServiceNFSe.Models.NotaDados) From {x}, pathTempGerarNFSe)
+                                   If Not MontarXml(New List(Of ServiceNFSe.Models.NotaDados) From {x}, pathTempGerarNFSe) Then
+                                       Throw New IOException(pathTempGerarNFSe)
+                                   End If
 
                                    ' Must run before the temporary file is deleted, because it
                                    ' reads that path.
@@ -181,7 +183,9 @@ Public Class Aspec
             ' is shown.
             vResult = client.Execute(request).Content.Trim
 
-            JsonParaXml(vResult, pathArquivoResposta)
+            If TypeOf JsonParaXml(vResult, pathArquivoResposta) Is String Then
+                Return False
+            End If
 
             Return True
         Catch ex As Exception
@@ -363,12 +367,17 @@ Public Class Aspec
             ' Each fragment ends with a comma because MontarXml inserts it in the middle of the
             ' object.
             Return $"""cpfPessoaTomador"": ""{dadosNota.CnpjCpf.Replace("Cpf", "")}"",
-                         ""nomePessoaTomador"": ""{dadosNota.ClienteRazao}"","
+                         ""nomePessoaTomador"": ""{EscaparJson(dadosNota.ClienteRazao)}"","
         Else
             Return $"""cnpjPessoaTomador"": ""{dadosNota.CnpjCpf.Replace("Cnpj", "")}"",
-                         ""razaoSocialPessoaTomador"": ""{dadosNota.ClienteRazao}"",
-                         ""nomeFantasiaTomador"": ""{dadosNota.ClienteFantasia}"","
+                         ""razaoSocialPessoaTomador"": ""{EscaparJson(dadosNota.ClienteRazao)}"",
+                         ""nomeFantasiaTomador"": ""{EscaparJson(dadosNota.ClienteFantasia)}"","
         End If
+    End Function
+
+    Private Shared Function EscaparJson(valor As String) As String
+        Dim texto As String = JsonConvert.ToString(If(valor, String.Empty))
+        Return texto.Substring(1, texto.Length - 2)
     End Function
 
 End Class

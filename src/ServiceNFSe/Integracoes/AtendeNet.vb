@@ -353,16 +353,16 @@ FINALIZAR:
         Dim isOrgaoPublico = nota.ClienteAtividade.Equals("orgao publico")
 
         If Not dadosConfigurador.UtilizaRegimePadraoAtendenet Then
-            If Not nota.DeduzISS And Not isOrgaoPublico Then
+            If nota.ClienteNaturezaOperacao = "3" Then 'Microempresa Individual / OPTANTE_MICROEMPRESA_INDIVIDUAL
+                situacaoTributaria = "6"
+            ElseIf nota.ClienteNaturezaOperacao = "4" Then 'Optante pelo Simples Nacional / OPTANTE_SIMPLES_NACIONAL
+                situacaoTributaria = "7"
+            ElseIf Not nota.DeduzISS And Not isOrgaoPublico Then
                 situacaoTributaria = "0"
             ElseIf isOrgaoPublico Then
                 situacaoTributaria = "1"
             ElseIf (nota.DeduzISS) And Not isOrgaoPublico Then
                 situacaoTributaria = "2"
-            ElseIf nota.ClienteNaturezaOperacao = "3" Then 'Microempresa Individual / OPTANTE_MICROEMPRESA_INDIVIDUAL
-                situacaoTributaria = "6"
-            ElseIf nota.ClienteNaturezaOperacao = "4" Then 'Optante pelo Simples Nacional / OPTANTE_SIMPLES_NACIONAL
-                situacaoTributaria = "7"
             End If
         End If
 

@@ -164,6 +164,7 @@ Namespace Integracoes
                 File.Close()
 
             Catch ex As Exception
+                File.Close()
                 finalizarSqlTransaction()
                 path = String.Empty
                 MsgBox(ex.Message + vbNewLine + "Método: gerarArquivo.", MsgBoxStyle.Critical, "Informação")

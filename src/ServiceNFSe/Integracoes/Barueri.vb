@@ -49,7 +49,7 @@ Public Class Barueri
                 str &= "".PadRight(5, " ")
                 str &= nota.NumeroRps.PadLeft(10, "0")
                 str &= DateTime.Now.ToString("yyyyMMdd")
-                str &= DateTime.Now.ToString("T").Replace(":", "")
+                str &= DateTime.Now.ToString("HHmmss")
                 str &= "E"
 
                 str &= "  "
@@ -90,10 +90,12 @@ Public Class Barueri
                 Else
                     str &= "2" 'Tipo endereco
                     str &= Left(nota.Endereco.PadRight(75, " "), 75)  'Endereco
-                    ' When the number is configured as not sent, this 9-character field is left
-                    ' out and the fields after it move 9 positions left.
+                    ' When the number is configured as not sent, this 9-character field is sent
+                    ' blank.
                     If Util.Funcoes.dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then
                         str &= Left(nota.EnderecoNumero.PadRight(9, " "), 9) 'Nro
+                    Else
+                        str &= "".PadRight(9, " ") 'Nro
                     End If
                     str &= Left(nota.ComplementoEndereco.PadRight(30, " "), 30) 'Complemento endereco
                     str &= Left(nota.Bairro.PadRight(40, " "), 40) 'Bairro
@@ -121,6 +123,8 @@ Public Class Barueri
                 str &= Left(nota.Endereco.PadRight(75, " "), 75)
                 If Util.Funcoes.dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then
                     str &= Left(nota.EnderecoNumero.PadRight(9, " "), 9)
+                Else
+                    str &= "".PadRight(9, " ")
                 End If
                 str &= Left(nota.ComplementoEndereco.PadRight(30, " "), 30)
                 str &= Left(nota.Bairro.PadRight(40, " "), 40)
@@ -195,7 +199,7 @@ Public Class Barueri
                     str &= vbNewLine
 
                     qtdRegistros += 1
-                    vlrTotalDeducoes += Convert.ToDouble(nota.ValorIR.ToString("F2", System.Globalization.CultureInfo.InvariantCulture))
+                    vlrTotalDeducoes += Convert.ToDouble(nota.ValorIR.ToString("F2", System.Globalization.CultureInfo.InvariantCulture), System.Globalization.CultureInfo.InvariantCulture)
                 End If
 
                 If nota.DeduzPIS Then
@@ -205,7 +209,7 @@ Public Class Barueri
                     str &= vbNewLine
 
                     qtdRegistros += 1
-                    vlrTotalDeducoes += Convert.ToDouble(nota.ValorPIS.ToString("F2", System.Globalization.CultureInfo.InvariantCulture))
+                    vlrTotalDeducoes += Convert.ToDouble(nota.ValorPIS.ToString("F2", System.Globalization.CultureInfo.InvariantCulture), System.Globalization.CultureInfo.InvariantCulture)
                 End If
 
                 If nota.DeduzCOFINS Then
@@ -215,7 +219,7 @@ Public Class Barueri
                     str &= vbNewLine
 
                     qtdRegistros += 1
-                    vlrTotalDeducoes += Convert.ToDouble(nota.ValorCOFINS.ToString("F2", System.Globalization.CultureInfo.InvariantCulture))
+                    vlrTotalDeducoes += Convert.ToDouble(nota.ValorCOFINS.ToString("F2", System.Globalization.CultureInfo.InvariantCulture), System.Globalization.CultureInfo.InvariantCulture)
                 End If
 
                 If nota.DeduzCSLL Then
@@ -225,10 +229,10 @@ Public Class Barueri
                     str &= vbNewLine
 
                     qtdRegistros += 1
-                    vlrTotalDeducoes += Convert.ToDouble(nota.ValorCSLL.ToString("F2", System.Globalization.CultureInfo.InvariantCulture))
+                    vlrTotalDeducoes += Convert.ToDouble(nota.ValorCSLL.ToString("F2", System.Globalization.CultureInfo.InvariantCulture), System.Globalization.CultureInfo.InvariantCulture)
                 End If
 
-                vlrTotalServicos += Convert.ToDouble(nota.ValorServicos.ToString("F2", System.Globalization.CultureInfo.InvariantCulture))
+                vlrTotalServicos += Convert.ToDouble(nota.ValorServicos.ToString("F2", System.Globalization.CultureInfo.InvariantCulture), System.Globalization.CultureInfo.InvariantCulture)
 
             Next
 
@@ -236,8 +240,8 @@ Public Class Barueri
             qtdRegistros += 1
             str &= "9"
             str &= qtdRegistros.ToString.PadLeft(7, "0")
-            str &= vlrTotalServicos.ToString.Replace(".", "").PadLeft(15, "0")
-            str &= vlrTotalDeducoes.ToString.Replace(".", "").PadLeft(15, "0")
+            str &= vlrTotalServicos.ToString("F2", System.Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0")
+            str &= vlrTotalDeducoes.ToString("F2", System.Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0")
             str &= vbNewLine
 
             ' Truncates the file to the new content so a longer file left at the same path keeps
@@ -254,6 +258,9 @@ Public Class Barueri
             Util.Funcoes.finalizarSqlTransaction()
             path = String.Empty
             MsgBox(ex.Message & vbNewLine & "Método: gerarArquivo.", MsgBoxStyle.Critical, "Informação")
+        Finally
+            sw.Dispose()
+            fs.Dispose()
         End Try
 
         Return path

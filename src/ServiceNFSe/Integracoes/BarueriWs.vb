@@ -17,7 +17,6 @@ Namespace Integracoes
 Public Class BarueriWs
 
     Private Shared Function MontarXml(lista As List(Of Models.NotaDados), path As String) As Boolean
-        Dim xmlTextWriter As New XmlTextWriter(path, New UTF8Encoding(False))
 
         Dim txt As New System.Text.StringBuilder()
         Dim sequence = 1
@@ -132,6 +131,8 @@ Public Class BarueriWs
         'TRAILLER DO TXT
         txt.AppendLine(String.Format("9{0}{1}{2}", sequence.ToString.PadLeft(7, "0"c), sumServicos.ToString("F2", Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0"c), sumRetencoes.ToString("F2", Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0"c)))
 
+        Dim xmlTextWriter As New XmlTextWriter(path, New UTF8Encoding(False))
+
         Try
             ' The whole fixed-width text, line breaks included, is sent as UTF-8 Base64 inside the
             ' XML.
@@ -155,6 +156,7 @@ Public Class BarueriWs
             xmlTextWriter.Close()
             Return True
         Catch ex As Exception
+            xmlTextWriter.Close()
             Return False
         End Try
 
@@ -307,7 +309,7 @@ Public Class BarueriWs
                 ' Only the download response is decoded: the Base64 file is replaced by its UTF-8
                 ' text before saving, so ProcessarRespostas can slice it by fixed position.
                 If {Servicos.ConsultarLoteRps}.Contains(servico) Then
-                    Dim base64Interno = xml.SelectSingleNode("//ArquivoRPSBase64")
+                    Dim base64Interno = xml.SelectSingleNode("//*[local-name()='ArquivoRPSBase64']")
                     If base64Interno IsNot Nothing AndAlso Not String.IsNullOrEmpty(base64Interno.InnerText) Then
                         Dim bytes() As Byte = Convert.FromBase64String(base64Interno.InnerText)
                         Dim conteudoDecodificado As String = Encoding.UTF8.GetString(bytes)

@@ -110,7 +110,7 @@ Public Class BhIssDigital
                     ' When items were added, the text already ends in a line break, so the due
                     ' date gets no leading break.
                     If Util.Funcoes.dadosConfigurador.ExibeVencimentoNota And nota.DataVencimento <> String.Empty Then
-                        If Util.Funcoes.dadosConfigurador.SeparaServicos = True Then
+                        If Util.Funcoes.dadosConfigurador.SeparaServicos = True AndAlso nota.Operacao.Contains("OS") Then
                             nota.DiscriminacaoServico &= "VENCIMENTO: " & nota.DataVencimento
                         Else
                             nota.DiscriminacaoServico &= vbNewLine & "VENCIMENTO: " & nota.DataVencimento
@@ -231,6 +231,8 @@ Public Class BhIssDigital
 
         Try
 
+            Dim descricoesOriginais As List(Of String) = listaNotas.ConvertAll(Function(n) n.DiscriminacaoServico)
+
             If Not MontarXml(listaNotas, fullPath) Then
                 Return String.Empty
             End If
@@ -239,6 +241,7 @@ Public Class BhIssDigital
             ' example TempBhIssDigital123_A.xml. The file is stored for the lot and then deleted.
             listaNotas.ForEach(Sub(x)
                                    Dim arquivoTemp As String = String.Format("{0}\TempBhIssDigital{1}_{2}.xml", Application.StartupPath, x.NumeroRps, x.SerieRps)
+                                   x.DiscriminacaoServico = descricoesOriginais(listaNotas.IndexOf(x))
                                    MontarXml(New List(Of Models.NotaDados) From {x}, arquivoTemp)
                                    Util.Funcoes.GravarXmlRps(arquivoTemp, Util.Funcoes.dadosEmpresa.CodEmpresa, Util.Funcoes.vNUMEROLOTE, x.NumeroRps, x.SerieRps)
                                    File.Delete(arquivoTemp)

@@ -168,9 +168,8 @@ Public Class CamposDoJordao
                     If nota.usaTransparenciaImpostos = "1" Then
                         If nota.tipoIndiceUtilizado = "0" Then
                             Dim percentual As String = pesquisa("Descreve", "dadosEntidades", "CodEntidade='227' AND Codigo='" & Val(vCODEMPRESA) & "'")
-                            ' The dot is swapped for a comma before CDec, which relies on a
-                            ' comma-decimal culture.
-                            percentual = Format(CDec(percentual.Replace(".", ",")), "0.00")
+                            ' The percentage is read in dot form with the invariant culture.
+                            percentual = Format(Decimal.Parse(percentual.Replace(",", "."), System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture), "0.00")
                             observacao = "Valor aproximado dos tributos R$ " & nota.percentualPadrao.ToString & " (" & percentual & "%) - Lei N. 12.741/2012"
                         Else
                             If nota.textoIbpt <> String.Empty Then
@@ -186,10 +185,10 @@ Public Class CamposDoJordao
                     ' obsISS is always filled. Retained ISS adds the net note value, and amounts
                     ' use Brazilian formatting.
                     If nota.DeduzISS Then
-                        obsISS = "ISS Retido R$ " & nota.ValorISS.ToString("F2", CultureInfoBr) & " conforme alíquota do simples nacional " & Format(CType(nota.AliquotaISS.ToString("F4", System.Globalization.CultureInfo.InvariantCulture), Decimal) * 100, "0.00").Replace(".", ",") _
+                        obsISS = "ISS Retido R$ " & nota.ValorISS.ToString("F2", CultureInfoBr) & " conforme alíquota do simples nacional " & Format(Decimal.Parse(nota.AliquotaISS.ToString("F4", System.Globalization.CultureInfo.InvariantCulture), System.Globalization.CultureInfo.InvariantCulture) * 100, "0.00").Replace(".", ",") _
                                   & "%. Valor líquido da nota: R$ " & nota.ValorLiquido.ToString("F2", CultureInfoBr)
                     ElseIf Not nota.DeduzISS Then
-                        obsISS = "ISS R$ " & nota.ValorISS.ToString("F2", CultureInfoBr) & " conforme alíquota do simples nacional " & Format(CType(nota.AliquotaISS.ToString("F4", System.Globalization.CultureInfo.InvariantCulture), Decimal) * 100, "0.00").Replace(".", ",") _
+                        obsISS = "ISS R$ " & nota.ValorISS.ToString("F2", CultureInfoBr) & " conforme alíquota do simples nacional " & Format(Decimal.Parse(nota.AliquotaISS.ToString("F4", System.Globalization.CultureInfo.InvariantCulture), System.Globalization.CultureInfo.InvariantCulture) * 100, "0.00").Replace(".", ",") _
                                   & "%."
                     End If
 
@@ -247,9 +246,13 @@ Public Class CamposDoJordao
             If File.Exists(path) Then
                 File.Delete(path)
             End If
+            Dim descricoes As List(Of String) = listaNotas.ConvertAll(Function(n) n.DiscriminacaoServico)
             If Not MontarXml(listaNotas, path) Then
                 Return String.Empty
             Else
+                For i As Integer = 0 To listaNotas.Count - 1
+                    listaNotas(i).DiscriminacaoServico = descricoes(i)
+                Next
                 listaNotas.ForEach(Sub(x)
                                        Dim path2 As String = String.Format("{0}\TempCamposDoJordao{1}_{2}.xml", Application.StartupPath, x.NumeroRps, x.SerieRps)
                                        MontarXml(New List(Of NotaDados) From {x}, path2)

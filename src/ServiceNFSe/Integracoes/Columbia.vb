@@ -30,9 +30,9 @@ Public Class Columbia
         Dim nota As NotaDados = Nothing
 
         Try
-            ' The total is kept as text in current-culture format and is zero-padded to 15 in the
-            ' trailer.
-            Dim vrServicos As String = lista.Sum(Function(soma) Convert.ToDecimal(soma.ValorServicos))
+            ' The total is kept as text with two decimals and no separator, and is zero-padded to 15
+            ' in the trailer.
+            Dim vrServicos As String = FormataValor(lista.Sum(Function(soma) Convert.ToDecimal(soma.ValorServicos)).ToString("F2", Globalization.CultureInfo.InvariantCulture), 15)
             arquivo = New FileStream(path, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
             sw = New StreamWriter(arquivo)
 
@@ -74,10 +74,11 @@ Public Class Columbia
                 conteudo &= Left(nota.ClienteRazao.PadRight(75, " "), 75)
                 conteudo &= "Rua"
                 conteudo &= Left(nota.ClienteEndereco.PadRight(50, " "), 50)
-                ' When NaoEnviar is set, this 10-character field is left out entirely, which
-                ' shifts every later column.
+                ' When NaoEnviar is set, this 10-character field is sent blank.
                 If Funcoes.dadosConfigurador.FormaEnvioNumeroEndereco <> FormaEnvioNumeroEndereco.NaoEnviar Then
                     conteudo &= Left(nota.ClienteEnderecoNumero.PadRight(10, " "), 10)
+                Else
+                    conteudo &= "".PadRight(10, " ")
                 End If
 
 
@@ -112,6 +113,9 @@ Public Class Columbia
         Catch ex As Exception
             MsgBox(Funcoes.GetExceptionInfo(ex, "gerarArquivo"), MsgBoxStyle.Critical, "Erro")
             Return String.Empty
+        Finally
+            If sw IsNot Nothing Then sw.Close()
+            If arquivo IsNot Nothing Then arquivo.Close()
         End Try
         Return path
     End Function

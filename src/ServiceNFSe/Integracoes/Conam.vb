@@ -98,10 +98,10 @@ Namespace Integracoes
                         If nota.tipoIndiceUtilizado = "0" Then
 
                             ' Index type "0" reads the tax percentage from entity 227 for the
-                            ' current company. The dot is swapped for a comma before CDec, e.g.
-                            ' "12.5" is formatted as "12,50".
+                            ' current company. It is read in dot form with the invariant culture,
+                            ' e.g. "12.5" is formatted as "12,50".
                             Dim dados As String = Util.Funcoes.pesquisa("Descreve", "dadosEntidades", "CodEntidade='227' AND Codigo='" & CStr(Val(Util.Funcoes.vCODEMPRESA)) & "'")
-                            dados = Format(CDec(dados.Replace(".", ",")), "0.00")
+                            dados = Format(Decimal.Parse(dados.Replace(",", "."), System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture), "0.00")
 
                             listaDescricao = " Valor aproximado dos tributos R$ " & nota.percentualPadrao.ToString() & " (" & dados & "%) - Lei N. 12.741/2012"
 
@@ -221,10 +221,12 @@ Namespace Integracoes
 
                     conteudo += nota.Endereco & "|"
 
-                    ' With NaoEnviar the number field is left out entirely, so the record has one
-                    ' column fewer, not an empty one.
+                    ' With NaoEnviar the number field is sent empty, so the column count stays the
+                    ' same.
                     If Util.Funcoes.dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then
                         conteudo += nota.EnderecoNumero & "|"
+                    Else
+                        conteudo += "|"
                     End If
 
                     If nota.ComplementoEndereco <> String.Empty Then
@@ -261,6 +263,8 @@ Namespace Integracoes
 
                     If Util.Funcoes.dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then
                         conteudo += nota.ClienteEnderecoNumero & "|"
+                    Else
+                        conteudo += "|"
                     End If
 
                     If nota.ClienteComplementoEndereco <> String.Empty Then
@@ -291,7 +295,9 @@ Namespace Integracoes
 
                     conteudo += vbNewLine
 
-                    ' Each withheld tax adds a 30 record on the same line after the invoice
+                    Dim impostosNota As Integer = conteudoImposto
+
+                    ' Each withheld tax adds a 30 record on its own line after the invoice
                     ' record: tax name, rate and value.
                     If nota.DeduzIR Then
                         conteudo += "30|"
@@ -307,6 +313,7 @@ Namespace Integracoes
                     End If
 
                     If nota.DeduzPIS Then
+                        If conteudoImposto > impostosNota Then conteudo += vbNewLine
                         conteudo += "30|"
                         conteudo += "PIS|"
                         conteudo += Format(CDec(nota.AliquotaPIS.ToString("F4", System.Globalization.CultureInfo.InvariantCulture)) / 100, "0.00").Replace(".", ",") & "|"
@@ -318,6 +325,7 @@ Namespace Integracoes
                     End If
 
                     If nota.DeduzCOFINS Then
+                        If conteudoImposto > impostosNota Then conteudo += vbNewLine
                         conteudo += "30|"
                         conteudo += "COFINS|"
                         conteudo += Format(CDec(nota.AliquotaCOFINS.ToString("F4", System.Globalization.CultureInfo.InvariantCulture)) / 100, "0.00").Replace(".", ",") & "|"
@@ -329,6 +337,7 @@ Namespace Integracoes
                     End If
 
                     If nota.DeduzCSLL Then
+                        If conteudoImposto > impostosNota Then conteudo += vbNewLine
                         conteudo += "30|"
                         conteudo += "CSLL|"
                         conteudo += Format(CDec(nota.AliquotaCSLL.ToString("F4", System.Globalization.CultureInfo.InvariantCulture)) / 100, "0.00").Replace(".", ",") & "|"
@@ -340,6 +349,7 @@ Namespace Integracoes
                     End If
 
                     If nota.DeduzINSS Then
+                        If conteudoImposto > impostosNota Then conteudo += vbNewLine
                         conteudo += "30|"
                         conteudo += "INSS|"
                         conteudo += Format(CDec(nota.AliquotaINSS.ToString("F4", System.Globalization.CultureInfo.InvariantCulture)) / 100, "0.00").Replace(".", ",") & "|"
@@ -350,9 +360,8 @@ Namespace Integracoes
                         conteudoImposto += 1
                     End If
 
-                    ' The counter is file-wide, so once any tax record exists this line break
-                    ' follows every later invoice as well.
-                    If conteudoImposto > 0 Then
+                    ' The line break ends the last tax record of this invoice, if it has any.
+                    If conteudoImposto > impostosNota Then
                         conteudo += vbNewLine
                     End If
 
@@ -367,7 +376,7 @@ Namespace Integracoes
 
                 If arrVlrTotImpISS.Length > 1 Then
                     If arrVlrTotImpISS(1) = "00" Then
-                        conteudo += Format(vlrTotImpISS / 100, "0.00").Replace(".", ",") & "|"
+                        conteudo += Format(vlrTotImpISS, "0.00").Replace(".", ",") & "|"
                     Else
                         conteudo += Format(vlrTotImpISS, "0.00").Replace(".", ",") & "|"
                     End If
@@ -395,6 +404,7 @@ Namespace Integracoes
             Catch ex As Exception
                 ' On any error the SQL transaction is ended and the path is cleared, so callers
                 ' treat an empty return as failure.
+                stream.Close()
                 Util.Funcoes.finalizarSqlTransaction()
 
                 pasta = String.Empty

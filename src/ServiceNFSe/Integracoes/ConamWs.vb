@@ -104,6 +104,7 @@ Namespace Integracoes
                     System.IO.File.Delete(caminho)
                 End If
 
+                Dim descricoesOriginais As List(Of String) = listaNotas.Select(Function(n) n.DiscriminacaoServico).ToList()
                 MontarXml(listaNotas, caminho, monitoramentoPrestadoNoEnderecoPrestador)
 
                 listaNotas.ForEach(
@@ -111,6 +112,7 @@ Namespace Integracoes
                         ' Each single-note request goes to a temporary file in the startup folder,
                         ' named by RPS number and series, and is deleted once stored.
                         Dim pathTemp As String = String.Format("{0}\TempConamWs{1}_{2}.xml", Application.StartupPath, x.NumeroRps, x.SerieRps)
+                        x.DiscriminacaoServico = descricoesOriginais(listaNotas.IndexOf(x))
                         MontarXml(New List(Of Models.NotaDados)(New Models.NotaDados() {x}), pathTemp, monitoramentoPrestadoNoEnderecoPrestador)
                         Funcoes.GravarXmlRps(pathTemp, CInt(Funcoes.dadosEmpresa.CodEmpresa), Funcoes.vNUMEROLOTE, x.NumeroRps, x.SerieRps)
                         File.Delete(pathTemp)
@@ -180,20 +182,21 @@ Namespace Integracoes
                     If (Funcoes.RequisicaoWebServiceRestSharp(servico, requestAction, requestUri, xmlSoap, retorno, certificado, True, Text.Encoding.UTF8, True, False, True, True, Nothing, "")) Then
 
                         ' Only a successful post replaces doc with the reply and saves it to
-                        ' pathRetorno. Otherwise doc still holds the request that was sent.
+                        ' pathRetorno. A failed post saves nothing and returns False.
                         doc.LoadXml(retorno)
                         doc.Save(pathRetorno)
 
+                    Else
+                        Return False
                     End If
 
-                    ' The phrase check reads doc. After a failed post doc holds the request, which
-                    ' contains neither phrase, so no follow-up RPS is sent.
+                    ' The phrase check reads doc, which holds the reply saved above.
                     If (servico.Equals(Servicos.CancelarNfse)) Then
                         RegistraSequenciaRpsCancelada(doc.OuterXml.ToString, numeroRps)
                     End If
 
-                    ' This branch returns True whether or not the post succeeded. The outcome is
-                    ' read later from the saved reply file.
+                    ' This branch returns True once the post succeeded. The outcome is read later
+                    ' from the saved reply file.
                     Return True
                 End If
 
@@ -740,7 +743,7 @@ Namespace Integracoes
 
                                     dtRow = dtError.NewRow
                                     dtRow.Item("NumeroLote") = Funcoes.vNUMEROLOTE
-                                    dtRow.Item("Situacao") = "NFS-e Gerada"
+                                    dtRow.Item("Situacao") = vSITUACAO
                                     dtRow.Item("Primeiro RPS Processado") = retornarCampoXml(ds, "SDT_ConsultaProtocoloOut", 0, "PrtCRps_1")
                                     dtRow.Item("Último RPS Processado") = retornarCampoXml(ds, "SDT_ConsultaProtocoloOut", 0, "PrtCRps_2")
                                     dtRow.Item("Início Processamento") = retornarCampoXml(ds, "SDT_ConsultaProtocoloOut", 0, "PrtLPrcIni")
@@ -751,7 +754,7 @@ Namespace Integracoes
                                     dtError.Rows.Add(dtRow)
 
                                     If dtError.Rows.Count > 0 Then
-                                        Funcoes.UPDATE_EnviosLoteRps(Funcoes.vNUMEROLOTE, Date.Now, Funcoes.vPROTOCOLO, "NFS-e Gerada", "", True)
+                                        Funcoes.UPDATE_EnviosLoteRps(Funcoes.vNUMEROLOTE, Date.Now, Funcoes.vPROTOCOLO, vSITUACAO, "", True)
                                     End If
 
                                 End If
@@ -891,8 +894,8 @@ Namespace Integracoes
             Dim retorno As String
 
             retorno = If(consultaSituacao,
-                        Funcoes.RetornaPathPorServico(Servicos.ConsultarSituacao, False, numeroLote, 0, 0, Funcoes.vSERIE, Funcoes.vCODEMPRESA, "", False),
-                        Funcoes.RetornaPathPorServico(Servicos.ConsultarLoteRps, False, numeroLote, 0, 0, Funcoes.vSERIE, Funcoes.vCODEMPRESA, "", False))
+                        Funcoes.RetornaPathPorServico(Servicos.ConsultarSituacao, False, numeroLote, 0, 0, Funcoes.vSERIE, codEmpresa, "", False),
+                        Funcoes.RetornaPathPorServico(Servicos.ConsultarLoteRps, False, numeroLote, 0, 0, Funcoes.vSERIE, codEmpresa, "", False))
 
             Try
 
@@ -1406,6 +1409,9 @@ Namespace Integracoes
                 nota = New Models.NotaDados
                 nota = lista.Item(i)
 
+                Dim inicioReg30 As Integer = qtdReg30
+                rpsInSdtrpsReg20ItemReg30Item = DirectCast(Array.CreateInstance(rpsInSdtrpsReg20ItemReg30Item.GetType.GetElementType, {nota.DeduzCOFINS, nota.DeduzCSLL, nota.DeduzINSS, nota.DeduzIR, nota.DeduzPIS}.Count(Function(d) d)), Object())
+
                 rpsInSdtrpsReg20 = Activator.CreateInstance(rpsInSdtrpsReg20.GetType)
                 ' Only status 1 becomes RPS. The hand-written builder also accepts A.
                 rpsInSdtrpsReg20.TipoNFS = If(nota.Status = "1", "RPS", "RPC")
@@ -1470,7 +1476,7 @@ Namespace Integracoes
                 End If
 
                 ' Trims the separator left at the end of the description.
-                nota.DiscriminacaoServico = If(nota.DiscriminacaoServico.EndsWith("\\"), Mid(nota.DiscriminacaoServico, 1, nota.DiscriminacaoServico.Length - 4), nota.DiscriminacaoServico)
+                nota.DiscriminacaoServico = If(nota.DiscriminacaoServico.EndsWith("\\"), Mid(nota.DiscriminacaoServico, 1, nota.DiscriminacaoServico.Length - 2), nota.DiscriminacaoServico)
 
                 ' With tax transparency on, the approximate tax amount is appended. Index type 0
                 ' uses percentualPadrao without a source note, and any other type uses
@@ -1572,7 +1578,7 @@ Namespace Integracoes
                     rpsInSdtrpsReg20ItemReg30.TributoSigla = "COFINS"
                     rpsInSdtrpsReg20ItemReg30.TributoAliquota = Format((CDec(nota.AliquotaCOFINS.ToString("F4", System.Globalization.CultureInfo.InvariantCulture)) / 100), "0.00").Replace(".", ",")
                     rpsInSdtrpsReg20ItemReg30.TributoValor = nota.ValorCOFINS.ToString("F2", Funcoes.CultureInfoBr)
-                    rpsInSdtrpsReg20ItemReg30Item.SetValue(rpsInSdtrpsReg20ItemReg30, qtdReg30)
+                    rpsInSdtrpsReg20ItemReg30Item.SetValue(rpsInSdtrpsReg20ItemReg30, qtdReg30 - inicioReg30)
                     rpsInSdtrpsReg20.Reg30 = rpsInSdtrpsReg20ItemReg30Item
 
                     qtdReg30 = qtdReg30 + 1
@@ -1586,7 +1592,7 @@ Namespace Integracoes
                     rpsInSdtrpsReg20ItemReg30.TributoSigla = "CSLL"
                     rpsInSdtrpsReg20ItemReg30.TributoAliquota = Format((CDec(nota.AliquotaCSLL.ToString("F4", System.Globalization.CultureInfo.InvariantCulture)) / 100), "0.00").Replace(".", ",")
                     rpsInSdtrpsReg20ItemReg30.TributoValor = nota.ValorCSLL.ToString("F2", Funcoes.CultureInfoBr)
-                    rpsInSdtrpsReg20ItemReg30Item.SetValue(rpsInSdtrpsReg20ItemReg30, qtdReg30)
+                    rpsInSdtrpsReg20ItemReg30Item.SetValue(rpsInSdtrpsReg20ItemReg30, qtdReg30 - inicioReg30)
                     rpsInSdtrpsReg20.Reg30 = rpsInSdtrpsReg20ItemReg30Item
 
                     qtdReg30 = qtdReg30 + 1
@@ -1601,7 +1607,7 @@ Namespace Integracoes
                     rpsInSdtrpsReg20ItemReg30.TributoSigla = "INSS"
                     rpsInSdtrpsReg20ItemReg30.TributoAliquota = Format((CDec(nota.AliquotaINSS.ToString("F4", System.Globalization.CultureInfo.InvariantCulture)) / 100), "0.00").Replace(".", ",")
                     rpsInSdtrpsReg20ItemReg30.TributoValor = nota.ValorINSS.ToString("F2", Funcoes.CultureInfoBr)
-                    rpsInSdtrpsReg20ItemReg30Item.SetValue(rpsInSdtrpsReg20ItemReg30, qtdReg30)
+                    rpsInSdtrpsReg20ItemReg30Item.SetValue(rpsInSdtrpsReg20ItemReg30, qtdReg30 - inicioReg30)
                     rpsInSdtrpsReg20.Reg30 = rpsInSdtrpsReg20ItemReg30Item
 
                     qtdReg30 = qtdReg30 + 1
@@ -1616,7 +1622,7 @@ Namespace Integracoes
                     rpsInSdtrpsReg20ItemReg30.TributoSigla = "IR"
                     rpsInSdtrpsReg20ItemReg30.TributoAliquota = Format((CDec(nota.AliquotaIRRF.ToString("F4", System.Globalization.CultureInfo.InvariantCulture)) / 100), "0.00").Replace(".", ",")
                     rpsInSdtrpsReg20ItemReg30.TributoValor = nota.ValorIR.ToString("F2", Funcoes.CultureInfoBr)
-                    rpsInSdtrpsReg20ItemReg30Item.SetValue(rpsInSdtrpsReg20ItemReg30, qtdReg30)
+                    rpsInSdtrpsReg20ItemReg30Item.SetValue(rpsInSdtrpsReg20ItemReg30, qtdReg30 - inicioReg30)
                     rpsInSdtrpsReg20.Reg30 = rpsInSdtrpsReg20ItemReg30Item
 
                     qtdReg30 = qtdReg30 + 1
@@ -1630,7 +1636,7 @@ Namespace Integracoes
                     rpsInSdtrpsReg20ItemReg30.TributoSigla = "PIS"
                     rpsInSdtrpsReg20ItemReg30.TributoAliquota = Format((CDec(nota.AliquotaPIS.ToString("F4", System.Globalization.CultureInfo.InvariantCulture)) / 100), "0.00").Replace(".", ",")
                     rpsInSdtrpsReg20ItemReg30.TributoValor = nota.ValorPIS.ToString("F2", Funcoes.CultureInfoBr)
-                    rpsInSdtrpsReg20ItemReg30Item.SetValue(rpsInSdtrpsReg20ItemReg30, qtdReg30)
+                    rpsInSdtrpsReg20ItemReg30Item.SetValue(rpsInSdtrpsReg20ItemReg30, qtdReg30 - inicioReg30)
                     rpsInSdtrpsReg20.Reg30 = rpsInSdtrpsReg20ItemReg30Item
 
                     qtdReg30 = qtdReg30 + 1

@@ -35,6 +35,7 @@ Public Class Curitiba
 
     Private Shared Sub MontarXml(listaNota As List(Of Models.NotaDados), ByVal path As String)
         Dim objGravar As New System.Xml.XmlTextWriter(path, System.Text.Encoding.UTF8) ' Cria arquivo
+        Try
 
         ' Define bloco de identação
         objGravar.Formatting = System.Xml.Formatting.Indented
@@ -216,8 +217,10 @@ Public Class Curitiba
         ' Closes the root EnviarLoteRpsEnvio opened at the top.
         objGravar.WriteFullEndElement() 'Final do arquivo
 
-        ' Close flushes the writer. The file is not complete on disk before this.
-        objGravar.Close()
+        Finally
+            ' Close flushes the writer. The file is not complete on disk before this.
+            objGravar.Close()
+        End Try
         objGravar = Nothing
     End Sub
 
@@ -227,9 +230,10 @@ Public Class Curitiba
     ''' </summary>
     Public Shared Function ConsultarSituacaoLoteRps(codEmpresa As String, protocolo As String, numLote As String, Optional verifyRpsExists As Boolean = False) As String
         Dim path As String = Util.Funcoes.RetornaPathPorServico(Enumeradores.Servicos.ConsultarSituacao, False, numLote, 0, 0, Util.Funcoes.vSERIE, codEmpresa, "", False)
+        Dim objGravar As System.Xml.XmlTextWriter = Nothing
 
         Try
-            Dim objGravar As New System.Xml.XmlTextWriter(path, System.Text.Encoding.UTF8) ' Cria arquivo
+            objGravar = New System.Xml.XmlTextWriter(path, System.Text.Encoding.UTF8) ' Cria arquivo
 
             ' Define bloco de identação
             objGravar.Formatting = System.Xml.Formatting.Indented
@@ -252,6 +256,7 @@ Public Class Curitiba
 
             Return path
         Catch ex As Exception
+            If objGravar IsNot Nothing Then objGravar.Close()
             Util.Funcoes.finalizarSqlTransaction()
             MsgBox(Util.Funcoes.GetExceptionInfo(ex, "ConsultarSituacaoLoteRps"), MsgBoxStyle.Information, "Atenção")
         End Try
@@ -260,10 +265,11 @@ Public Class Curitiba
     End Function
 
     Public Shared Function ConsultarLoteRps(codEmpresa As Integer, protocolo As String, numLote As String) As String
-        Dim path As String = Util.Funcoes.RetornaPathPorServico(Enumeradores.Servicos.ConsultarLoteRps, False, numLote, 0, 0, Util.Funcoes.vSERIE, Util.Funcoes.vCODEMPRESA, "", False)
+        Dim path As String = Util.Funcoes.RetornaPathPorServico(Enumeradores.Servicos.ConsultarLoteRps, False, numLote, 0, 0, Util.Funcoes.vSERIE, codEmpresa, "", False)
+        Dim objGravar As System.Xml.XmlTextWriter = Nothing
 
         Try
-            Dim objGravar As New System.Xml.XmlTextWriter(path, System.Text.Encoding.UTF8) ' Cria arquivo
+            objGravar = New System.Xml.XmlTextWriter(path, System.Text.Encoding.UTF8) ' Cria arquivo
 
             ' Define bloco de identação
             objGravar.Formatting = System.Xml.Formatting.Indented
@@ -286,6 +292,7 @@ Public Class Curitiba
 
             Return path
         Catch ex As Exception
+            If objGravar IsNot Nothing Then objGravar.Close()
             Util.Funcoes.finalizarSqlTransaction()
             MsgBox(Util.Funcoes.GetExceptionInfo(ex, "ConsultarLoteRps"), MsgBoxStyle.Information, "Atenção")
         End Try
@@ -298,9 +305,10 @@ Public Class Curitiba
     ''' </summary>
     Public Shared Function ConsultarNfsePorRps(codEmpresa As String, numeroNota As String, serie As String, numLote As String) As String
         Dim path As String = Util.Funcoes.RetornaPathPorServico(Enumeradores.Servicos.ConsultarNfsePorRps, False, numLote, numeroNota, 0, serie, codEmpresa, "", False)
+        Dim objGravar As System.Xml.XmlTextWriter = Nothing
 
         Try
-            Dim objGravar As New System.Xml.XmlTextWriter(path, System.Text.Encoding.UTF8) ' Cria arquivo
+            objGravar = New System.Xml.XmlTextWriter(path, System.Text.Encoding.UTF8) ' Cria arquivo
 
             ' Define bloco de identação
             objGravar.Formatting = System.Xml.Formatting.Indented
@@ -326,6 +334,7 @@ Public Class Curitiba
 
             Return path
         Catch ex As Exception
+            If objGravar IsNot Nothing Then objGravar.Close()
             Util.Funcoes.finalizarSqlTransaction()
             MsgBox(Util.Funcoes.GetExceptionInfo(ex, "ConsultarNfsePorRps"), MsgBoxStyle.Information, "Atenção")
         End Try
@@ -335,9 +344,10 @@ Public Class Curitiba
 
     Public Shared Function CancelarNfse(ByVal numeroNota As String, ByVal codEmpresa As String, ByVal codMotivoCancelamento As String) As String
         Dim path As String = Util.Funcoes.RetornaPathPorServico(Enumeradores.Servicos.CancelarNfse, False, 0, 0, 0, String.Empty, codEmpresa, numeroNota, False)
+        Dim objGravar As System.Xml.XmlTextWriter = Nothing
 
         Try
-            Dim objGravar As New System.Xml.XmlTextWriter(path, System.Text.Encoding.UTF8)
+            objGravar = New System.Xml.XmlTextWriter(path, System.Text.Encoding.UTF8)
 
             ' Define bloco de identação
             objGravar.Formatting = System.Xml.Formatting.Indented
@@ -370,6 +380,7 @@ Public Class Curitiba
 
             Return path
         Catch ex As Exception
+            If objGravar IsNot Nothing Then objGravar.Close()
             Util.Funcoes.finalizarSqlTransaction()
             MsgBox(Util.Funcoes.GetExceptionInfo(ex, "CancelarNfse"), MsgBoxStyle.Information, "Atenção")
         End Try

@@ -378,7 +378,7 @@ Namespace Integracoes
                         urlNfse = retornarCampoXml(data, metodo, 0, "linkPdfNota", False)
                     End If
 
-                    If Not String.IsNullOrWhiteSpace(urlNfse) AndAlso Not urlNfse.Contains("http://") Then urlNfse = $"http://{urlNfse}"
+                    If Not String.IsNullOrWhiteSpace(urlNfse) AndAlso Not urlNfse.Contains("http://") AndAlso Not urlNfse.Contains("https://") Then urlNfse = $"http://{urlNfse}"
 
                     'GERA DATATABLE
                     row = listaErros.NewRow
@@ -462,7 +462,7 @@ Namespace Integracoes
                     .WriteStartElement("cancelamentoNfseLote", "http://www.ctaconsult.com/nfse")
                     .WriteAttributeString("xmlns:xsi", "http://www.w3.org/2001/XMLSchema-instance")
 
-                    .WriteElementString("codigoMunicipio", "803")
+                    .WriteElementString("codigoMunicipio", Municipio.ObtemCodigoTOM(dadosEmpresa.IBGE))
                     ' The cancellation carries the note's original emission date, not the current
                     ' time.
                     .WriteElementString("dtEmissao", dataEmissao.ToString("yyyy-MM-ddTHH:mm:ss"))
@@ -518,15 +518,22 @@ Namespace Integracoes
                     Return String.Empty
                 End If
 
+                Dim falhou As Boolean = False
                 listaNotas.ForEach(
                     Sub(x)
+                        If falhou Then Return
                         ' The temporary name includes the RPS number and series, so notes of one
                         ' batch do not collide.
                         Dim auxPath As String = $"{Application.StartupPath}\TempD2ti{x.NumeroRps}_{x.SerieRps}.xml"
-                        MontarXml(New List(Of NotaDados) From {x}, auxPath)
+                        If Not MontarXml(New List(Of NotaDados) From {x}, auxPath) Then
+                            falhou = True
+                            If System.IO.File.Exists(auxPath) Then System.IO.File.Delete(auxPath)
+                            Return
+                        End If
                         GravarXmlRps(auxPath, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
                         System.IO.File.Delete(auxPath)
                     End Sub)
+                If falhou Then Return String.Empty
             Catch ex As Exception
                 pathRps = ""
                 finalizarSqlTransaction()
@@ -582,9 +589,9 @@ Namespace Integracoes
                 If nota.tipoIndiceUtilizado = "0" Then 'Retorna percentual fixo de 0%
                     Dim percentualFixo As String = CStr(pesquisa("Descreve", "dadosEntidades", "CodEntidade='227' AND Codigo='" & Val(vCODEMPRESA) & "'"))
 
-                    ' The dot is turned into a comma before CDec, so parsing expects a
-                    ' comma-decimal culture. "12.5" becomes "12,50".
-                    percentualFixo = Format(CDec(percentualFixo.Replace(".", ",")), "0.00")
+                    ' The stored rate is read in dot form with the invariant culture.
+                    ' "12.5" becomes "12,50".
+                    percentualFixo = Format(Decimal.Parse(percentualFixo.Replace(",", "."), Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture), "0.00")
                     texto = " Valor aproximado dos tributos R$ " + nota.percentualPadrao.ToString + " (" + percentualFixo + "%) - Lei N. 12.741/2012"
                 ElseIf Not nota.textoIbpt = String.Empty Then
                     texto = nota.textoIbpt

@@ -21,6 +21,7 @@ Public Class Demms
         Dim outrasbases As New Decimal()
         Dim cont As Integer = 0
 
+        Try
         linha = "0"
         ' The header is "0", then the registration truncated or zero-padded to 11 characters, then
         ' a 2-digit month and the year.
@@ -28,7 +29,6 @@ Public Class Demms
         linha += Month(CDate(Left(Dados.DataEmissao, 10))).ToString().PadLeft(2, "0") & Year(CDate(Left(Dados.DataEmissao, 10)))
         file.WriteLine(linha)
 
-        Try
             linha = ""
             For item As Integer = 0 To lista.Count - 1
                 Dados = New NotaDados
@@ -139,6 +139,7 @@ Public Class Demms
                 file.Close()
             End If
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Informação")
+            Return String.Empty
         End Try
 
         Return pathArquivo

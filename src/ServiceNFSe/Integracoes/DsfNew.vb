@@ -240,9 +240,8 @@ Public Class DsfNew
 
                     Dim vTIPO_ENDERECO As String = "Rua"
                     ' Only the first three characters decide the street type, and anything
-                    ' unrecognised stays "Rua". An address shorter than three characters throws
-                    ' here and fails the whole batch.
-                    Dim vPREFIXO_ENDERECO As String = nota.Endereco.Substring(0, 3).ToUpper
+                    ' unrecognised stays "Rua". A shorter address is checked as it is.
+                    Dim vPREFIXO_ENDERECO As String = Left(nota.Endereco, 3).ToUpper
                     If vPREFIXO_ENDERECO.Contains("AV") Then
                         vTIPO_ENDERECO = "Avenida"
                     End If
@@ -416,10 +415,11 @@ Public Class DsfNew
                         .WriteEndElement()
                     ElseIf dadosConfigurador.SeparaServicos Then
                         Dim vTOTAL_ITEM As String = String.Empty
+                        Dim vDISCRIMINACAO_ORIGINAL As String = nota.DiscriminacaoServico
                         If nota.Operacao.Contains("OS") Then
-                            ' This clears the field on the shared note object. GerarXml later
-                            ' rebuilds each note from the same objects, so the per-note file sees
-                            ' an empty DiscriminacaoServico wherever it is read.
+                            ' This clears the field on the shared note object. It is restored
+                            ' after the items, so the per-note rebuild in GerarXml sees the
+                            ' original DiscriminacaoServico.
                             nota.DiscriminacaoServico = ""
                             Dim ItemOS As ItemOS = New ItemOS
                             For i = 0 To nota.ListaItensOS.Count - 1
@@ -459,9 +459,9 @@ Public Class DsfNew
                                         ' Format returns strings, which are converted back to
                                         ' numbers and multiplied. The product is split on the
                                         ' comma, so the current culture must use a comma as the
-                                        ' decimal separator. Decimals are truncated, not rounded:
-                                        ' 1.5 × 2.33 = 3.495 gives "3.49".
-                                        Dim vValor() As String = Split(Format(itemServAdd.Quantidade, "0.0000") * Format(itemServAdd.ValorUnitario, "0.00"), ",")
+                                        ' decimal separator. Decimals are rounded to two places:
+                                        ' 1.5 × 2.33 = 3.495 gives "3.50".
+                                        Dim vValor() As String = Split(Math.Round(CDec(Format(itemServAdd.Quantidade, "0.0000")) * CDec(Format(itemServAdd.ValorUnitario, "0.00")), 2, MidpointRounding.AwayFromZero), ",")
                                         If vValor.Length = 2 Then
                                             vTOTAL_ITEM = vValor(0) & "." & Left(vValor(1), 2)
                                         Else
@@ -486,7 +486,7 @@ Public Class DsfNew
                                                     From ServiçosTextos ST
                                                     Inner Join ServiçosAdicionais SA On ST.CodServiço = SA.CodInterno
                                                     Inner Join NotasServiçosAdicionais NSA On NSA.CodServiço = SA.CodInterno
-                                                    Where NSA.Planílha = (Select NFS.Planílha From NotasFiscaisSaída NFS inner join NotasServiçosAdicionais NSA on NSA.Planílha = NFS.Planílha Where NúmeroNota = @numeroNota and NSA.CodServiço = @codServico)"
+                                                    Where NSA.Planílha = (Select NFS.Planílha From NotasFiscaisSaída NFS inner join NotasServiçosAdicionais NSA on NSA.Planílha = NFS.Planílha Where NúmeroNota = @numeroNota and NSA.CodServiço = @codServico) And NSA.CodServiço = @codServico"
                                                 scCommand.Parameters.AddWithValue("@numeroNota", nota.NumeroRps)
                                                 scCommand.Parameters.AddWithValue("@codServico", itemServAdd.CodServico)
                                                 scCommand.Connection = strConn2
@@ -500,7 +500,7 @@ Public Class DsfNew
                                                         .WriteElementString("DiscriminacaoServico", RetornaDiscriminacaoServico(nota, vDescricaoWebFranca, vUF))
                                                         .WriteElementString("Quantidade", Format(itemServAdd.Quantidade, "0.0000").Replace(",", "."))
                                                         .WriteElementString("ValorUnitario", Format(itemServAdd.ValorUnitario, "0.00").Replace(",", "."))
-                                                        Dim vValorFranca() As String = Split(Format(itemServAdd.Quantidade, "0.0000") * Format(itemServAdd.ValorUnitario, "0.00"), ",")
+                                                        Dim vValorFranca() As String = Split(Math.Round(CDec(Format(itemServAdd.Quantidade, "0.0000")) * CDec(Format(itemServAdd.ValorUnitario, "0.00")), 2, MidpointRounding.AwayFromZero), ",")
                                                         If vValorFranca.Length = 2 Then
                                                             vTOTAL_ITEM = vValorFranca(0) & "." & Left(vValorFranca(1), 2)
                                                         Else
@@ -522,7 +522,7 @@ Public Class DsfNew
                                     .WriteElementString("DiscriminacaoServico", RetornaDiscriminacaoServico(nota, itemServAdd.Descricao, vUF))
                                     .WriteElementString("Quantidade", Format(itemServAdd.Quantidade, "0.0000").Replace(",", "."))
                                     .WriteElementString("ValorUnitario", Format(itemServAdd.ValorUnitario, "0.00").Replace(",", "."))
-                                    Dim vValor() As String = Split(Format(itemServAdd.Quantidade, "0.0000") * Format(itemServAdd.ValorUnitario, "0.00"), ",")
+                                    Dim vValor() As String = Split(Math.Round(CDec(Format(itemServAdd.Quantidade, "0.0000")) * CDec(Format(itemServAdd.ValorUnitario, "0.00")), 2, MidpointRounding.AwayFromZero), ",")
                                     If vValor.Length = 2 Then
                                         vTOTAL_ITEM = vValor(0) & "." & Left(vValor(1), 2)
                                     Else
@@ -534,6 +534,7 @@ Public Class DsfNew
                                 End If
                             Next
                         End If
+                        nota.DiscriminacaoServico = vDISCRIMINACAO_ORIGINAL
                     Else
                         .WriteStartElement("Item")
                         .WriteElementString("DiscriminacaoServico", RetornaDiscriminacaoServico(nota, nota.DiscriminacaoServico, vUF))

@@ -200,9 +200,9 @@ Namespace Integracoes
 
                     Dim tipoLogradouroTomador As String = "Rua"
                     ' Only the first three letters, upper-cased, decide the street type. "Rua" is
-                    ' the default. An address shorter than three characters makes Substring throw,
-                    ' and the whole file then fails through the Catch.
-                    Dim inicioEndereco As String = nota.Endereco.Substring(0, 3).ToUpper
+                    ' the default. An address shorter than three characters is checked as it is
+                    ' and keeps the default unless it matches.
+                    Dim inicioEndereco As String = Microsoft.VisualBasic.Left(nota.Endereco, 3).ToUpper
                     If inicioEndereco.Contains("AV") Then
                         tipoLogradouroTomador = "Avenida"
                     End If

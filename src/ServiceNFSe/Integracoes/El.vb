@@ -218,6 +218,8 @@ Public Class El
 
 
                     End If
+
+                    svc.Close()
                 Else
                     Dim svc = New EL_Barreiras_H.nfseClient()
 
@@ -266,6 +268,7 @@ Public Class El
 
                     End If
 
+                    svc.Close()
                 End If
             ElseIf Util.Funcoes.dadosEmpresa.Cidade.Equals("NOVA VENECIA") Then
 
@@ -331,6 +334,8 @@ Public Class El
                                                      }.CancelarNfseResponse(1).OuterXml.ToString)
 
                     End If
+
+                    svc.Close()
                 End If
             Else
                 ' Generic path: the SOAP envelope is written by hand, and the method name fills

@@ -88,6 +88,7 @@ Partial Public Class ElIssOnline
                             ' with a value from the reply.
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
                             linha.Item("Mensagem") = loteRpsResposta1.mensagens(i)
+                            erros = erros & loteRpsResposta1.mensagens(i) & "|"
                             tabelaRetorno.Rows.Add(linha)
                         Next
 
@@ -339,15 +340,17 @@ Partial Public Class ElIssOnline
                                 ' can set it. Only Colatina's ConsultarLoteRps takes this step;
                                 ' the other cities and the other services do not call these two
                                 ' functions.
-                                Dim dataCan As String = String.Empty
-                                ' The loop has ended here, so linha is the row of the last entry
-                                ' in notasFiscais. Only that note's RPS number and NFS-e number go
-                                ' to VerificaRPSgeradaOS and RegistraEventoEmissaoNFSeOS. dataCan
-                                ' is passed so VerificaRPSgeradaOS can fill it before the event is
-                                ' registered.
-                                If Util.Funcoes.VerificaRPSgeradaOS(linha.Item("Rps Numero"), Util.Funcoes.vSERIE, dataCan) Then
-                                    Util.Funcoes.RegistraEventoEmissaoNFSeOS(linha.Item("Numero"), Util.Funcoes.vSERIE, linha.Item("Rps Numero"), dataCan)
-                                End If
+                                For j As Integer = 0 To tabelaRetorno.Rows.Count - 1
+                                    linha = tabelaRetorno.Rows(j)
+                                    Dim dataCan As String = String.Empty
+                                    ' Each note's RPS number and NFS-e number go to
+                                    ' VerificaRPSgeradaOS and RegistraEventoEmissaoNFSeOS. dataCan
+                                    ' is passed so VerificaRPSgeradaOS can fill it before the event
+                                    ' is registered.
+                                    If Util.Funcoes.VerificaRPSgeradaOS(linha.Item("Rps Numero"), Util.Funcoes.vSERIE, dataCan) Then
+                                        Util.Funcoes.RegistraEventoEmissaoNFSeOS(linha.Item("Numero"), Util.Funcoes.vSERIE, linha.Item("Rps Numero"), dataCan)
+                                    End If
+                                Next
                             ElseIf nfseResposta1.mensagens IsNot Nothing Then
                                 ' This branch runs only when the reply has no notes; its messages
                                 ' are logged the same way as a rejected send.
@@ -493,13 +496,10 @@ Partial Public Class ElIssOnline
                                             sqlcmd.Parameters.AddWithValue("@Status", "C")
                                             sqlcmd.Parameters.AddWithValue("@NumeroLote", Util.Funcoes.vNUMEROLOTE)
                                             ' Turns the returned RPS number back into the number
-                                            ' stored in the RPS table. Every occurrence of the
-                                            ' current year's digits is removed, and Val reads the
-                                            ' leading digits that are left. For example, with
-                                            ' current year YYYY, "YYYY0000123" becomes "0000123"
-                                            ' and then 123. A number that carries a different year
-                                            ' keeps that prefix, so Val returns the whole value.
-                                            sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero.Replace(Date.Now.Year, "")))
+                                            ' stored in the RPS table. Val reads what follows the
+                                            ' four-digit year prefix, whatever year it carries. For
+                                            ' example, "YYYY0000123" becomes "0000123" and then 123.
+                                            sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(Mid(nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero, 5)))
                                             sqlcmd.Parameters.AddWithValue("@NumeroNFSe", nfseRpsResposta1.nfeRpsNotaFiscal.numero)
                                             ' Val keeps only the leading numeric part of
                                             ' vCODEMPRESA and returns 0 if it has none. For
@@ -920,10 +920,10 @@ Partial Public Class ElIssOnline
                                         sqlcmd.Parameters.AddWithValue("@DataCancelamento", Format(CDate(Left(nfseRpsResposta1.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")), "yyyy/MM/dd HH:mm:ss"))
                                         sqlcmd.Parameters.AddWithValue("@Status", "C")
                                         sqlcmd.Parameters.AddWithValue("@NumeroLote", Util.Funcoes.vNUMEROLOTE)
-                                        ' Strips the current year's digits from the RPS number
+                                        ' Strips the four-digit year prefix from the RPS number
                                         ' before Val reads it. For example, "YYYY0000045" becomes
-                                        ' 45 when YYYY is the current year.
-                                        sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero.Replace(Date.Now.Year, "")))
+                                        ' 45 whatever year YYYY is.
+                                        sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(Mid(nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero, 5)))
                                         sqlcmd.Parameters.AddWithValue("@NumeroNFSe", nfseRpsResposta1.nfeRpsNotaFiscal.numero)
                                         ' The company code is read with Val, so a non-numeric code
                                         ' matches company 0.
@@ -1038,6 +1038,7 @@ Partial Public Class ElIssOnline
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
                                 linha.Item("Mensagem") = loteRpsResposta1.mensagens(i)
+                                erros = erros & loteRpsResposta1.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -1363,9 +1364,9 @@ Partial Public Class ElIssOnline
                                         sqlcmd.Parameters.AddWithValue("@DataCancelamento", Format(CDate(Left(nfseRpsResposta1.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")), "yyyy/MM/dd HH:mm:ss"))
                                         sqlcmd.Parameters.AddWithValue("@Status", "C")
                                         sqlcmd.Parameters.AddWithValue("@NumeroLote", Util.Funcoes.vNUMEROLOTE)
-                                        ' The current year's digits are removed before Val reads
-                                        ' the RPS number, as in the other cities.
-                                        sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero.Replace(Date.Now.Year, "")))
+                                        ' The year prefix is removed before Val reads the RPS
+                                        ' number, as in the other cities.
+                                        sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(Mid(nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero, 5)))
                                         sqlcmd.Parameters.AddWithValue("@NumeroNFSe", nfseRpsResposta1.nfeRpsNotaFiscal.numero)
                                         sqlcmd.Parameters.AddWithValue("@CodEmpresa", Val(Util.Funcoes.vCODEMPRESA))
                                         sqlcmd.Parameters.AddWithValue("@Ambiente", Util.Funcoes.dadosConfigurador.AmbienteProducao)
@@ -1474,6 +1475,7 @@ Partial Public Class ElIssOnline
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
                                 linha.Item("Mensagem") = loteRpsResposta1.mensagens(i)
+                                erros = erros & loteRpsResposta1.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -1791,9 +1793,9 @@ Partial Public Class ElIssOnline
                                         sqlcmd.Parameters.AddWithValue("@DataCancelamento", Format(CDate(Left(nfseRpsResposta1.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")), "yyyy/MM/dd HH:mm:ss"))
                                         sqlcmd.Parameters.AddWithValue("@Status", "C")
                                         sqlcmd.Parameters.AddWithValue("@NumeroLote", Util.Funcoes.vNUMEROLOTE)
-                                        ' Removing the current year's digits assumes the number
-                                        ' carries this year's prefix.
-                                        sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero.Replace(Date.Now.Year, "")))
+                                        ' Removing the first four characters drops the year
+                                        ' prefix, whatever year it carries.
+                                        sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(Mid(nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero, 5)))
                                         sqlcmd.Parameters.AddWithValue("@NumeroNFSe", nfseRpsResposta1.nfeRpsNotaFiscal.numero)
                                         sqlcmd.Parameters.AddWithValue("@CodEmpresa", Val(Util.Funcoes.vCODEMPRESA))
                                         sqlcmd.Parameters.AddWithValue("@Ambiente", Util.Funcoes.dadosConfigurador.AmbienteProducao)
@@ -1906,6 +1908,7 @@ Partial Public Class ElIssOnline
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
                                 linha.Item("Mensagem") = loteRpsResposta1.mensagens(i)
+                                erros = erros & loteRpsResposta1.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -2229,9 +2232,9 @@ Partial Public Class ElIssOnline
                                         sqlcmd.Parameters.AddWithValue("@DataCancelamento", Format(CDate(Left(nfseRpsResposta1.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")), "yyyy/MM/dd HH:mm:ss"))
                                         sqlcmd.Parameters.AddWithValue("@Status", "C")
                                         sqlcmd.Parameters.AddWithValue("@NumeroLote", Util.Funcoes.vNUMEROLOTE)
-                                        ' The current year's digits are stripped before Val. For
+                                        ' The year prefix is stripped before Val. For
                                         ' example, "YYYY0000007" becomes 7.
-                                        sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero.Replace(Date.Now.Year, "")))
+                                        sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(Mid(nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero, 5)))
                                         sqlcmd.Parameters.AddWithValue("@NumeroNFSe", nfseRpsResposta1.nfeRpsNotaFiscal.numero)
                                         sqlcmd.Parameters.AddWithValue("@CodEmpresa", Val(Util.Funcoes.vCODEMPRESA))
                                         sqlcmd.Parameters.AddWithValue("@Ambiente", Util.Funcoes.dadosConfigurador.AmbienteProducao)
@@ -2351,6 +2354,7 @@ Partial Public Class ElIssOnline
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
                                 linha.Item("Mensagem") = loteRpsResposta1.mensagens(i)
+                                erros = erros & loteRpsResposta1.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 

@@ -190,21 +190,22 @@ Partial Public Class ElIssOnline
                             Next
                         End If
                     End If
+                    Dim descricao As String = nota.DiscriminacaoServico
                     If dadosConfigurador.ExibeVencimentoNota AndAlso String.IsNullOrWhiteSpace(nota.DataVencimento) = False Then
                         ' In this mode each item line already ends with a newline, so the due date
                         ' needs no leading one.
                         If dadosConfigurador.SeparaServicos Then
-                            nota.DiscriminacaoServico += "VENCIMENTO: " & nota.DataVencimento
+                            descricao += "VENCIMENTO: " & nota.DataVencimento
                         Else
-                            nota.DiscriminacaoServico += vbNewLine & "VENCIMENTO: " & nota.DataVencimento
+                            descricao += vbNewLine & "VENCIMENTO: " & nota.DataVencimento
                         End If
                     End If
                     ' vbNewLine is CR+LF, two characters, so dropping the last two removes one
                     ' trailing line break. Mid is 1-based.
-                    nota.DiscriminacaoServico = If(nota.DiscriminacaoServico.EndsWith(vbNewLine), Mid(nota.DiscriminacaoServico, 1, nota.DiscriminacaoServico.Length - 2), nota.DiscriminacaoServico)
-                    nota.DiscriminacaoServico = RemoveAcentos(removerCaracteresEspeciais(nota.DiscriminacaoServico))
+                    descricao = If(descricao.EndsWith(vbNewLine), Mid(descricao, 1, descricao.Length - 2), descricao)
+                    descricao = RemoveAcentos(removerCaracteresEspeciais(descricao))
 
-                    .WriteElementString("Descricao", nota.DiscriminacaoServico)
+                    .WriteElementString("Descricao", descricao)
                     ' InvariantCulture forces a dot as the decimal separator whatever the
                     ' machine's locale. The rate uses four decimals, so 2.5 becomes "2.5000".
                     .WriteElementString("Aliquota", nota.AliquotaISS.ToString("F4", CultureInfo.InvariantCulture))

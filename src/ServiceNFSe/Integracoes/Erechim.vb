@@ -110,7 +110,7 @@ Namespace Integracoes
 
                         ' With separated services the item text already ends in "&#10", so the due
                         ' date is appended directly. Otherwise the separator is added first.
-                        If Util.dadosConfigurador.ExibeVencimentoNota And nota.DataVencimento <> String.Empty Then
+                        If Util.dadosConfigurador.ExibeVencimentoNota And nota.DataVencimento <> String.Empty AndAlso Not nota.DiscriminacaoServico.EndsWith("Vencimento: " & nota.DataVencimento) Then
                             If Util.dadosConfigurador.SeparaServicos Then
                                 nota.DiscriminacaoServico = nota.DiscriminacaoServico & "Vencimento: " & nota.DataVencimento
                             Else

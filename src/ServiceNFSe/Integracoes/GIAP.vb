@@ -425,9 +425,9 @@ Public Class Giap
     End Function
 
     Public Shared Function ObtemUrlNfse(codVerificacao As String) As String
-        ' The {CV_SOMENTENUMEROS} placeholder gets the first eight characters of the code without
-        ' filtering, e.g. "AB12CD34EF" gives "AB12CD34"; shorter codes are used whole.
-        Return dadosConfigurador.UrlAutenticidade.Replace("{IM}", dadosEmpresa.IM).Replace("{CV}", codVerificacao).Replace("{CV_SOMENTENUMEROS}", Left(codVerificacao, 8))
+        ' The {CV_SOMENTENUMEROS} placeholder gets the first eight digits of the code, letters
+        ' removed, e.g. "AB12CD34EF" gives "1234"; shorter results are used whole.
+        Return dadosConfigurador.UrlAutenticidade.Replace("{IM}", dadosEmpresa.IM).Replace("{CV}", codVerificacao).Replace("{CV_SOMENTENUMEROS}", Left(System.Text.RegularExpressions.Regex.Replace(If(codVerificacao, String.Empty), "[^0-9]", String.Empty), 8))
     End Function
 End Class
 End Namespace

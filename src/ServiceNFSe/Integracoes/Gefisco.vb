@@ -146,6 +146,8 @@ Public Class Gefisco
         Catch ex As Exception
             ' Any failure, including in the second file, shows the error and returns an empty
             ' string. A header file already written stays on disk.
+            If sw IsNot Nothing Then sw.Dispose()
+            If strPath IsNot Nothing Then strPath.Dispose()
             MsgBox(ServiceNFSe.Util.Funcoes.GetExceptionInfo(ex, "gerarArquivo"), MsgBoxStyle.Critical, "Erro")
             Return String.Empty
         End Try

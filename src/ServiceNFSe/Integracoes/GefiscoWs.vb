@@ -455,6 +455,10 @@ Namespace Integracoes
             ' this path.
             If File.Exists(path) Then File.Delete(path)
 
+            ' Descriptions as received, so each per-RPS build starts from the same text as the batch.
+            Dim descricoesOriginais As List(Of String) = listaNotas.Select(Function(n) n.DiscriminacaoServico).ToList()
+            Dim indiceNota As Integer = 0
+
             Try
 
                 If Not MontarXml(listaNotas, path) Then
@@ -468,9 +472,14 @@ Namespace Integracoes
                 listaNotas.ForEach(
                     Sub(x)
                         Dim pathAux As String = String.Format("{0}\TempGefisco{1}_{2}.xml", Application.StartupPath, x.NumeroRps, x.SerieRps)
-                        MontarXml(New List(Of NotaDados) From {x}, pathAux)
-                        GravarXmlRps(pathAux, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
-                        IO.File.Delete(pathAux)
+                        x.DiscriminacaoServico = descricoesOriginais(indiceNota)
+                        indiceNota += 1
+                        Try
+                            MontarXml(New List(Of NotaDados) From {x}, pathAux)
+                            GravarXmlRps(pathAux, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
+                        Finally
+                            IO.File.Delete(pathAux)
+                        End Try
                     End Sub)
 
             Catch ex As Exception
@@ -603,11 +612,13 @@ Namespace Integracoes
                             'INTEGRAÇÃO FULL - ORDEM DE SERVIÇO
                             Dim idOsPrestador As String = String.Empty
 
-                            ' dr here is the row the loop left behind, the last note of the reply,
-                            ' so only that RPS is checked against a service order.
-                            If VerificaRPSgeradaOS(dr("Número RPS"), vSERIE, idOsPrestador) Then
-                                RegistraEventoEmissaoNFSeOS(dr("NFS-e"), vSERIE, dr("Número RPS"), idOsPrestador)
-                            End If
+                            ' Every RPS of the reply is checked against a service order.
+                            For Each linhaRps As DataRow In dtRps.Rows
+                                idOsPrestador = String.Empty
+                                If VerificaRPSgeradaOS(linhaRps("Número RPS"), vSERIE, idOsPrestador) Then
+                                    RegistraEventoEmissaoNFSeOS(linhaRps("NFS-e"), vSERIE, linhaRps("Número RPS"), idOsPrestador)
+                                End If
+                            Next
 
                         End Using
 

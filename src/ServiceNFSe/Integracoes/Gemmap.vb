@@ -423,7 +423,7 @@ Namespace Integracoes
                 Dim camponosXmlKey = node?.ParentNode.Name
                 ' key and resposta come back unencrypted and are left as they are. Every other
                 ' text node must be Base64 ciphertext. Any other value makes TextoAesBase64 show a
-                ' message and become an empty string.
+                ' message and throw.
                 If Not lsNames.Contains(CStr(camponosXmlKey)) Then nodeNavigator.SetValue(TextoAesBase64(val, False))
             Next
             Return navigator.OuterXml
@@ -433,7 +433,7 @@ Namespace Integracoes
             Try
                 Using aes As AesManaged = New AesManaged()
                     ' ChaveAutenticacao must decode from Base64 to 16, 24 or 32 bytes. Any other
-                    ' length throws here, and the method then returns an empty string.
+                    ' length throws here, and the method then passes the error to the caller.
                     aes.Key = System.Convert.FromBase64String(dadosConfigurador.ChaveAutenticacao)
                     aes.Mode = CipherMode.ECB
                     aes.Padding = PaddingMode.PKCS7
@@ -477,8 +477,9 @@ Namespace Integracoes
                 End Using
             Catch ex As Exception
                 ' Any failure, including a key or Base64 text that cannot be read, shows a message
-                ' and yields an empty string instead of stopping the caller.
+                ' and is passed on to the caller.
                 MsgBox(GetExceptionInfo(ex, "Gemmap.TextoAesBase64"), vbInformation, "Atenção")
+                Throw
             End Try
             Return String.Empty
         End Function
@@ -536,7 +537,7 @@ Namespace Integracoes
                     Return "RPS possui uma solicitação de cancelamento"
                 Case "209"
                     Return "O prazo para cancelamento da nota expirou"
-                Case "210"
+                Case "210", "211", "214", "215", "216", "217", "218", "219"
                     Return "a 219 Erro no acesso aos Dados do Banco"
                 Case "212"
                     Return "Contribuinte não liberado para emitir de RPS"

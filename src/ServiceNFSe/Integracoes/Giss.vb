@@ -147,7 +147,7 @@ Public Class Giss
                     linha &= Strings.Left(nota.Endereco, 5)
                     linha &= Strings.Space(5)
                     'ENDERECO
-                    linha &= Strings.Left(nota.Endereco, 50)
+                    linha &= Strings.Left(nota.Endereco, 50).PadRight(50, " ")
                     linha &= Strings.Space(40)
 
 
@@ -155,7 +155,7 @@ Public Class Giss
 
                     linha &= Strings.Left(nota.Bairro, 50).PadRight(50, " ")
 
-                    linha &= nota.Estado
+                    linha &= Strings.Left(nota.Estado, 2).PadRight(2, " ")
 
                     linha &= Strings.Left(nota.Cidade, 50).PadRight(50, " ")
 

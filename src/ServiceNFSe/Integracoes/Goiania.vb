@@ -140,7 +140,7 @@ Public Class Goiania
                     nota.DiscriminacaoServico += String.Format("\s\nRef. RPS: {0} - ISSRetido: {1} -  AliquotaISS: {2}% {3} -  ValorISS: R$ {4}",
                                                                nota.NumeroRps.PadLeft(10, "0"),
                                                                If(nota.DeduzISS, "SIM", "NAO"),
-                                                               Format(CDec(nota.AliquotaISS.ToString("F4", Globalization.CultureInfo.InvariantCulture).ToString.Replace(".", ",")) * 100, "0.00").ToString,
+                                                               (nota.AliquotaISS * 100).ToString("F2", Util.Funcoes.CultureInfoBr),
                                                                If(nota.DeduzISS, "para fins de retencoes ", String.Empty),
                                                                nota.ValorISS.ToString("F2", Util.Funcoes.CultureInfoBr))
                 End If
@@ -254,9 +254,16 @@ Public Class Goiania
             ' A previous file at this path is removed so stale content is not left in it.
             If File.Exists(path) Then File.Delete(path)
 
+            ' MontarXml appends to the first note's description, so that text is restored before
+            ' the per-note pass writes it again.
+            Dim discriminacaoOriginal As String = If(listaNotas.Count > 0, listaNotas(0).DiscriminacaoServico, String.Empty)
+            Dim falhaNota As Boolean = False
+
             If Not MontarXml(listaNotas, path) Then
                 Return String.Empty
             End If
+
+            listaNotas(0).DiscriminacaoServico = discriminacaoOriginal
 
             listaNotas.ForEach(
             Sub(x)
@@ -265,11 +272,17 @@ Public Class Goiania
                 ' Each note is also written alone to a temporary file in the startup folder,
                 ' stored in the database, and then deleted. For example, RPS 15 with series 1
                 ' gives TempGoiania15_1.xml.
+                If falhaNota Then Return
                 pathUnica = String.Format("{0}\TempGoiania{1}_{2}.xml", Application.StartupPath, x.NumeroRps, x.SerieRps)
-                MontarXml(New List(Of NotaDados) From {x}, pathUnica)
+                If Not MontarXml(New List(Of NotaDados) From {x}, pathUnica) Then
+                    falhaNota = True
+                    Return
+                End If
                 GravarXmlRps(pathUnica, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
                 File.Delete(pathUnica)
             End Sub)
+
+            If falhaNota Then Return String.Empty
         Catch ex As Exception
             ' An empty path signals failure to the caller, the same as an empty return after
             ' MontarXml fails.
@@ -530,10 +543,10 @@ Public Class Goiania
                         NumeroNFSe = retornarCampoXml(dsLote, "InfNfse", 0, "Numero", False)
                         Dim numeroNfseSubstituidaXml As Long
                         If Long.TryParse(retornarCampoXml(dsLote, "InfNfse", 0, "NfseSubstituida", False), numeroNfseSubstituidaXml) Then
-                            ' From here on, NumeroRPS holds the replaced note's RPS, and that is
-                            ' the value the e-mail call below receives.
-                            NumeroRPS = pesquisa("TOP 1 NumeroRps", "Rps", String.Format("NumeroNfse = {0} AND CodEmpresa = {1}", numeroNfseSubstituidaXml, dadosEmpresa.CodEmpresa))
-                            AtualizarStatusRpsSubstituido(NumeroRPS, NumeroNFSe)
+                            ' The replaced note's RPS is kept apart, so NumeroRPS still holds the
+                            ' new note's RPS for the e-mail call below.
+                            Dim numeroRpsSubstituido As String = pesquisa("TOP 1 NumeroRps", "Rps", String.Format("NumeroNfse = {0} AND CodEmpresa = {1}", numeroNfseSubstituidaXml, dadosEmpresa.CodEmpresa))
+                            AtualizarStatusRpsSubstituido(numeroRpsSubstituido, NumeroNFSe)
                         End If
                     End If
 

@@ -7,6 +7,8 @@ Imports ServiceNFSe.Util.Funcoes
 Namespace Integracoes
 Public Class InfiscXml
 
+    Private Shared ReadOnly zGeradorAleatorio As New Random()
+
     ''' <summary>
     ''' Writes one envioLote file with one NFS-e element per note, in list order. Returns True on
     ''' success, or False after showing the error.
@@ -34,7 +36,7 @@ Public Class InfiscXml
                     ' Next excludes its upper bound, so this is always a 9-digit number from
                     ' 100000000 to 999999998. A new draw is made for every note and on every call,
                     ' so the batch file and each stored copy get different cNFS-e values.
-                    Dim numAleatorio As String = New Random().Next(100000000, 999999999)
+                    Dim numAleatorio As String = zGeradorAleatorio.Next(100000000, 999999999)
                     .WriteElementString("cNFS-e", numAleatorio)
                     .WriteElementString("mod", "98")
                     .WriteElementString("serie", "S")
@@ -297,10 +299,9 @@ Public Class InfiscXml
                     If item.usaTransparenciaImpostos = "1" Then
                         If item.tipoIndiceUtilizado = "0" Then
                             Dim taxaPadrao As String = pesquisa("Descreve", "DadosEntidades", "CodEntidade='227' AND Codigo='" & Val(vCODEMPRESA) & "'")
-                            ' The stored rate's dot is turned into a comma before CDec, which
-                            ' parses with the current culture. For example, "4.5" is shown as
-                            ' "4,50" under a comma culture.
-                            taxaPadrao = Format(CDec(taxaPadrao.Replace(".", ",")), "0.00")
+                            ' The stored rate is read in dot form with the invariant culture.
+                            ' For example, "4.5" is shown as "4,50" under a comma culture.
+                            taxaPadrao = Format(Decimal.Parse(taxaPadrao.Replace(",", "."), NumberStyles.Number, CultureInfo.InvariantCulture), "0.00")
                             .WriteElementString("infAdic", "Valor aproximado dos tributos R$ " & item.percentualPadrao.ToString & " (" & taxaPadrao & "%) - Lei N. 12.741/2012")
                         Else
                             ' This keeps the first five characters of the text and does not round,
@@ -342,6 +343,8 @@ Public Class InfiscXml
                 IO.File.Delete(path)
             End If
 
+            Dim textosOriginais As List(Of String) = listaNotas.ConvertAll(Function(n) n.DiscriminacaoServico)
+
             ' MontarXml has already shown its message, so this just returns an empty path.
             If Not MontarXml(listaNotas, path) Then
                 Return String.Empty
@@ -354,8 +357,9 @@ Public Class InfiscXml
                     Dim caminho = $"{Application.StartupPath}\TempInfiscXml{x.NumeroRps}_{x.SerieRps}.xml"
                     ' The note is rebuilt on its own, so the stored XML has its own dhTrans and
                     ' cNFS-e rather than the ones in the batch file. MontarXml also writes back
-                    ' into item.DiscriminacaoServico, so this run starts from the text left by the
-                    ' batch run.
+                    ' into item.DiscriminacaoServico, so this run starts from the text the note had
+                    ' before the batch run.
+                    x.DiscriminacaoServico = textosOriginais(listaNotas.IndexOf(x))
                     MontarXml(New List(Of NotaDados)({x}), caminho)
                     GravarXmlRps(caminho, CInt(dadosEmpresa.CodEmpresa), CDec(vNUMEROLOTE), CDec(x.NumeroRps), x.SerieRps)
 

@@ -224,7 +224,7 @@ Public Class Ipm
 
                 If String.IsNullOrWhiteSpace(motivoCancelamento) AndAlso dadosConfigurador.EnviarFormaPagamento AndAlso nota.ListaDuplicatas IsNot Nothing Then
                     .WriteStartElement("forma_pagamento")
-                    .WriteElementString("tipo_pagamento", If(CDate(nota.DataEmissao).Date = CDate(nota.DataVencimento).Date, "1", "2"))
+                    .WriteElementString("tipo_pagamento", If(String.IsNullOrWhiteSpace(nota.DataVencimento) OrElse CDate(nota.DataEmissao).Date = CDate(nota.DataVencimento).Date, "1", "2"))
                     .WriteStartElement("parcelas")
                     If nota.SeparaRecibo Then
                         .WriteStartElement("parcela")

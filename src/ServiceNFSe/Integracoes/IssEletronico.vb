@@ -149,11 +149,11 @@ Namespace Integracoes
                         .WriteElementString("DescricaoLocalPrestacao", "")
                         .WriteElementString("DescricaoLocalPrestacaoComplementar", "")
                         .WriteElementString("InscricaoImovel", 0)
-                        ' This branch is chosen by the client's registered IBGE, independently of
-                        ' the LocalPrestacao value computed above.
-                        If dadosEmpresa.IBGE <> n.IbgeClienteDadosGerais Then
+                        ' This branch is chosen by the same service location IBGE as the
+                        ' LocalPrestacao value computed above.
+                        If dadosEmpresa.IBGE <> ibgeLocalPrestacao Then
                             .WriteElementString("UFLocalPrestacao", n.Estado)
-                            .WriteElementString("CidadeLocalPrestacao", n.IbgeClienteDadosGerais)
+                            .WriteElementString("CidadeLocalPrestacao", ibgeLocalPrestacao)
                             .WriteElementString("EnderecoLocalPrestacao", n.Endereco)
                             If dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then
                                 .WriteElementString("NumeroLocalPrestacao", n.EnderecoNumero)
@@ -163,9 +163,11 @@ Namespace Integracoes
                             .WriteElementString("CEPLocalPrestacao", Left(n.Cep, 5) + "-" + Right(n.Cep, 3))
                         Else
                             .WriteElementString("UFLocalPrestacao", n.Estado)
-                            .WriteElementString("CidadeLocalPrestacao", n.IbgeNotaFiscal)
+                            .WriteElementString("CidadeLocalPrestacao", ibgeLocalPrestacao)
                             .WriteElementString("EnderecoLocalPrestacao", n.Endereco)
-                            .WriteElementString("NumeroLocalPrestacao", n.EnderecoNumero)
+                            If dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then
+                                .WriteElementString("NumeroLocalPrestacao", n.EnderecoNumero)
+                            End If
                             .WriteElementString("ComplementoLocalPrestacao", n.ComplementoEndereco)
                             .WriteElementString("BairroLocalPrestacao", n.Bairro)
                             .WriteElementString("CEPLocalPrestacao", Left(n.Cep, 5) + "-" + Right(n.Cep, 3))
@@ -181,7 +183,7 @@ Namespace Integracoes
                         ' separated by a real CR/LF, unlike the literal "\s\n" used elsewhere.
                         If dadosEmpresa.Unidade = "454" Then
                             Dim _baseISS As String = n.BaseISS.ToString("F2", CultureInfoBr)
-                            Dim _aliquotaISS As String = (n.AliquotaISS.ToString("F4", CultureInfoBr) * 100).ToString
+                            Dim _aliquotaISS As String = (Double.Parse(n.AliquotaISS.ToString("F4", CultureInfoBr), CultureInfoBr) * 100).ToString(CultureInfoBr)
                             Dim _valorISS As String = n.ValorISS.ToString("F2", CultureInfoBr)
                             .WriteElementString("TextoItem", n.DiscriminacaoServico + vbCrLf + "Base de cálculo: R$ " + _baseISS + " - Alíquota: " + _aliquotaISS + "% - Valor ISSQN: R$ " + _valorISS)
                         Else
@@ -263,20 +265,27 @@ Namespace Integracoes
                     System.IO.File.Delete(PATH_File)
                 End If
 
+                Dim descricoesOriginais As List(Of String) = listaNotas.ConvertAll(Function(nota) nota.DiscriminacaoServico)
+
                 If Not MontarXml(listaNotas, PATH_File) Then
                     Return String.Empty
                 End If
 
-                ' Runs after the batch file, on the same note objects. MontarXml has already
-                ' modified their descriptions, so each stored single-note XML is built from the
-                ' extended text. The temporary file's build result is not checked before
-                ' GravarXmlRps reads it.
+                ' Runs after the batch file, on the same note objects. Each description is first
+                ' restored to the text it held before the batch was built, so each stored
+                ' single-note XML matches the batch. A failed build of the temporary file ends
+                ' the generation.
+                Dim indiceNota As Integer = 0
                 listaNotas.ForEach(Sub(x)
                                        ' Named by RPS number and series in the application folder.
                                        ' Each file is stored and deleted before the next note is
                                        ' processed.
                                        Dim pathReceitaTemp As String = $"{Application.StartupPath}\TempIssEletronico{x.NumeroRps}_{x.SerieRps}.xml"
-                                       MontarXml(New List(Of Models.NotaDados) From {x}, pathReceitaTemp)
+                                       x.DiscriminacaoServico = descricoesOriginais(indiceNota)
+                                       indiceNota += 1
+                                       If Not MontarXml(New List(Of Models.NotaDados) From {x}, pathReceitaTemp) Then
+                                           Throw New Exception("Falha ao montar o XML do RPS " & x.NumeroRps)
+                                       End If
                                        GravarXmlRps(pathReceitaTemp, CInt(dadosEmpresa.CodEmpresa), vNUMEROLOTE, x.NumeroRps, x.SerieRps)
                                        IO.File.Delete(pathReceitaTemp)
                                    End Sub)
@@ -511,8 +520,8 @@ Namespace Integracoes
                         codigo = retornarCampoXml(ds, "Erro", i, "ID", False)
                         m = retornarCampoXml(ds, "Erro", i, "Erros", False)
                         ' For example, codigo "12" and m "abc" give "12: abc; ". The value is
-                        ' overwritten on each pass, not accumulated.
-                        motivo = String.Format("{0}: {1}; ", codigo, m)
+                        ' accumulated on each pass.
+                        motivo += String.Format("{0}: {1}; ", codigo, m)
 
                         linha = tabRetorno.NewRow
                         linha("NumeroLote") = vNUMEROLOTE
@@ -523,8 +532,8 @@ Namespace Integracoes
                         tabRetorno.Rows.Add(linha)
                     Next
 
-                    ' Runs after the loop, so the batch is recorded with the situation and message
-                    ' of the last error only.
+                    ' Runs after the loop, so the batch is recorded with the situation of the last
+                    ' error and the messages of all errors.
                     UPDATE_EnviosLoteRps(vNUMEROLOTE, Now, vPROTOCOLO, CStr(linha("Situacao")), motivo, False)
 
                 ElseIf servico = Enumeradores.Servicos.GerarNfse Then

@@ -229,11 +229,13 @@ Public Class IssIntel
                 '“Endereço Tomador”;
                 sTexto += """" & nota.Endereco & ""","
 
-                ' With NaoEnviar the number column is left out entirely, so the line has one field
-                ' fewer than with any other setting.
+                ' With NaoEnviar the number column is sent empty, so the line keeps the same
+                ' number of fields as with any other setting.
                 If Util.Funcoes.dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then
                     '“Número Endereço Tomador”;
                     sTexto += """" & nota.EnderecoNumero & ""","
+                Else
+                    sTexto += """" & ""","
                 End If
 
                 '“Complemento Endereço Tomador”;
@@ -301,6 +303,7 @@ Public Class IssIntel
         Catch ex As Exception
             ' Any failure ends the open database transaction and returns an empty path, so the
             ' caller can tell that no file was produced.
+            oFile.Close()
             Util.Funcoes.finalizarSqlTransaction()
             sArquivo = String.Empty
             MsgBox(ex.Message & vbNewLine & "Método: gerarArquivo.", vbCritical, "Informação")

@@ -18,6 +18,7 @@ Namespace Integracoes
         ''' </summary>
         Private Shared Function MontarXml(ByVal listaNotas As List(Of NotaDados), ByVal path As String) As Boolean
             Dim vXmlWriter As New XmlTextWriter(path, System.Text.Encoding.UTF8)
+            Try
             vXmlWriter.Formatting = Formatting.Indented
             vXmlWriter.WriteStartDocument()
             vXmlWriter.WriteStartElement("EnviarLoteRpsEnvio")
@@ -162,14 +163,17 @@ Namespace Integracoes
                 If nota.usaTransparenciaImpostos = "1" Then
                     If nota.tipoIndiceUtilizado = "0" Then
                         Dim percentualTributoAproximado As String = pesquisa("Descreve", "dadosEntidades", "CodEntidade='227' And Codigo='" & Val(vCODEMPRESA) & "'")
-                        percentualTributoAproximado = Format(CDec(percentualTributoAproximado.Replace(".", ",")), "0.00")
+                        percentualTributoAproximado = Format(Decimal.Parse(percentualTributoAproximado.Replace(",", "."), NumberStyles.Number, CultureInfo.InvariantCulture), "0.00")
 
                         Dim strTributoAprox As String = " Valor aproximado dos tributos R$ " & nota.percentualPadrao.ToString() & " (" & percentualTributoAproximado & "%) - Lei N. 12.741/2012"
+                        nota.DiscriminacaoServico += strTributoAprox
                     Else
                         If nota.textoIbpt <> String.Empty Then
                             Dim texto As String = nota.textoIbpt
+                            nota.DiscriminacaoServico += texto
                         Else
                             Dim strTributoAprox As String = " Valor aproximado dos tributos R$ " & nota.percentualServico.ToString() & " (" & nota.percentualIbpt & "%) - Lei N. 12.741/2012 - Fonte IBPT"
+                            nota.DiscriminacaoServico += strTributoAprox
                         End If
                     End If
                 End If
@@ -248,7 +252,9 @@ Namespace Integracoes
             vXmlWriter.WriteEndElement()
             vXmlWriter.WriteEndElement()
             vXmlWriter.WriteFullEndElement()
-            vXmlWriter.Close()
+            Finally
+                vXmlWriter.Close()
+            End Try
             vXmlWriter = Nothing
 
             ' An empty list still produces a file with QuantidadeRps 0 and returns True.
@@ -272,6 +278,9 @@ Namespace Integracoes
 
             Try
 
+                ' Descriptions as received, so that each per-note pass starts from the same text.
+                Dim descricoesOriginais As List(Of String) = listaNotas.ConvertAll(Function(n) n.DiscriminacaoServico)
+
                 ' If the lot file was not written, nothing is stored per note.
                 If Not MontarXml(listaNotas, path) Then
                     Return String.Empty
@@ -283,7 +292,8 @@ Namespace Integracoes
                         ' folder so that GravarXmlRps receives a single-RPS file.
                         Dim tempPath As String = String.Format("{0}\TempIssIntelWs{1}_{2}.xml", Application.StartupPath, x.NumeroRps, x.SerieRps)
                         ' The same NotaDados objects go through MontarXml a second time, so their
-                        ' Discriminacao is built again from the text the first pass left.
+                        ' Discriminacao is first put back to the text held before the first pass.
+                        x.DiscriminacaoServico = descricoesOriginais(listaNotas.IndexOf(x))
                         MontarXml(New List(Of NotaDados) From {x}, tempPath)
                         GravarXmlRps(tempPath, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
                         ' If GravarXmlRps throws, this delete is skipped and the temporary file

@@ -31,9 +31,11 @@ Namespace Integracoes
                     'ENDEREÇO 70 POSIÇÕES
                     Linha += Left(nota.Endereco, 70).PadRight(70, " ")
                     ' The 10-position address number is written only when the configuration sends
-                    ' it. When it is not sent, the record is 10 positions shorter.
+                    ' it. When it is not sent, the 10 positions are blank.
                     If dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then
                         Linha += Left(nota.EnderecoNumero, 10).PadRight(10, " ")
+                    Else
+                        Linha += Space(10)
                     End If
 
                     'COMPLEMENTO ENDEREÇO 40 POSIÇÕES
@@ -69,7 +71,7 @@ Namespace Integracoes
                         ' digits after the Cnpj/Cpf prefix is removed, which means a CNPJ. A CPF
                         ' always gets 20 blanks.
                         If nota.ClienteInscricaoEstadual <> String.Empty Then
-                            Linha += nota.ClienteInscricaoEstadual.PadRight(20, " ")
+                            Linha += Left(nota.ClienteInscricaoEstadual, 20).PadRight(20, " ")
                         Else
                             Linha += Space(20)
 
@@ -80,14 +82,14 @@ Namespace Integracoes
                     End If
                     'INSCRICAO MUNICIPAL 25 POSIÇÕES
                     If nota.ClienteInscricaoMunicipal <> String.Empty Then
-                        Linha += nota.ClienteInscricaoMunicipal.PadRight(25, " ")
+                        Linha += Left(nota.ClienteInscricaoMunicipal, 25).PadRight(25, " ")
                     Else
                         Linha += Space(25)
 
                     End If
                     'E-MAIL 80 POSIÇÕES
                     If nota.ClienteEmailNotaDigital <> String.Empty Then
-                        Linha += nota.ClienteEmailNotaDigital.PadRight(80, " ")
+                        Linha += Left(nota.ClienteEmailNotaDigital, 80).PadRight(80, " ")
                     Else
                         Linha += Space(80)
 
@@ -203,7 +205,7 @@ Namespace Integracoes
                     If nota.DeduzIR = True Then
                         ' The IR rate is rounded to four decimal places before it is multiplied by
                         ' 100, so at most two decimals reach the 4-position field.
-                        Linha += (Format((CDec(nota.AliquotaIRRF.ToString("F4", Globalization.CultureInfo.InvariantCulture)) * 100D), "0.00")).Replace(".", "")
+                        Linha += (Format((Decimal.Parse(nota.AliquotaIRRF.ToString("F4", Globalization.CultureInfo.InvariantCulture), Globalization.CultureInfo.InvariantCulture) * 100D), "0.00")).Replace(".", "")
                     Else
                         Linha += "0000"
                     End If
@@ -233,7 +235,7 @@ Namespace Integracoes
                             Case "2"
                                 NATUREZA_OPERACAO = "N"
                             Case "3", "4"
-                                If nota.Cidade = dadosEmpresa.Cidade Then
+                                If nota.Cidade.ToUpper = dadosEmpresa.Cidade.ToUpper Then
                                     NATUREZA_OPERACAO = "S"
                                 Else
                                     NATUREZA_OPERACAO = "N"

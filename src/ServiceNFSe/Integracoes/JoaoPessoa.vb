@@ -159,10 +159,9 @@ Namespace Integracoes
                             If nota.tipoIndiceUtilizado = "0" Then
                                 'Valor de cadastro da Primeira linha do campo "Outros" de Cadastro de Entidades----------------------------
                                 Dim ValorAproximado As String = Funcoes.pesquisa("Descreve", "dadosEntidades", "CodEntidade='227' AND Codigo='" & Val(Funcoes.vCODEMPRESA) & "'")
-                                ' CDec parses with the current culture. Turning the dot into a
-                                ' comma means "13.45" is read as 13,45 under a comma-decimal
-                                ' culture.
-                                ValorAproximado = Format(CDec(ValorAproximado.Replace(".", ",")), "0.00")
+                                ' The stored value is read in dot form with the invariant culture,
+                                ' so "13.45" is read as 13,45 in any culture.
+                                ValorAproximado = Format(Decimal.Parse(ValorAproximado.Replace(",", "."), NumberStyles.Number, CultureInfo.InvariantCulture), "0.00")
                                 textoImposto = " Valor aproximado dos tributos R$ " & nota.percentualPadrao.ToString() & " (" & ValorAproximado & "%) - Lei N. 12.741/2012"
                             Else
                                 ' A ready-made IBPT text replaces the generated one.
@@ -269,6 +268,7 @@ Namespace Integracoes
             Try
                 ' A file left over from an earlier attempt is removed first.
                 If File.Exists(pathArquivo) Then File.Delete(pathArquivo)
+                Dim discriminacoesOriginais As List(Of String) = listaNotas.ConvertAll(Function(n) n.DiscriminacaoServico)
                 If Not MontarXml(listaNotas, pathArquivo, enviarValorIss, enviarAliquotaIss) Then Return String.Empty
 
                 ' After the batch file is written, each note goes through MontarXml a second time
@@ -278,6 +278,7 @@ Namespace Integracoes
                 ' here.
                 listaNotas.ForEach(Sub(x)
                                        Dim tempPath As String = String.Format("{0}\TempJoaoPessoa{1}_{2}.xml", Application.StartupPath, x.NumeroRps, x.SerieRps)
+                                       x.DiscriminacaoServico = discriminacoesOriginais(listaNotas.IndexOf(x))
                                        MontarXml(New List(Of NotaDados) From {x}, tempPath, enviarValorIss, enviarAliquotaIss)
                                        Funcoes.GravarXmlRps(tempPath, Funcoes.dadosEmpresa.CodEmpresa, Funcoes.vNUMEROLOTE, x.NumeroRps, x.SerieRps)
                                        File.Delete(tempPath)
@@ -443,7 +444,7 @@ Namespace Integracoes
                             correcao = Funcoes.retornarCampoXml(dataSet, "MensagemRetorno", tot, "Correcao", False)
                         End If
 
-                        condMsg += codigo & "|" & mensagem & If(String.IsNullOrEmpty(correcao), "", correcao)
+                        condMsg += codigo & "|" & mensagem & If(String.IsNullOrEmpty(correcao), ";", "|" & correcao & ";")
 
                         tmpRow = dataTable.NewRow
 
@@ -641,6 +642,8 @@ Namespace Integracoes
 
             Catch ex As Exception
                 MsgBox(Funcoes.GetExceptionInfo(ex, "ProcessarRespostas. Serviço: " & servico), MsgBoxStyle.Critical, "Informação")
+            Finally
+                If xmlReader IsNot Nothing Then xmlReader.Close()
             End Try
 
             Return dataTable
@@ -687,7 +690,7 @@ Namespace Integracoes
             Catch ex As Exception
                 If xmlTextWriter IsNot Nothing Then xmlTextWriter.Close()
                 MsgBox(Funcoes.GetExceptionInfo(ex, "CancelarNfseEnvio"), MsgBoxStyle.Critical, "Informação")
-                Return (path = "")
+                Return String.Empty
             End Try
             Return path
         End Function
@@ -726,7 +729,7 @@ Namespace Integracoes
             Catch ex As Exception
                 If xmlTextWriter IsNot Nothing Then xmlTextWriter.Close()
                 MsgBox(Funcoes.GetExceptionInfo(ex, "ConsultarLoteRpsEnvio"), MsgBoxStyle.Critical, "Informação")
-                Return (path = "")
+                Return String.Empty
             End Try
             Return path
         End Function
@@ -763,7 +766,7 @@ Namespace Integracoes
             Catch ex As Exception
                 If xmlTextWriter IsNot Nothing Then xmlTextWriter.Close()
                 MsgBox(Funcoes.GetExceptionInfo(ex, "ConsultarNfseRpsEnvio."), MsgBoxStyle.Critical, "Informação")
-                Return (path = "")
+                Return String.Empty
             End Try
             Return path
         End Function
@@ -866,7 +869,7 @@ Namespace Integracoes
             Catch ex As Exception
                 If xmlTextWriter IsNot Nothing Then xmlTextWriter.Close()
                 MsgBox(Funcoes.GetExceptionInfo(ex, "ConsultarNfseServicoTomadoEnvio."), MsgBoxStyle.Critical, "Informação")
-                Return PATH = String.Empty
+                Return String.Empty
             End Try
             Return PATH
         End Function

@@ -45,7 +45,7 @@ Namespace Integracoes
 
                         ' Only the first entry is read, so each file describes a single note.
                         Dim notas As NotaDados = listaNotas(0)
-                        Dim cpf As Boolean = notas.CnpjCpf.Contains("cpf")
+                        Dim cpf As Boolean = notas.CnpjCpf.IndexOf("cpf", StringComparison.OrdinalIgnoreCase) >= 0
                         ' The place of service falls back to the invoice's IBGE code when the
                         ' service-location code is blank.
                         Dim codCidade = If(Not String.IsNullOrWhiteSpace(notas.IbgePrestacaoServico), notas.IbgePrestacaoServico, notas.IbgeNotaFiscal)
@@ -124,6 +124,7 @@ Namespace Integracoes
                     End With
                 End Using
             Catch ex As Exception
+                Throw
             Finally
                 ' This Close is what releases the file, even after an exception.
                 If writer IsNot Nothing Then

@@ -170,6 +170,8 @@ Public Class Linhares
         Dim rst As New DataTable
         Dim rstEmpresa As New DataTable
         Dim STR_SQL As String = ""
+        Dim fs As FileStream = Nothing
+        Dim arq As StreamWriter = Nothing
 
         Try
             Dim STR_SQL1_LOTE As String = String.Format("Select CGC, 
@@ -233,8 +235,8 @@ Public Class Linhares
                 Return ""
             End If
 
-            Dim fs As New FileStream(STR_CAMINHO_TXT, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
-            Dim arq As New StreamWriter(fs)
+            fs = New FileStream(STR_CAMINHO_TXT, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
+            arq = New StreamWriter(fs, System.Text.Encoding.GetEncoding("ISO-8859-1"))
 
             Dim juncao As String = ""
             Dim sequencial As Integer = 1
@@ -339,9 +341,10 @@ Public Class Linhares
                 Dim total_trib As String = ""
 
                 Dim oIbpt As New Models.Ibpt
-                ' Converting the item code to Integer throws when it is empty or not numeric. The
-                ' batch then ends in the Catch below, which returns an empty path.
-                Dim cnaeServico As Integer = vCodigoItemListaServico
+                ' Converting the item code, or the company default when it is empty, to Integer
+                ' throws when it is empty or not numeric. The batch then ends in the Catch below,
+                ' which returns an empty path.
+                Dim cnaeServico As Integer = If(vCodigoItemListaServico <> "", vCodigoItemListaServico, vCodItemListaServico)
                 Dim aliqServico As Decimal = vBaseDosCalc1
                 Dim CodIBPTEmpresa As String = ""
                 Dim descMediaEstadualIBPT As String = ""
@@ -742,8 +745,8 @@ Public Class Linhares
             juncao = CodificarText_Em_ISO88591(juncao)
 
             fs.Position = 0
-            ' SetLength cuts off any longer content left in the file. The writer then extends it
-            ' as needed, since the encoded bytes can outnumber the characters.
+            ' SetLength cuts off any longer content left in the file. The writer then writes
+            ' one byte per character.
             fs.SetLength(juncao.Length)
             arq.Write(juncao)
             arq.Flush()
@@ -754,6 +757,8 @@ Public Class Linhares
 
         Catch ex As Exception
             ' Any error returns an empty path, the same as the other aborts.
+            If arq IsNot Nothing Then arq.Close()
+            If fs IsNot Nothing Then fs.Close()
             finalizarSqlTransaction()
             STR_CAMINHO_TXT = ""
             MsgBox(GetExceptionInfo(ex, "EnviarLoteRpsEnvio"), vbCritical, "Erro")

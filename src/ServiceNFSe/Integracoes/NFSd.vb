@@ -144,7 +144,7 @@ Public Class NFSd
             strEnvelope &= $"<ws:{metodo}>"
             ' The signed document goes as escaped text inside the xml element, not as child nodes,
             ' so the service receives it as one string.
-            strEnvelope &= $"<xml>{xmlEnvio.OuterXml.Replace("<", "&lt;").Replace(">", "&gt;")}</xml>"
+            strEnvelope &= $"<xml>{xmlEnvio.OuterXml.Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;")}</xml>"
             strEnvelope &= $"</ws:{metodo}>"
             strEnvelope &= "</soapenv:Body>"
             strEnvelope &= "</soapenv:Envelope>"

@@ -69,10 +69,11 @@ Public Class NfseNacional
                 Texto += Left(nota.ClienteRazao, 115).PadRight(115, " ")
                 Texto += Space(3)
                 Texto += Left(nota.Endereco, 125).PadRight(125, " ")
-                ' With NaoEnviar this 10-character field is left out, and every later column moves
-                ' left by 10.
+                ' With NaoEnviar this 10-character field is sent blank.
                 If Funcoes.dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then
                     Texto += Left(nota.EnderecoNumero, 10).PadRight(10, " ")
+                Else
+                    Texto += Space(10)
                 End If
                 Texto += Space(60)
                 Texto += Left(nota.Bairro, 72).PadRight(72, " ")
@@ -106,7 +107,7 @@ Public Class NfseNacional
                 End If
                 ' The rate is a fraction. With a comma decimal separator, 0.05 becomes "5,00",
                 ' then "500", then "00500".
-                Texto += Format(CDec(nota.AliquotaISS.ToString("F4", Funcoes.CultureInfoBr) * 100), "0.00").Replace(",", "").PadLeft(5, "0")
+                Texto += (Decimal.Parse(nota.AliquotaISS.ToString("F4", Funcoes.CultureInfoBr), Funcoes.CultureInfoBr) * 100).ToString("0.00", Funcoes.CultureInfoBr).Replace(",", "").PadLeft(5, "0")
                 ' Amounts have two implied decimals: 1234.5 becomes "123450", padded to 15.
                 Texto += nota.ValorServicos.ToString("F2", System.Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0")
                 Texto += "000000000000000"
@@ -158,7 +159,7 @@ Public Class NfseNacional
             Texto += "90"
             ' The record count is eight digits and includes only detail lines.
             Texto += Format(CInt(TotalRegistros0), "00000000")
-            Texto += Format(CDec(TotServi), "0.00").ToString.Replace(",", "").PadLeft(15, "0")
+            Texto += TotServi.ToString("F2", System.Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0")
             Texto += "000000000000000"
             Texto += "000000000000000"
             Texto += "000000000000000"

@@ -33,6 +33,7 @@ Public Class Osasco
         Dim strCEPTomador As String = ""
         Dim uf As String = ""
         Dim strCanceladaOSASCO = ""
+        Dim stream As FileStream = Nothing
 
 
         'Tratando o número da nota inicial e final
@@ -57,7 +58,7 @@ Public Class Osasco
             '=> PERCORRER O RESULTADO PARA PODER LER OS CAMPOS
             For Each rowEMP As DataRow In tabela.Rows
                 strCGC = LimpaCaracteres(rowEMP("CGC").ToString)
-                strSimples = If(NZ(rowEMP("Simples"), "NÃO"), "S", "N")
+                strSimples = If(NZ(rowEMP("Simples"), False), "S", "N")
             Next
 
             '============================================================================================
@@ -91,7 +92,7 @@ Public Class Osasco
             End If
 
             '=======================CRIAÇÃO DO ARQUIVO BASE PARA ENVIO================================
-            Dim stream As FileStream = New FileStream(nomeArq, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
+            stream = New FileStream(nomeArq, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
             Dim stwriter As New StreamWriter(stream)
             Dim stArquivoTXT As String = ""
 
@@ -189,11 +190,11 @@ Public Class Osasco
                 strComplEndereco = Left(If(NZ(Trim(row("EmailNotaDigital").ToString), "") = "", Trim(row("Email").ToString), NZ(Trim(row("EmailNotaDigital").ToString), "")), 200)
                 strComplEndereco = RemoveAcentos(strComplEndereco)
 
-                ' The e-mail is kept only if at least one part is a valid address. The semicolons
-                ' are then removed so the value fills one column.
+                ' The e-mail is kept only if at least one part is a valid address. Only the first
+                ' valid address is kept so the value fills one column.
                 Dim emailsStr() As String = strComplEndereco.Split(";"c)
                 If emailsStr.Any(Function(x) IsValidEmail(x)) Then
-                    strComplEndereco = Replace(strComplEndereco, ";", "")
+                    strComplEndereco = emailsStr.First(Function(x) IsValidEmail(x))
                 Else
                     strComplEndereco = ""
                 End If
@@ -244,8 +245,7 @@ Public Class Osasco
                 Integer.TryParse(strBairro, nValor)
 
                 If nValor = 0 Then
-                    ' NaoEnviar matches no case. The number column is then left out of the record
-                    ' entirely.
+                    ' NaoEnviar matches no case. The number column is then sent empty.
                     Select Case dadosConfigurador.FormaEnvioNumeroEndereco
 
                         Case Enumeradores.FormaEnvioNumeroEndereco.EnviarSN
@@ -269,8 +269,8 @@ Public Class Osasco
                 strCMun = Left(RemoveAcentos(If(strEndereco.Trim = "", row("CidadeCli").ToString.Trim, row("CidadeNF").ToString.Trim)), 50).Replace(";", "")
                 command.Parameters("@Estado").Value = If(strEndereco.Trim = "", row("EstadoCli"), row("EstadoNF"))
                 strCPAIS = Left(If(strEndereco.Trim = "", row("EstadoCli").ToString.Trim, row("EstadoNF").ToString.Trim), 2)
-                command.Parameters("@CEP").Value = If(strEndereco = "", row("CEPCli"), row("CEPNF"))
-                strCEPTomador = LimpaCaracteres(If(strEndereco = "", row("CEPCli").ToString.Trim, row("CEPNF").ToString.Trim))
+                command.Parameters("@CEP").Value = If(strEndereco.Trim = "", row("CEPCli"), row("CEPNF"))
+                strCEPTomador = LimpaCaracteres(If(strEndereco.Trim = "", row("CEPCli").ToString.Trim, row("CEPNF").ToString.Trim))
 
                 If dadosConfigurador.AmbienteProducao Then command.ExecuteNonQuery()
                 command = Nothing
@@ -297,6 +297,8 @@ Public Class Osasco
                 stArquivoTXT &= strXAbrevLogradouro & ";"
                 If dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then
                     stArquivoTXT &= strXBairro & ";"
+                Else
+                    stArquivoTXT &= ";"
                 End If
                 stArquivoTXT &= ";"
                 stArquivoTXT &= strXLogradouro & ";"
@@ -332,6 +334,7 @@ Public Class Osasco
 
         Catch ex As Exception
             ' Any error shows its message and makes the method return "".
+            If stream IsNot Nothing Then stream.Close()
             MsgBox("Erro: " & Err.Number & " - " & Err.Description, MsgBoxStyle.Critical, "Erro")
             nomeArq = ""
         End Try

@@ -1539,7 +1539,7 @@ Namespace Integracoes
 
                                         Dim dataEmissao As Date = Date.Now
 
-                                        Date.TryParse(r("Emissão"), dataEmissao)
+                                        If Not Date.TryParse(r("Emissão"), dataEmissao) Then dataEmissao = Date.Now
 
                                         Dim competencia As String = dataEmissao.ToString("MM-yyyy")
 
@@ -1565,8 +1565,10 @@ Namespace Integracoes
 
                                         Dim grp_EmailPrefeitura As String = String.Empty
 
-                                        If Funcoes.VerificaRPSgeradaOS(numeroRps, Funcoes.vSERIE, grp_EmailPrefeitura) Then
-                                            Funcoes.RegistraEventoEmissaoNFSeOS(r("NFS-e"), Funcoes.vSERIE, numeroRps, grp_EmailPrefeitura)
+                                        Dim rpsLinha As String = If(String.IsNullOrWhiteSpace(r("RPS")), numeroRps, CStr(r("RPS")))
+
+                                        If Funcoes.VerificaRPSgeradaOS(rpsLinha, Funcoes.vSERIE, grp_EmailPrefeitura) Then
+                                            Funcoes.RegistraEventoEmissaoNFSeOS(r("NFS-e"), Funcoes.vSERIE, rpsLinha, grp_EmailPrefeitura)
                                         End If
                                     Next
 
@@ -1797,7 +1799,7 @@ Namespace Integracoes
 
                                 Dim dataEmissao As Date = Date.Now
 
-                                Date.TryParse(dr("Emissão NFS-e Substituidora"), dataEmissao)
+                                If Not Date.TryParse(dr("Emissão NFS-e Substituidora"), dataEmissao) Then dataEmissao = Date.Now
 
                                 Dim competencia As String = dataEmissao.ToString("MM-yyyy")
 
@@ -2036,7 +2038,7 @@ Namespace Integracoes
 
                                         Dim dataEmissao As Date = Date.Now
 
-                                        Date.TryParse(r("Emissão"), dataEmissao)
+                                        If Not Date.TryParse(r("Emissão"), dataEmissao) Then dataEmissao = Date.Now
 
                                         Dim competencia As String = dataEmissao.ToString("MM-yyyy")
 

@@ -471,7 +471,7 @@ Public Class PortalFacilWs
                         dtRetorno.Rows.Add(dr)
                     Next
 
-                    If servico.Equals(Enumeradores.Servicos.CancelarNfse) AndAlso codigo.Equals("E79") OrElse codigo.Equals("E906") Then
+                    If servico.Equals(Enumeradores.Servicos.CancelarNfse) AndAlso (codigo.Equals("E79") OrElse codigo.Equals("E906")) Then
                         AtualizarRpsCancelado(Now, numeroRps, numeroNfse, "", "")
                     End If
 
@@ -529,7 +529,7 @@ Public Class PortalFacilWs
                                 linha("NumeroNFSe") = retornarCampoXml(ds, "InfNfse", i, "Numero", False)
 
                                 Dim data As DateTime = Now
-                                DateTime.TryParse(retornarCampoXml(ds, "InfNfse", i, "DataEmissao", False), data)
+                                If Not DateTime.TryParse(retornarCampoXml(ds, "InfNfse", i, "DataEmissao", False), data) Then data = Now
                                 linha("DataEmissaoNFSe") = data.ToString("dd/MM/yyyy HH:mm:ss")
                                 linha("Competencia") = data.ToString("MM/yyyy")
                                 linha("CodigoVerificacao") = retornarCampoXml(ds, "InfNfse", i, "CodigoVerificacao", False)

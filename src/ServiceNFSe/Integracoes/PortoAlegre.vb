@@ -266,18 +266,23 @@ Namespace Integracoes
             Try
                 If System.IO.File.Exists(pathArquivo) Then System.IO.File.Delete(pathArquivo)
 
+                Dim discriminacoes = listaNotas.ConvertAll(Function(n) n.DiscriminacaoServico)
                 If Not MontarXml(listaNotas, pathArquivo) Then
                     Return String.Empty
                 End If
 
                 ' MontarXml has already changed fields of each item: NaturezaOperacao,
-                ' ItemListaServico and DiscriminacaoServico. This second pass, which writes one
-                ' file per RPS, runs on those changed items. Its return value is ignored, and the
-                ' temporary file is stored through GravarXmlRps and then deleted.
+                ' ItemListaServico and DiscriminacaoServico. DiscriminacaoServico is restored to
+                ' its original text before this second pass, which writes one file per RPS. A
+                ' failure throws, and the temporary file is stored through GravarXmlRps and then
+                ' deleted.
+                For i = 0 To listaNotas.Count - 1
+                    listaNotas(i).DiscriminacaoServico = discriminacoes(i)
+                Next
                 listaNotas.ForEach(
                     Sub(x)
                         Dim path = $"{Application.StartupPath}\TempPortoAlegre{x.NumeroRps}_{x.SerieRps}.xml"
-                        MontarXml(New List(Of NotaDados) From {x}, path)
+                        If Not MontarXml(New List(Of NotaDados) From {x}, path) Then Throw New Exception($"Não foi possível gerar o XML do RPS {x.NumeroRps}")
                         Funcoes.GravarXmlRps(path, dadosEmpresa.CodEmpresa, Funcoes.vNUMEROLOTE, x.NumeroRps, x.SerieRps)
                         System.IO.File.Delete(path)
                     End Sub)
@@ -527,7 +532,7 @@ Namespace Integracoes
                             ' value.
                             Date.TryParse(dr("Emissão NFS-e"), dataEmissao)
 
-                            Dim dataCompetencia = retornarCampoXml(ds, "InfNfse", 0, "Competencia", False).Replace("T", " ")
+                            Dim dataCompetencia = retornarCampoXml(ds, "InfNfse", i, "Competencia", False).Replace("T", " ")
                             ' A blank Competencia falls back to today. Any other value is
                             ' rewritten as dd/MM/yyyy.
                             dataCompetencia = If(String.IsNullOrWhiteSpace(dataCompetencia), Now.ToString("dd/MM/yyyy"), CDate(dataCompetencia).ToString("dd/MM/yyyy"))
@@ -618,6 +623,8 @@ Namespace Integracoes
 
             Catch ex As Exception
                 MsgBox(Funcoes.GetExceptionInfo(ex, "ProcessarRespostas. Serviço: " & servico), MsgBoxStyle.Information, "Atenção")
+            Finally
+                reader.Close()
             End Try
 
             ' This point is reached with an empty table when no branch applies, or when a

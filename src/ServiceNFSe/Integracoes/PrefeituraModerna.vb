@@ -91,6 +91,8 @@ Public Class PrefeituraModerna
                 ElseIf dadosEmpresa.Unidade = "877" Then
                     If Val(vCODEMPRESA) = 21 Then
                         textoRemessa &= "172".PadRight(10, " ")
+                    Else
+                        textoRemessa &= " ".PadRight(10, " ")
                     End If
                 ElseIf dadosEmpresa.Unidade = "880" Then
                     textoRemessa &= "172".PadRight(10, " ")
@@ -117,10 +119,11 @@ Public Class PrefeituraModerna
                 textoRemessa &= Left(Nota.ClienteRazao.PadRight(115, " "), 115)
                 textoRemessa &= Left(Nota.Endereco.PadRight(125, " "), 125)
 
-                ' When the configuration is NaoEnviar, this 10-character field is left out
-                ' completely, so the positions of the following fields depend on this setting.
+                ' When the configuration is NaoEnviar, this 10-character field is sent blank.
                 If dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then
                     textoRemessa &= Left(removerCaracteresEspeciais(Nota.EnderecoNumero).PadRight(10, " "), 10)
+                Else
+                    textoRemessa &= " ".PadRight(10, " ")
                 End If
 
                 textoRemessa &= Left(Nota.ComplementoEndereco.PadRight(60, " "), 60)

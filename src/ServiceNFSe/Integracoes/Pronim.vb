@@ -202,8 +202,8 @@ Namespace Integracoes
 
                             ' This block and the ones below change DiscriminacaoServico on the
                             ' shared NotaDados, not a copy. GerarXml runs MontarXml again on the
-                            ' same notes for the per-RPS files, and that second pass starts from
-                            ' the text this pass left behind.
+                            ' same notes for the per-RPS files, and puts the original text back
+                            ' before that second pass.
                             If dadosConfigurador.SeparaServicos Then
 
                                 If nota.Operacao.Contains("OS") Then
@@ -261,10 +261,10 @@ Namespace Integracoes
                                     Dim perc As String
 
                                     ' The percentage comes from dadosEntidades entity 227 for the
-                                    ' current company. Dots are turned into commas before CDec,
-                                    ' and the result is shown with two decimals.
+                                    ' current company. It is read in dot form with the invariant
+                                    ' culture, and the result is shown with two decimals.
                                     perc = pesquisa("Descreve", "dadosEntidades", "CodEntidade='227' AND Codigo='" & Val(vCODEMPRESA) & "'")
-                                    perc = Format(CDec(perc.Replace(".", ",")), "0.00")
+                                    perc = Format(Decimal.Parse(perc.Replace(",", "."), NumberStyles.Number, CultureInfo.InvariantCulture), "0.00")
                                     pulaLinha = " Valor aproximado dos tributos R$ " & nota.percentualPadrao.ToString & " (" & perc & "%) - Lei N. 12.741/2012"
 
                                 ElseIf nota.textoIbpt <> String.Empty Then
@@ -435,7 +435,7 @@ Namespace Integracoes
                             ' The older layout sends the stored rate with seven decimals as is.
                             ' Only the v2.02 layout divides it by 100.
                             .WriteElementString("Aliquota", nota.AliquotaISS.ToString("F7", CultureInfo.InvariantCulture))
-                            .WriteElementString("ValorLiquidoNfse", If(nota.DeduzISS, nota.ValorLiquido.ToString("F2", CultureInfo.InvariantCulture), nota.ValorServicos.ToString("F2", CultureInfo.InvariantCulture)))
+                            .WriteElementString("ValorLiquidoNfse", If(nota.DeduzISS, nota.ValorLiquido.ToString("F2", CultureInfo.InvariantCulture), (nota.ValorServicos - If(nota.DeduzPIS, nota.ValorPIS, 0) - If(nota.DeduzCOFINS, nota.ValorCOFINS, 0) - If(nota.DeduzINSS, nota.ValorINSS, 0) - If(nota.DeduzIR, nota.ValorIR, 0) - If(nota.DeduzCSLL, nota.ValorCSLL, 0)).ToString("F2", CultureInfo.InvariantCulture)))
                             .WriteElementString("ValorIssRetido", If(nota.DeduzISS, nota.ValorISS.ToString("F2", CultureInfo.InvariantCulture), "0.00"))
 
                             .WriteEndElement() 'Fim valores
@@ -552,6 +552,8 @@ Namespace Integracoes
                 ' lot in place.
                 If File.Exists(path) Then File.Delete(path)
 
+                Dim descricoesOriginais As List(Of String) = listaNotas.ConvertAll(Function(n) n.DiscriminacaoServico)
+
                 If Not MontarXml(listaNotas, path) Then
                     Return String.Empty
                 End If
@@ -564,6 +566,8 @@ Namespace Integracoes
                                            ' TempPronim15_A.xml in the startup folder. The file is
                                            ' deleted once stored.
                                            Dim newPath As String = String.Format("{0}\TempPronim{1}_{2}.xml", Application.StartupPath, x.NumeroRps, x.SerieRps)
+
+                                           x.DiscriminacaoServico = descricoesOriginais(listaNotas.IndexOf(x))
 
                                            MontarXml(New List(Of NotaDados) From {x}, newPath)
 

@@ -608,9 +608,10 @@ Public Class PronimWs
     Public Shared Function ConsultarNfse(codigoEmpresa As Integer, dataInicial As String, dataFinal As String,
                                          cnpjCpf As String, numeroNfse As String) As String
         Dim pathConsultaNFSe As String = Util.Funcoes.RetornaPathPorServico(Enumeradores.Servicos.ConsultarNfse, False, Util.Funcoes.vNUMEROLOTE, 0, 0, Util.Funcoes.vSERIE, codigoEmpresa, numeroNfse, False)
+        Dim xmlNFSe As XmlTextWriter = Nothing
         Try
             ' Monta Objetos para a geração do XML
-            Dim xmlNFSe As XmlTextWriter = New XmlTextWriter(pathConsultaNFSe, Text.Encoding.UTF8)
+            xmlNFSe = New XmlTextWriter(pathConsultaNFSe, Text.Encoding.UTF8)
             With xmlNFSe
                 .Formatting = Formatting.Indented
                 .WriteStartDocument()
@@ -624,6 +625,9 @@ Public Class PronimWs
                 .Close()
             End With
         Catch ex As Exception
+            If xmlNFSe IsNot Nothing Then
+                xmlNFSe.Close()
+            End If
             MsgBox(ex.Message, vbCritical, "Informação")
             Return String.Empty
         End Try
@@ -1058,7 +1062,7 @@ Public Class PronimWs
                             linha.Item("DataHoraCancelamento") = dataCancelamento.ToString("dd/MM/yyyy HH:mm:ss")
                             tabelaRetorno.Rows.Add(linha)
 
-                            Util.Funcoes.AtualizarRpsCancelado(dataCancelamento, numeroNfse, numeroNfse, "", "")
+                            Util.Funcoes.AtualizarRpsCancelado(dataCancelamento, numeroRps, numeroNfse, "", "")
                         End If
 
                     Case Enumeradores.Servicos.SubstituirNfse
@@ -1109,13 +1113,16 @@ Public Class PronimWs
                 Dim encoding = New ASCIIEncoding()
                 Dim byteData = encoding.GetBytes(postData)
 
-                Dim postStream = requestWeb.GetRequestStream()
-                postStream.Write(byteData, 0, byteData.Length)
+                Using postStream = requestWeb.GetRequestStream()
+                    postStream.Write(byteData, 0, byteData.Length)
+                End Using
 
-                Dim responseWeb = DirectCast(requestWeb.GetResponse(), HttpWebResponse)
-
-                Dim reader = New StreamReader(responseWeb.GetResponseStream())
-                Dim JSON = reader.ReadToEnd()
+                Dim JSON As String
+                Using responseWeb = DirectCast(requestWeb.GetResponse(), HttpWebResponse)
+                    Using reader = New StreamReader(responseWeb.GetResponseStream())
+                        JSON = reader.ReadToEnd()
+                    End Using
+                End Using
 
                 Dim Dic = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(JSON)
                 If Dic.ContainsKey("IdentificadorCriptografado") Then

@@ -231,10 +231,10 @@ ComRet:
                     .WriteElementString("Cep", dados.Cep) '95
                     .WriteEndElement() 'Endereco
 
-                    If Not String.IsNullOrWhiteSpace(dados.ClienteTelefone) OrElse Not String.IsNullOrWhiteSpace(dados.ClienteEmailNotaDigital) Then
+                    If Not String.IsNullOrWhiteSpace(dados.ClienteTelefone) OrElse Not String.IsNullOrWhiteSpace(dados.ClienteTelefone2) OrElse Not String.IsNullOrWhiteSpace(dados.ClienteEmailNotaDigital) Then
                         .WriteStartElement("Contato")
 
-                        If Not String.IsNullOrWhiteSpace(dados.ClienteTelefone) Then
+                        If Not String.IsNullOrWhiteSpace(dados.ClienteTelefone) OrElse Not String.IsNullOrWhiteSpace(dados.ClienteTelefone2) Then
                             Dim telefone As String = String.Empty
 
                             'pegar primeiro telefone
@@ -285,9 +285,12 @@ ComRet:
             listaNotas.ForEach(
                 Sub(x)
                     Dim pathForWebService = $"{Application.StartupPath}\TempPublica{x.NumeroRps}_{x.SerieRps}.xml"
-                    MontarXml(New List(Of NotaDados) From {x}, pathForWebService)
-                    GravarXmlRps(pathForWebService, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
-                    File.Delete(pathForWebService)
+                    Try
+                        MontarXml(New List(Of NotaDados) From {x}, pathForWebService)
+                        GravarXmlRps(pathForWebService, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
+                    Finally
+                        File.Delete(pathForWebService)
+                    End Try
                 End Sub
                 )
 
@@ -354,6 +357,7 @@ ComRet:
             End With
 
         Catch ex As Exception
+            writer.Close()
             MsgBox(ex.Message + vbCrLf + "Método: cancelarNfse", MsgBoxStyle.Critical, "Informação")
             Return String.Empty
         End Try
@@ -428,6 +432,7 @@ ComRet:
             End With
 
         Catch ex As Exception
+            writer.Close()
             MsgBox(ex.Message + vbCrLf + "Método: ConsultarLoteRpsEnvio.", MsgBoxStyle.Critical, "Informação")
             Return String.Empty
         End Try
@@ -461,6 +466,7 @@ ComRet:
             End With
 
         Catch ex As Exception
+            writer.Close()
             MsgBox(ex.Message + vbCrLf + "Método: ConsultarNfseRps.", MsgBoxStyle.Critical, "Informação")
             Return String.Empty
         End Try

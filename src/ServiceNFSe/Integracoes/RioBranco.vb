@@ -51,7 +51,7 @@ Namespace Integracoes
         ''' <summary>
         ''' Writes one Rps per item of lista under a single LoteRps. XmlTextWriter emits elements
         ''' strictly in call order, so moving a call moves the element in the file. Returns True
-        ''' once written, False on any exception.
+        ''' once written; any exception is passed on to the caller.
         ''' </summary>
         Private Shared Function MontarXml(lista As List(Of NotaDados), path As String) As Boolean
             Try
@@ -233,6 +233,7 @@ Namespace Integracoes
 
             Catch ex As Exception
                 finalizarSqlTransaction()
+                Throw
             End Try
 
             Return False
@@ -697,7 +698,7 @@ Namespace Integracoes
                         Return reader("COD").ToString
                     End If
                 Finally
-                    reader.Close()
+                    If reader IsNot Nothing Then reader.Close()
                 End Try
             End Using
 

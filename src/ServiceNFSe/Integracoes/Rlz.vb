@@ -58,7 +58,7 @@ Namespace Integracoes
                     conteudo = conteudo + "E"
                     ' An empty service item falls back to the configured default.
                     conteudo = conteudo + If(item.ItemListaServico <> String.Empty, item.ItemListaServico, dadosConfigurador.ItemListaServico)
-                    Dim aliquota As Double = item.AliquotaISS.ToString("F4", System.Globalization.CultureInfo.InvariantCulture) * 100
+                    Dim aliquota As Double = Double.Parse(item.AliquotaISS.ToString("F4", System.Globalization.CultureInfo.InvariantCulture), System.Globalization.CultureInfo.InvariantCulture) * 100
                     ' The rate is multiplied by 100 and its separators removed, so this field's
                     ' width follows the digit count: 0.025 gives 2.5, written "25".
                     conteudo = conteudo + aliquota.ToString().Replace(",", "").Replace(".", "")
@@ -70,10 +70,12 @@ Namespace Integracoes
                     conteudo = conteudo + Microsoft.VisualBasic.Left(item.ClienteRazao, 80).PadRight(80, " ")
                     conteudo = conteudo + Microsoft.VisualBasic.Left(item.ClienteFantasia, 40).PadRight(40, " ")
                     conteudo = conteudo + Microsoft.VisualBasic.Left(item.Endereco, 40).PadRight(40, " ")
-                    ' When the address number is not sent, every detail line is five characters
-                    ' shorter.
+                    ' When the address number is not sent, its five characters are filled with
+                    ' spaces.
                     If dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then
                         conteudo = conteudo + Microsoft.VisualBasic.Left(item.EnderecoNumero, 5).PadLeft(5, "0")
+                    Else
+                        conteudo = conteudo + Space(5)
                     End If
                     conteudo = conteudo + Space(20)
                     conteudo = conteudo + Microsoft.VisualBasic.Left(item.Bairro, 40).PadRight(40, " ")
@@ -105,6 +107,9 @@ Namespace Integracoes
 
                 MsgBox(GetExceptionInfo(ex, "gerarArquivo"), MsgBoxStyle.Critical, "Informação")
 
+            Finally
+                stwFiscal.Close()
+                fs.Close()
             End Try
 
             Return arquivo

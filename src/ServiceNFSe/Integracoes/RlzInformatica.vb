@@ -92,10 +92,10 @@ Namespace Integracoes
                                 .WriteElementString("valor", item.ValorBruto.ToString("F2", System.Globalization.CultureInfo.InvariantCulture))
                                 .WriteElementString("deducao", "0.00")
                                 .WriteElementString("codigoservico", item.ItemListaServico)
-                                ' Unlike the header aliquota, this one is the raw percentage, not
-                                ' divided by 100.
-                                .WriteElementString("aliquota", item.AliquotaISS)
-                                .WriteElementString("inss", item.AliquotaINSS)
+                                ' Unlike the header aliquota, this one is the raw value, not
+                                ' rounded to two decimals.
+                                .WriteElementString("aliquota", Convert.ToString(item.AliquotaISS, System.Globalization.CultureInfo.InvariantCulture))
+                                .WriteElementString("inss", Convert.ToString(item.AliquotaINSS, System.Globalization.CultureInfo.InvariantCulture))
                                 .WriteElementString("total", item.ValorBruto.ToString("F2", System.Globalization.CultureInfo.InvariantCulture))
 
                                 .WriteEndElement() 'servico - fim
@@ -142,7 +142,7 @@ Namespace Integracoes
                         End Using
 
                     Catch ex As Exception
-
+                        Throw
                     Finally
 
                         If writer IsNot Nothing Then writer.Close()

@@ -268,7 +268,8 @@ Namespace Integracoes
                     If _DadosNF.ClienteNaturezaOperacao <> "1" Then
                         ' The incidence city code is taken from IbgeIncidenciaIss when present.
                         ' Otherwise it comes from the customer's code when that differs from the
-                        ' company's. Otherwise it is 7 zeros.
+                        ' company's, then from the note's code when that differs. Otherwise it is
+                        ' 7 zeros.
                         If Not String.IsNullOrWhiteSpace(_DadosNF.IbgeIncidenciaIss) Then
                             _Linha += _DadosNF.IbgeIncidenciaIss
                         Else
@@ -276,7 +277,7 @@ Namespace Integracoes
                                 _Linha += _DadosNF.IbgeClienteDadosGerais
                             Else
                                 If dadosEmpresa.IBGE <> _DadosNF.IbgeNotaFiscal Then
-                                    _Linha += _DadosNF.IbgeClienteDadosGerais
+                                    _Linha += _DadosNF.IbgeNotaFiscal
                                 Else
                                     _Linha += "0000000"
                                 End If

@@ -126,7 +126,7 @@ Public Class Semut
 
                     ' Trim removes only spaces and CR at the ends, and each CRLF becomes the
                     ' marker text, so the description is written on one line.
-                    discriminacao = discriminacao.Trim(" "c, vbCr).Replace(vbCrLf, " &#x00AC; ")
+                    discriminacao = discriminacao.Trim(" "c, vbCr).Replace(vbCrLf, " " & ChrW(&HAC) & " ")
                     ' The cut happens after the replacement, so the markers count toward the 2000
                     ' characters.
                     .WriteElementString("Discriminacao", Left(discriminacao, 2000))

@@ -199,8 +199,12 @@ Public Class SiapNetWS
                         xmlDoc.LoadXml(resposta)
                         xmlDoc.Save(caminhoResposta)
 
+                    Else
+                        Return False
                     End If
 
+                Case Else
+                    Return False
             End Select
 
         Catch ex As Exception
@@ -268,12 +272,16 @@ Public Class SiapNetWS
 
                 Dim envio = Text.Encoding.ASCII.GetBytes(String.Format("cpfcnpj_prestador={0}&nr_nfse={1}&cd_verificacao={2}",
                                                                         dadosEmpresa.CNPJ, numeroNfse, codVerificacao))
-                requisicao.GetRequestStream().Write(envio, 0, envio.Length)
+                Using reqStream = requisicao.GetRequestStream()
+                    reqStream.Write(envio, 0, envio.Length)
+                End Using
 
-                Dim result = CType(requisicao.GetResponse(), HttpWebResponse)
-
-                Dim sr = New IO.StreamReader(result.GetResponseStream())
-                Dim json = sr.ReadToEnd()
+                Dim json As String
+                Using result = CType(requisicao.GetResponse(), HttpWebResponse)
+                    Using sr = New IO.StreamReader(result.GetResponseStream())
+                        json = sr.ReadToEnd()
+                    End Using
+                End Using
 
                 Dim parseJson = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(json)
 

@@ -15,8 +15,8 @@ Namespace Integracoes
     Public Class Siappa
 
         ''' <summary>
-        ''' Returns the request path even when an error was caught and shown, or when the city is
-        ''' not ITUPEVA. In those cases the file may not exist.
+        ''' Returns an empty string when an error was caught and shown. Returns the request path
+        ''' when the city is not ITUPEVA, in which case the file may not exist.
         ''' </summary>
         Public Shared Function GerarXml(ByVal lista As List(Of NotaDados)) As String
 
@@ -151,6 +151,7 @@ Namespace Integracoes
 
                 Catch ex As Exception
                     MsgBox(GetExceptionInfo(ex, "GerarXml"), vbCritical, "Erro")
+                    Return String.Empty
                 End Try
 
             End If
@@ -216,10 +217,16 @@ Namespace Integracoes
 
                 Dim vCodigo As Integer = Nothing
 
-                ' Here only the unit is checked. Any unit other than 430 sends insc seq 0, since
-                ' Usuario is not read.
-                If dadosEmpresa.Unidade = "430" Then
+                ' Unit 430 with company 0002 uses a fixed code. Otherwise the code is read from the
+                ' Usuario field of the configuration, as in generation and query.
+                If dadosEmpresa.Unidade = "430" AndAlso dadosEmpresa.CodEmpresa = "0002" Then
                     vCodigo = 12597
+                ElseIf Not String.IsNullOrWhiteSpace(dadosConfigurador.Usuario) Then
+                    Try
+                        vCodigo = Convert.ToInt32(dadosConfigurador.Usuario)
+                    Catch ex As Exception
+                        Throw New Exception("Informe a Insc Seq no campo Usuario da configuração!")
+                    End Try
                 End If
 
                 xmlNFSE.ws_002_in_prest_insc_seq = vCodigo
@@ -459,7 +466,6 @@ Namespace Integracoes
                         dr.Item("Emissão") = retornarCampoXml(ds, "sdt_ws_001_out_gera_nfse_x_pnfse", 0, "ws_001_out_nfse_data_hora", False).Replace("T", " ")
                         dr.Item("ISS") = retornarCampoXml(ds, "sdt_ws_001_out_gera_nfse_x_pnfse", 0, "ws_001_out_nfse_valor_issqn", False)
                         dr.Item("URL NFS-e") = retornarCampoXml(ds, "sdt_ws_001_out_gera_nfse_x_pnfse", 0, "ws_001_out_nfse_url_emissao", False)
-                        dt.Rows.Add(dr)
 
                         ' Instancia o registro que será utilizado
                         Dim registroBlocoSIAPPA As New RegistroBlocoSIAPPA
@@ -472,6 +478,7 @@ Namespace Integracoes
                         registroBlocoSIAPPA.MesApuracao = CInt(retornarCampoXml(ds, "sdt_ws_001_out_gera_nfse_x_pnfse", 0, "ws_001_out_nfse_mes_p_a", False))
                         registroBlocoSIAPPA.AnoApuracao = CInt(retornarCampoXml(ds, "sdt_ws_001_out_gera_nfse_x_pnfse", 0, "ws_001_out_nfse_ano_p_a", False))
                         registroBlocoSIAPPA.StatusSeq = True
+                        dt.Rows.Add(dr)
                         ' Atualiza o registro
                         UPDATE_VALIDACAO(vCODEMPRESA, registroBlocoSIAPPA)
 

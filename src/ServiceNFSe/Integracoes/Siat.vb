@@ -72,7 +72,7 @@ Namespace Integracoes
                     ' With NaoEnviar, the 100-character address field is left out entirely,
                     ' shifting every later column of RPS2.
                     If dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then
-                        Linha &= If(Not String.IsNullOrWhiteSpace(nota.EnderecoNumero), nota.Endereco & " " & nota.EnderecoNumero, nota.Endereco).ToString.PadRight(100, " ")
+                        Linha &= Left(If(Not String.IsNullOrWhiteSpace(nota.EnderecoNumero), nota.Endereco & " " & nota.EnderecoNumero, nota.Endereco), 100).ToString.PadRight(100, " ")
                     End If
                     Linha &= Left(nota.Bairro, 60).ToString.PadRight(60, " ")
                     Linha &= Left(nota.Cidade, 60).ToString.PadRight(60, " ")
@@ -102,7 +102,7 @@ Namespace Integracoes
                     Linha &= nota.ValorCSLL.ToString("F2", System.Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(16, "0")
                     Linha &= nota.ValorINSS.ToString("F2", System.Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(16, "0")
                     If dadosEmpresa.Unidade = "547" OrElse dadosEmpresa.Unidade = "136" Then
-                        Linha &= nota.ObservacoesServico.PadRight(500, " ")
+                        Linha &= Left(nota.ObservacoesServico, 500).PadRight(500, " ")
                     Else
                         Linha &= Space(500)
                     End If
@@ -124,10 +124,10 @@ Namespace Integracoes
                                 Linha &= Format(Servicos, "00")
                                 Linha &= Left(Funcoes.RemoveAcentos(removerCaracteresEspeciais(itemServico.Descricao.Replace("/", " "))), 100).PadRight(100, " ")
                                 Linha &= itemServico.Quantidade.ToString.PadLeft(7, "0")
-                                ' This Format follows the current culture. The comma removal gives
-                                ' implied cents only where that culture's decimal separator is a
-                                ' comma.
-                                Linha &= Format(itemServico.ValorUnitario, "0.00").ToString.Replace(",", "").PadLeft(16, "0")
+                                ' This Format follows the current culture. Removing both comma and
+                                ' period gives implied cents whichever decimal separator that
+                                ' culture uses.
+                                Linha &= Format(itemServico.ValorUnitario, "0.00").ToString.Replace(",", "").Replace(".", "").PadLeft(16, "0")
 
                                 Arquivo.WriteLine(Linha)
                             Next
@@ -141,7 +141,7 @@ Namespace Integracoes
                                 Linha &= Format(Servicos, "00")
                                 Linha &= Left(Funcoes.RemoveAcentos(removerCaracteresEspeciais(itemServico.Descricao.Replace("/", " "))), 100).PadRight(100, " ")
                                 Linha &= itemServico.Quantidade.ToString.PadLeft(7, "0")
-                                Linha &= Format(itemServico.ValorUnitario, "0.00").ToString.Replace(",", "").PadLeft(16, "0")
+                                Linha &= Format(itemServico.ValorUnitario, "0.00").ToString.Replace(",", "").Replace(".", "").PadLeft(16, "0")
 
                                 Arquivo.WriteLine(Linha)
                             Next

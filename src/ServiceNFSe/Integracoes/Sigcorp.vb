@@ -98,7 +98,7 @@ Public Class Sigcorp
 
                     ' Only Simples optants send a rate, AliquotaISS times 100 at two decimals
                     ' (0.025 gives 2.50); others send an empty element.
-                    xmlString += $"<aliquota_simples xsi:type=""xsdString"">{If(dadosEmpresa.OptanteSimples, (nota.AliquotaISS * 100).ToString("F2", CultureInfoBr), "")}</aliquota_simples>"
+                    xmlString += $"<aliquota_simples xsi:type=""xsd:string"">{If(dadosEmpresa.OptanteSimples, (nota.AliquotaISS * 100).ToString("F2", CultureInfoBr), "")}</aliquota_simples>"
                     xmlString += $"<id_sis_legado xsi:type=""xsd:String"">{nota.NumeroRps}</id_sis_legado>"
                     ' ItemListaServico must convert to an Int32; a value that doesn't throws and
                     ' fails the whole list.
@@ -106,7 +106,7 @@ Public Class Sigcorp
                     xmlString += $"<situacao xsi:type=""xsd:string"">{nota.ClienteNaturezaOperacao}</situacao>"
                     xmlString += $"<valor xsi:type=""xsd:string"">{nota.ValorServicos.ToString("F2", CultureInfoBr)}</valor>"
                     xmlString += $"<base xsi:type=""xsd:string"">{nota.BaseISS.ToString("F2", CultureInfoBr)}</base>"
-                    xmlString += $"<descricaoNF xsi:type=""xsd:string"">{FormatarDescricaoServicos(nota)},</descricaoNF>"
+                    xmlString += $"<descricaoNF xsi:type=""xsd:string"">{FormatarDescricaoServicos(nota)}</descricaoNF>"
                     xmlString += $"<tomador_tipo xsi:type=""xsd:int"">{tomadorTipo}</tomador_tipo>"
                     xmlString += $"<tomador_cnpj xsi:type=""xsd:string"">{If(isTomadorExterior, "", nota.CnpjCpf.Replace("Cpf", "").Replace("Cnpj", ""))}</tomador_cnpj>"
                     xmlString += $"<tomador_email xsi:type=""xsd:string"">{nota.ClienteEmailNotaDigital}</tomador_email>"
@@ -345,10 +345,18 @@ Public Class Sigcorp
                 File.Delete(path)
             End If
 
+            Dim descricoesOriginais As List(Of String) = listaNotas.ConvertAll(Function(n) n.DiscriminacaoServico)
+            Dim textosOriginais As List(Of String) = listaNotas.ConvertAll(Function(n) n.TextoPersonalizado)
+
             ' A failed build returns an empty string, which the caller reads as nothing to send.
             If Not MontarXml(listaNotas, path) Then
                 Return String.Empty
             End If
+
+            For i As Integer = 0 To listaNotas.Count - 1
+                listaNotas(i).DiscriminacaoServico = descricoesOriginais(i)
+                listaNotas(i).TextoPersonalizado = textosOriginais(i)
+            Next
 
             ' Each note is built again on its own into a temporary file in the startup folder,
             ' named by RPS number and series. GravarXmlRps therefore stores one document per RPS,
@@ -762,7 +770,7 @@ Public Class Sigcorp
 
                             'FIM PARA OS OSCONF
 
-                            tbl = data.Tables("RetornoNota")
+                            tbl = data.Tables(tipoResposta)
                         ElseIf retornoResultado = "0" Then
                             For i As Integer = 0 To data.Tables("item").Rows.Count - 1
                                 vCodServidor = retornarCampoXml(data, "item", i, "DescricaoProcesso")
@@ -826,7 +834,7 @@ Public Class Sigcorp
                             Next
                             ' A reply saying the note is already cancelled still marks the RPS
                             ' cancelled locally, matching the portal's state.
-                            If RemoveAcentos(vErros).ToUpper.Contains("NOTA FISCAL JÁ ESTÁ CANCELADA") OrElse RemoveAcentos(vErros).ToUpper.Contains("SE ENCONTRA CANCELADA") Then 'Retorno de cancelamento para Marilia e Govenador Valadares
+                            If RemoveAcentos(vErros).ToUpper.Contains("NOTA FISCAL JA ESTA CANCELADA") OrElse RemoveAcentos(vErros).ToUpper.Contains("SE ENCONTRA CANCELADA") Then 'Retorno de cancelamento para Marilia e Govenador Valadares
                                 AtualizarRpsCancelado(Now, numeroRps, numeroNfse)
                             End If
                             tbl = data.Tables("item")

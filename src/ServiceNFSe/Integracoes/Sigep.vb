@@ -23,11 +23,13 @@ Namespace Integracoes
 
             Try
                 ' MontarXml reads only listaNotas(0), so the lot file holds the first note.
+                Dim descricoesOriginais As List(Of String) = listaNotas.ConvertAll(Function(n) n.DiscriminacaoServico)
                 MontarXml(listaNotas, pathArquivo)
                 listaNotas.ForEach(Sub(x)
                                        ' The number and series in the temporary file name keep
                                        ' each note's file separate.
                                        Dim pathArquivoTemp = $"{Application.StartupPath}\TempSigep{x.NumeroRps}_{x.SerieRps}.xml"
+                                       x.DiscriminacaoServico = descricoesOriginais(listaNotas.IndexOf(x))
                                        MontarXml(New List(Of Models.NotaDados) From {x}, pathArquivoTemp)
                                        GravarXmlRps(pathArquivoTemp, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
                                        ' If GravarXmlRps throws, this delete and the remaining
@@ -37,6 +39,7 @@ Namespace Integracoes
             Catch ex As Exception
                 ' On failure the SQL transaction is finalized before the message is shown.
                 finalizarSqlTransaction()
+                File.Delete(pathArquivo)
                 MsgBox(GetExceptionInfo(ex, "GerarXml"), MsgBoxStyle.Information, "Atenção")
             End Try
 
@@ -122,7 +125,7 @@ Namespace Integracoes
 
                     ' Line breaks in the note text are replaced by the literal marker " \s\n ".
                     ' The result is also written back to nota.DiscriminacaoServico.
-                    nota.DiscriminacaoServico = RetornaTextoNota(nota, True, True, True).Trim(vbCrLf, " ").Replace(vbCrLf, " \s\n ")
+                    nota.DiscriminacaoServico = RetornaTextoNota(nota, True, True, True).Trim(ControlChars.Cr, ControlChars.Lf, " "c).Replace(vbCrLf, " \s\n ")
                     .WriteElementString("Discriminacao", nota.DiscriminacaoServico)
 
                     ' Falls back to the client's IBGE code when no service-location code is set.

@@ -175,7 +175,7 @@ Namespace Integracoes
                             If Not String.IsNullOrWhiteSpace(nota.ClienteTelefone) OrElse Not String.IsNullOrWhiteSpace(nota.ClienteEmailNotaDigital) Then
                                 .WriteStartElement("Contato")
                                 ' The all-zero placeholder phone is left out.
-                                If Not String.IsNullOrWhiteSpace(nota.ClienteTelefone) And nota.ClienteTelefone.Equals("0000000000") = False Then
+                                If Not String.IsNullOrWhiteSpace(nota.ClienteTelefone) AndAlso nota.ClienteTelefone.Equals("0000000000") = False Then
                                     .WriteElementString("Telefone", nota.ClienteTelefone)
                                 End If
                                 If Not String.IsNullOrWhiteSpace(nota.ClienteEmailNotaDigital) Then
@@ -207,7 +207,7 @@ Namespace Integracoes
                 ' Rewraps the error with message and source so GerarXml's handler can show it.
                 Throw New Exception($"{vbNewLine}Function: GerarXmlEnvioLoteRpsV204.{vbNewLine}Message: {ex.Message}{vbNewLine}Source: {ex.Source}")
             Finally
-                writer.Close()
+                If writer IsNot Nothing Then writer.Close()
             End Try
         End Sub
 
@@ -218,7 +218,7 @@ Namespace Integracoes
         End Function
 
         Public Shared Function ConsultarNfsePorRps(codEmpresa As Integer, numeroRPS As String, serieRPS As String) As String
-            Dim path = Funcoes.RetornaPathPorServico(Enumeradores.Servicos.ConsultarNfsePorRps, False, Funcoes.vNUMEROLOTE, numeroRPS, "", serieRPS, Funcoes.vCODEMPRESA, "", False)
+            Dim path = Funcoes.RetornaPathPorServico(Enumeradores.Servicos.ConsultarNfsePorRps, False, Funcoes.vNUMEROLOTE, numeroRPS, "", serieRPS, codEmpresa, "", False)
             PadraoAbrasf.GerarXmlConsultaNfsePorRpsV200(path, numeroRPS, serieRPS, PadraoAbrasf.NamespacePadrao, System.Text.Encoding.UTF8)
             Return path
         End Function

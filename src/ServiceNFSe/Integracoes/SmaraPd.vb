@@ -247,7 +247,9 @@ Public Class SmaraPd
                 Sub(x)
                     ' Example: RPS 123, series "00000" gives TempSmaraPd123_00000.xml.
                     Dim arquivoTemp As String = String.Format("{0}\TempSmaraPd{1}_{2}.xml", Application.StartupPath, x.NumeroRps, x.SerieRps)
-                    MontarXml(New List(Of Models.NotaDados) From {x}, arquivoTemp)
+                    If Not MontarXml(New List(Of Models.NotaDados) From {x}, arquivoTemp) Then
+                        Throw New Exception(String.Format("Falha ao montar o XML do RPS {0}.", x.NumeroRps))
+                    End If
                     Funcoes.GravarXmlRps(arquivoTemp, CInt(Funcoes.dadosEmpresa.CodEmpresa), CDec(Funcoes.vNUMEROLOTE), CDec(x.NumeroRps), x.SerieRps)
                     File.Delete(arquivoTemp)
                 End Sub)

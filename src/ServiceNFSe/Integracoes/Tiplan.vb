@@ -160,7 +160,7 @@ Namespace Integracoes
                 Catch ex As Exception
                     Throw New Exception($"{Environment.NewLine}Function: GerarXmlEnvioLoteRpsV203.{Environment.NewLine}Message: {ex.Message}{Environment.NewLine}Source: {ex.Source}")
                 Finally
-                    xmlw.Close()
+                    If xmlw IsNot Nothing Then xmlw.Close()
                 End Try
 
                 Return True
@@ -249,7 +249,7 @@ Namespace Integracoes
                                         For i As Integer = 0 To item.ListaItensOS.Count - 1
                                             itemOs = item.ListaItensOS.Item(i)
 
-                                            item.DiscriminacaoServico &= itemOs.Descricao & " - " & "R$ " & Format(itemOs.ValorTotal, "0.00") & "#BR"
+                                            item.DiscriminacaoServico &= itemOs.Descricao & " - " & "R$ " & Format(itemOs.ValorTotal, "0.00") & "#BR#"
                                         Next
 
                                     ElseIf (item.Operacao.Contains("FatLote") Or item.Operacao.Contains("FatAvulso")) Then
@@ -350,6 +350,7 @@ Namespace Integracoes
                 Catch ex As Exception
                     xmlw.Close()
                     finalizarSqlTransaction()
+                    MsgBox(ex.Message & vbNewLine & "Método: MontarXml.", vbCritical, "Informação")
                     Return False
                 End Try
 
@@ -364,11 +365,13 @@ Namespace Integracoes
             Try
                 If File.Exists(path) Then File.Delete(path)
 
+                Dim descricoesOriginais As List(Of String) = listaNotas.ConvertAll(Function(n) n.DiscriminacaoServico)
                 If Not MontarXml(listaNotas, path) Then Return String.Empty
 
                 listaNotas.ForEach(Sub(x)
                                        Dim pathTmp = $"{Application.StartupPath}\TempTiplan{x.NumeroRps}_{x.SerieRps}.xml"
                                        'monta o novo xml apenas para a nota corrente
+                                       x.DiscriminacaoServico = descricoesOriginais(listaNotas.IndexOf(x))
                                        MontarXml(New List(Of NotaDados) From {x}, pathTmp)
                                        GravarXmlRps(pathTmp, CInt(dadosEmpresa.CodEmpresa), CDec(vNUMEROLOTE), CDec(x.NumeroRps), x.SerieRps)
                                        File.Delete(pathTmp)

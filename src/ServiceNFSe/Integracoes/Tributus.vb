@@ -149,6 +149,7 @@ Namespace Integracoes
                             If novoTexto(i).Equals(CChar(Chr(34))) Then
                                 If i > 0 AndAlso novoTexto(i - 1).Equals(CChar(Chr(34))) Then
                                     novoTexto = novoTexto.Remove(i, 1)
+                                    i -= 1
                                 End If
                             End If
                         Next

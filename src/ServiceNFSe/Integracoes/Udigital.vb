@@ -394,7 +394,7 @@ Public Class Udigital
         Catch ex As Exception
             Throw New Exception(String.Format("{0}Function: GerarXmlCancelamento Udigital.{1}Message: {2}{3}Source: {4}", vbNewLine, vbNewLine, ex.Message, vbNewLine, ex.Source))
         Finally
-            xml.Close()
+            If xml IsNot Nothing Then xml.Close()
         End Try
 
         Return path
@@ -616,7 +616,7 @@ Public Class Udigital
         Catch ex As Exception
             Throw New Exception(String.Format("{0}Function: GerarXmlSubstituicao Udigital.{1}Message: {2}{3}Source: {4}", vbNewLine, vbNewLine, ex.Message, vbNewLine, ex.Source))
         Finally
-            xml.Close()
+            If xml IsNot Nothing Then xml.Close()
         End Try
 
         Return path
@@ -782,10 +782,10 @@ Public Class Udigital
                     If Not DadoFinal.Columns.Contains("Protocolo") Then DadoFinal.Columns.Add("Protocolo", GetType(String))
                     If Not DadoFinal.Columns.Contains("DataRecebimento") Then DadoFinal.Columns.Add("DataRecebimento", GetType(String))
 
-                    vPROTOCOLO = retornarCampoXml(dsXML, "EnviarLoteRpsResposta", 0, "Protocolo", False)
+                    vPROTOCOLO = retornarCampoXml(dsXML, If(servico.Equals(Enumeradores.Servicos.EnviarLoteRpsSincrono), "EnviarLoteRpsSincronoResposta", "EnviarLoteRpsResposta"), 0, "Protocolo", False)
                     ' The "T" between date and time becomes a space: "yyyy-MM-ddTHH:mm:ss" gives
                     ' "yyyy-MM-dd HH:mm:ss".
-                    dataRecebimento = retornarCampoXml(dsXML, "EnviarLoteRpsResposta", 0, "DataRecebimento", False).Replace("T", " ")
+                    dataRecebimento = retornarCampoXml(dsXML, If(servico.Equals(Enumeradores.Servicos.EnviarLoteRpsSincrono), "EnviarLoteRpsSincronoResposta", "EnviarLoteRpsResposta"), 0, "DataRecebimento", False).Replace("T", " ")
 
                     Dim row = DadoFinal.NewRow
                     row("NumeroLote") = vNUMEROLOTE

@@ -407,7 +407,7 @@ Namespace Integracoes
                                 ' Row iNota of IdentificacaoRps, InfNfse and Servico is taken to
                                 ' belong to the same CompNfse, so these tables must list the notes
                                 ' in the same order.
-                                Dim qtdNotas As Integer = ds.Tables("CompNfse").Rows.Count
+                                Dim qtdNotas As Integer = If(ds.Tables.Contains("CompNfse"), ds.Tables("CompNfse").Rows.Count, 0)
 
                                 For iNota As Integer = 0 To qtdNotas - 1
                                     row = tabela.NewRow
@@ -456,7 +456,15 @@ Namespace Integracoes
 
                                     ' A returned note that carries a cancellation code is also
                                     ' marked cancelled locally.
-                                    If Not String.IsNullOrWhiteSpace(retornarCampoXml(ds, "InfPedidoCancelamento", iNota, "CodigoCancelamento", False)) Then
+                                    Dim cancelada As Boolean = False
+                                    If ds.Tables.Contains("InfPedidoCancelamento") Then
+                                        For iCanc As Integer = 0 To ds.Tables("InfPedidoCancelamento").Rows.Count - 1
+                                            If PertenceACompNfse(ds.Tables("InfPedidoCancelamento").Rows(iCanc), ds.Tables("CompNfse").Rows(iNota)) AndAlso Not String.IsNullOrWhiteSpace(retornarCampoXml(ds, "InfPedidoCancelamento", iCanc, "CodigoCancelamento", False)) Then
+                                                cancelada = True
+                                            End If
+                                        Next
+                                    End If
+                                    If cancelada Then
                                         AtualizarRpsCancelado(Now, row("NumeroRPS"), row("NumeroNFSe"), "", "")
                                     End If
 
@@ -494,6 +502,20 @@ Namespace Integracoes
             End Try
 
             Return tabela
+        End Function
+
+        Private Shared Function PertenceACompNfse(ByVal linha As DataRow, ByVal compNfse As DataRow) As Boolean
+            Dim atual As DataRow = linha
+            While atual IsNot Nothing
+                If atual Is compNfse Then Return True
+                Dim pai As DataRow = Nothing
+                For Each rel As DataRelation In atual.Table.ParentRelations
+                    pai = atual.GetParentRow(rel)
+                    If pai IsNot Nothing Then Exit For
+                Next
+                atual = pai
+            End While
+            Return False
         End Function
     End Class
 End Namespace

@@ -89,8 +89,8 @@ Public Class VitoriaXml
                     End If
 
                     ' The item is built from its first two and last two characters. For example,
-                    ' "1401" becomes "14.01", and a 3-character "101" becomes "10.01".
-                    w.WriteElementString("ItemListaServico", Strings.Left(nota.ItemListaServico, 2) & "." & Strings.Right(nota.ItemListaServico, 2))
+                    ' "1401" becomes "14.01", and a 3-character "101" becomes "1.01".
+                    w.WriteElementString("ItemListaServico", Strings.Left(nota.ItemListaServico, If(Len(nota.ItemListaServico) = 3, 1, 2)) & "." & Strings.Right(nota.ItemListaServico, 2))
                     w.WriteElementString("CodigoCnae", nota.CodigoTributacaoMunicipio)
 
 
@@ -102,7 +102,7 @@ Public Class VitoriaXml
                             Dim itemOS As New Models.ItemOS
                             For itemInicio As Integer = 0 To nota.ListaItensOS.Count - 1
                                 itemOS = nota.ListaItensOS.Item(itemInicio)
-                                nota.DiscriminacaoServico += itemOS.Descricao & " - R$: " & Format(itemOS.ValorTotal, "0.00") & "\r\n"
+                                nota.DiscriminacaoServico += itemOS.Descricao & " - R$: " & Format(itemOS.ValorTotal, "0.00") & vbCrLf
                             Next
                         ElseIf (nota.Operacao.Contains("FatLote") Or nota.Operacao.Contains("FatAvulso")) Then
                             nota.DiscriminacaoServico = ""
@@ -113,9 +113,9 @@ Public Class VitoriaXml
                                 ' Count - 1 = 0 means exactly one item. In that case only its
                                 ' description is listed, without a value.
                                 If (nota.ListaItensServicosAdicionais.Count - 1) = 0 Then
-                                    nota.DiscriminacaoServico += ServicoAdicional.Descricao & "\r\n"
+                                    nota.DiscriminacaoServico += ServicoAdicional.Descricao & vbCrLf
                                 Else
-                                    nota.DiscriminacaoServico += ServicoAdicional.Descricao & " - R$: " & Format(ServicoAdicional.ValorUnitario, "0.00") & "\r\n"
+                                    nota.DiscriminacaoServico += ServicoAdicional.Descricao & " - R$: " & Format(ServicoAdicional.ValorUnitario, "0.00") & vbCrLf
                                 End If
 
                             Next
@@ -129,11 +129,11 @@ Public Class VitoriaXml
                         If Util.Funcoes.dadosConfigurador.SeparaServicos Then
                             nota.DiscriminacaoServico += "VENCIMENTO: " & nota.DataVencimento
                         Else
-                            nota.DiscriminacaoServico += "\r\nVENCIMENTO: " & nota.DataVencimento
+                            nota.DiscriminacaoServico += vbCrLf & "VENCIMENTO: " & nota.DataVencimento
                         End If
                     End If
 
-                    nota.DiscriminacaoServico = If(nota.DiscriminacaoServico.EndsWith("\r\n"), Mid(nota.DiscriminacaoServico, 1, nota.DiscriminacaoServico.Length - 2), nota.DiscriminacaoServico)
+                    nota.DiscriminacaoServico = If(nota.DiscriminacaoServico.EndsWith(vbCrLf), Mid(nota.DiscriminacaoServico, 1, nota.DiscriminacaoServico.Length - 2), nota.DiscriminacaoServico)
 
                     If nota.usaTransparenciaImpostos = "1" Then
                         If nota.tipoIndiceUtilizado = "0" Then
@@ -247,6 +247,9 @@ Public Class VitoriaXml
                 File.Delete(path)
             End If
 
+            Dim descricoes As New List(Of String)
+            listaNotas.ForEach(Sub(n) descricoes.Add(n.DiscriminacaoServico))
+
             If (Not MontarXml(listaNotas, path)) Then
                 Return String.Empty
             End If
@@ -256,6 +259,7 @@ Public Class VitoriaXml
             ' removed.
             listaNotas.ForEach(Sub(x)
                                    Dim tempPath As String = String.Format("{0}\TempVitoriaXml{1}_{2}.xml", Application.StartupPath, x.NumeroRps, x.SerieRps)
+                                   x.DiscriminacaoServico = descricoes(listaNotas.IndexOf(x))
                                    MontarXml(New List(Of Models.NotaDados) From {x}, tempPath)
                                    Util.Funcoes.GravarXmlRps(tempPath, Util.Funcoes.dadosEmpresa.CodEmpresa, Util.Funcoes.vNUMEROLOTE, x.NumeroRps, x.SerieRps)
                                    File.Delete(tempPath)

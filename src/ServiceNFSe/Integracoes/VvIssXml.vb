@@ -120,7 +120,7 @@ Namespace Integracoes
                             End If
                         End If
 
-                        If dadosConfigurador.ExibeVencimentoNota And x.DataVencimento <> String.Empty Then
+                        If dadosConfigurador.ExibeVencimentoNota And x.DataVencimento <> String.Empty And Not x.DiscriminacaoServico.EndsWith("Vencimento: " & x.DataVencimento) Then
                             ' The SeparaServicos lists already end with "#BR#", so the due date is
                             ' appended directly. Otherwise it needs its own separator.
                             If dadosConfigurador.SeparaServicos Then
@@ -238,8 +238,13 @@ Namespace Integracoes
                 ' Each invoice is also written alone as a one-RPS batch to a temporary file. That
                 ' file is stored through GravarXmlRps and then deleted.
                 listaNotas.ForEach(Sub(x)
+                                       If path = String.Empty Then Return
                                        Dim path2 = $"{Application.StartupPath}\TempVvIssXml{x.NumeroRps}_{x.SerieRps}.xml"
-                                       MontarXml(New List(Of NotaDados)({x}), path2)
+                                       If Not MontarXml(New List(Of NotaDados)({x}), path2) Then
+                                           File.Delete(path2)
+                                           path = String.Empty
+                                           Return
+                                       End If
                                        GravarXmlRps(path2, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
                                        File.Delete(path2)
                                    End Sub)

@@ -123,7 +123,7 @@ Public Class WebGoverno
                 ElseIf Util.Funcoes.dadosEmpresa.Cidade.Equals("PIRENOPOLIS") Then
                     ServicePointManager.Expect100Continue = False
                     ServicePointManager.ServerCertificateValidationCallback = Nothing
-                    ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls12
+                    ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
                     Util.Funcoes.RequisicaoWebService(Of ServiceNFSe.WEBGOVERNO_Pirenopolis_NFSeWS_P.NfseWSService)(nomeMetodo, dadosXml, certificado, responseXml, msgRetornoWebService)
                 End If
 
@@ -349,10 +349,12 @@ Public Class WebGoverno
                         If dtRespostas.Rows.Count > 0 Then
                             Sollemex.UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, Date.Now, Util.Funcoes.vPROTOCOLO, "NFS-e Gerada", "", False)
                             Sollemex.UPDATE_RPS(dtRespostas)
-                            Dim numeroChamadoOS As String = String.Empty
-                            If Util.Funcoes.VerificaRPSgeradaOS(dr("Número RPS"), Util.Funcoes.vSERIE, numeroChamadoOS) Then
-                                Util.Funcoes.RegistraEventoEmissaoNFSeOS(dr("NFS-e"), Util.Funcoes.vSERIE, dr("Número RPS"), numeroChamadoOS)
-                            End If
+                            For Each row As DataRow In dtRespostas.Rows
+                                Dim numeroChamadoOS As String = String.Empty
+                                If Util.Funcoes.VerificaRPSgeradaOS(row("Número RPS"), Util.Funcoes.vSERIE, numeroChamadoOS) Then
+                                    Util.Funcoes.RegistraEventoEmissaoNFSeOS(row("NFS-e"), Util.Funcoes.vSERIE, row("Número RPS"), numeroChamadoOS)
+                                End If
+                            Next
                         End If
                     Else
 

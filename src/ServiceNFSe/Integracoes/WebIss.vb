@@ -421,14 +421,16 @@ Public Class WebIss
                 IO.File.Delete(path)
             End If
             ' The single-note copies are made only after the whole batch has been written.
+            Dim descricoesOriginais As List(Of String) = listaNotas.ConvertAll(Function(n) n.DiscriminacaoServico)
             If Not MontarXml(listaNotas, path) Then Return String.Empty
             listaNotas.ForEach(Sub(x)
                                    ' Each copy goes to a temporary file in the startup folder,
                                    ' named by RPS number and series, which is deleted once stored.
                                    Dim pathCreated = $"{Application.StartupPath}\TempWebIss{x.NumeroRps}_{x.SerieRps}.xml"
                                    ' These Nota objects were already changed by the batch pass, so
-                                   ' each copy is built from the changed description. The copy
+                                   ' the original description is put back before each copy is built. The copy
                                    ' keeps the same lot number, with QuantidadeRps 1.
+                                   x.DiscriminacaoServico = descricoesOriginais(listaNotas.IndexOf(x))
                                    Integracoes.WebIss.MontarXml(New List(Of Models.NotaDados) From {x}, pathCreated)
                                    Funcoes.GravarXmlRps(pathCreated, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
                                    IO.File.Delete(pathCreated)

@@ -427,4 +427,47 @@ Public Class FrmEnvioMensagensTests
         Assert.Contains($"Relatórios/{pasta}.txt", listados)
     End Sub
 
+    ''' <summary>Saving an NFS-e's files with link-only NFS-e sending on still saves its PDF: the setting leaves the PDF out of plain e-mail only.</summary>
+    <Fact>
+    Public Sub SalvarArquivosComEnvioSomenteLinkGuardaOPdf()
+        Preparar()
+        NovaNota(55)
+        BancoTeste.Executar("UPDATE ParametrosNFSe SET EnviarSomenteLinkNfse = 1 WHERE CodEmpresa = @p0", Empresa)
+        Try
+            Dim mensagens = NaJanela(
+                Sub(frm)
+                    frm.CboAcao.SelectedValue = CInt(Enumeradores.AcaoTelaEmail.SalvarArquivos)
+                    Filtrar(frm, 155)
+                    frm.BtnExecutar.PerformClick()
+                    Aguardar(frm.BwkEnviarEmails)
+                End Sub)
+            Assert.Empty(mensagens)
+            Assert.Contains("Nota155_CLIENTE ENVIO MENSAGENS.pdf", Directory.GetFiles(Funcoes.vPastaNFSe).Select(Function(x) Path.GetFileName(x)))
+        Finally
+            BancoTeste.Executar("UPDATE ParametrosNFSe SET EnviarSomenteLinkNfse = 0 WHERE CodEmpresa = @p0", Empresa)
+        End Try
+    End Sub
+
+    ''' <summary>WhatsApp of a grouped bill (duplicate 7560) holding two NFS-e: it is queued once, with its history row, and both RPS are marked sent.</summary>
+    <Fact>
+    Public Sub EnviarPorWhatsappBoletoAgrupadoDeDuasNotasEnfileiraEMarcaAsDuas()
+        Preparar()
+        For Each numero In {56, 57}
+            NovaNota(numero)
+            BancoTeste.Executar("INSERT INTO ContasReceberAgrupadas (Cliente, DuplAgrupada, Empresa, Número, Planílha) VALUES (7101, 7560, @p0, 7560, @p1)", Empresa, 7100 + numero)
+        Next
+        Dim mensagens = NaJanela(
+            Sub(frm)
+                frm.TabControl.SelectedIndex = 1
+                frm.CboProcessoWhats.SelectedValue = CInt(Enumeradores.ProcessoEmailWhatsapp.DocumentoBoletosAgrupados)
+                Filtrar(frm, 7560)
+                Assert.Equal("1 - Documentos listados", frm.lbListadosWhats.Text)
+                frm.BtnExecutarWhats.PerformClick()
+                Aguardar(frm.BwkEnviarEmails)
+            End Sub)
+        Assert.Empty(mensagens)
+        Assert.True(CBool(BancoTeste.Executar("SELECT ProcessoFinalizado FROM HistoricoEmailNFSe WHERE CodEmpresa = 71 AND EnviaWhatsapp = 1 AND NumeroNFSeAgrupado = '156, 157'")))
+        Assert.Equal(2, CInt(BancoTeste.Executar("SELECT COUNT(*) FROM RPS WHERE CodEmpresa = @p0 AND NumeroRPS IN (56, 57) AND EmailEnviado = 1", Empresa)))
+    End Sub
+
 End Class

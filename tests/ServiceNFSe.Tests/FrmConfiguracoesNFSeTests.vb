@@ -357,4 +357,30 @@ Public Class FrmConfiguracoesNFSeTests
         Assert.True(CBool(BancoTeste.Executar($"SELECT {colunaEnviados} FROM ParametrosNFSe WHERE CodEmpresa = @p0", codEmpresa)))
     End Sub
 
+    ''' <summary>Choosing production for an ATENDE_NET company in Cascavel, where that provider has a web service, brings the production URLs (the company has no IBGE code, so the list's ATENDE_NET line serves it).</summary>
+    <Fact>
+    Public Sub AtendeNetEmCascavelTrocaAsUrlsComOAmbiente()
+        TelasTeste.SemearEmpresa(920, "ATENDE_NET")
+        BancoTeste.Executar("UPDATE Empresas SET Município = 'CASCAVEL' WHERE CodEmpresa = 920")
+        ExecutarComPrefeituras(
+            Sub()
+                Dim janela = Abrir(920)
+                janela.chkProducao.Checked = True
+                Assert.Equal("http://127.0.0.1:8085/ATENDE_NET-p", janela.txtUrlWebService.Text)
+                janela.Close()
+            End Sub, "ATENDE_NET")
+    End Sub
+
+    ''' <summary>Opening a SAO_PAULO_SP company's settings offers that provider's own options, such as duplicates in the service description.</summary>
+    <Fact>
+    Public Sub SaoPauloSpMostraSuasOpcoes()
+        TelasTeste.SemearEmpresa(922, "SAO_PAULO_SP")
+        Janelas.Executar(
+            Sub()
+                Dim janela = Abrir(922)
+                Assert.True(janela.ChkExibirDuplicatasDiscriminacaoServicos.Enabled)
+                janela.Close()
+            End Sub, DialogResult.No)
+    End Sub
+
 End Class

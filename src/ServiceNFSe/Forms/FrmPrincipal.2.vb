@@ -292,12 +292,12 @@ Partial Class FrmPrincipal
                     xmlCanc.LoadXml(StrCanc)
                     Try
                         ' UTF8Encoding(False) writes no byte-order mark. An error while writing is
-                        ' dropped here, and the transmit step then reads whatever file already
-                        ' sits at caminho.
+                        ' passed on to the outer handler, and nothing is transmitted.
                         Using writer As TextWriter = New StreamWriter(caminho, False, New UTF8Encoding(False))
                             xmlCanc.Save(writer)
                         End Using
                     Catch
+                        Throw
                     End Try
 
                     lbMensagem.Text = "Aguarde, cancelando a NFS-e " + vNumeroNF + "..."
@@ -699,6 +699,7 @@ Partial Class FrmPrincipal
                                 xmlCanc.Save(writer)
                             End Using
                         Catch
+                            Throw
                         End Try
 
                         Dim retorno As Boolean = False
@@ -1112,6 +1113,7 @@ CONTEXTO:
                                 xmlCanc.Save(writer)
                             End Using
                         Catch
+                            Throw
                         End Try
 
                         If Integracoes.Dsf.TransmitirServicos(Enumeradores.Servicos.CancelarNfse, caminho, certificado) Then
@@ -1448,6 +1450,7 @@ CONTEXTO:
                             xmlCanc.Save(writer)
                         End Using
                     Catch
+                        Throw
                     End Try
 
                     ' SAATRI also rewrites the generated file with StrCanc minus the exact

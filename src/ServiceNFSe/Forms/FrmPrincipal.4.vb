@@ -163,14 +163,14 @@ Partial Public Class FrmPrincipal
                         XmlAssinado = XmlTratado
                     End If
                     doc.LoadXml(XmlAssinado)
-                    ' A failed write is ignored. The transmission below then sends whatever
-                    ' arqConsulta already holds.
+                    ' A failed write is passed on to the outer handler, and nothing is sent.
                     Try
                         ' Overwrites any existing file and writes UTF-8 without a byte-order mark.
                         Using sw As TextWriter = New StreamWriter(arqConsulta, False, New System.Text.UTF8Encoding(False))
                             doc.Save(sw)
                         End Using
                     Catch
+                        Throw
                     End Try
                 End If
             Else

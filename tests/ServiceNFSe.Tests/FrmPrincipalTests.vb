@@ -654,4 +654,59 @@ Public Class FrmPrincipalTests
         Assert.Equal({recusada, recusada, recusada}, {dialogoDaChave, fechada, finalizar})
     End Sub
 
+    ''' <summary>
+    ''' "Importar XML de Substituição" (GINFES, whose XML is rewritten before it is read): an amount
+    ''' written without decimals ("150") matches the cancelled note's 150,00, so the new NFS-e is
+    ''' recorded, and the chosen file is left as the city gave it.
+    ''' </summary>
+    <Fact>
+    Public Sub GinfesImportaXmlDeSubstituicaoSemAlterarOArquivo()
+        Dim cod = NovaEmpresa(Prestadora.GINFES, "http://127.0.0.1:1/", cidade:="DIADEMA", uf:="SP", ibge:="3513801")
+        InserirLote(cod, cod * 100 + 1, "NFS-e Gerada", 803, 9803)
+        BancoTeste.Executar("UPDATE NotasFiscaisSaída SET Status = 'C', PlaSubstituta = '804' WHERE Empresa = @p0 AND NúmeroNota = '803'", cod)
+        InserirNota(cod, 804, 803)
+        Dim xml = Path.Combine(Path.GetTempPath(), "substituicao" & cod & ".xml")
+        Dim conteudo = "<?xml version=""1.0"" encoding=""utf-8""?>" & vbLf & "<ns3:Nfse xmlns:ns3=""http://www.ginfes.com.br/tipos_v03.xsd""><ns3:DataEmissao>2026-12-02T09:00:00</ns3:DataEmissao>" &
+                       "<ns3:IdentificacaoNfse><ns3:Numero>8804</ns3:Numero><ns3:CodigoVerificacao>SUB804</ns3:CodigoVerificacao></ns3:IdentificacaoNfse><ns3:NfseSubstituida><ns3:Numero>9803</ns3:Numero></ns3:NfseSubstituida>" &
+                       "<ns3:Servico><ns3:Valores><ns3:ValorServicos>150</ns3:ValorServicos></ns3:Valores></ns3:Servico><ns3:TomadorServico><ns3:RazaoSocial>TOMADOR TESTE SA</ns3:RazaoSocial>" &
+                       "<ns3:Endereco><ns3:Endereco>AV BRASIL</ns3:Endereco><ns3:Numero>100</ns3:Numero></ns3:Endereco></ns3:TomadorServico></ns3:Nfse>"
+        File.WriteAllText(xml, conteudo)
+        Dim mensagens = Janelas.Executar(
+            Sub()
+                EscolherNoDialogo(xml)
+                Dim janela = Abrir(cod)
+                janela.cbxServicos.SelectedIndex = janela.cbxServicos.FindStringExact("Importar XML de Substituição")
+                janela.btnBuscar.PerformClick()
+                janela.btnProcessar.PerformClick()
+                janela.Close()
+            End Sub, DialogResult.Yes)
+
+        Assert.Empty(mensagens)
+        Assert.Equal("8804", Rps(cod, 804, "NumeroNfse"))
+        Assert.Equal(conteudo, File.ReadAllText(xml))
+    End Sub
+
+    ''' <summary>
+    ''' Consultar NFS-e by period (TIPLAN): the query runs from the chosen start date, so an NFS-e
+    ''' issued today is found when the period picked ends tomorrow.
+    ''' </summary>
+    <Fact>
+    Public Sub TiplanConsultaNfseDoPeriodoDesdeADataInicial()
+        Dim cod = NovaEmpresa(Prestadora.TIPLAN)
+        EnviarDuasRps(cod, 911)
+        Dim resposta As String = Nothing
+        Janelas.Executar(Sub()
+                             Dim janela = Abrir(cod)
+                             Pesquisar(janela, "Consultar NFS-e", 0, 0, porData:=True)
+                             Selecionar(janela)
+                             janela.DataFinalDateTimePicker.Value = Date.Today.AddDays(1)
+                             janela.btnTransmitir.PerformClick()
+                             resposta = Grade(janela)
+                             janela.Close()
+                         End Sub, DialogResult.Yes)
+        Dim codigo = Rps(cod, 911, "CodigoVerificacao")
+        Assert.NotEqual("", codigo)
+        Assert.Contains(codigo, resposta)
+    End Sub
+
 End Class

@@ -212,4 +212,35 @@ Public Class IntegracoesFamiliasTests
         Assert.Equal("C", IntegracaoTeste.Rps(numeroRps)("StatusRps"))
     End Sub
 
+    ''' <summary>
+    ''' CONAM's protocol query answered with Retorno true while the city is still waiting: the grid
+    ''' and the lot keep the status the reply gives (PrtXSts 1), not "NFS-e Gerada".
+    ''' </summary>
+    <Fact>
+    Public Sub ConamWsConsultaProtocoloAguardandoNaoMarcaGerada()
+        IntegracaoTeste.Preparar(Enumeradores.Prestadora.CONAM_WS)
+        Dim resposta = IntegracaoTeste.Resposta("<SDT_ConsultaProtocoloOut xmlns=""NFe""><Retorno>true</Retorno><PrtXSts>1</PrtXSts>" &
+                                                "<Messages><Message><Id>0</Id><Description>Aguardando</Description></Message></Messages></SDT_ConsultaProtocoloOut>")
+        Dim tabela = IntegracaoTeste.Rodar(Function() ConamWs.ProcessarRespostas(Enumeradores.Servicos.ConsultarSituacao, resposta, "", 0, 0))
+        Assert.Equal("Aguardando Processamento", Assert.Single(tabela.Rows.Cast(Of DataRow))("Situacao"))
+        Assert.Equal("Aguardando Processamento", IntegracaoTeste.Lote()("Status"))
+    End Sub
+
+    ''' <summary>CONAM's lot for a city with proxies (TABOAO DA SERRA): a note withholding COFINS and PIS sends both as Reg30 items.</summary>
+    <Fact>
+    Public Sub ConamWsLoteComDuasRetencoesEnviaAsDuas()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.CONAM_WS)
+        dadosEmpresa.Cidade = "TABOAO DA SERRA"
+        dadosConfigurador.Senha = Funcoes.encrypt("segredo")
+        Dim nota = IntegracaoTeste.Nota(numeroRps)
+        nota.DeduzCOFINS = True
+        nota.ValorCOFINS = 30
+        nota.DeduzPIS = True
+        nota.ValorPIS = 6.5
+        Dim caminho = IntegracaoTeste.Rodar(Function() ConamWs.GerarXml(New List(Of NotaDados) From {nota}, False))
+        Dim xml As New XmlDocument
+        xml.Load(caminho)
+        Assert.Equal({"COFINS", "PIS"}, xml.GetElementsByTagName("TributoSigla").Cast(Of XmlNode).Select(Function(n) n.InnerText))
+    End Sub
+
 End Class

@@ -83,7 +83,7 @@ Public Class SeproRgs
         Return caminhoArquivo
     End Function
     Public Shared Function ConsultarLoteRps(numeroLote As String, protocolo As String, codEmpresa As String) As String
-        Dim caminhoArquivo As String = Util.Funcoes.RetornaPathPorServico(Enumeradores.Servicos.ConsultarLoteRps, False, numeroLote, "0", "0", Util.Funcoes.vSERIE, CStr(Util.Funcoes.vCODEMPRESA), "", False)
+        Dim caminhoArquivo As String = Util.Funcoes.RetornaPathPorServico(Enumeradores.Servicos.ConsultarLoteRps, False, numeroLote, "0", "0", Util.Funcoes.vSERIE, codEmpresa, "", False)
 
         PadraoAbrasf.GerarXmlConsultaLoteRpsV200(caminhoArquivo, protocolo, NamespaceURI, Nothing)
 

@@ -153,10 +153,10 @@ Public Class WebFisco
                         ' Val drops leading zeros from the company code, so "007" is matched as
                         ' Codigo='7'.
                         Dim vpercentualPadrao As String = Funcoes.pesquisa("Descreve", "dadosEntidades", "CodEntidade='227' AND Codigo='" & Val(Funcoes.vCODEMPRESA) & "'")
-                        ' The point is turned into a comma so CDec parses it as a decimal under a
-                        ' comma-decimal culture; a stored "12.5" becomes "12,50". An empty lookup
-                        ' result makes CDec throw, which aborts the whole document.
-                        vpercentualPadrao = Format(CDec(vpercentualPadrao.Replace(".", ",")), "0.00")
+                        ' The comma is turned into a point and parsed with the invariant culture;
+                        ' a stored "12.5" becomes "12,50" under a comma-decimal culture. An empty
+                        ' lookup result makes the parse throw, which aborts the whole document.
+                        vpercentualPadrao = Format(Decimal.Parse(vpercentualPadrao.Replace(",", "."), Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture), "0.00")
 
                         msgIbpt = " Valor aproximado dos tributos R$ " & itemNota.percentualPadrao.ToString & " (" & vpercentualPadrao & "%) - Lei N. 12.741/2012"
                     ElseIf itemNota.textoIbpt <> String.Empty Then

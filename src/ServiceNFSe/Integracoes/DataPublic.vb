@@ -138,11 +138,11 @@ Public Class DataPublic
     End Sub
 
     ''' <summary>
-    ''' 1234.5 gives "1234.50", then 1234,50, then 00000123450. CDec reads the comma text with the
-    ''' current culture, so this expects a culture whose decimal separator is a comma.
+    ''' 1234.5 gives "1234.50", then 1234.50, then 00000123450. The text is read in dot form with
+    ''' the invariant culture, whatever the current culture.
     ''' </summary>
     Private Shared Function FormataValor(ByVal valor As String, tamanhoCampo As UInt32) As String
-        Return CDec(valor.Replace(".", ",")).ToString("F2", CultureInfo.InvariantCulture).Replace(".", "").PadLeft(CInt(tamanhoCampo), CChar("0"))
+        Return Decimal.Parse(valor.Replace(",", "."), NumberStyles.Number, CultureInfo.InvariantCulture).ToString("F2", CultureInfo.InvariantCulture).Replace(".", "").PadLeft(CInt(tamanhoCampo), CChar("0"))
     End Function
 End Class
 End Namespace

@@ -44,7 +44,7 @@ Public Class SeproRgs
             </parameters>
         </{3}>
     </Body>
-</Envelope>", urlNomeMetodo, cabecalho, xmlInner.OuterXml.Replace("<", "&lt;").Replace(">", "&gt;"), urlNomeMetodo)
+</Envelope>", urlNomeMetodo, cabecalho, xmlInner.OuterXml.Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;"), urlNomeMetodo)
 
             ' SOAPAction is the ABRASF namespace plus the method name; the endpoint is the
             ' configured WSDL URL with "wsdl" replaced by "soap".

@@ -258,6 +258,7 @@ Public Class Abase
 
         Try
             If File.Exists(pathArquivo) Then File.Delete(pathArquivo)
+            Dim descricoes As List(Of String) = listaNotas.ConvertAll(Function(n) n.DiscriminacaoServico)
             If Not MontarXml(listaNotas, pathArquivo) Then Return String.Empty
 
             'Se salvou o XML dentro do pathNota, vamos criar o XML de cada nota para ser salvo na pasta de cada nota
@@ -265,6 +266,7 @@ Public Class Abase
             listaNotas.ForEach(Sub(x)
                                    ' For example, RPS 15 with series 1 gives TempAbase15_1.xml.
                                    Dim pathArquivoNota As String = String.Format("{0}\TempAbase{1}_{2}.xml", Application.StartupPath, x.NumeroRps, x.SerieRps)
+                                   x.DiscriminacaoServico = descricoes(listaNotas.IndexOf(x))
                                    MontarXml(New List(Of NotaDados) From {x}, pathArquivoNota)
                                    GravarXmlRps(pathArquivoNota, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
                                    File.Delete(pathArquivoNota)

@@ -139,6 +139,9 @@ Public Class DeIss
         Catch ex As Exception
             MsgBox(GetExceptionInfo(ex, "gerarArquivo"), MsgBoxStyle.Critical, "Erro")
             Return String.Empty
+        Finally
+            If sw IsNot Nothing Then sw.Close()
+            If fs IsNot Nothing Then fs.Close()
         End Try
         Return caminho
     End Function

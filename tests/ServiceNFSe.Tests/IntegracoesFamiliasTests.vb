@@ -243,4 +243,26 @@ Public Class IntegracoesFamiliasTests
         Assert.Equal({"COFINS", "PIS"}, xml.GetElementsByTagName("TributoSigla").Cast(Of XmlNode).Select(Function(n) n.InnerText))
     End Sub
 
+    ''' <summary>
+    ''' Columbia's fixed-width export file (Gerar Arquivo para Exportação): the trailer "9" carries the
+    ''' lot's total in cents with two decimals, as each "2" record carries its value.
+    ''' </summary>
+    <Fact>
+    Public Sub ColumbiaTrailerTrazTotalEmCentavos()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.COLUMBIA)
+        Dim nota = IntegracaoTeste.Nota(numeroRps)
+        nota.IdCNAE = "6201501"
+        nota.ClienteInscricaoMunicipal = "ISENTO"
+        nota.ClienteEndereco = "Rua Um"
+        nota.ClienteEnderecoNumero = "10"
+        nota.ClienteComplementoEndereco = ""
+        nota.ClienteBairro = "Centro"
+        nota.ClienteEstado = "SP"
+        nota.ClienteCEP = "01001000"
+        Dim caminho = IntegracaoTeste.Rodar(Function() Columbia.GerarArquivo(New List(Of NotaDados) From {nota}))
+        Dim linhas = File.ReadAllLines(caminho)
+        Assert.Contains("000000000100000", linhas(1))
+        Assert.Equal("9001000000000100000000000000000000", linhas.Last())
+    End Sub
+
 End Class

@@ -265,4 +265,18 @@ Public Class IntegracoesFamiliasTests
         Assert.Equal("9001000000000100000000000000000000", linhas.Last())
     End Sub
 
+    ''' <summary>
+    ''' Aspec's JSON emission: a description with double quotes goes out as valid JSON, so the city
+    ''' stand-in issues the NFS-e.
+    ''' </summary>
+    <Fact>
+    Public Sub AspecEmiteNotaComAspasNaDescricao()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.ASPEC, "/aspec")
+        Dim nota = IntegracaoTeste.Nota(numeroRps)
+        nota.DiscriminacaoServico = "Instalacao de monitor ""Full HD"""
+        Dim caminho = IntegracaoTeste.Rodar(Function() Aspec.GerarXml(New List(Of NotaDados) From {nota}))
+        Assert.True(IntegracaoTeste.Rodar(Function() Aspec.TransmitirServicos(Enumeradores.Servicos.GerarNfse, caminho, Nothing)))
+        Assert.Contains("NFS-e emitida com sucesso!", Campo(PATH_Respostas & Path.GetFileName(caminho), "json"))
+    End Sub
+
 End Class

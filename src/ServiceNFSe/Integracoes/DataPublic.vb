@@ -78,9 +78,11 @@ Public Class DataPublic
         conteudoArquivo += nota.ClienteEmailNotaDigital.PadRight(60, CChar(" ")) 'Email: 60 char
         conteudoArquivo += nota.ClienteTelefone.PadRight(15, CChar(" ")) 'Telefone: 15 char
         conteudoArquivo += Left(nota.ClienteEndereco.PadRight(60, CChar(" ")), 60) 'Endereco: 60 char
-        ' With NaoEnviar the 10-character number field is left out entirely, not blanked.
+        ' With NaoEnviar the 10-character number field is sent blank.
         If dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then
             conteudoArquivo += nota.ClienteEnderecoNumero.PadRight(10, CChar(" ")) 'Numero: 10 char
+        Else
+            conteudoArquivo += "".PadRight(10, CChar(" ")) 'Numero: 10 char
         End If
         conteudoArquivo += Left(nota.ClienteComplementoEndereco.PadRight(45, CChar(" ")), 45) 'Complemento: 45 char
         conteudoArquivo += Left(nota.ClienteBairro.PadRight(50, CChar(" ")), 50) 'Bairro: 50 char

@@ -425,7 +425,7 @@ Partial Module Funcoes
         If String.IsNullOrWhiteSpace(modeloUrl) Then Return String.Empty
         codigoVerificacao = If(codigoVerificacao, String.Empty)
         Return modeloUrl.Replace("{NFSE}", If(numeroNfse, String.Empty)).
-                         Replace("{CV_SOMENTENUMEROS}", LimpaCaracteres(codigoVerificacao)).
+                         Replace("{CV_SOMENTENUMEROS}", New String(codigoVerificacao.Where(Function(c) Char.IsDigit(c)).ToArray())).
                          Replace("{CV}", codigoVerificacao).
                          Replace("{chaveAcesso}", codigoVerificacao).
                          Replace("{CNPJ}", If(dadosEmpresa IsNot Nothing, LimpaCaracteres(NZ(dadosEmpresa.CNPJ, "")), String.Empty)).

@@ -279,4 +279,42 @@ Public Class IntegracoesFamiliasTests
         Assert.Contains("NFS-e emitida com sucesso!", Campo(PATH_Respostas & Path.GetFileName(caminho), "json"))
     End Sub
 
+
+    ''' <summary>GISS's fixed-width file: a street address shorter than 50 characters keeps the columns after it in place.</summary>
+    <Fact>
+    Public Sub GissGravaColunasDeLarguraFixaAposEnderecoCurto()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.GISS)
+        Dim nota = IntegracaoTeste.Nota(numeroRps)
+        nota.ClienteInscricaoMunicipal = "98765"
+        Dim caminho = IntegracaoTeste.Rodar(Function() Giss.GerarArquivo(New List(Of NotaDados) From {nota}))
+        Dim linha = File.ReadAllLines(caminho)(0)
+        ' Address 50, blanks 40, number 10 and district 50: the state follows 150 characters after the address starts.
+        Assert.Equal("SP", linha.Substring(linha.LastIndexOf("Rua Um") + 150, 2))
+    End Sub
+
+    ''' <summary>ISS's text file: the T3 line of an additional service with quantity 2 carries the item's total, not its unit price.</summary>
+    <Fact>
+    Public Sub IssGravaTotalDoItemAdicionalComQuantidade()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.ISS)
+        dadosConfigurador.SeparaServicos = True
+        Dim nota = IntegracaoTeste.Nota(numeroRps)
+        nota.Status = "1"
+        nota.Operacao = "FatLote"
+        nota.ListaItensServicosAdicionais = New List(Of ItemServicosAdicionais) From {
+            New ItemServicosAdicionais With {.Descricao = "MONITORAMENTO", .Quantidade = 1, .ValorUnitario = 800, .ValorTotal = 800},
+            New ItemServicosAdicionais With {.Descricao = "RONDA", .Quantidade = 2, .ValorUnitario = 100, .ValorTotal = 200}}
+        Dim caminho = IntegracaoTeste.Rodar(Function() Integracoes.Iss.GerarArquivo(New List(Of NotaDados) From {nota}))
+        Dim linha = File.ReadAllLines(caminho).Single(Function(l) l.Contains("|RONDA|"))
+        Assert.EndsWith("|" & Format(200D, "0.00") & "|", linha)
+    End Sub
+
+    ''' <summary>ISS Eletrônico: a reply with several errors leaves every one of them in the lot's message.</summary>
+    <Fact>
+    Public Sub IssEletronicoGuardaTodosOsErrosNoLote()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.ISS_ELETRONICO)
+        Dim resposta = IntegracaoTeste.Resposta("<Retorno><Erro><ID>10</ID><Erros>Primeiro erro</Erros></Erro><Erro><ID>20</ID><Erros>Segundo erro</Erros></Erro></Retorno>")
+        IntegracaoTeste.Rodar(Function() IssEletronico.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, resposta, numeroRps))
+        Assert.Equal("10: Primeiro erro; 20: Segundo erro; ", IntegracaoTeste.Lote()("MensagemErro"))
+    End Sub
+
 End Class

@@ -222,4 +222,48 @@ Public Class IntegracoesAbrasfTests
         Assert.Equal("C", IntegracaoTeste.Rps(numeroRps)("StatusRps"))
     End Sub
 
+    ''' <summary>
+    ''' PORTO_ALEGRE (BH-ISS) lot with the due date shown: the RPS's stored XML carries the same
+    ''' description as the lot sent, with the due date once.
+    ''' </summary>
+    <Fact>
+    Public Sub PortoAlegreXmlGuardadoDoRpsTrazOVencimentoUmaVez()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.BH_WS)
+        dadosConfigurador.ExibeVencimentoNota = True
+        Dim nota = IntegracaoTeste.Nota(numeroRps)
+        nota.DataVencimento = "10/01/2027"
+        Dim caminho = IntegracaoTeste.Rodar(Function() BhWs.GerarXml(New List(Of NotaDados) From {nota}))
+        Dim lote As New XmlDocument, guardado As New XmlDocument
+        lote.Load(caminho)
+        guardado.LoadXml(IntegracaoTeste.Rps(numeroRps)("XmlNfse").ToString())
+        Assert.Contains("Vencimento", Valor(lote, "//Servico/Discriminacao"))
+        Assert.Equal(Valor(lote, "//Servico/Discriminacao"), Valor(guardado, "//Servico/Discriminacao"))
+    End Sub
+
+    ''' <summary>PORTO_ALEGRE lot query reply with two NFS-e of different months: each RPS keeps its own competence.</summary>
+    <Fact>
+    Public Sub PortoAlegreConsultaLoteGuardaACompetenciaDeCadaNota()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.PORTO_ALEGRE)
+        Dim outroRps = (CInt(numeroRps) * 10).ToString()
+        BancoTeste.Executar("INSERT INTO RPS (NumeroRPS, SerieRPS, NumeroLote, RPSProducao, CodEmpresa) VALUES (@p0, 'A', @p1, 0, 1)", outroRps, numeroRps)
+        Dim nfse = "<CompNfse><Nfse><InfNfse><Numero>{0}</Numero><CodigoVerificacao>CV{0}</CodigoVerificacao><DataEmissao>2026-11-05T10:00:00</DataEmissao>" &
+                   "<IdentificacaoRps><Numero>{1}</Numero><Serie>A</Serie><Tipo>1</Tipo></IdentificacaoRps><Competencia>{2}</Competencia></InfNfse></Nfse></CompNfse>"
+        Dim resposta = IntegracaoTeste.Resposta("<ConsultarLoteRpsResposta xmlns=""http://www.abrasf.org.br/nfse.xsd""><ListaNfse>" &
+                                                String.Format(nfse, "951", numeroRps, "2026-10-01T00:00:00") & String.Format(nfse, "952", outroRps, "2026-11-01T00:00:00") &
+                                                "</ListaNfse></ConsultarLoteRpsResposta>")
+        IntegracaoTeste.Rodar(Function() PortoAlegre.ProcessarRespostas(Enumeradores.Servicos.ConsultarLoteRps, resposta))
+        Assert.Equal({"01/10/2026", "01/11/2026"}, {IntegracaoTeste.Rps(numeroRps)("DataCompetencia").ToString(), IntegracaoTeste.Rps(outroRps)("DataCompetencia").ToString()})
+    End Sub
+
+    ''' <summary>PORTAL_FACIL lot send refused with E906, read as GerarLoteRPS reads it: the lot is in error and no RPS is marked cancelled.</summary>
+    <Fact>
+    Public Sub PortalFacilEnvioRecusadoComE906NaoCancelaRps()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.PORTAL_FACIL)
+        Dim resposta = IntegracaoTeste.Resposta("<EnviarLoteRpsSincronoResposta xmlns=""http://www.abrasf.org.br/nfse.xsd""><ListaMensagemRetorno><MensagemRetorno>" &
+                                                "<Codigo>E906</Codigo><Mensagem>Lote recusado</Mensagem></MensagemRetorno></ListaMensagemRetorno></EnviarLoteRpsSincronoResposta>")
+        IntegracaoTeste.Rodar(Function() PortalFacilWs.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRpsSincrono, resposta, vNUMEROLOTE, "", ""))
+        Assert.Equal("Processado com Erro", IntegracaoTeste.Lote()("Status"))
+        Assert.NotEqual("C", IntegracaoTeste.Rps(numeroRps)("StatusRps").ToString())
+    End Sub
+
 End Class

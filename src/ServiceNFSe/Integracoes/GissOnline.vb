@@ -250,7 +250,7 @@ Public Class GissOnline
             Throw New Exception($"{vbCrLf}Function: GerarXmlEnvioLoteRpsV200.{vbCrLf}Message: {ex.Message}{vbCrLf}Source: {ex.Source}")
 
         Finally
-            writer.Close()
+            If writer IsNot Nothing Then writer.Close()
         End Try
     End Sub
 
@@ -291,7 +291,7 @@ Public Class GissOnline
         Catch ex As Exception
             Throw New Exception($"{vbCrLf}Function: GerarXmlConsultaLoteRpsV200.{vbCrLf}Message: {ex.Message}{vbCrLf}Source: {ex.Source}")
         Finally
-            writer.Close()
+            If writer IsNot Nothing Then writer.Close()
         End Try
 
         Return path
@@ -340,7 +340,7 @@ Public Class GissOnline
         Catch ex As Exception
             Throw New Exception($"{vbCrLf}Function: GerarXmlConsultaNfsePorRpsV200.{vbCrLf}Message: {ex.Message}{vbCrLf}Source: {ex.Source}")
         Finally
-            writer.Close()
+            If writer IsNot Nothing Then writer.Close()
         End Try
 
         Return path
@@ -389,7 +389,7 @@ Public Class GissOnline
         Catch ex As Exception
             Throw New Exception($"{vbCrLf}Function: GerarXmlCancelamentoNfseV200.{vbCrLf}Message: {ex.Message}{vbCrLf}Source: {ex.Source}")
         Finally
-            writer.Close()
+            If writer IsNot Nothing Then writer.Close()
         End Try
 
         Return path
@@ -575,7 +575,7 @@ Public Class GissOnline
         Catch ex As Exception
             Throw New Exception($"{vbCrLf}Function: GerarXmlSubstituicaoV200.{vbCrLf}Message: {ex.Message}{vbCrLf}Source: {ex.Source}")
         Finally
-            writer.Close()
+            If writer IsNot Nothing Then writer.Close()
         End Try
 
         Return path

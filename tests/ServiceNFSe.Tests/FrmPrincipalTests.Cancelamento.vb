@@ -88,4 +88,34 @@ Partial Public Class FrmPrincipalTests
         Assert.Equal(protocolo, BancoTeste.Executar("SELECT Protocolo FROM EnviosLoteRPS WHERE CodEmpresa = @p0", cod))
     End Sub
 
+    ''' <summary>
+    ''' Consultar Lote Rps for VITORIA_WS after the second NFS-e of a lot of two was cancelled: the lot's
+    ''' reply carries that note's cancellation only, so only its RPS is marked "C" and the first stays "A".
+    ''' </summary>
+    <Fact>
+    Public Sub VitoriaWsConsultaLoteMarcaCanceladaSoANotaDoCancelamento()
+        Dim cod = NovaEmpresa(Prestadora.VITORIA_WS)
+        Assert.Contains("Confirma", Assert.Single(EnviarDuasRps(cod, 401).Avisos))
+        Dim lote = CInt(Rps(cod, 401, "NumeroLote"))
+        Janelas.Executar(
+            Sub()
+                Responder(Of FrmMotivoCancela)(AddressOf MotivoErroNaEmissao)
+                Dim janela = Abrir(cod)
+                Pesquisar(janela, "Cancelar NFS-e", 402, 402)
+                Selecionar(janela)
+                janela.btnCancelarNF.PerformClick()
+                janela.Close()
+            End Sub, DialogResult.Yes)
+        Assert.Equal("C", Rps(cod, 402, "StatusRps"))
+        Janelas.Executar(
+            Sub()
+                Dim janela = Abrir(cod)
+                Pesquisar(janela, "Consultar Lote Rps", lote, lote, porLote:=True)
+                Selecionar(janela)
+                janela.btnTransmitir.PerformClick()
+                janela.Close()
+            End Sub)
+        Assert.Equal({"A", "C"}, {Rps(cod, 401, "StatusRps"), Rps(cod, 402, "StatusRps")})
+    End Sub
+
 End Class

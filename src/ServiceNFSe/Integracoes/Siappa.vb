@@ -15,6 +15,20 @@ Namespace Integracoes
     Public Class Siappa
 
         ''' <summary>
+        ''' The prestador's insc seq: a fixed code for unit 430 with company 0002, otherwise the
+        ''' integer in the configuration's Usuario field, or 0 when it is empty.
+        ''' </summary>
+        Private Shared Function InscSeq() As Integer
+            If dadosEmpresa.Unidade = "430" AndAlso dadosEmpresa.CodEmpresa = "0002" Then Return 12597
+            If String.IsNullOrWhiteSpace(dadosConfigurador.Usuario) Then Return 0
+            Try
+                Return Convert.ToInt32(dadosConfigurador.Usuario)
+            Catch ex As Exception
+                Throw New Exception("Informe a Insc Seq no campo Usuario da configuração!")
+            End Try
+        End Function
+
+        ''' <summary>
         ''' Returns an empty string when an error was caught and shown. Returns the request path
         ''' when the city is not ITUPEVA, in which case the file may not exist.
         ''' </summary>
@@ -51,21 +65,7 @@ Namespace Integracoes
 
                         xmlNFSE = New SIAPPA_Itupeva_Envio.sdt_ws_001_in_gera_nfse_x_pnfse()
 
-                        ' An Integer set to Nothing is 0. When neither rule below matches, the
-                        ' request goes out with insc seq 0.
-                        Dim vCodigo As Integer = Nothing
-
-                        ' Unit 430 with company 0002 uses a fixed code. Otherwise the code is read
-                        ' from the Usuario field of the configuration and must be an integer.
-                        If dadosEmpresa.Unidade = "430" AndAlso dadosEmpresa.CodEmpresa = "0002" Then
-                            vCodigo = 12597
-                        ElseIf Not String.IsNullOrWhiteSpace(dadosConfigurador.Usuario) Then
-                            Try
-                                vCodigo = Convert.ToInt32(dadosConfigurador.Usuario)
-                            Catch ex As Exception
-                                Throw New Exception("Informe a Insc Seq no campo Usuario da configuração!")
-                            End Try
-                        End If
+                        Dim vCodigo As Integer = InscSeq()
 
                         ' Alteração do campo para discriminar o vencimento
                         If dadosConfigurador.ExibeVencimentoNota And dadosXml.DataVencimento <> String.Empty Then
@@ -215,19 +215,7 @@ Namespace Integracoes
                 Dim xmlNFSE As New SIAPPA_Itupeva_Cancelamento.sdt_ws_002_in_canc_nfse_x_pnfse()
                 Dim xDoc As New XmlDocument
 
-                Dim vCodigo As Integer = Nothing
-
-                ' Unit 430 with company 0002 uses a fixed code. Otherwise the code is read from the
-                ' Usuario field of the configuration, as in generation and query.
-                If dadosEmpresa.Unidade = "430" AndAlso dadosEmpresa.CodEmpresa = "0002" Then
-                    vCodigo = 12597
-                ElseIf Not String.IsNullOrWhiteSpace(dadosConfigurador.Usuario) Then
-                    Try
-                        vCodigo = Convert.ToInt32(dadosConfigurador.Usuario)
-                    Catch ex As Exception
-                        Throw New Exception("Informe a Insc Seq no campo Usuario da configuração!")
-                    End Try
-                End If
+                Dim vCodigo As Integer = InscSeq()
 
                 xmlNFSE.ws_002_in_prest_insc_seq = vCodigo
                 xmlNFSE.ws_002_in_prest_cnpj = dadosEmpresa.CNPJ
@@ -269,18 +257,8 @@ Namespace Integracoes
 
             If dadosEmpresa.Cidade.Equals("ITUPEVA") Then
 
-                Dim vCodigo As Integer = Nothing
-
-                If dadosEmpresa.Unidade = "430" AndAlso dadosEmpresa.CodEmpresa = "0002" Then
-                    vCodigo = 12597
-                ElseIf Not String.IsNullOrWhiteSpace(dadosConfigurador.Usuario) Then
-                    Try
-                        vCodigo = Convert.ToInt32(dadosConfigurador.Usuario)
-                    Catch ex As Exception
-                        ' This method has no outer Try, so the exception goes to the caller.
-                        Throw New Exception("Informe a Insc Seq no campo Usuario da configuração!")
-                    End Try
-                End If
+                ' This method has no outer Try, so an invalid Usuario goes to the caller.
+                Dim vCodigo As Integer = InscSeq()
 
                 Dim senha As String = decrypt(NZ(dadosConfigurador.Senha, ""))
 

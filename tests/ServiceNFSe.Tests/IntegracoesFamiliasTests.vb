@@ -279,7 +279,6 @@ Public Class IntegracoesFamiliasTests
         Assert.Contains("NFS-e emitida com sucesso!", Campo(PATH_Respostas & Path.GetFileName(caminho), "json"))
     End Sub
 
-
     ''' <summary>GISS's fixed-width file: a street address shorter than 50 characters keeps the columns after it in place.</summary>
     <Fact>
     Public Sub GissGravaColunasDeLarguraFixaAposEnderecoCurto()

@@ -1318,7 +1318,7 @@ Partial Class LayoutPadraoNFSeDevExpress
         '
         Me.label45.BorderColor = System.Drawing.Color.Transparent
         Me.label45.CanGrow = False
-        Me.label45.ExpressionBindings.AddRange(New DevExpress.XtraReports.UI.ExpressionBinding() {New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Text", "Iif([Nota.NumeroNFSe] == '', '','[Nota.DataCompetencia]')")})
+        Me.label45.ExpressionBindings.AddRange(New DevExpress.XtraReports.UI.ExpressionBinding() {New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Text", "Iif([Nota.NumeroNFSe] == '', '',[Nota.DataCompetencia])")})
         Me.label45.Font = New DevExpress.Drawing.DXFont("Tahoma", 9.0!)
         Me.label45.LocationFloat = New DevExpress.Utils.PointFloat(354.7823!, 130.9438!)
         Me.label45.Multiline = True
@@ -1346,7 +1346,7 @@ Partial Class LayoutPadraoNFSeDevExpress
         '
         Me.label83.BorderColor = System.Drawing.Color.Transparent
         Me.label83.CanGrow = False
-        Me.label83.ExpressionBindings.AddRange(New DevExpress.XtraReports.UI.ExpressionBinding() {New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Text", "Iif([Nota.NumeroNFSe] == '', '', '[Nota.DataMovimento]')" & Global.Microsoft.VisualBasic.ChrW(10))})
+        Me.label83.ExpressionBindings.AddRange(New DevExpress.XtraReports.UI.ExpressionBinding() {New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Text", "Iif([Nota.NumeroNFSe] == '', '', [Nota.DataMovimento])" & Global.Microsoft.VisualBasic.ChrW(10))})
         Me.label83.Font = New DevExpress.Drawing.DXFont("Tahoma", 9.0!)
         Me.label83.LocationFloat = New DevExpress.Utils.PointFloat(248.1248!, 130.9457!)
         Me.label83.Multiline = True
@@ -1388,7 +1388,7 @@ Partial Class LayoutPadraoNFSeDevExpress
         '
         Me.label80.BorderColor = System.Drawing.Color.Transparent
         Me.label80.CanGrow = False
-        Me.label80.ExpressionBindings.AddRange(New DevExpress.XtraReports.UI.ExpressionBinding() {New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Text", "Iif([Nota.NumeroNFSe] == '', '', '[Nota.NumeroRPS]')")})
+        Me.label80.ExpressionBindings.AddRange(New DevExpress.XtraReports.UI.ExpressionBinding() {New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Text", "Iif([Nota.NumeroNFSe] == '', '', [Nota.NumeroRPS])")})
         Me.label80.Font = New DevExpress.Drawing.DXFont("Tahoma", 9.0!)
         Me.label80.LocationFloat = New DevExpress.Utils.PointFloat(13.65478!, 130.9438!)
         Me.label80.Multiline = True
@@ -1402,7 +1402,7 @@ Partial Class LayoutPadraoNFSeDevExpress
         '
         Me.label81.BorderColor = System.Drawing.Color.Transparent
         Me.label81.CanGrow = False
-        Me.label81.ExpressionBindings.AddRange(New DevExpress.XtraReports.UI.ExpressionBinding() {New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Text", "Iif([Nota.NumeroNFSe] == '', '', '[Nota.SerieRPS]')")})
+        Me.label81.ExpressionBindings.AddRange(New DevExpress.XtraReports.UI.ExpressionBinding() {New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Text", "Iif([Nota.NumeroNFSe] == '', '', [Nota.SerieRPS])")})
         Me.label81.Font = New DevExpress.Drawing.DXFont("Tahoma", 9.0!)
         Me.label81.LocationFloat = New DevExpress.Utils.PointFloat(140.2557!, 130.9457!)
         Me.label81.Multiline = True
@@ -1756,7 +1756,7 @@ Partial Class LayoutPadraoNFSeDevExpress
         '
         Me.XrLabel23.Borders = DevExpress.XtraPrinting.BorderSide.None
         Me.XrLabel23.CanGrow = False
-        Me.XrLabel23.ExpressionBindings.AddRange(New DevExpress.XtraReports.UI.ExpressionBinding() {New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Text", "Iif([Nota.NumeroNFSe] == '', '[Nota.SerieRPS]','[Nota.CodigoVerificacao]')")})
+        Me.XrLabel23.ExpressionBindings.AddRange(New DevExpress.XtraReports.UI.ExpressionBinding() {New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Text", "Iif([Nota.NumeroNFSe] == '', [Nota.SerieRPS],[Nota.CodigoVerificacao])")})
         Me.XrLabel23.Font = New DevExpress.Drawing.DXFont("Tahoma", 9.0!)
         Me.XrLabel23.LocationFloat = New DevExpress.Utils.PointFloat(1.296997!, 19.63989!)
         Me.XrLabel23.Name = "XrLabel23"
@@ -1818,7 +1818,7 @@ Partial Class LayoutPadraoNFSeDevExpress
         Me.label7.BorderColor = System.Drawing.Color.Transparent
         Me.label7.Borders = DevExpress.XtraPrinting.BorderSide.None
         Me.label7.CanGrow = False
-        Me.label7.ExpressionBindings.AddRange(New DevExpress.XtraReports.UI.ExpressionBinding() {New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Text", "Iif([Nota.NumeroNFSe] == '', '[Nota.DataMovimento]', '[Nota.DataEmissaoNFSe]')")})
+        Me.label7.ExpressionBindings.AddRange(New DevExpress.XtraReports.UI.ExpressionBinding() {New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Text", "Iif([Nota.NumeroNFSe] == '', [Nota.DataMovimento], [Nota.DataEmissaoNFSe])")})
         Me.label7.Font = New DevExpress.Drawing.DXFont("Tahoma", 8.0!)
         Me.label7.LocationFloat = New DevExpress.Utils.PointFloat(1.178171!, 21.23163!)
         Me.label7.Name = "label7"
@@ -1847,7 +1847,7 @@ Partial Class LayoutPadraoNFSeDevExpress
         Me.label5.BorderColor = System.Drawing.Color.Transparent
         Me.label5.Borders = DevExpress.XtraPrinting.BorderSide.None
         Me.label5.CanGrow = False
-        Me.label5.ExpressionBindings.AddRange(New DevExpress.XtraReports.UI.ExpressionBinding() {New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Text", "Iif([Nota.NumeroNFSe] == '', '[Nota.NumeroRPS]', '[Nota.NumeroNFSe]')")})
+        Me.label5.ExpressionBindings.AddRange(New DevExpress.XtraReports.UI.ExpressionBinding() {New DevExpress.XtraReports.UI.ExpressionBinding("BeforePrint", "Text", "Iif([Nota.NumeroNFSe] == '', [Nota.NumeroRPS], [Nota.NumeroNFSe])")})
         Me.label5.Font = New DevExpress.Drawing.DXFont("Tahoma", 9.0!)
         Me.label5.LocationFloat = New DevExpress.Utils.PointFloat(1.317542!, 19.54295!)
         Me.label5.Name = "label5"

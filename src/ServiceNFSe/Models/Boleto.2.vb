@@ -40,7 +40,7 @@ Partial Public Class Boleto
             dadosBoleto.TextoNota6 = linha("TextoNota6").ToString
             dadosBoleto.TextoNota7 = linha("TextoNota7").ToString
             dadosBoleto.TextoNota8 = linha("TextoNota8").ToString
-            dadosBoleto.TextoNota8 = linha("TextoNota8").ToString
+            dadosBoleto.TextoNota9 = linha("TextoNota9").ToString
             dadosBoleto.TextoNota10 = linha("TextoNota10").ToString
 
             ' Only these two banks carry the client key, and both take their line and barcode from
@@ -503,7 +503,7 @@ Partial Public Class Boleto
                 Dim anoSegundoAno As Integer = CDate(linha("DataEmissão")).Year
                 Dim dataSegAnoDez As New Date(anoSegundoAno - 1, 12, 31)
                 Dim dataSegAnoUm As New Date(anoSegundoAno - 1, 1, 1)
-                Dim debito As Integer = NZ(dSum("Saldo", "ContasReceber", $"Cliente = '{dadosBoleto.CodCliente}' And Vencimento = '{dataSegAnoDez}'"), 0)
+                Dim debito As Decimal = NZ(pesquisa("SUM(Saldo)", "ContasReceber", $"Cliente = '{dadosBoleto.CodCliente}' And Vencimento >= @inicio And Vencimento <= @fim", New Dictionary(Of String, Object) From {{"@inicio", dataSegAnoUm}, {"@fim", dataSegAnoDez}}), 0)
 
                 ' The message is set only when the summed Saldo is zero. Otherwise
                 ' MensagemQuitacao keeps its default.

@@ -172,7 +172,7 @@ Partial Public Class Boleto
                     CampoLivre = (If(carteira = "C", "3", "1") & "1" & Trim(nossoNumero).ToString().PadLeft(9, "0") & SzAgencia & SzCodServ1 & SzConta & "10") & Modulo11T(If(carteira = "C", "3", "1") & "1" & Trim(nossoNumero).ToString().PadLeft(9, "0") & SzAgencia & SzCodServ1 & SzConta & "10")
                 Case "756"
                     SzConta = Funcoes.pesquisa("Conta", "BancosEmpresa WITH (NOLOCK)", "CodBanco='756' And Empresa=" & empresaDuplicata & " And FormaPagamento=" & formaPagamento).ToString.PadLeft(7, "0")
-                    Dim digitoBenef As Integer = Funcoes.pesquisa("Digito", "BancosEmpresa WITH (NOLOCK)", "CodBanco='756' And Empresa=" & empresaDuplicata & " And FormaPagamento=" & formaPagamento)
+                    Dim digitoBenef As String = Convert.ToString(Funcoes.pesquisa("Digito", "BancosEmpresa WITH (NOLOCK)", "CodBanco='756' And Empresa=" & empresaDuplicata & " And FormaPagamento=" & formaPagamento))
                     Dim tipoModalidade As Long = Funcoes.NZ(Funcoes.pesquisa("Modalidade", "BancosEmpresa WITH (NOLOCK)", "CodBanco='756' And Empresa=" & empresaDuplicata & " And FormaPagamento=" & formaPagamento), 0)
 
                     If Not String.IsNullOrEmpty(digitoBenef) Then
@@ -199,7 +199,7 @@ Partial Public Class Boleto
 
                 Case "422"
                     If Val(carteira) <> 6 Then
-                        SzConta = Funcoes.pesquisa("Agência", "BancosEmpresa WITH (NOLOCK)", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)).ToString().PadLeft(4, "0") & Funcoes.NZ(Funcoes.pesquisa("DígitoAgência", "BancosEmpresa", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata), 0) & Funcoes.pesquisa("Conta", "BancosEmpresa", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata).ToString().PadLeft(8, "0") & Funcoes.NZ(Funcoes.pesquisa("Digito", "BancosEmpresa", "CodBanco='422' And Empresa=" & empresaDuplicata), 0)
+                        SzConta = Funcoes.pesquisa("Agência", "BancosEmpresa WITH (NOLOCK)", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)).ToString().PadLeft(4, "0") & Funcoes.NZ(Funcoes.pesquisa("DígitoAgência", "BancosEmpresa", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)), 0) & Funcoes.pesquisa("Conta", "BancosEmpresa", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)).ToString().PadLeft(8, "0") & Funcoes.NZ(Funcoes.pesquisa("Digito", "BancosEmpresa", "CodBanco='422' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)), 0)
                         CampoLivre = "7" & SzConta & Trim(nossoNumero).ToString().PadLeft(9, "0") & "2"
                     Else
                         SzConta = Funcoes.pesquisa("ConvênioDébito", "BancosEmpresa WITH (NOLOCK)", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)).ToString().PadLeft(6, "0")
@@ -232,7 +232,7 @@ Partial Public Class Boleto
                 Case "136"
                     SzConta = Funcoes.pesquisa("Conta", "BancosEmpresa WITH (NOLOCK)", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)).ToString()
                     SzDigCedente = Funcoes.pesquisa("DígitoConta", "BancosEmpresa WITH (NOLOCK)", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)).ToString()
-                    CampoLivre = SzAgencia & (SzConta & SzDigCedente).PadLeft(10, "0") & Right(nossoNumero.PadLeft(10, "0"), 11)
+                    CampoLivre = SzAgencia & (SzConta & SzDigCedente).PadLeft(10, "0") & Right(nossoNumero.PadLeft(11, "0"), 11)
                 Case "246"
                     SZCedenteUF = Funcoes.pesquisa("Cobradora", "BancosEmpresa WITH (NOLOCK)", $"CodBanco = '{banco}' AND Empresa = {empresaDuplicata} AND FormaPagamento={formaPagamento}")
                     CampoLivre = SzAgencia & carteira & SZCedenteUF & Right(nossoNumero.PadLeft(11, "0"), 11)

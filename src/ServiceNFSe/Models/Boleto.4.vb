@@ -318,7 +318,7 @@ Namespace Models
 
         'DATA JULIANA
         Private Function DataJuliana(ByVal data As Date) As String
-            DataJuliana = Format(Format(data, "Y"), "000") & Right$(Format(data, "yyyy"), 1)
+            DataJuliana = Format(data.DayOfYear, "000") & Right$(Format(data, "yyyy"), 1)
         End Function
 
         'MÓDULO 11 UNIVERSAL

@@ -262,33 +262,34 @@ Namespace Models
                 ' bound as BigInt, so it must be numeric text.
                 cmdBoletos.Parameters.Add("@planilha", SqlDbType.BigInt).Value = If(agrupado, planilhaAgrupada, planilha)
 
-                Dim rdBoleto = cmdBoletos.ExecuteReader
+                Using rdBoleto = cmdBoletos.ExecuteReader
 
-                ' A rejected row does not stop the loop and is not added to the list. infoEnvio
-                ' keeps only the last rejection message, because each one overwrites the previous.
-                If rdBoleto.HasRows Then
-                    While rdBoleto.Read
+                    ' A rejected row does not stop the loop and is not added to the list. infoEnvio
+                    ' keeps only the last rejection message, because each one overwrites the previous.
+                    If rdBoleto.HasRows Then
+                        While rdBoleto.Read
 
-                        If String.IsNullOrWhiteSpace(NZ(rdBoleto("NossoNumero"), String.Empty)) Then
-                            infoEnvio.TipoInformacao = Enumeradores.TipoInfoEnvioEmail.Erro
-                            infoEnvio.Mensagem = "O boleto não possui 'Nosso Número'"
-                        ElseIf CBool(rdBoleto("Pago")) Then
-                            infoEnvio.TipoInformacao = Enumeradores.TipoInfoEnvioEmail.Erro
-                            infoEnvio.Mensagem = "O boleto já foi pago."
-                        ElseIf String.IsNullOrWhiteSpace(NZ(rdBoleto("Saldo"), String.Empty)) OrElse Val(rdBoleto("Saldo")) = 0 Then
-                            infoEnvio.TipoInformacao = Enumeradores.TipoInfoEnvioEmail.Erro
-                            infoEnvio.Mensagem = "O boleto não possuí saldo."
-                        Else
-                            Dim objBoleto As New Boleto With {.LinkBoleto = NZ(rdBoleto("LinkBoleto"), String.Empty), .NossoNumero = NZ(rdBoleto("NossoNumero"), String.Empty), .CodInterno = rdBoleto("CodInterno")}
+                            If String.IsNullOrWhiteSpace(NZ(rdBoleto("NossoNumero"), String.Empty)) Then
+                                infoEnvio.TipoInformacao = Enumeradores.TipoInfoEnvioEmail.Erro
+                                infoEnvio.Mensagem = "O boleto não possui 'Nosso Número'"
+                            ElseIf CBool(rdBoleto("Pago")) Then
+                                infoEnvio.TipoInformacao = Enumeradores.TipoInfoEnvioEmail.Erro
+                                infoEnvio.Mensagem = "O boleto já foi pago."
+                            ElseIf String.IsNullOrWhiteSpace(NZ(rdBoleto("Saldo"), String.Empty)) OrElse Val(rdBoleto("Saldo")) = 0 Then
+                                infoEnvio.TipoInformacao = Enumeradores.TipoInfoEnvioEmail.Erro
+                                infoEnvio.Mensagem = "O boleto não possuí saldo."
+                            Else
+                                Dim objBoleto As New Boleto With {.LinkBoleto = NZ(rdBoleto("LinkBoleto"), String.Empty), .NossoNumero = NZ(rdBoleto("NossoNumero"), String.Empty), .CodInterno = rdBoleto("CodInterno")}
 
-                            listaBoletos.Add(objBoleto)
-                        End If
+                                listaBoletos.Add(objBoleto)
+                            End If
 
-                    End While
-                End If
-                ' Closing the reader here frees strConn1 for other commands before the downloads
-                ' start.
-                rdBoleto.Close()
+                        End While
+                    End If
+                    ' Closing the reader here frees strConn1 for other commands before the downloads
+                    ' start.
+                    rdBoleto.Close()
+                End Using
 
 
                 ' listaBoletos is passed by reference and is not cleared first. Entries the caller

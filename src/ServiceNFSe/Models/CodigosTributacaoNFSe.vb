@@ -84,7 +84,7 @@ Public Class CodigosTributacaoNFSe
             Catch ex As Exception
                 MsgBox(ServiceNFSe.Util.Funcoes.GetExceptionInfo(ex, sfnNomeFuncao), MsgBoxStyle.Information, "Atenção")
             Finally
-                rs.Close()
+                If rs IsNot Nothing Then rs.Close()
             End Try
         End Using
 

@@ -22,36 +22,42 @@ Public Class ComparativoOrcadoXOS
 
         Try
             Using cmd As New SqlClient.SqlCommand("", Util.Funcoes.strConn1)
-                ' The inner join on CodProduto lists only products found in both the quote and the
-                ' work order. Before summing, each quote row pairs with every work-order row of
-                ' the same product. With 2 quote rows and 3 work-order rows, each quote quantity
-                ' is added 3 times. Quote values count only when CobraLocado = 1 or Modalidade is
-                ' 'V', and work-order values only when CobraCliente = 1; otherwise they add 0, and
-                ' on the quote side Motivo becomes 'Locado'. Grouping by CobraLocado, Modalidade
-                ' and Motivo can give one product several rows.
+                ' The quote and the work order are each summed per product first and then joined
+                ' with a full join on CodProduto, so products found in only one of them are listed
+                ' too, one row per product. Quote values count only when CobraLocado = 1 or
+                ' Modalidade is 'V', and work-order values only when CobraCliente = 1; otherwise
+                ' they add 0, and on the quote side Motivo becomes 'Locado'. Unit values are the
+                ' charged total divided by the charged quantity.
                 cmd.CommandText = "SELECT P.CodProduto,
-                                   	          P.Descriçao As NomeProduto,
-                                   	          SUM(IsNull(OP.Quantidade,0)) As QuantidadeOrçamento,
-                                   	          SUM(Case When OP.CobraLocado = 1 Or O.Modalidade = 'V' Then IsNull(OP.Líquido,0) Else 0 End) As ValorUnitárioOrçamento,
-                                   	          SUM(Case When OP.CobraLocado = 1 Or O.Modalidade = 'V' Then (IsNull(OP.Quantidade,0) * IsNull(OP.Líquido,0)) Else 0 End) As ValorTotalOrçamento,
-                                   	          SUM(IsNull(OSP.Quantidade,0)) As QuantidadeOS,
-                                   	          SUM(Case When OSP.CobraCliente = 1 Then IsNull(OSP.Liquido,0) Else 0 End) As ValorUnitárioOS,
-                                   	          SUM(Case When OSP.CobraCliente = 1 Then (IsNull(OSP.Quantidade,0) * IsNull(OSP.Liquido,0)) Else 0 End) As ValorTotalOS,
-                                   	          ISNULL((Case When OP.CobraLocado = 1 Or O.Modalidade = 'V' Then Null Else 'Locado' End), OSP.Motivo) As Motivo
+                                              P.Descriçao As NomeProduto,
+                                              IsNull(OPA.Quantidade,0) As QuantidadeOrçamento,
+                                              IsNull(OPA.ValorTotal / NullIf(OPA.QuantidadeCobrada,0),0) As ValorUnitárioOrçamento,
+                                              IsNull(OPA.ValorTotal,0) As ValorTotalOrçamento,
+                                              IsNull(OSA.Quantidade,0) As QuantidadeOS,
+                                              IsNull(OSA.ValorTotal / NullIf(OSA.QuantidadeCobrada,0),0) As ValorUnitárioOS,
+                                              IsNull(OSA.ValorTotal,0) As ValorTotalOS,
+                                              ISNULL(OPA.Motivo, OSA.Motivo) As Motivo
                                        FROM
-                                       	      OSProdutos As OSP
-                                       	      JOIN OrçamentosProdutos As OP On (OP.CodProduto = OSP.CodProduto And OP.Planílha = @PlanilhaOrcamento And OSP.Planílha = @PlanilhaOS)
-                                       	      JOIN Orçamentos As O On (O.Planílha = OP.Planílha)
-                                       	      LEFT JOIN Produtos As P On (P.CodProduto = IsNull(OSP.CodProduto,OP.CodProduto))
-                                       WHERE
-                                       	      OP.Planílha = @PlanilhaOrcamento
-                                       	      Or OSP.Planílha = @PlanilhaOS
-                                       GROUP BY
-                                       	      P.CodProduto,
-                                       	      P.Descriçao,
-                                       	      OP.CobraLocado,
-                                       	      O.Modalidade,
-                                       	      OSP.Motivo"
+                                              (SELECT OP.CodProduto,
+                                                      SUM(IsNull(OP.Quantidade,0)) As Quantidade,
+                                                      SUM(Case When OP.CobraLocado = 1 Or O.Modalidade = 'V' Then IsNull(OP.Quantidade,0) Else 0 End) As QuantidadeCobrada,
+                                                      SUM(Case When OP.CobraLocado = 1 Or O.Modalidade = 'V' Then (IsNull(OP.Quantidade,0) * IsNull(OP.Líquido,0)) Else 0 End) As ValorTotal,
+                                                      MAX(Case When OP.CobraLocado = 1 Or O.Modalidade = 'V' Then Null Else 'Locado' End) As Motivo
+                                                 FROM OrçamentosProdutos As OP
+                                                      JOIN Orçamentos As O On (O.Planílha = OP.Planílha)
+                                                WHERE OP.Planílha = @PlanilhaOrcamento
+                                                GROUP BY OP.CodProduto) As OPA
+                                              FULL JOIN
+                                              (SELECT OSP.CodProduto,
+                                                      SUM(IsNull(OSP.Quantidade,0)) As Quantidade,
+                                                      SUM(Case When OSP.CobraCliente = 1 Then IsNull(OSP.Quantidade,0) Else 0 End) As QuantidadeCobrada,
+                                                      SUM(Case When OSP.CobraCliente = 1 Then (IsNull(OSP.Quantidade,0) * IsNull(OSP.Liquido,0)) Else 0 End) As ValorTotal,
+                                                      MAX(OSP.Motivo) As Motivo
+                                                 FROM OSProdutos As OSP
+                                                WHERE OSP.Planílha = @PlanilhaOS
+                                                GROUP BY OSP.CodProduto) As OSA
+                                              On (OSA.CodProduto = OPA.CodProduto)
+                                              LEFT JOIN Produtos As P On (P.CodProduto = IsNull(OSA.CodProduto,OPA.CodProduto))"
 
                 cmd.Parameters.AddWithValue("@PlanilhaOrcamento", planilhaOrcamento)
                 cmd.Parameters.AddWithValue("@PlanilhaOS", planilhaOS)

@@ -752,8 +752,8 @@ Namespace Models
                         ' A blank or whitespace LocaçãoSérieEspecial gives 0, which means False.
                         ' Any other value is trimmed and converted to Boolean, so it has to read
                         ' as True/False or a number.
-                        result.UsaSerieEspecialNfLocacao = If(String.IsNullOrEmpty(Funcoes.pesquisa("LocaçãoSérieEspecial", "empresas", $"CodEmpresa = {dadosEmpresa.CodEmpresa}").ToString.Trim), 0, Funcoes.pesquisa("LocaçãoSérieEspecial", "empresas", $"CodEmpresa = {dadosEmpresa.CodEmpresa}").ToString.Trim)
-                        result.SerieEspecialNfLocacao = Funcoes.pesquisa("LocaçãoSérie", "empresas", $"CodEmpresa = {dadosEmpresa.CodEmpresa}").ToString.Trim
+                        result.UsaSerieEspecialNfLocacao = If(String.IsNullOrEmpty(Funcoes.pesquisa("LocaçãoSérieEspecial", "empresas", $"CodEmpresa = {result.CodEmpresa}").ToString.Trim), 0, Funcoes.pesquisa("LocaçãoSérieEspecial", "empresas", $"CodEmpresa = {result.CodEmpresa}").ToString.Trim)
+                        result.SerieEspecialNfLocacao = Funcoes.pesquisa("LocaçãoSérie", "empresas", $"CodEmpresa = {result.CodEmpresa}").ToString.Trim
                         ' This changes shared state as a side effect of loading, and only on the
                         ' row-found path.
                         _utilizaBucket = Funcoes.UtilizaBucket

@@ -99,7 +99,7 @@ Namespace Models
                                    	          Case When IsNull(OS.CodEndereço,0) = 0 Then C.Cidade + '/' + C.Estado Else CE.Cidade + '/' + CE.Estado End As Cidade,
                                    	          C.Fone1 As Telefone,
                                    	          OS.DataAbertura,
-                                   	          Cast(OS.DataFechamento As DateTime) + Cast(OS.HoraFechamento As Time) As DataFechamento,
+                                   	          Cast(OS.DataFechamento As DateTime) + Cast(Cast(OS.HoraFechamento As Time) As DateTime) As DataFechamento,
                                    	          OS.DataFaturamento,
                                    	          OS.DataCancelamento,
                                    	          OS.Agendada,

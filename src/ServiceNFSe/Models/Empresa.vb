@@ -155,8 +155,9 @@ Namespace Models
                     If vPrestadora = Prestadora.DSF OrElse vPrestadora = Prestadora.DSF_NEW OrElse vPrestadora = Prestadora.DSF_XML Then
                         empresaAtual.CodigoSiafi = Municipio.ObtemCodigoSIAFI(empresaAtual.IBGE)
                     End If
-                    ' Unidade must be numeric here, because CInt is applied without a blank check.
-                    empresaAtual.AdicionaAcrescimoFinanceiroBaseISS = VerificarParametroAdicionaAcrescimoFinanceiroBaseISS(CInt(empresaAtual.Unidade))
+                    ' AndAlso keeps CInt from running on a blank Unidade. A non-blank Unidade
+                    ' must be numeric.
+                    empresaAtual.AdicionaAcrescimoFinanceiroBaseISS = Not String.IsNullOrWhiteSpace(empresaAtual.Unidade) AndAlso VerificarParametroAdicionaAcrescimoFinanceiroBaseISS(CInt(empresaAtual.Unidade))
                     ' ParametrosNfse decides whether the state or the federal Simples flag counts
                     ' as the company's option.
                     Select Case RetornarCampoIdentificadorSimples(codEmpresa)

@@ -80,7 +80,7 @@ Public Class Ibpt
         Catch ex As Exception
             MsgBox(GetExceptionInfo(ex, "Ibpt.Carregar()"), MsgBoxStyle.Information, "Atenção")
         Finally
-            If oDR.IsClosed = False Then oDR.Close()
+            If oDR IsNot Nothing AndAlso oDR.IsClosed = False Then oDR.Close()
         End Try
 
         ' When no row is found or an error occurs, the result is an all-zero Ibpt, so callers

@@ -50,6 +50,8 @@ Public Class LogRPS
             End Using
         Catch ex As Exception
             MsgBox(String.Format("{0}", ex.Message), MsgBoxStyle.Critical, "Falha!")
+        Finally
+            If dr IsNot Nothing AndAlso Not dr.IsClosed Then dr.Close()
         End Try
         Return lstLogRps
     End Function

@@ -83,8 +83,6 @@ Public Class FrmCadModeloEmail
                 Close()
                 Exit Sub
             End If
-            ' Encontrar does not read the channel; the template was found on this channel.
-            _modelo.EnviaWhatsapp = Not _tipoEmail
             lbCodigo.Text = $"Código: {_modelo.CodModelo}"
             TxtNome.Text = _modelo.Nome
             CboProcesso.SelectedValue = CInt(_modelo.Processo)

@@ -44,7 +44,6 @@ Public Class FrmReativarModelos
         For Each m As ModeloEmail In lstModelos.CheckedItems
             ' Only the flag and the change stamp are written: the name shown carries the code.
             Dim modelo = ModeloEmail.Encontrar(m.CodInterno, CStr(m.CodEmpresa), EnviaWhatsapp)
-            modelo.EnviaWhatsapp = EnviaWhatsapp
             modelo.Ativo = True
             modelo.UsuarioAlteracao = Funcoes.vNOMEUsuario
             modelo.DataHoraAlteracao = Date.Now

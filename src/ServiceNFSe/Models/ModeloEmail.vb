@@ -252,7 +252,8 @@ Namespace Models
                                                                  .UsuarioCriacao = dr("UsuarioCriacao"),
                                                                  .UsuarioAlteracao = dr("UsuarioAlteracao"),
                                                                  .DataHoraCriacao = dr("DataHoraCriacao"),
-                                                                 .DataHoraAlteracao = dr("DataHoraAlteracao")}
+                                                                 .DataHoraAlteracao = dr("DataHoraAlteracao"),
+                                                                 .EnviaWhatsapp = enviaWhatsapp}
                         End If
                     End Using
                 End Using

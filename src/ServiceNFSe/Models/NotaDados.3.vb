@@ -51,9 +51,18 @@ Partial Public Class NotaDados
             WhereSubistituirNota = If(substituirNfse, "AND NFS.PlaSubstituída IS NOT NULL ", "AND NFS.PlaSubstituída IS NULL ")
 
             If porLoteComErro Then
-                sql = "SELECT CLI.CodOcupação AS ocupacao, CLI.InscriçãoMunicipal AS InscMunicipal, CLI.GeraCréditoICMS AS GeraCredito, CLI.TpISS, CLI.CGCCPF AS CGCCPFcli, CLI.Endereço AS EnderecoCli, CLI.Bairro AS BairroCli, CLI.Cidade AS CidadeCli, CLI.Estado AS EstadoCli, CLI.CEP AS CEPCli, CLI.NumCasa, CLI.ComplEndereço, CLI.Observações AS ObservacoesCli, CLI.Email, CLI.EmailNotaDigital, CLI.SubstitutoTributário, CLI.MunicípioPrestação As MunicipioPrestacaoCli, CLI.EstadoPrestação As EstadoPrestacaoCli, CAST(NFS.NúmeroNota AS Numeric(18,0)) AS NúmeroNota, NFS.CodTipoServiço, * " +
+                sql = "SELECT CLI.CodOcupação AS ocupacao, CLI.InscriçãoMunicipal AS InscMunicipal, CLI.GeraCréditoICMS AS GeraCredito, CLI.TpISS, CLI.CGCCPF AS CGCCPFcli, CLI.Endereço AS EnderecoCli, CLI.Bairro AS BairroCli, CLI.Cidade AS CidadeCli, CLI.Estado AS EstadoCli, CLI.CEP AS CEPCli, CLI.NumCasa, CLI.ComplEndereço, CLI.Observações AS ObservacoesCli, CLI.Email, CLI.EmailNotaDigital, CLI.SubstitutoTributário, CLI.MunicípioPrestação As MunicipioPrestacaoCli, CLI.EstadoPrestação As EstadoPrestacaoCli, CAST(NFS.NúmeroNota AS Numeric(18,0)) AS NumeroNota, NFS.CodTipoServiço, CLI.CodTipoServiço AS CodTipoServiçoCliente, " +
+                      "CLI.textoNF1 AS PTXT1, CLI.textoNF2 AS PTXT2, CLI.textoNF3 AS PTXT3, " +
+                      "CLI.textoNF4 AS PTXT4, CLI.textoNF5 AS PTXT5, CLI.textoNF6 AS PTXT6, " +
+                      "CLI.textoNF7 AS PTXT7, CLI.textoNF8 AS PTXT8, " +
+                      "CLI.textoNF9 AS PTXT9, CLI.textoNF10 AS PTXT10, " +
+                      "NFS.TextoNF1 AS TXT1, NFS.TextoNF2 AS TXT2, NFS.TextoNF3 AS TXT3, " +
+                      "NFS.TextoNF4 AS TXT4, NFS.TextoNF5 AS TXT5, NFS.TextoNF6 AS TXT6, " +
+                      "NFS.TextoNF7 AS TXT7, NFS.TextoNF8 AS TXT8, " +
+                      "NFS.TextoNF9 AS TXT9, NFS.TextoNF10 AS TXT10, * " +
                       "From NOTASFISCAISSAÍDA AS NFS INNER JOIN CLIENTES AS CLI ON NFS.Cliente = CLI.CodCliente " +
-                      "WHERE NúmeroNota IN (SELECT NumeroRPS FROM RPS WHERE NumeroLote=@NumeroLoteComErro AND RPSProducao='" & Funcoes.dadosConfigurador.AmbienteProducao.ToString() & "' AND CodEmpresa = " & vCODEMPRESA & ") AND NFS.Empresa=" & codEmpresa & " AND NFS.Série =@Serie " & WhereSubistituirNota & "ORDER BY NúmeroNota"
+                      "LEFT JOIN FormasPagto AS FP on FP.CodFormaPagto = NFS.FormaPgto " +
+                      "WHERE NúmeroNota IN (SELECT NumeroRPS FROM RPS WHERE NumeroLote=@NumeroLoteComErro AND RPSProducao='" & Funcoes.dadosConfigurador.AmbienteProducao.ToString() & "' AND CodEmpresa = " & vCODEMPRESA & ") AND NFS.Empresa=" & codEmpresa & " AND NFS.Série =@Serie " & WhereSubistituirNota & "ORDER BY NumeroNota"
             Else
                 If Not porLoteComErro Then
 
@@ -1359,6 +1368,7 @@ Partial Public Class NotaDados
             Return listaNotas
         Catch sqlEx As SqlException
             Funcoes.finalizarSqlTransaction()
+            listaNotas.Clear()
             'Numero 2627 é unique key (duplicado)
             If sqlEx.Number = 2627 Then
                 MsgBox($"Não foi possível recuperar a chave para geração do lote.{vbNewLine}Tente novamente.", MsgBoxStyle.Information, "Atenção")
@@ -1367,6 +1377,7 @@ Partial Public Class NotaDados
             End If
         Catch ex As Exception
             Funcoes.finalizarSqlTransaction()
+            listaNotas.Clear()
             MsgBox(Funcoes.GetExceptionInfo(ex, "listarNotas"), MsgBoxStyle.Information, "Atenção")
         End Try
 

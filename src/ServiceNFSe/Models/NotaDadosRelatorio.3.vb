@@ -154,7 +154,7 @@ Namespace Models
 
                             oDadosRelatorio.ClienteOptanteSimples = Util.Funcoes.NZ(oDR("GeraCréditoICMS"), 0)
                             oDadosRelatorio.NotaCGCCPF = Util.Funcoes.NZ(oDR("CGCCPF"), String.Empty).ToString()
-                            oDadosRelatorio.NotaInscricaoMunicipal = Util.Funcoes.NZ(oDR("InscriçãoMunicipal"), String.Empty).ToString()
+                            oDadosRelatorio.NotaInscricaoMunicipal = Util.Funcoes.NZ(oDR("Inscrição"), String.Empty).ToString()
                             oDadosRelatorio.NotaEndereco = Util.Funcoes.NZ(oDR("Endereço"), String.Empty).ToString()
                             oDadosRelatorio.NotaEstado = Util.Funcoes.NZ(oDR("Estado"), String.Empty).ToString()
                             oDadosRelatorio.NotaBairro = Util.Funcoes.NZ(oDR("Bairro"), String.Empty).ToString()

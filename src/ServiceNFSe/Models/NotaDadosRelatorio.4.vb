@@ -25,7 +25,9 @@ Partial Public Class NotaDadosRelatorio
 
     ' An explicit number list overrides both the date range and the number range.
     If listaNumerosRecibo IsNot Nothing Then
-      If porNumeroRecibo Then
+      If listaNumerosRecibo.Count = 0 Then
+        where &= " AND 1 = 0" & vbNewLine
+      ElseIf porNumeroRecibo Then
         where &= String.Format(" AND Nfs.NúmeroReciboLocação IN ({0})", String.Join(",", listaNumerosRecibo.ConvertAll(AddressOf LiteralNumerico))) & vbNewLine
       Else
         where &= String.Format(" AND Nfs.NúmeroNota IN ({0})", String.Join(",", listaNumerosRecibo.ConvertAll(AddressOf LiteralNumerico))) & vbNewLine

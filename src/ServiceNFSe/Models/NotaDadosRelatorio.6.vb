@@ -39,8 +39,8 @@ Partial Public Class NotaDadosRelatorio
         End If
 
         If dadosConfigurador.ExibeVencimentoNota AndAlso Not String.IsNullOrWhiteSpace(nota.DataVencimento) Then
-            ' In separated mode each item already ends with a newline, so no extra break is added.
-            If dadosConfigurador.SeparaServicos Then
+            ' In separated mode, when the text already ends with a newline, no extra break is added.
+            If dadosConfigurador.SeparaServicos AndAlso txtDiscriminacaoServico.EndsWith(vbNewLine) Then
                 txtDiscriminacaoServico &= textoVencimento
             Else
                 txtDiscriminacaoServico &= vbNewLine & textoVencimento

@@ -172,7 +172,7 @@ Public Class NotaProduto
             Next
 
         Catch ex As Exception
-
+            MsgBox(GetExceptionInfo(ex, $"NotaProduto.GerarDanfe()"), MsgBoxStyle.Information, "Atenção")
         End Try
 
         Return listArquivoDanfe
@@ -217,7 +217,7 @@ Public Class NotaProduto
             Next
 
         Catch ex As Exception
-
+            MsgBox(GetExceptionInfo(ex, $"NotaProduto.GerarDanfce()"), MsgBoxStyle.Information, "Atenção")
         End Try
 
         Return listArquivoDanfce

@@ -49,21 +49,22 @@ Public Class RelatorioGestaoRiscoView
     Public Shared Sub GerarLayoutGestaoRisco(nota As NotaDadosRelatorio,
                                              diretorioGravacao As String)
 
-        Dim relatorioGr As New RelatorioGestaoRisco
-        ' The layout must be loaded before the data source is bound.
-        relatorioGr.CarregarLayout()
+        Using relatorioGr As New RelatorioGestaoRisco
+            ' The layout must be loaded before the data source is bound.
+            relatorioGr.CarregarLayout()
 
-        Dim list As New List(Of RelatorioGestaoRiscoView)
-        list.Add(New RelatorioGestaoRiscoView(nota.ClienteCodigo,
-                                              nota.NumeroNota,
-                                              dadosEmpresa,
-                                              dadosConfigurador))
-        ' A one-item list, so the report renders exactly one record.
-        relatorioGr.DataSource = list
+            Dim list As New List(Of RelatorioGestaoRiscoView)
+            list.Add(New RelatorioGestaoRiscoView(nota.ClienteCodigo,
+                                                  nota.NumeroNota,
+                                                  dadosEmpresa,
+                                                  dadosConfigurador))
+            ' A one-item list, so the report renders exactly one record.
+            relatorioGr.DataSource = list
 
-        ' Pages are generated here so the export writes the filled document.
-        relatorioGr.CreateDocument()
-        relatorioGr.ExportToPdf(diretorioGravacao)
+            ' Pages are generated here so the export writes the filled document.
+            relatorioGr.CreateDocument()
+            relatorioGr.ExportToPdf(diretorioGravacao)
+        End Using
     End Sub
 
 End Class

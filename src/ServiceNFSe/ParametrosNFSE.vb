@@ -1220,7 +1220,6 @@ Public Class ParametrosNFSE
                             {"9", "9 - Nota Fiscal Avulsa"}
                         }
             Case Enumeradores.Prestadora.ALEGRETE, Enumeradores.Prestadora.VVISS_WS,
-                 Not (New String() {"BRASILIA", "MACAPA", "DUQUE DE CAXIAS", "CRUZ ALTA", "ITAUNA", "PRAIA GRANDE", "CUIABA", "APARECIDA DE GOIANIA", "SANTA MARIA", "RIBEIRAO PRETO"}).Contains(Util.Funcoes.dadosEmpresa.Cidade),
                  Enumeradores.Prestadora.ISSINTEL, Enumeradores.Prestadora.ISSINTEL_XML
                 Return New Dictionary(Of String, String) From {
                                         {"0", "0 - Nenhum"},
@@ -1349,8 +1348,12 @@ Public Class ParametrosNFSE
                                {"P", "P - Pago em Outro Município"},
                                {"T", "T - Substituição Tributária"}
                            }
-            ' Unlike ISSNET's operation nature, this list does not depend on the company's city.
+            ' As with ISSNET's operation nature, only the ten cities get this list; the others get
+            ' ALEGRETE's list (keys 0–4).
             Case Enumeradores.Prestadora.ISSNET
+                If Not (New String() {"BRASILIA", "MACAPA", "DUQUE DE CAXIAS", "CRUZ ALTA", "ITAUNA", "PRAIA GRANDE", "CUIABA", "APARECIDA DE GOIANIA", "SANTA MARIA", "RIBEIRAO PRETO"}).Contains(Util.Funcoes.dadosEmpresa.Cidade) Then
+                    Return RetornarRegimeTributacao(Enumeradores.Prestadora.ALEGRETE, ibge)
+                End If
                 Return New Dictionary(Of String, String) From {
                            {"0", "0 - Nenhum"},
                            {"1", "1 - Microempresa municipal"},

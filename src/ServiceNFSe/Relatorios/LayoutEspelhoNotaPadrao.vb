@@ -696,6 +696,8 @@ Namespace Relatorios
                                 vlrPIS = Format(BaseISS * PIS, "0.0000")
                                 PIS = Format(PIS * 100, "0.00")
                                 vlrPIS = Format(vlrPIS, "0.00")
+                            Else
+                                PIS = Format(PIS * 100, "0.00")
                             End If
                         Else
                             If PIS <> 0 Then
@@ -712,6 +714,8 @@ Namespace Relatorios
                                 vlrCOFINS = Format(BaseISS * COFINS, "0.0000")
                                 COFINS = Format(COFINS * 100, "0.00")
                                 vlrCOFINS = Format(vlrCOFINS, "0.00")
+                            Else
+                                COFINS = Format(COFINS * 100, "0.00")
                             End If
                         Else
                             If COFINS <> 0 Then
@@ -728,6 +732,8 @@ Namespace Relatorios
                                 vlrINSS = Format(BaseISS * INSS, "0.0000")
                                 INSS = Format(INSS * 100, "0.00")
                                 vlrINSS = Format(vlrINSS, "0.00")
+                            Else
+                                INSS = Format(INSS * 100, "0.00")
                             End If
                         Else
                             If INSS <> 0 Then
@@ -744,6 +750,8 @@ Namespace Relatorios
                                 vlrIRPF = Format(BaseISS * IRPF, "0.0000")
                                 IRPF = Format(IRPF * 100, "0.00")
                                 vlrIRPF = Format(vlrIRPF, "0.00")
+                            Else
+                                IRPF = Format(IRPF * 100, "0.00")
                             End If
                         Else
                             If IRPF <> 0 Then
@@ -760,6 +768,8 @@ Namespace Relatorios
                                 vlrCSLL = Format(BaseISS * CSLL, "0.0000")
                                 CSLL = Format(CSLL * 100, "0.00")
                                 vlrCSLL = Format(vlrCSLL, "0.00")
+                            Else
+                                CSLL = Format(CSLL * 100, "0.00")
                             End If
                         Else
                             If CSLL <> 0 Then
@@ -775,8 +785,9 @@ Namespace Relatorios
                                 vlrISS = Format(BaseISS * ISS, "0.0000")
                                 ISS = Format(ISS * 100, "0.00")
                                 vlrISS = Format(vlrISS, "0.00")
+                            Else
+                                ISS = Format(ISS * 100, "0.00")
                             End If
-                            ISS = Format(ISS * 100, "0.00")
                         Else
                             If ISS <> 0 Then
                                 vlrISS = Format(BaseISS * ISS, "0.0000")
@@ -787,7 +798,7 @@ Namespace Relatorios
 
                         ' Zero rates and amounts print fixed pt-BR text such as "0,0%" and "0,00".
                         ' Non-zero values are turned into text with the current culture.
-                        texto = New PdfPCell(New Phrase("PIS (" & If(PIS <> 0, PIS & "%)", "0, 0%)"), fonteCorpo))
+                        texto = New PdfPCell(New Phrase("PIS (" & If(PIS <> 0, PIS & "%)", "0,0%)"), fonteCorpo))
                         texto.HorizontalAlignment = Element.ALIGN_CENTER
                         texto.PaddingTop = 5.0F
                         texto.Border = 0
@@ -819,7 +830,7 @@ Namespace Relatorios
 
                         ' The OUTRAS rate is shown only when the withheld amount is non-zero, not
                         ' when the rate is.
-                        texto = New PdfPCell(New Phrase("OUTRAS (" & If(VOUTROS <> 0, PercentOutros & "%)", "0,0%)"), fonteCorpo))
+                        texto = New PdfPCell(New Phrase("OUTRAS (" & If(VOUTROS <> 0, Format(PercentOutros * 100, "0.00") & "%)", "0,0%)"), fonteCorpo))
                         texto.HorizontalAlignment = Element.ALIGN_CENTER
                         texto.PaddingTop = 5.0F
                         texto.Border = 0
@@ -1212,6 +1223,7 @@ Namespace Relatorios
             Dim strCaminho As String = ""
             Dim MensagemAutenticidade As String = ""
             Dim doc2 As iTextSharp.text.Document = Nothing
+            Dim fsRps As FileStream = Nothing
 
             Try
                 Using cm As New SqlCommand
@@ -1365,7 +1377,8 @@ Namespace Relatorios
 
                             'Criando o documento para impressão
                             doc2 = New iTextSharp.text.Document(iTextSharp.text.PageSize.A4, 10.0F, 10.0F, 10.0F, 10.0F)
-                            Dim PdfWriter As PdfWriter = PdfWriter.GetInstance(doc2, New FileStream(strCaminho, FileMode.Create))
+                            fsRps = New FileStream(strCaminho, FileMode.Create)
+                            Dim PdfWriter As PdfWriter = PdfWriter.GetInstance(doc2, fsRps)
 
                             'Adicionando fontes para o documentos
                             Dim tituloRelRps As Font = FontFactory.GetFont("Verdana", 10, Font.BOLD, BaseColor.BLACK)
@@ -2006,7 +2019,7 @@ Namespace Relatorios
                                 texto.Border = 0
                                 tabTribOficial.AddCell(texto)
 
-                                texto = New PdfPCell(New Phrase("OUTRAS (" & If(OUTROS <> 0, OUTROS & "%)", "0,0%)"), labelRelRps))
+                                texto = New PdfPCell(New Phrase("OUTRAS (" & If(OUTROS <> 0, Format(OUTROS * 100, "0.00") & "%)", "0,0%)"), labelRelRps))
                                 texto.HorizontalAlignment = Element.ALIGN_CENTER
                                 texto.PaddingTop = 5.0F
                                 texto.Border = 0
@@ -2158,6 +2171,16 @@ Namespace Relatorios
                     f.Kill()
                 Next
                 MsgBox(ex.Message & vbNewLine & "Método: gerarRelatorioRPS.", MsgBoxStyle.Critical, "Informação")
+            Finally
+                If doc2 IsNot Nothing AndAlso doc2.IsOpen() Then
+                    Try
+                        doc2.Close()
+                    Catch
+                    End Try
+                End If
+                If fsRps IsNot Nothing Then
+                    fsRps.Dispose()
+                End If
             End Try
         End Sub
 
@@ -2206,12 +2229,12 @@ Namespace Relatorios
 
             Try
                 ' The file is written as UTF-8 without a byte order mark. A failed write is
-                ' ignored, and the transmission still uses this path.
+                ' passed on to the caller, and nothing is transmitted.
                 Using w1 As TextWriter = New StreamWriter(nomeArquivoConsulta, False, New UTF8Encoding(False))
                     doc.Save(w1)
                 End Using
             Catch
-
+                Throw
             End Try
 
             If Not Integracoes.PortalFacilWs.TransmitirServicos(Enumeradores.Servicos.ConsultarNfse, nomeArquivoConsulta, certificado) Then

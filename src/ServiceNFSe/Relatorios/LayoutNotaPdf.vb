@@ -155,7 +155,7 @@ Public Class LayoutNotaPdf
                         '-+- NOME ARQUIVO PDF -+-'
                         If IsDate(dataRpsInicial) Then
                             ' The _H suffix marks files built outside the production environment.
-                            localArquivoPdf = localAppInicio + "\RelRPS_Di" & Replace(dataRpsInicial, "/", "") & "_Df" & Replace(dataRpsFinal, "/", "") & "_E" & codEmpresa.ToString & If(Funcoes.dadosConfigurador.AmbienteProducao = False, "_H.pdf", ".pdf")
+                            localArquivoPdf = localAppInicio + "\RelRPS_Di" & Replace(Left(dataRpsInicial, 10), "/", "") & "_Df" & Replace(Left(dataRpsFinal, 10), "/", "") & "_E" & codEmpresa.ToString & If(Funcoes.dadosConfigurador.AmbienteProducao = False, "_H.pdf", ".pdf")
                         Else
                             ' Both bounds are zero-padded to ten characters, e.g. 123 becomes
                             ' 0000000123.
@@ -1732,6 +1732,14 @@ Public Class LayoutNotaPdf
             For i = 0 To findAdobe.Length - 1
                 findAdobe(i).Kill()
             Next
+
+            ' Releases the file; a close that fails (no page yet) must not hide the message.
+            If doc IsNot Nothing AndAlso doc.IsOpen() Then
+                Try
+                    doc.Close()
+                Catch
+                End Try
+            End If
 
             MsgBox(Funcoes.GetExceptionInfo(ex, "relatorioRpsConvertidoNfse"), MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Erro")
 

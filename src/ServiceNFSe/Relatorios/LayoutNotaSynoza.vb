@@ -34,7 +34,8 @@ Namespace Relatorios
             Dim tinypFontLeft As Font = FontFactory.GetFont("Arial", 8, Font.BOLD, BaseColor.BLACK)
             pdfDoc = New Document(PageSize.A4, 10.0F, 10.0F, 10.0F, 10.0F)
             ' FileMode.Create replaces any existing file at diretorio.
-            Dim pdfWrit As PdfWriter = PdfWriter.GetInstance(pdfDoc, New FileStream(diretorio, FileMode.Create))
+            Using fs As FileStream = New FileStream(diretorio, FileMode.Create)
+            Dim pdfWrit As PdfWriter = PdfWriter.GetInstance(pdfDoc, fs)
             pdfDoc.Open()
             Dim page1 As Integer = 1
             ' The document opens at the top of page 1 at 100% zoom.
@@ -495,7 +496,7 @@ Namespace Relatorios
             tableFed.WidthPercentage = 100
             cell0 = New PdfPCell()
             cell0.BorderWidth = 1
-            paragrafo = New Paragraph(New Phrase("PIS (" + If(PercentualPIS <> 0D, PercentualPIS & "%)", "0,0%)"), tinypFont))
+            paragrafo = New Paragraph(New Phrase("PIS (" + If(PercentualPIS <> 0D, If(nota.DeduzPIS, PercentualPIS, CDec(Format(PercentualPIS * 100, "0.00"))) & "%)", "0,0%)"), tinypFont))
             paragrafo.Alignment = 2
             paragrafo.SetLeading(0.5F, 1)
             cell0.AddElement(paragrafo)
@@ -509,18 +510,18 @@ Namespace Relatorios
             tableFed.AddCell(cell0)
             cell0 = New PdfPCell()
             cell0.BorderWidth = 1
-            paragrafo = New Paragraph(New Phrase("COFINS (" + If(PercentualCOFIS <> 0D, PercentualCOFIS & "%)", "0,0%)"), tinypFont))
+            paragrafo = New Paragraph(New Phrase("COFINS (" + If(PercentualCOFIS <> 0D, If(nota.DeduzCOFINS, PercentualCOFIS, CDec(Format(PercentualCOFIS * 100, "0.00"))) & "%)", "0,0%)"), tinypFont))
             paragrafo.Alignment = 2
             paragrafo.SetLeading(0.5F, 1)
             cell0.AddElement(paragrafo)
-            paragrafo = New Paragraph(New Phrase("R$ " + If(nota.DeduzCOFINS, COFINSValor.ToString("C").Replace("R$ ", ""), "0, 0"), tinypFontLeft))
+            paragrafo = New Paragraph(New Phrase("R$ " + If(nota.DeduzCOFINS, COFINSValor.ToString("C").Replace("R$ ", ""), "0,00"), tinypFontLeft))
             paragrafo.Alignment = 2
             paragrafo.SetLeading(0F, 1.5F)
             cell0.AddElement(paragrafo)
             tableFed.AddCell(cell0)
             cell0 = New PdfPCell()
             cell0.BorderWidth = 1
-            paragrafo = New Paragraph(New Phrase("IR (" + If(PercentualIRPS <> 0D, PercentualIRPS & "%)", "0, 0%)"), tinypFont))
+            paragrafo = New Paragraph(New Phrase("IR (" + If(PercentualIRPS <> 0D, If(nota.DeduzIRPF, PercentualIRPS, CDec(Format(PercentualIRPS * 100, "0.00"))) & "%)", "0,0%)"), tinypFont))
             paragrafo.Alignment = 2
             paragrafo.SetLeading(0.5F, 1)
             cell0.AddElement(paragrafo)
@@ -531,18 +532,18 @@ Namespace Relatorios
             tableFed.AddCell(cell0)
             cell0 = New PdfPCell()
             cell0.BorderWidth = 1
-            paragrafo = New Paragraph(New Phrase("INSS (" + If(PercentualINSS <> 0D, PercentualINSS & "%)", "0,0%)"), tinypFont))
+            paragrafo = New Paragraph(New Phrase("INSS (" + If(PercentualINSS <> 0D, If(nota.DeduzINSS, PercentualINSS, CDec(Format(PercentualINSS * 100, "0.00"))) & "%)", "0,0%)"), tinypFont))
             paragrafo.Alignment = 2
             paragrafo.SetLeading(0.5F, 1)
             cell0.AddElement(paragrafo)
-            paragrafo = New Paragraph(New Phrase("R$ " + If(nota.DeduzINSS, INSSValor.ToString("C").Replace("R$ ", ""), "0, 0"), tinypFontLeft))
+            paragrafo = New Paragraph(New Phrase("R$ " + If(nota.DeduzINSS, INSSValor.ToString("C").Replace("R$ ", ""), "0,00"), tinypFontLeft))
             paragrafo.Alignment = 2
             paragrafo.SetLeading(0F, 1.5F)
             cell0.AddElement(paragrafo)
             tableFed.AddCell(cell0)
             cell0 = New PdfPCell()
             cell0.BorderWidth = 1
-            paragrafo = New Paragraph(New Phrase("CSLL (" + If(PercentualCSLL <> 0D, PercentualCSLL & "%)", "0, 0%)"), tinypFont))
+            paragrafo = New Paragraph(New Phrase("CSLL (" + If(PercentualCSLL <> 0D, If(nota.DeduzCSLL, PercentualCSLL, CDec(Format(PercentualCSLL * 100, "0.00"))) & "%)", "0,0%)"), tinypFont))
             paragrafo.Alignment = 2
             paragrafo.SetLeading(0.5F, 1)
             cell0.AddElement(paragrafo)
@@ -644,7 +645,7 @@ Namespace Relatorios
             cell0 = New PdfPCell()
             cell0.Border = 0
             cell0.PaddingBottom = 5
-            paragrafo = New Paragraph(New Phrase(If(nota.DeduzISS, ISSValor.ToString("C").Replace("R$ ", ""), "0, 0"), tinypFont))
+            paragrafo = New Paragraph(New Phrase(If(nota.DeduzISS, ISSValor.ToString("C").Replace("R$ ", ""), "0,00"), tinypFont))
             paragrafo.Alignment = 2
             cell0.AddElement(paragrafo)
             tableDetalhamento.AddCell(cell0)
@@ -686,7 +687,7 @@ Namespace Relatorios
             paragrafo.Alignment = 1
             cell0.AddElement(paragrafo)
             ' This is the operation text that MunicipioPrestacao placed after the "|".
-            paragrafo = New Paragraph(New Phrase(dados(1).ToString(), tinypFont))
+            paragrafo = New Paragraph(New Phrase(If(dados.Length > 1, dados(1).ToString(), ""), tinypFont))
             paragrafo.Alignment = 1
             cell0.AddElement(paragrafo)
             paragrafo = New Paragraph(New Phrase("  "))
@@ -737,7 +738,7 @@ Namespace Relatorios
             tableCalculoISSQN.AddCell(cell0)
             cell0 = New PdfPCell()
             cell0.Border = 0
-            paragrafo = New Paragraph(New Phrase("0, 0", tinypFont))
+            paragrafo = New Paragraph(New Phrase("0,00", tinypFont))
             paragrafo.Alignment = 2
             cell0.AddElement(paragrafo)
             tableCalculoISSQN.AddCell(cell0)
@@ -802,7 +803,7 @@ Namespace Relatorios
             cell0 = New PdfPCell()
             cell0.Border = 0
             ' The ISS amount is shown whenever it was computed, whether or not it is withheld.
-            paragrafo = New Paragraph(New Phrase(If(ISSValor <> 0D, ISSValor.ToString("C").Replace("R$ ", ""), "0, 0"), tinypFontLeft))
+            paragrafo = New Paragraph(New Phrase(If(ISSValor <> 0D, ISSValor.ToString("C").Replace("R$ ", ""), "0,00"), tinypFontLeft))
             paragrafo.Alignment = 2
             paragrafo.SetLeading(0.5F, 1)
             cell0.AddElement(paragrafo)
@@ -840,32 +841,32 @@ Namespace Relatorios
             ' as Xangri-La, gets only the text above.
             Select Case _cidade
                 Case "PORTO ALEGRE"
-                    paragrafo = New Paragraph(New Phrase("https//nfe.portoalegre.rs.gov.br/nfse/pages/consultaNFS-e_cidadao.jsf", tinypFontBlue))
+                    paragrafo = New Paragraph(New Phrase("https://nfe.portoalegre.rs.gov.br/nfse/pages/consultaNFS-e_cidadao.jsf", tinypFontBlue))
                     paragrafo.Alignment = 0
                     cell0.AddElement(paragrafo)
 
                 Case "CANOAS"
-                    paragrafo = New Paragraph(New Phrase("https//www.e-nfs.com.br/e-nfs_canoas/index.jsp", tinypFontBlue))
+                    paragrafo = New Paragraph(New Phrase("https://www.e-nfs.com.br/e-nfs_canoas/index.jsp", tinypFontBlue))
                     paragrafo.Alignment = 0
                     cell0.AddElement(paragrafo)
 
                 Case "CAXIAS DO SUL"
-                    paragrafo = New Paragraph(New Phrase("https//nfse.caxias.rs.gov.br/portal/consulta.jspx?nf=0", tinypFontBlue))
+                    paragrafo = New Paragraph(New Phrase("https://nfse.caxias.rs.gov.br/portal/consulta.jspx?nf=0", tinypFontBlue))
                     paragrafo.Alignment = 0
                     cell0.AddElement(paragrafo)
 
                 Case "ITAJAI"
-                    paragrafo = New Paragraph(New Phrase("http//nfse.itajai.sc.gov.br/nfse/jsp/nfs/nfp/externo/consulta.jsp", tinypFontBlue))
+                    paragrafo = New Paragraph(New Phrase("http://nfse.itajai.sc.gov.br/nfse/jsp/nfs/nfp/externo/consulta.jsp", tinypFontBlue))
                     paragrafo.Alignment = 0
                     cell0.AddElement(paragrafo)
 
                 Case "NOVO HAMBURGO"
-                    paragrafo = New Paragraph(New Phrase("http//free.notaeletronica.com.br/novohamburgo/NotaDigital/VerificaAutenticidade.aspx", tinypFontBlue))
+                    paragrafo = New Paragraph(New Phrase("http://free.notaeletronica.com.br/novohamburgo/NotaDigital/VerificaAutenticidade.aspx", tinypFontBlue))
                     paragrafo.Alignment = 0
                     cell0.AddElement(paragrafo)
 
                 Case "PAROBE"
-                    paragrafo = New Paragraph(New Phrase("https//nfse.parobe.rs.gov.br/portal/consulta.jspx?nf=0", tinypFontBlue))
+                    paragrafo = New Paragraph(New Phrase("https://nfse.parobe.rs.gov.br/portal/consulta.jspx?nf=0", tinypFontBlue))
                     paragrafo.Alignment = 0
                     cell0.AddElement(paragrafo)
 
@@ -880,6 +881,7 @@ Namespace Relatorios
             ' The whole grid is added at once, and Close finalises the PDF.
             pdfDoc.Add(table0)
             pdfDoc.Close()
+            End Using
 
         End Sub
 
@@ -1026,14 +1028,13 @@ Namespace Relatorios
                         StrMunicipio = Funcoes.dadosEmpresa.IBGE + " - " + Funcoes.dadosEmpresa.Cidade + "/" + Funcoes.dadosEmpresa.UF.ToUpper
                     Else
                         ' A 7-digit IBGE code splits into 2 state digits and 5 municipality digits
-                        ' for the lookup. The UF suffix is taken from the customer's code, not
-                        ' from codIBGE.
+                        ' for the lookup. The UF suffix is taken from the same codIBGE.
                         StrMunicipio = codIBGE & " - " & Funcoes.NZ(Funcoes.pesquisa("NomeMunic", "MunicípiosIBGE", "Uf='" & Left(codIBGE, 2) & "' AND Munic='" & Right(codIBGE, 5) & "'"), "").ToString().ToUpper()
-                        StrMunicipio = StrMunicipio & "/" & BuscaSiglaEstado(Left(codIBGECliente, 2)).ToUpper
+                        StrMunicipio = StrMunicipio & "/" & BuscaSiglaEstado(Left(codIBGE, 2)).ToUpper
                     End If
                 ElseIf Funcoes.dadosEmpresa.Cidade = "CANOAS" Then
                     StrMunicipio = codIBGE & " - " & Funcoes.NZ(Funcoes.pesquisa("NomeMunic", "MunicípiosIBGE", "Uf='" & Left(codIBGE, 2) & "' AND Munic='" & Right(codIBGE, 5) & "'"), "").ToString().ToUpper()
-                    StrMunicipio = StrMunicipio & "/" & BuscaSiglaEstado(Left(codIBGECliente, 2)).ToUpper
+                    StrMunicipio = StrMunicipio & "/" & BuscaSiglaEstado(Left(codIBGE, 2)).ToUpper
                 ElseIf Funcoes.dadosEmpresa.Cidade = "CAXIAS DO SUL" Then
                     If _tipoIss = "1" Then
                         StrMunicipio = Funcoes.dadosEmpresa.IBGE + " - " + Funcoes.dadosEmpresa.Cidade + "/" + Funcoes.dadosEmpresa.UF.ToUpper

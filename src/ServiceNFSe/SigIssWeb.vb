@@ -88,10 +88,12 @@ Public Class SigIssWeb
                 registro2 &= Funcoes.FormatarTexto(item.ClienteInscricaoMunicipal, 15, " ", True)
                 registro2 &= Funcoes.FormatarTexto(item.ClienteInscricaoEstadual, 15, " ", True)
                 registro2 &= Funcoes.FormatarTexto(item.Endereco, 60, " ", True)
-                ' When the number is not sent, the field is left out and every later field moves
-                ' 10 characters left.
+                ' When the number is not sent, the field is filled with 10 spaces so later fields
+                ' keep their positions.
                 If Funcoes.dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then
                     registro2 &= Funcoes.FormatarTexto(item.EnderecoNumero, 10, " ", True)
+                Else
+                    registro2 &= Space(10)
                 End If
                 registro2 &= Funcoes.FormatarTexto(item.ComplementoEndereco, 40, " ", True)
                 registro2 &= Funcoes.FormatarTexto(item.Cep, 8, " ", True)

@@ -62,8 +62,8 @@ Public Class TextBoxNumeros
             Dim v As String = Trim(Me.Text)
             Dim i As Integer = qtdMaxNumeros
 
-            ' Empty or non-numeric text becomes zero, so clearing the box shows all zeros.
-            If Not IsNumeric(v) Then v = "0"
+            ' Empty text or text with anything but digits becomes zero, so clearing the box shows all zeros.
+            If v = "" OrElse v Like "*[!0-9]*" Then v = "0"
 
             If Len(v) < i Then
                 v = StrDup(i - Len(v), "0") & v
@@ -72,7 +72,7 @@ Public Class TextBoxNumeros
             ' Pads to at least the configured width, for example 5 digits turn "42" into "00042".
             ' A typed digit appended to "00042" gives "000423", which becomes "00423", so digits
             ' shift in from the right.
-            v = Format(CLng(v), StrDup(i, "0"))
+            v = v.TrimStart("0"c).PadLeft(Math.Max(i, 1), "0"c)
 
             ' Assigning Text raises TextChanged again; this check ends that second pass.
             If Me.Text <> v Then

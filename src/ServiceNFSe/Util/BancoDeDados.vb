@@ -479,8 +479,8 @@ Public Class BancoDeDados
                         cmd = New SqlCommand(strSql, strConn1)
                         cmd.CommandTimeout = 5000
                         If CInt(cmd.ExecuteScalar) = 0 Then
-                            ' Each step has its own Try with an empty Catch, so a failing step is
-                            ' skipped silently and the next one still runs. The steps must keep
+                            ' Each step has its own Try whose Catch shows the error, so a failing
+                            ' step is reported and the next one still runs. The steps must keep
                             ' this order because each relies on the ones before it.
                             Try
                                 cmd = New SqlCommand("ALTER TABLE EnviosLoteRPS ADD CodEnvioLoteRPS NUMERIC(18,0)", strConn1)
@@ -494,6 +494,7 @@ Public Class BancoDeDados
                                 cmd = New SqlCommand("UPDATE EnviosLoteRPS SET CodEnvioLoteRPS = NumeroLote", strConn1)
                                 cmd.ExecuteNonQuery()
                             Catch ex As Exception
+                                MsgBox(GetExceptionInfo(ex, "CriarTabelasParaNFSe"), MsgBoxStyle.Critical, "Erro")
                             End Try
 
                             Try
@@ -504,6 +505,7 @@ Public Class BancoDeDados
                                 cmd = New SqlCommand("UPDATE RPS SET CodEnvioLoteRPS = NumeroLote", strConn1)
                                 cmd.ExecuteNonQuery()
                             Catch ex As Exception
+                                MsgBox(GetExceptionInfo(ex, "CriarTabelasParaNFSe"), MsgBoxStyle.Critical, "Erro")
                             End Try
 
                             Try
@@ -513,6 +515,7 @@ Public Class BancoDeDados
                                 cmd = New SqlCommand("ALTER TABLE RPS ALTER COLUMN CodEnvioLoteRPS NUMERIC(18,0) NOT NULL", strConn1)
                                 cmd.ExecuteNonQuery()
                             Catch ex As Exception
+                                MsgBox(GetExceptionInfo(ex, "CriarTabelasParaNFSe"), MsgBoxStyle.Critical, "Erro")
                             End Try
 
                             Try
@@ -521,6 +524,7 @@ Public Class BancoDeDados
                                 cmd = New SqlCommand("ALTER TABLE EnviosLoteRPS ALTER COLUMN CodEnvioLoteRPS NUMERIC(18,0) NOT NULL", strConn1)
                                 cmd.ExecuteNonQuery()
                             Catch ex As Exception
+                                MsgBox(GetExceptionInfo(ex, "CriarTabelasParaNFSe"), MsgBoxStyle.Critical, "Erro")
                             End Try
 
                             Try
@@ -529,6 +533,7 @@ Public Class BancoDeDados
                                 cmd = New SqlCommand("ALTER TABLE RPS DROP CONSTRAINT Ref_NumeroLote_RPS", strConn1)
                                 cmd.ExecuteNonQuery()
                             Catch ex As Exception
+                                MsgBox(GetExceptionInfo(ex, "CriarTabelasParaNFSe"), MsgBoxStyle.Critical, "Erro")
                             End Try
 
                             Try
@@ -537,6 +542,7 @@ Public Class BancoDeDados
                                 cmd = New SqlCommand("ALTER TABLE EnviosLoteRPS DROP CONSTRAINT PK_EnviosLoteRPS", strConn1)
                                 cmd.ExecuteNonQuery()
                             Catch ex As Exception
+                                MsgBox(GetExceptionInfo(ex, "CriarTabelasParaNFSe"), MsgBoxStyle.Critical, "Erro")
                             End Try
 
                             Try
@@ -545,6 +551,7 @@ Public Class BancoDeDados
                                 cmd = New SqlCommand("ALTER TABLE EnviosLoteRPS ADD CONSTRAINT PK_EnviosLoteRPS PRIMARY KEY (CodEnvioLoteRPS)", strConn1)
                                 cmd.ExecuteNonQuery()
                             Catch ex As Exception
+                                MsgBox(GetExceptionInfo(ex, "CriarTabelasParaNFSe"), MsgBoxStyle.Critical, "Erro")
                             End Try
 
                             Try
@@ -555,6 +562,7 @@ Public Class BancoDeDados
                                 cmd = New SqlCommand("ALTER TABLE RPS WITH CHECK ADD CONSTRAINT Ref_CodEnvioLoteRPS_RPS FOREIGN KEY(CodEnvioLoteRPS) REFERENCES EnviosLoteRPS (CodEnvioLoteRPS)", strConn1)
                                 cmd.ExecuteNonQuery()
                             Catch ex As Exception
+                                MsgBox(GetExceptionInfo(ex, "CriarTabelasParaNFSe"), MsgBoxStyle.Critical, "Erro")
                             End Try
 
                         End If

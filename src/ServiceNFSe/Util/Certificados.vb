@@ -18,10 +18,12 @@ Public Class Certificados
             Else
                 Dim XX As New X509Store("MY", StoreLocation.CurrentUser)
                 XX.Open(OpenFlags.OpenExistingOnly)
-                Dim certCollection As X509Certificate2Collection = XX.Certificates
+                ' A copy: Mono's Close empties the collection that Certificates returned.
+                Dim certCollection As New X509Certificate2Collection(XX.Certificates)
+                XX.Close()
                 Dim sel As X509Certificate2Collection
                 ' The checkbox is read only while a FrmPrincipal is open.
-                If dadosConfigurador.UtilizaCertificadoDataValidade OrElse (temController AndAlso FrmPrincipal.cbCertificado.Checked) Then
+                If (dadosConfigurador IsNot Nothing AndAlso dadosConfigurador.UtilizaCertificadoDataValidade) OrElse (temController AndAlso FrmPrincipal.cbCertificado.Checked) Then
                     sel = X509Certificate2UI.SelectFromCollection(certCollection.Find(X509FindType.FindByTimeValid, DateTime.Now, False), "Certificado(s) Digital(is) disponível(is)", "Selecione o certificado digital para uso no aplicativo", X509SelectionFlag.SingleSelection)
                 Else
                     sel = X509Certificate2UI.SelectFromCollection(certCollection.Find(X509FindType.FindByKeyUsage, X509KeyUsageFlags.DigitalSignature, True), "Certificado(s) Digital(is) disponível(is)", "Selecione o certificado digital para uso no aplicativo", X509SelectionFlag.SingleSelection)

@@ -118,7 +118,7 @@ Partial Module Funcoes
                 comando.Parameters.AddWithValue("@CodEmpresa", Val(vCODEMPRESA))
                 comando.Parameters.AddWithValue("@Ambiente", dadosConfigurador.AmbienteProducao)
                 comando.Parameters.AddWithValue("@NumeroRPS", Val(numeroRps))
-                comando.Parameters.AddWithValue("@Serie", vSERIE)
+                comando.Parameters.AddWithValue("@Serie", serieRps)
                 comando.ExecuteNonQuery()
 
             End Using
@@ -302,10 +302,11 @@ Partial Module Funcoes
                                          ByVal codEmpresa As Integer,
                                          ByVal xmlNfsePrefZip As Byte())
         Try
-            ' The filter does not include RPSProducao, so rows from both environments with the
-            ' same keys are updated.
-            Using command As New SqlCommand("UPDATE RPS SET XmlNfsePrefZip=@XmlNfsePrefZip WHERE NumeroRPS=@NumeroRPS AND SerieRPS=@SerieRPS AND NumeroLote=@NumeroLote AND CodEmpresa=@CodEmpresa",
+            ' The filter includes RPSProducao, so only rows of the configured environment are
+            ' updated.
+            Using command As New SqlCommand("UPDATE RPS SET XmlNfsePrefZip=@XmlNfsePrefZip WHERE NumeroRPS=@NumeroRPS AND SerieRPS=@SerieRPS AND NumeroLote=@NumeroLote AND CodEmpresa=@CodEmpresa AND RPSProducao=@Ambiente",
                                             strConn1)
+                command.Parameters.AddWithValue("@Ambiente", dadosConfigurador.AmbienteProducao)
                 command.Parameters.AddWithValue("@XmlNfsePrefZip", xmlNfsePrefZip)
                 command.Parameters.AddWithValue("@NumeroRPS", numeroRps)
                 command.Parameters.AddWithValue("@SerieRPS", serie)

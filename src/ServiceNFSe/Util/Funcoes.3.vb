@@ -88,9 +88,10 @@ Public Async Function EncaminharEmailNfse(vCodCliente As String, vNFSE As String
 
         ' OpenOrCreate creates an empty template when the file is missing, so the mail goes out
         ' with an empty body instead of failing.
-        Dim file As New FileStream(Application.StartupPath & "\Dependencias\EmailNFSe.html", FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
-        Dim sw As New StreamWriter(file)
-        Dim strMsg As String = New StreamReader(file).ReadToEnd()
+        Dim strMsg As String
+        Using file As New FileStream(Application.StartupPath & "\Dependencias\EmailNFSe.html", FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite), sr As New StreamReader(file)
+            strMsg = sr.ReadToEnd()
+        End Using
 
         ' Pads to six digits, e.g. "123" becomes "000123". Longer numbers are left unchanged.
         strMsg = strMsg.Replace("[NFSE]", vNFSE.PadLeft(6, "0"c))
@@ -210,7 +211,7 @@ Public Async Function EncaminharEmailNfse(vCodCliente As String, vNFSE As String
                     ' The OAuth path needs GerarEmailToken and a stored token row. The refresh
                     ' token is exchanged on every send, and the new tokens are saved before the
                     ' fresh access token is used.
-                    If CBool(senhasEnvio.GerarEmailToken) AndAlso Not valorBancoDadosJson.Equals(Nothing) Then
+                    If CBool(senhasEnvio.GerarEmailToken) AndAlso valorBancoDadosJson IsNot Nothing AndAlso valorBancoDadosJson.Count > 0 Then
 
                         Dim token = valorBancoDadosJson(0).item("AccesTokenUser")
                         Dim refreshToken = valorBancoDadosJson(0).item("RefreshTokenUser").ToString

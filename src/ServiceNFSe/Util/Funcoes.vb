@@ -290,9 +290,9 @@ Partial Module Funcoes
             Dim uniSen As DataRowCollection = NZ(retornarResultadoSELECT($"SELECT Unidade FROM SenhasUnidades WHERE Usuário='{usuarioSql}'"), Nothing)
             Dim empRes As DataRowCollection = NZ(retornarResultadoSELECT($"SELECT Empresa FROM EmpresasRestritas WHERE Usuário='{usuarioSql}'"), Nothing)
 
-            If uniSen.Count <> 0 And empRes.Count <> 0 Then
+            If uniSen.Count <> 0 OrElse empRes.Count <> 0 Then
 
-                Dim sqlCmd = "SELECT CodEmpresa, RazãoSocial, CGC, InscriçãoEstadual, InscriçãoMunicipal, Unidade FROM Empresas WHERE Unidade IN (SELECT Unidade FROM SenhasUnidades WHERE Usuário=@usuario) AND CodEmpresa NOT IN (SELECT Empresa FROM EmpresasRestritas WHERE Usuário=@usuario) AND CodEmpresa IN (SELECT CodEmpresa FROM ParametrosNFSe) ORDER BY CodEmpresa;"
+                Dim sqlCmd = "SELECT CodEmpresa, RazãoSocial, CGC, InscriçãoEstadual, InscriçãoMunicipal, Unidade FROM Empresas WHERE " & If(uniSen.Count <> 0, "Unidade IN (SELECT Unidade FROM SenhasUnidades WHERE Usuário=@usuario) AND ", "") & "CodEmpresa NOT IN (SELECT Empresa FROM EmpresasRestritas WHERE Usuário=@usuario) AND CodEmpresa IN (SELECT CodEmpresa FROM ParametrosNFSe) ORDER BY CodEmpresa;"
 
                 Using cmd As New SqlCommand
                     cmd.CommandText = sqlCmd

@@ -294,7 +294,7 @@ Partial Public Class Boleto
 
                 Case "756"
                     dadosBoleto.CarteiraTipoCobranca = linha("TipoCobrança")
-                    If Not String.IsNullOrEmpty(linha("Digito")) Then
+                    If Not String.IsNullOrEmpty(linha("Digito").ToString) Then
                         dadosBoleto.CodigoCedente = linha("Agência").ToString.PadLeft(4, "0"c) & "/" & linha("Conta").ToString.PadLeft(7, "0"c) & linha("Digito")
                     Else
                         dadosBoleto.CodigoCedente = linha("Agência").ToString.PadLeft(4, "0"c) & "/" & linha("Conta").ToString.PadLeft(7, "0"c)

@@ -104,6 +104,62 @@ Public Class RelatoriosTests
         Next
     End Sub
 
+    ''' <summary>
+    ''' The receivable 5100 + rps of the note of GravarNotas (issued 2026-12-01, due 2027-01-10, 150.75) paid by
+    ''' formaPagamento, and its boleto made in the Envelope layout as the e-mail job does, under pt-BR.
+    ''' </summary>
+    Private Shared Function GerarBoleto(rps As Integer, formaPagamento As Integer, nossoNumero As String) As Models.Boleto
+        BancoTeste.Executar("INSERT INTO ContasReceber (Empresa, Cliente, CodInterno, Planílha, Número, Letra, NotaFiscal, Série, FormaPagamento, NossoNumero, DataEmissão, " &
+                            "Vencimento, ValorDuplicata, Saldo, Pago) VALUES (@p0, 5101, @p1, @p1, @p2, 'A', @p2, 'RPS', @p3, @p4, '2026-12-01', '2027-01-10', 150.75, 150.75, 0)",
+                            Empresa, 5100 + rps, rps, formaPagamento, nossoNumero)
+        Directory.CreateDirectory(Path.Combine(Application.StartupPath, "Log"))
+        Dim pasta = Path.Combine(Path.GetTempPath(), "boletos-" & Guid.NewGuid().ToString()) & Path.DirectorySeparatorChar
+        Directory.CreateDirectory(pasta)
+        Dim boletos As New List(Of Models.Boleto), info As New Controladores.Emails.InfoEnvioEmail
+        Assert.Empty(Janelas.Executar(Sub()
+                                          Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("pt-BR")
+                                          Call New Models.Boleto().GeraImpressaoBoleto(rps.ToString(), (5100 + rps).ToString(), "PADARIA BOM PAO", Empresa.ToString(),
+                                                                                      Nothing, Enumeradores.TipoBoleto.Envelope, boletos, Nothing, info, novoLocalArquivo:=pasta)
+                                      End Sub))
+        Return boletos.Single()
+    End Function
+
+    ''' <summary>
+    ''' Unicred (136) with a ten-digit nosso número, Sicoob (756) with no beneficiary digit: the boleto is made and its
+    ''' barcode has 44 digits, ending with the 25 of the campo livre.
+    ''' </summary>
+    <Theory>
+    <InlineData(136, 32, "1234567890", "1234000056789001234567890")>
+    <InlineData(756, 33, "1234567", "1123401005678901234567001")>
+    Public Sub BoletoDoBancoTemCodigoDeBarrasCom44Digitos(banco As Integer, rps As Integer, nossoNumero As String, campoLivre As String)
+        GravarNotas(5100 + rps, rps)
+        BancoTeste.Executar("INSERT INTO BancosEmpresa (Empresa, FormaPagamento, CodBanco, Agência, Conta, DígitoConta, TipoCobrança, Pagavel, Espécie, Aceite, Multa, Mora) " &
+                            "VALUES (@p0, @p1, @p1, '1234', '56789', '0', '1', 'PAGAVEL EM QUALQUER BANCO', 'DM', 'N', 2, 0.033)", Empresa, banco)
+        BancoTeste.Executar("INSERT INTO FormasPagto (Bloqueto, CodFormaPagto, DébitoAutomático, FormaPagto) VALUES (@p0, @p1, 0, 'BOLETO')", banco.ToString("000"), banco)
+
+        Dim boleto = GerarBoleto(rps, banco, nossoNumero)
+
+        Assert.Equal(44, boleto.CodigoBarras.Length)
+        Assert.EndsWith(campoLivre, boleto.CodigoBarras)
+    End Sub
+
+    ''' <summary>
+    ''' A company that prints the yearly settlement declaration (lei 12.007/09): a client with a balance due in June of
+    ''' the year before the emission gets no declaration on the boleto.
+    ''' </summary>
+    <Fact>
+    Public Sub BoletoNaoDeclaraQuitacaoComSaldoEmAbertoNoAnoAnterior()
+        GravarNotas(5134, 34)
+        BancoTeste.Executar("INSERT INTO ContasReceber (Empresa, Cliente, CodInterno, Planílha, Número, Letra, FormaPagamento, NossoNumero, DataEmissão, Vencimento, ValorDuplicata, Saldo, Pago) " &
+                            "VALUES (@p0, 5101, 5199, 5199, 99, 'A', 7, '12345699', '2025-05-10', '2025-06-10', 80, 80, 0)", Empresa)
+        BancoTeste.Executar("UPDATE Empresas SET ExibirMensagemQuitação = 1 WHERE CodEmpresa = @p0", Empresa)
+        Try
+            Assert.Equal(String.Empty, GerarBoleto(34, 7, "12345634").MensagemQuitacao)
+        Finally
+            BancoTeste.Executar("UPDATE Empresas SET ExibirMensagemQuitação = 0 WHERE CodEmpresa = @p0", Empresa)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ImprimirRpsDoLoteEscrevePdfComOsRpsNaoCancelados()
         GravarNotas(5121, 21, 22, 23)

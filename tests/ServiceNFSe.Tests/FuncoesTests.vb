@@ -68,6 +68,25 @@ Public Class FuncoesTests
         Assert.True(File.Exists(resposta))
     End Sub
 
+    ''' <summary>
+    ''' A user set to generate the e-mail token (OAuth) who has no stored token yet: the e-mail service routine's
+    ''' test mail goes out through the SMTP sink, authenticated with the user's password.
+    ''' </summary>
+    <Fact>
+    Public Sub EmailDaRotinaSemTokenGravadoUsaASenhaDoUsuario()
+        BancoTeste.Preparar()
+        Dim endereco = $"token{BancoTeste.Catalogo}@empresa.test"
+        vNOMEUsuario = "TOKEN"
+        dadosConfigurador = New ConfiguracaoEmpresa
+        BancoTeste.Executar("INSERT INTO Senhas (Usuário, Email, EmailSmtp, PortaEmail, SSL, EmailAutenticado, GeraEmailToken, EmailUsuário, EmailSenha) VALUES ('TOKEN', @p0, '127.0.0.1', @p1, 2, 1, 1, 'token', @p2)",
+                            endereco, CInt(If(Environment.GetEnvironmentVariable("SMTP_PORT"), "2525")), "$p$" & CriptografaSenha("segredo"))
+        Dim enviado As Boolean
+        Dim mensagens = Janelas.Executar(Sub() enviado = TestarEnvioEmail(False, True).GetAwaiter().GetResult())
+        Assert.Empty(mensagens)
+        Assert.True(enviado)
+        Assert.Contains(Directory.GetFiles(If(Environment.GetEnvironmentVariable("SMTP_DIR"), "/tmp/smtp-stand-in/mail"), "*.eml"), Function(f) File.ReadAllText(f).Contains(endereco))
+    End Sub
+
     Private Shared Sub NovoLoteComRps(lote As Integer)
         BancoTeste.Preparar()
         vCODEMPRESA = 331

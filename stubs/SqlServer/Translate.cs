@@ -410,6 +410,9 @@ public class Translator
         bool lstr = lt?.Kind == 's' || b.L is Lit { Value: string }, rstr = rt?.Kind == 's' || b.R is Lit { Value: string };
         if (b.Op == "+" && (lstr && (rstr || rt == null) || rstr && lt == null) || b.Op == "||")
             return ("(" + ls + " || " + rs + ")", new SqlType("nvarchar", lt?.Len < 0 || rt?.Len < 0 ? -1 : Math.Min(4000, (lt?.Len ?? 30) + (rt?.Len ?? 30))));
+        // SQL Server refuses time in + and - with another date/time (datetime + time is error 402)
+        if (b.Op is "+" or "-" && lt?.Kind == 't' && rt?.Kind == 't' && (lt.Name == "time" || rt.Name == "time"))
+            throw new SqlError(402, $"The data types {lt.Name} and {rt.Name} are incompatible in the {(b.Op == "+" ? "add" : "subtract")} operator.");
         if (lt?.Kind == 't' && b.Op is "+" or "-") return ($"tdadd({ls}, {(b.Op == "-" ? "-" : "")}{rs})", SqlType.DateTime);
         if (b.Op is "&" or "|" or "^")
             return (b.Op == "^" ? $"(({ls} | {rs}) - ({ls} & {rs}))" : "(" + ls + " " + b.Op + " " + rs + ")", Higher(lt, rt));

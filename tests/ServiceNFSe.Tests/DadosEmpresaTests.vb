@@ -77,6 +77,18 @@ Public Class DadosEmpresaTests
     End Sub
 
     <Fact>
+    Public Sub EmpresaSemUnidadeCarregaComOsDadosDaLinha()
+        NovaEmpresa(331, 0, "55.555.555/0001-55", "Delta Serviços", comParametros:=False)  ' kept out of the company lists of other tests
+        BancoTeste.Executar("UPDATE Empresas SET Unidade = NULL WHERE CodEmpresa = 331")
+
+        Dim empresaLida As Empresa = Nothing
+        Assert.Empty(Janelas.Executar(Sub() empresaLida = Empresa.ListarDadosEmpresa(331)))
+
+        Assert.Equal({"55555555000155", "", "Delta Servicos"}, {empresaLida.CNPJ, empresaLida.Unidade, empresaLida.RazaoSocial})
+        Assert.False(empresaLida.AdicionaAcrescimoFinanceiroBaseISS)
+    End Sub
+
+    <Fact>
     Public Sub LogRPSGravaELeDeVoltaOsNumerosDoLote()
         BancoTeste.Preparar()
         Dim mensagens = Janelas.Executar(

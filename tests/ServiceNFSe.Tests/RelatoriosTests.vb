@@ -4,7 +4,8 @@ Imports ServiceNFSe.Util
 ''' <summary>
 ''' The PDFs of the reports: the NFS-e mirror (LayoutPadraoNFSeDevExpress) and the boletos
 ''' (LayoutBoletoEnvelope, LayoutBoletoPublicidade, LayoutBoletoFatura, LayoutBoletoFatura2) from the rows the e-mail job reads, and the
-''' RPS-lot print (LayoutEspelhoNotaPadrao.GerarRelatorioRps) of FrmPrincipal's menu.
+''' RPS-lot print (LayoutEspelhoNotaPadrao.GerarRelatorioRps) of FrmPrincipal's menu, and the data of the
+''' service-order review report (DadosOS, ComparativoOrcadoXOS).
 ''' </summary>
 Public Class RelatoriosTests
 
@@ -178,6 +179,40 @@ Public Class RelatoriosTests
         Assert.Contains("Número RPS:   22", texto)
         Assert.DoesNotContain("Número RPS:   23", texto)
         Assert.Contains("MONITORAMENTO ALARME RPS 22", texto)
+    End Sub
+
+    ''' <summary>
+    ''' The service-order review report's quote x work-order comparison: one row per product of
+    ''' either side, each side summed on its own rows.
+    ''' </summary>
+    <Fact>
+    Public Sub ComparativoOrcadoXOSSomaCadaLadoPorProdutoEListaOsDeUmSoLado()
+        BancoTeste.Preparar()
+        BancoTeste.Executar("INSERT INTO Produtos (CodProduto, Descriçao) VALUES (6111, 'SENSOR'), (6112, 'SIRENE'), (6113, 'CABO')")
+        BancoTeste.Executar("INSERT INTO Orçamentos (Planílha, Modalidade, NumOrçamento) VALUES (6201, 'V', '6201')")
+        BancoTeste.Executar("INSERT INTO OrçamentosProdutos (CodProduto, Planílha, Líquido, Quantidade, CobraLocado) VALUES (6111, 6201, 10, 2, 0), (6111, 6201, 10, 1, 0), (6112, 6201, 5, 4, 0)")
+        BancoTeste.Executar("INSERT INTO OSProdutos (CodProduto, Planílha, Liquido, Quantidade, CobraCliente) VALUES (6111, 6101, 10, 1, 1), (6111, 6101, 10, 1, 1), (6111, 6101, 10, 1, 1), (6113, 6101, 7, 2, 1)")
+
+        Dim linhas As List(Of Models.ComparativoOrcadoXOS) = Nothing
+        Assert.Empty(Janelas.Executar(Sub() linhas = Models.ComparativoOrcadoXOS.ObtemComparativoOrcadoXOS(6101, 6201)))
+
+        Dim texto = linhas.OrderBy(Function(l) l.CodProduto).Select(Function(l) String.Format(Globalization.CultureInfo.InvariantCulture, "{0} {1} {2:0.00} {3:0.00} {4} {5:0.00} {6:0.00}",
+                                                                                         l.CodProduto, l.QuantidadeOrcamento, l.ValorUnitarioOrcamento, l.ValorTotalOrcamento, l.QuantidadeOS, l.ValorUnitarioOS, l.ValorTotalOS))
+        Assert.Equal({"6111 3 10.00 30.00 3 10.00 30.00", "6112 4 5.00 20.00 0 0.00 0.00", "6113 0 0.00 0.00 2 7.00 14.00"}, texto)
+    End Sub
+
+    <Fact>
+    Public Sub DadosDaOSTrazemODiaEAHoraDoFechamento()
+        BancoTeste.Preparar()
+        BancoTeste.Executar("INSERT INTO Clientes (CodCliente, Nome, Fantasia, CGCCPF) VALUES (6102, 'MERCADO CENTRAL', 'CENTRAL', '12.345.678/0001-90')")
+        BancoTeste.Executar("INSERT INTO OSs (Planílha, Ordem, Empresa, Cliente, Status, Tipo, DataAbertura, DataFechamento, HoraFechamento) " &
+                            "VALUES (6102, 88, 51, 6102, 'B', 'M', '2026-12-09', '2026-12-10', '1899-12-30 14:35:00')")
+
+        Dim dados As Models.DadosOS = Nothing
+        Assert.Empty(Janelas.Executar(Sub() dados = Models.DadosOS.RetornaDadosOS(6102, New Models.ConfiguracoesOS)))
+
+        Assert.Equal({"88", "Fechada", "MERCADO CENTRAL"}, {dados.NumeroOS, dados.Status, dados.NomeCliente})
+        Assert.Equal(New Date(2026, 12, 10, 14, 35, 0), CDate(dados.DataFechamento))
     End Sub
 
 End Class

@@ -63,7 +63,7 @@ Partial Public Class FrmConfiguracoesNFSe
             While sqlDataReader.Read()
                 objEmpresa = New Empresa With {
                     .CodEmpresa = sqlDataReader("CodEmpresa"),
-                    .Unidade = sqlDataReader("Unidade"),
+                    .Unidade = sqlDataReader("Unidade").ToString(),
                     .CNPJ = sqlDataReader("CNPJ"),
                     .RazaoSocial = sqlDataReader("RazãoSocial")
                 }
@@ -100,7 +100,7 @@ Partial Public Class FrmConfiguracoesNFSe
             While sqlDataReader.Read()
                 objEmpresa = New Empresa With {
                     .CodEmpresa = sqlDataReader("CodEmpresa"),
-                    .Unidade = sqlDataReader("Unidade"),
+                    .Unidade = sqlDataReader("Unidade").ToString(),
                     .CNPJ = sqlDataReader("CNPJ"),
                     .RazaoSocial = sqlDataReader("RazãoSocial")
                 }

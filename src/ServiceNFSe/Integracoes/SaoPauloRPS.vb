@@ -202,10 +202,12 @@ Namespace Integracoes
                     _Linha += Left(If(_DadosNF.ClienteRazao <> String.Empty, _DadosNF.ClienteRazao, "CONSUMIDOR"), 75).PadRight(75, " ")
                     _Linha += Space(3)
                     _Linha += Left(_DadosNF.Endereco, 50).PadRight(50, " ")
-                    ' When the configuration says not to send the address number, the line is 10
-                    ' characters shorter and all later fields shift.
+                    ' When the configuration says not to send the address number, the field is
+                    ' filled with 10 spaces so later fields keep their positions.
                     If dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then
                         _Linha += Left(_DadosNF.EnderecoNumero, 10).PadRight(10, " ")
+                    Else
+                        _Linha += Space(10)
                     End If
 
                     _Linha += Space(30)

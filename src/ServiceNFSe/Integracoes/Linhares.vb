@@ -650,10 +650,12 @@ Public Class Linhares
                 juncao = juncao & "".PadRight(3, " ")
                 juncao = juncao & Left(vLogradouroTom, 50).PadRight(50, " ")  'ENDEREÇO
 
-                ' With NaoEnviar the ten-character number field is left out, and record 3 is 389
-                ' characters instead of 399.
+                ' With NaoEnviar the ten-character number field is filled with blanks, so record 3
+                ' keeps its 399 characters.
                 If dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then
                     juncao = juncao & Left(NumeroEndereco, 10).PadRight(10, " ")   ' campo 8
+                Else
+                    juncao = juncao & "".PadRight(10, " ")   ' campo 8
                 End If
 
                 juncao = juncao & Left(vComplementoEndereco, 20).PadRight(20, " ")

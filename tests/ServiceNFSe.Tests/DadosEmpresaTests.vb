@@ -89,6 +89,19 @@ Public Class DadosEmpresaTests
     End Sub
 
     <Fact>
+    Public Sub EmpresaRestritaSaiDaListaDoUsuarioSemUnidades()
+        NovaEmpresa(315, 35, "55.555.555/0001-55", "Livre Serviços")
+        NovaEmpresa(316, 35, "66.666.666/0001-66", "Vedada Serviços")
+        BancoTeste.Executar("INSERT INTO EmpresasRestritas (Empresa, Usuário) VALUES (316, 'JOSE')")
+
+        Dim combo As New ComboBox
+        Assert.Empty(Janelas.Executar(Sub() carregarEmpresas(combo, "JOSE")))
+        Dim itens = combo.Items.Cast(Of String)().ToList()
+        Assert.Contains(itens, Function(i) i.StartsWith("0315"))
+        Assert.DoesNotContain(itens, Function(i) i.StartsWith("0316"))
+    End Sub
+
+    <Fact>
     Public Sub LogRPSGravaELeDeVoltaOsNumerosDoLote()
         BancoTeste.Preparar()
         Dim mensagens = Janelas.Executar(

@@ -265,6 +265,21 @@ Public Class FluxoNFSeTests
         Assert.Equal("Processado com Erro", Lote("Status"))
     End Sub
 
+    ''' <summary>GerarLoteRPS on "por Lote RPS": the notes of a lot that came back with errors are listed again under a new lot.</summary>
+    <Fact>
+    Public Sub AbrasfLoteComErroEListadoDeNovoPeloLote()
+        EscolherEmpresa(15, Prestadora.RIO_BRANCO, "11222333000100", "RIO BRANCO", "AC", "1200401", $"http://127.0.0.1:{PortaPrefeitura}/abrasf")
+        InserirNota(15, "5001", 51)
+        SemMensagens(Sub() EnviarLote("5001", "5001", Function(n) RioBranco.GerarXml(n),
+                                      Function(a) RioBranco.TransmitirServicos(Servicos.EnviarLoteRps, a, Nothing),
+                                      Function(r) RioBranco.ProcessarRespostas(Servicos.EnviarLoteRpsSincrono, r, "", "", "")))
+        Assert.Equal("Processado com Erro", Lote("Status"))
+        Dim notas As List(Of NotaDados) = Nothing
+        SemMensagens(Sub() notas = NotaDados.listarNotas(Funcoes.vCODEMPRESA, Funcoes.vSERIE, "5001", "5001", New List(Of CodigosTributacaoNFSe), Funcoes.vNUMEROLOTE, True, False, False, False))
+        Funcoes.finalizarSqlTransaction()
+        Assert.Equal("5001", Assert.Single(notas).NumeroRps)
+    End Sub
+
     <Fact>
     Public Sub NacionalDpsJaUsadoTrazErroDaSefinNaGrade()
         EscolherEmpresa(14, Prestadora.PADRAO_NFSE_NACIONAL, NovoCnpj(), "PORTO VELHO", "RO", "1100205", $"http://127.0.0.1:{PortaPrefeitura}/SefinNacional")

@@ -291,6 +291,19 @@ Public Class IntegracoesFamiliasTests
         Assert.Equal("SP", linha.Substring(linha.LastIndexOf("Rua Um") + 150, 2))
     End Sub
 
+    ''' <summary>SigISS Web's fixed-width file: with the address number not sent, record 2 keeps the field as blanks.</summary>
+    <Fact>
+    Public Sub SigIssWebSemNumeroDoEnderecoMantemAsColunasDoRegistro2()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.SIG_ISS_WEB_WS)
+        dadosConfigurador.FormaEnvioNumeroEndereco = Enumeradores.FormaEnvioNumeroEndereco.EnviarOriginal
+        Dim comNumero = File.ReadAllLines(IntegracaoTeste.Rodar(Function() SigIssWeb.GerarXml(Notas(numeroRps))))(2)
+        dadosConfigurador.FormaEnvioNumeroEndereco = Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar
+        Dim semNumero = File.ReadAllLines(IntegracaoTeste.Rodar(Function() SigIssWeb.GerarXml(Notas(numeroRps))))(2)
+        ' The number "10" sits at column 235, after the address's 60 characters.
+        Assert.Equal("10", comNumero.Substring(235, 10).Trim())
+        Assert.Equal(comNumero.Substring(0, 235) & Space(10) & comNumero.Substring(245), semNumero)
+    End Sub
+
     ''' <summary>ISS's text file: the T3 line of an additional service with quantity 2 carries the item's total, not its unit price.</summary>
     <Fact>
     Public Sub IssGravaTotalDoItemAdicionalComQuantidade()

@@ -71,6 +71,16 @@ Public Class NotaDadosRelatorioTests
     End Sub
 
     <Fact>
+    Public Sub ServicosSeparadosDeOutraOperacaoPoemOVencimentoNaLinhaSeguinte()
+        NovaNota(9004, "504", "Serviço", Nothing, 0, Nothing)
+
+        Dim notas = Listar(New ConfiguracaoEmpresa With {.SeparaServicos = True, .ExibeVencimentoNota = True},
+                           Function() NotaDadosRelatorio.ListarNotaDadosRelatorio(341, "WHERE Nfs.Planílha = 9004"))
+
+        Assert.Equal("Monitoramento eletrônico mensal" & vbCrLf & "Vencimento: 10/01/2027", Assert.Single(notas).DiscriminacaoServicos)
+    End Sub
+
+    <Fact>
     Public Sub FaturamentoSeparadoListaORestanteDaNotaEOsServicosAdicionais()
         NovaNota(9003, "503", "FatLote", Nothing, 0, Nothing)
         BancoTeste.Executar("INSERT INTO ServiçosAdicionais (CodInterno, Descrição) VALUES (61, 'Rastreamento')")

@@ -4,8 +4,9 @@ Imports ServiceNFSe.Util
 ''' <summary>
 ''' The PDFs of the reports: the NFS-e mirror (LayoutPadraoNFSeDevExpress) and the boletos
 ''' (LayoutBoletoEnvelope, LayoutBoletoPublicidade, LayoutBoletoFatura, LayoutBoletoFatura2) from the rows the e-mail job reads, and the
-''' RPS-lot print (LayoutEspelhoNotaPadrao.GerarRelatorioRps) of FrmPrincipal's menu, and the data of the
-''' service-order review report (DadosOS, ComparativoOrcadoXOS).
+''' RPS-lot print (LayoutEspelhoNotaPadrao.GerarRelatorioRps) of FrmPrincipal's menu, the note's own
+''' layouts (LayoutEspelhoNotaPadrao, LayoutNotaSynoza) and the data of the service-order review
+''' report (DadosOS, ComparativoOrcadoXOS).
 ''' </summary>
 Public Class RelatoriosTests
 
@@ -213,6 +214,33 @@ Public Class RelatoriosTests
 
         Assert.Equal({"88", "Fechada", "MERCADO CENTRAL"}, {dados.NumeroOS, dados.Status, dados.NomeCliente})
         Assert.Equal(New Date(2026, 12, 10, 14, 35, 0), CDate(dados.DataFechamento))
+    End Sub
+
+    <Fact>
+    Public Sub AliquotasSaemEmPercentualNoEspelhoDaNotaENoRps()
+        GravarNotas(5131, 31)
+        ' ISS 2 % withheld, PIS 0.65 % not withheld and other retentions of 1.5 %, as stored.
+        BancoTeste.Executar("UPDATE NotasFiscaisSaída SET DISS = 1, PIS = 0.65, DPIS = 0, OUTROS = 1.5, VOUTROS = 2.26 WHERE Planílha = 5131")
+        Dim nota = Models.NotaDadosRelatorio.ListarNotaDadosRelatorio(Empresa, "WHERE Nfs.Planílha = 5131").Single()
+        dadosEmpresa.Unidade = "674"  ' the unit that charges each tax by its Deduz flag
+        Dim caminho = Path.Combine(Path.GetTempPath(), "espelho-" & Guid.NewGuid().ToString() & ".pdf")
+        Dim arquivoRps = Path.Combine(Application.StartupPath, "Reports", "RelRPS_000031.pdf")
+        Directory.CreateDirectory(Path.GetDirectoryName(arquivoRps))
+
+        Janelas.Executar(Sub() Relatorios.EnvioLayoutNota.GerarLayoutNota(caminho, nota, Nothing, False, False))
+        Janelas.Executar(Sub() Relatorios.LayoutEspelhoNotaPadrao.GerarRelatorioRps(31, "RPS", Empresa, True))
+
+        Dim texto = TextoPdf(caminho)
+        For Each valor In {"PIS (0,65%)", "OUTRAS (1,50%)", " 2,00% "}
+            Assert.Contains(valor, texto)
+        Next
+        Assert.Contains("OUTRAS (1,50%)", TextoPdf(arquivoRps))
+
+        ' The SYNOZA units' layout (it draws the company's logo).
+        Dim caminhoSynoza = Path.Combine(Path.GetTempPath(), "synoza-" & Guid.NewGuid().ToString() & ".pdf")
+        dadosConfigurador.LogoEmpresa = New Drawing.Bitmap(20, 20)
+        Janelas.Executar(Sub() Relatorios.LayoutNotaSynoza.GerarNotaSynoza(nota, caminhoSynoza))
+        Assert.Contains("PIS (0,65%)", TextoPdf(caminhoSynoza))
     End Sub
 
 End Class

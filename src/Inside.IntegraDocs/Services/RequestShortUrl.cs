@@ -10,13 +10,13 @@ namespace Inside.IntegraDocs.Services
         public static string ObterUrlCurta(string originalUrl)
         {
             // The shortener's response is read only when its status code reports success.
-            var short_url = new RestClient(URL).Execute(ObterRequest(originalUrl));
+            var response = new RestClient(URL).Execute(ObterRequest(originalUrl));
 
-            if (!short_url.IsSuccessful)
-                throw new InvalidOperationException("Não foi possível obter a URL curta (status " + (int)short_url.StatusCode + ").", short_url.ErrorException);
+            if (!response.IsSuccessful)
+                throw new InvalidOperationException("Não foi possível obter a URL curta (status " + (int)response.StatusCode + ").", response.ErrorException);
 
             // The body is a JSON string, so stripping quotes leaves the bare link.
-            return short_url.Content.Replace("\"", "");
+            return response.Content.Replace("\"", "");
         }
 
         private static IRestRequest ObterRequest(string originalUrl)

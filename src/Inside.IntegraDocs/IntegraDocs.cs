@@ -40,7 +40,7 @@ namespace Inside.IntegraDocs
 			if (string.IsNullOrEmpty(subdominio))
 				throw new Exception("Não foi possível obter o subdomínio para a unidade " + codUnidade.PadLeft(4, '0') + ".");
 
-			// Quotation 123 and supplier 45 give "123CF45" before encryption; URL encoding keeps
+			// Quotation 123 and supplier 45 give "123CF45" before hashing; URL encoding keeps
 			// any '+', '/' or '=' from breaking the path.
 			var code = HttpUtility.UrlEncode(HashBase64.Encrypt(string.Format("{0}CF{1}", codCotacao, codFornecedor)));
 

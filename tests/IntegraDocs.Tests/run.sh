@@ -1,5 +1,5 @@
 #!/bin/bash
-# Builds 001's tests, starts the IntegraDocs stand-in (stubs/IntegraDocs/start.sh: hosts file,
+# Builds the tests of Inside.IntegraDocs, starts the IntegraDocs stand-in (stubs/IntegraDocs/start.sh: hosts file,
 # trusted test certificate, 127.0.0.1:443/80), runs the tests under Mono with xunit.runner.console
 # and stops the stand-in. Usage: run.sh [XML_RESULT_FILE]. Run as root.
 set -euo pipefail

@@ -208,7 +208,7 @@ Public Class FluxoNFSeTests
         InserirNota(13, "3002", 32)
         Dim certificado = CertificadoDescartavel()
         Dim grid As DataTable = Nothing
-        ' Enviar Lote Rps, one DPS a lot: GerarLoteRPS has no national case (reported); the class's emission call.
+        ' Enviar Lote Rps, one DPS a lot: GerarLoteRPS has no national case, so the test makes the class's emission call itself.
         For Each numero In {"3002", "3001"}
             SemMensagens(Sub() grid = EnviarLote(numero, numero, Function(n) PadraoNFSeNacional.GerarXml(n, certificado),
                                                   Function(a) PadraoNFSeNacional.TransmitirServicos(Servicos.GerarNfse, a, certificado),

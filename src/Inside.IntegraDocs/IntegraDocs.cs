@@ -54,7 +54,7 @@ namespace Inside.IntegraDocs
 		{
 			ValidarCampos(serial, identificador, urlIntegraService);
 
-			var url = $"{urlIntegraService.ValidaUrl()}IntegraDocs/#/document/" + HttpUtility.UrlEncode(HashBase64.Encrypt(serial + identificador));
+			var url = $"{urlIntegraService.ComBarraFinal()}IntegraDocs/#/document/" + HttpUtility.UrlEncode(HashBase64.Encrypt(serial + identificador));
 
 			return RequestShortUrl.ObterUrlCurta(url);
 		}

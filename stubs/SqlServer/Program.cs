@@ -56,7 +56,7 @@ class Session : ISink
                     case 0x06: Tds.Done(w, 0xFD, 0x20, 0, 0); break;
                     default: Tds.Error(w, 4002, "The incoming tabular data stream (TDS) protocol stream is incorrect."); Tds.Done(w, 0xFD, 2, 0, 0); break;
                 }
-                Tds.WriteMessage(net, (byte)(msg.Type == 0x12 ? 0x04 : 0x04), w.ToArray(), packetSize, spid);
+                Tds.WriteMessage(net, 0x04, w.ToArray(), packetSize, spid);
             }
         }
         catch (IOException) { }

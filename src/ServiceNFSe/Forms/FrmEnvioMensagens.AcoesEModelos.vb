@@ -348,7 +348,7 @@ Partial Public Class FrmEnvioMensagens
                     vAssinarXmlCancelamento = dadosConfigurador.AssinarXmlCancelamento
 
                     Me.Refresh()
-                    HabitarComponentes(True, False)
+                    HabilitarComponentes(True, False)
                 Else
                     GbxFiltrosWhats.Enabled = False
                     GbxFiltros2Whats.Enabled = False

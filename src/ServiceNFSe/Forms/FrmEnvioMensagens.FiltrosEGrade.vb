@@ -20,7 +20,7 @@ Partial Public Class FrmEnvioMensagens
                 dadosConfigurador = Nothing
                 _envioEmail = Nothing
 
-                HabitarComponentes(False, CBool(TabControl.SelectedIndex.Equals(0)))
+                HabilitarComponentes(False, TabControl.SelectedIndex.Equals(0))
             Else
                 ' The company code is read from the first four characters of the combo text. A
                 ' non-numeric prefix makes CInt throw, and the Catch below reports it as a
@@ -45,23 +45,22 @@ Partial Public Class FrmEnvioMensagens
                 ' configuration data loaded above stay assigned.
                 If Not VerificaPaths(dadosEmpresa) Then Exit Sub
 
-                ' Despite its name, this flag is True when the first tab is selected, and in that
-                ' case the controls without the "Whats" suffix are loaded. Every If(whatsapp, ...)
-                ' below follows that mapping.
-                Dim whatsapp As Boolean = CBool(TabControl.SelectedIndex.Equals(0))
+                ' True when the first (e-mail) tab is selected; the controls without the "Whats"
+                ' suffix are then loaded. Every If(envioEmail, ...) below follows that mapping.
+                Dim envioEmail As Boolean = TabControl.SelectedIndex.Equals(0)
 
                 CriarDiretorios(CInt(dadosEmpresa.CodEmpresa))
-                InicializarDataGridView(CBool(whatsapp))
+                InicializarDataGridView(envioEmail)
 
                 ' The action combo exists only on the first tab, so it is loaded only there.
-                CarregarComboBox(If(whatsapp, CboProcesso, CboProcessoWhats), If(whatsapp, dadosConfigurador.EmailProcesso, dadosConfigurador.WhatsAppProcesso))
-                If whatsapp Then
+                CarregarComboBox(If(envioEmail, CboProcesso, CboProcessoWhats), If(envioEmail, dadosConfigurador.EmailProcesso, dadosConfigurador.WhatsAppProcesso))
+                If envioEmail Then
                     CarregarComboBox(CboAcao, dadosConfigurador.EmailAcao)
                 End If
-                CarregarComboBox(If(whatsapp, CboBoleto, CboBoletoWhats), If(whatsapp, dadosConfigurador.EmailLayoutBoleto, dadosConfigurador.WhatsAppLayoutBoleto))
-                CarregarComboBox(If(whatsapp, CboModelo, CboModeloWhats), Nothing)
+                CarregarComboBox(If(envioEmail, CboBoleto, CboBoletoWhats), If(envioEmail, dadosConfigurador.EmailLayoutBoleto, dadosConfigurador.WhatsAppLayoutBoleto))
+                CarregarComboBox(If(envioEmail, CboModelo, CboModeloWhats), Nothing)
 
-                If whatsapp Then
+                If envioEmail Then
                     ' For the SOFTPLAN provider, the series comes from DadosEntidades entity 15,
                     ' keyed by the company code, and is trimmed and upper-cased. An empty lookup
                     ' gives an empty series. Every other provider uses SerieRps from the
@@ -83,7 +82,7 @@ Partial Public Class FrmEnvioMensagens
 
                 ' Components are enabled last, once every combo and setting for the company has
                 ' been loaded.
-                HabitarComponentes(True, CBool(whatsapp))
+                HabilitarComponentes(True, envioEmail)
             End If
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Information, "Atenção")
@@ -115,7 +114,7 @@ Partial Public Class FrmEnvioMensagens
         End Try
     End Sub
 
-    Private Sub FrmEnvioEmail_KeyPress(sender As Object, e As KeyPressEventArgs) Handles Me.KeyPress
+    Private Sub FrmEnvioMensagens_KeyPress(sender As Object, e As KeyPressEventArgs) Handles Me.KeyPress
         ' Enter is turned into Tab to move between fields. Setting Handled stops the default Enter
         ' behaviour.
         If e.KeyChar = Convert.ToChar(Keys.Enter) Then

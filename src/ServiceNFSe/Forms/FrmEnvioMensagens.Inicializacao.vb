@@ -156,13 +156,13 @@ Partial Public Class FrmEnvioMensagens
     Private Sub PrepararFormulario()
         _envioEmail = Nothing
         LimparFiltros(ProcessoEmailWhatsapp.Todos)
-        HabitarComponentes(False, TabControl.SelectedIndex.Equals(0))
+        HabilitarComponentes(False, TabControl.SelectedIndex.Equals(0))
     End Sub
 
     ''' <summary>
     ''' The flag chooses which tab's controls are switched.
     ''' </summary>
-    Private Sub HabitarComponentes(value As Boolean, envioEmail As Boolean)
+    Private Sub HabilitarComponentes(value As Boolean, envioEmail As Boolean)
         If envioEmail Then
             TabPageEmail.Enabled = value
             GbxFiltros.Enabled = value
@@ -348,7 +348,7 @@ Partial Public Class FrmEnvioMensagens
         End If
     End Sub
 
-    Private Sub FrmEnvioEmail_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub FrmEnvioMensagens_Load(sender As Object, e As EventArgs) Handles Me.Load
         TsLblInformacoes.Text = RetornaInformacaoBarraStatus()
         ' Forces the status text to paint before initialization runs.
         StsBarraStatus.Refresh()
@@ -359,7 +359,7 @@ Partial Public Class FrmEnvioMensagens
     ''' Commits a check box edit at once, so the cell value updates without the user leaving the
     ''' cell.
     ''' </summary>
-    Private Sub DataGridView1_CellValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub DgvDados_CurrentCellDirtyStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) _
     Handles DgvDados.CurrentCellDirtyStateChanged, DgvDadosWhats.CurrentCellDirtyStateChanged
         If TabControl.SelectedIndex.Equals(0) Then
             If DgvDados.IsCurrentCellDirty Then

@@ -222,19 +222,19 @@ Partial Public Class FrmEnvioMensagens
                            AND EnviaWhatsapp = @EnviaWhatsapp
                            AND Processo = 0
                            ORDER BY Padrao DESC"
-            Using CmdCliente As New SqlCommand(strSql, strConn1)
+            Using CmdModelo As New SqlCommand(strSql, strConn1)
                 'Parametros utilizados em ambos os pontos do sql
-                CmdCliente.Parameters.Add("@CodEmpresa", SqlDbType.Int).Value = codEmpresa
-                CmdCliente.Parameters.Add("@EnviaWhatsapp", SqlDbType.Int).Value = If(enviaWhatsapp, 1, 0)
+                CmdModelo.Parameters.Add("@CodEmpresa", SqlDbType.Int).Value = codEmpresa
+                CmdModelo.Parameters.Add("@EnviaWhatsapp", SqlDbType.Int).Value = If(enviaWhatsapp, 1, 0)
 
-                Using RsCliente As SqlDataReader = CmdCliente.ExecuteReader()
-                    If RsCliente.HasRows = True Then
-                        RsCliente.Read()
+                Using RsModelo As SqlDataReader = CmdModelo.ExecuteReader()
+                    If RsModelo.HasRows = True Then
+                        RsModelo.Read()
 
                         ' Nothing becomes False for a Boolean and 0 for an Integer, so a NULL
                         ' column counts as not default and no template.
-                        padrao = If(IsDBNull(RsCliente.Item("Padrao")), Nothing, RsCliente.Item("Padrao"))
-                        codModelo = If(IsDBNull(RsCliente.Item("CodModelo")), Nothing, RsCliente.Item("CodModelo"))
+                        padrao = If(IsDBNull(RsModelo.Item("Padrao")), Nothing, RsModelo.Item("Padrao"))
+                        codModelo = If(IsDBNull(RsModelo.Item("CodModelo")), Nothing, RsModelo.Item("CodModelo"))
                     End If
                 End Using
             End Using
@@ -253,18 +253,18 @@ Partial Public Class FrmEnvioMensagens
                            AND EnviaWhatsapp = @EnviaWhatsapp
                            AND Processo = @Processo
                            ORDER BY Padrao DESC"
-                Using CmdCliente As New SqlCommand(strSql, strConn1)
+                Using CmdModelo As New SqlCommand(strSql, strConn1)
                     'Parametros utilizados em ambos os pontos do sql
-                    CmdCliente.Parameters.Add("@CodEmpresa", SqlDbType.Int).Value = codEmpresa
-                    CmdCliente.Parameters.Add("@EnviaWhatsapp", SqlDbType.Int).Value = If(enviaWhatsapp, 1, 0)
-                    CmdCliente.Parameters.Add("@Processo", SqlDbType.Int).Value = processo
+                    CmdModelo.Parameters.Add("@CodEmpresa", SqlDbType.Int).Value = codEmpresa
+                    CmdModelo.Parameters.Add("@EnviaWhatsapp", SqlDbType.Int).Value = If(enviaWhatsapp, 1, 0)
+                    CmdModelo.Parameters.Add("@Processo", SqlDbType.Int).Value = processo
 
-                    Using RsCliente As SqlDataReader = CmdCliente.ExecuteReader()
-                        If RsCliente.HasRows = True Then
-                            RsCliente.Read()
+                    Using RsModelo As SqlDataReader = CmdModelo.ExecuteReader()
+                        If RsModelo.HasRows = True Then
+                            RsModelo.Read()
 
-                            padraoProcesso = If(IsDBNull(RsCliente.Item("Padrao")), Nothing, RsCliente.Item("Padrao"))
-                            codModeloProcesso = If(IsDBNull(RsCliente.Item("CodModelo")), Nothing, RsCliente.Item("CodModelo"))
+                            padraoProcesso = If(IsDBNull(RsModelo.Item("Padrao")), Nothing, RsModelo.Item("Padrao"))
+                            codModeloProcesso = If(IsDBNull(RsModelo.Item("CodModelo")), Nothing, RsModelo.Item("CodModelo"))
                         End If
                     End Using
                 End Using

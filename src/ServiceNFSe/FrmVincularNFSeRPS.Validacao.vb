@@ -18,8 +18,8 @@ Partial Public Class FrmVincularNFSeRPS
 
         Funcoes.dadosEmpresa.IM = Funcoes.LimpaCaracteres(Funcoes.dadosEmpresa.IM)
 
-        Dim valorPrestadorLimpo As Double
-        Dim valorTomadorLimpo As Double
+        Dim baseCalculoXML As Double
+        Dim valorNotaXML As Double
         Dim imPrestador As Double
 
         ' Passing the number through Val drops leading zeros, so an IM of "00123" in the file
@@ -37,14 +37,14 @@ Partial Public Class FrmVincularNFSeRPS
         ' decimal mark: "150,75" gives 150.75. Values with a dot are parsed as en-US: "150.75"
         ' gives 150.75.
         If Not tabelaNotasXML.Rows(0).Item("BaseCalculo").ToString.Contains(".") Then
-            valorPrestadorLimpo = Convert.ToDouble(tabelaNotasXML.Rows(0).Item("BaseCalculo"), Funcoes.CultureInfoBr)
+            baseCalculoXML = Convert.ToDouble(tabelaNotasXML.Rows(0).Item("BaseCalculo"), Funcoes.CultureInfoBr)
         Else
-            valorPrestadorLimpo = Convert.ToDouble(tabelaNotasXML.Rows(0).Item("BaseCalculo"), CultureInfo.GetCultureInfo("en-us"))
+            baseCalculoXML = Convert.ToDouble(tabelaNotasXML.Rows(0).Item("BaseCalculo"), CultureInfo.GetCultureInfo("en-us"))
         End If
         If Not tabelaNotasXML.Rows(0).Item("ValorNFSe").ToString.Contains(".") Then
-            valorTomadorLimpo = Convert.ToDouble(tabelaNotasXML.Rows(0).Item("ValorNFSe"), Funcoes.CultureInfoBr)
+            valorNotaXML = Convert.ToDouble(tabelaNotasXML.Rows(0).Item("ValorNFSe"), Funcoes.CultureInfoBr)
         Else
-            valorTomadorLimpo = Convert.ToDouble(tabelaNotasXML.Rows(0).Item("ValorNFSe"), CultureInfo.GetCultureInfo("en-us"))
+            valorNotaXML = Convert.ToDouble(tabelaNotasXML.Rows(0).Item("ValorNFSe"), CultureInfo.GetCultureInfo("en-us"))
         End If
 
         If documentoPrestadorXML <> Funcoes.dadosEmpresa.CNPJ Then
@@ -68,16 +68,16 @@ Partial Public Class FrmVincularNFSeRPS
             End If
         End If
 
-        If valorPrestadorLimpo <> baseCalculo Then
+        If baseCalculoXML <> baseCalculo Then
             ' The values only count as different if they still differ when rounded to two
             ' decimals, so 99.999 and 100.0 both give "100.00".
-            If valorPrestadorLimpo.ToString("F2", CultureInfo.InvariantCulture) <> baseCalculo.ToString("F2", CultureInfo.InvariantCulture) Then
-                erros &= String.Format("Base de Cálculo - XML: {0} - NF: {1};{2}", valorPrestadorLimpo, baseCalculo, vbCrLf)
+            If baseCalculoXML.ToString("F2", CultureInfo.InvariantCulture) <> baseCalculo.ToString("F2", CultureInfo.InvariantCulture) Then
+                erros &= String.Format("Base de Cálculo - XML: {0} - NF: {1};{2}", baseCalculoXML, baseCalculo, vbCrLf)
             End If
         End If
-        If valorTomadorLimpo <> valorNota Then
-            If valorTomadorLimpo.ToString("F2", CultureInfo.InvariantCulture) <> valorNota.ToString("F2", CultureInfo.InvariantCulture) Then
-                erros &= String.Format("Valor da Nota - XML: {0} - NF: {1};{2}", valorTomadorLimpo, valorNota, vbCrLf)
+        If valorNotaXML <> valorNota Then
+            If valorNotaXML.ToString("F2", CultureInfo.InvariantCulture) <> valorNota.ToString("F2", CultureInfo.InvariantCulture) Then
+                erros &= String.Format("Valor da Nota - XML: {0} - NF: {1};{2}", valorNotaXML, valorNota, vbCrLf)
             End If
         End If
 

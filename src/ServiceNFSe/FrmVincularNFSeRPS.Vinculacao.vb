@@ -171,23 +171,19 @@ Partial Public Class FrmVincularNFSeRPS
 
     Private Function ObtemIMPrestadorPadraoAbrasf(ds As DataSet, tomador As Boolean) As Object
         Dim Identificacao = If(Not ds.Tables.Contains("IdentificacaoPrestador"), "Prestador", "IdentificacaoPrestador")
-        Dim im_prestador As String = retornarCampoXml(ds, Identificacao, 0, "InscricaoMunicipal", False)
-
-        Return im_prestador
+        Return retornarCampoXml(ds, Identificacao, 0, "InscricaoMunicipal", False)
     End Function
 
     Private Function ObtemNumeroNfsePadraoAbrasf(ds As DataSet) As Object
         ' Layouts without IdentificacaoNfse keep the number directly under InfNfse. Only the first
         ' row is read.
         Dim Identificacao = If(Not ds.Tables.Contains("IdentificacaoNfse"), "InfNfse", "IdentificacaoNfse")
-        Dim numeroNfse As String = retornarCampoXml(ds, Identificacao, 0, "Numero", False)
-        Return numeroNfse
+        Return retornarCampoXml(ds, Identificacao, 0, "Numero", False)
     End Function
 
     Private Function ObtemCodigoVerificacaoPadraoAbrasf(ds As DataSet) As Object
         Dim Identificacao = If(Not ds.Tables.Contains("IdentificacaoNfse"), "InfNfse", "IdentificacaoNfse")
-        Dim codigoVerificacao As String = retornarCampoXml(ds, Identificacao, 0, "CodigoVerificacao", False)
-        Return codigoVerificacao
+        Return retornarCampoXml(ds, Identificacao, 0, "CodigoVerificacao", False)
     End Function
 
     Private Function ObtemDataEmissaoPadraoAbrasf(ds As DataSet) As Object
@@ -198,8 +194,7 @@ Partial Public Class FrmVincularNFSeRPS
         End If
         ' The "T" of an ISO date-time is replaced with a space so CDate can parse it under the
         ' current culture. The result is reformatted as dd/MM/yyyy HH:mm:ss.
-        Dim dataEmissao = CDate(retornarCampoXml(ds, Identificacao, 0, "DataEmissao", False).Replace("T", " ")).ToString("dd/MM/yyyy HH:mm:ss")
-        Return dataEmissao
+        Return CDate(retornarCampoXml(ds, Identificacao, 0, "DataEmissao", False).Replace("T", " ")).ToString("dd/MM/yyyy HH:mm:ss")
     End Function
 
 End Class

@@ -508,13 +508,13 @@ Partial Public Class FrmConfiguracoesNFSe
         ChkUsaCodCompletoLc116.Checked = False
 
         TxtSerieAutorizada.Text = String.Empty
-        CbxFormaEnvioTagEmail.SelectedItem = CType(1, FormaEnvioTagEmail)
+        CbxFormaEnvioTagEmail.SelectedItem = FormaEnvioTagEmail.EnviarTodosConfigurados
         ' The tax code buttons act on the grid above, so they are disabled together with it.
         BtnCadastroCodServico.Enabled = False
         BtnEditarCodServico.Enabled = False
-        CbxFormaEnvioNumeroEndereco.SelectedItem = CType(0, FormaEnvioNumeroEndereco)
-        CbxFormaEnvioRelatorioGR.SelectedItem = CType(0, FormaEnvioRelatorioGR)
-        CbxNomenclaturaDosArquivos.SelectedItem = CType(0, NomenclaturaDosArquivos)
+        CbxFormaEnvioNumeroEndereco.SelectedItem = FormaEnvioNumeroEndereco.EnviarZero
+        CbxFormaEnvioRelatorioGR.SelectedItem = FormaEnvioRelatorioGR.EnviarEmTodosOsTiposDeFaturamento
+        CbxNomenclaturaDosArquivos.SelectedItem = NomenclaturaDosArquivos.NumeroNotaRazaoSocialCliente
 
         ' Provider search is disabled along with the rest of the provider settings.
         btnLocalizaPrestadora.Enabled = False

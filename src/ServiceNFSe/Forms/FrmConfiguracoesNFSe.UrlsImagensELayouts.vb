@@ -315,7 +315,7 @@ Partial Public Class FrmConfiguracoesNFSe
                 Dim clienteNota = Util.Funcoes.pesquisa("TOP(1) Cliente", "NotasFiscaisSaída",
                 $"Empresa={Util.Funcoes.dadosEmpresa.CodEmpresa} AND NúmeroNota={numeroNota}")
 
-                Dim gestaoRiscoVeiw = New List(Of RelatorioGestaoRiscoView) From {
+                Dim gestaoRiscoView = New List(Of RelatorioGestaoRiscoView) From {
                     New RelatorioGestaoRiscoView(
                         CInt(clienteNota),
                         CInt(numeroNota),
@@ -324,7 +324,7 @@ Partial Public Class FrmConfiguracoesNFSe
                     )
                 }
 
-                report.DataSource = gestaoRiscoVeiw
+                report.DataSource = gestaoRiscoView
                 report.CreateDocument()
             Case Enumeradores.TipoRelatorio.CriticaOS
                 report = New RelatorioCriticaOS()

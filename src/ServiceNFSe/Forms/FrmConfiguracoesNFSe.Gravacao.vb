@@ -597,12 +597,12 @@ Partial Public Class FrmConfiguracoesNFSe
 
                     ' The row keyed by this company's own code is removed first, so while sharing
                     ' is on, only the CNPJ-keyed row holds the number for this company.
-                    If CStr(NZ(pesquisa("Unidade", "DadosEntidades", String.Format("CodEntidade=185 AND Unidade={0}", CInt(Empresa))), "")) <> "" Then
+                    If CStr(NZ(pesquisa("Unidade", "DadosEntidades", String.Format("CodEntidade=185 AND Unidade={0}", Empresa)), "")) <> "" Then
                         Using comando = New SqlCommand()
                             comando.CommandText = "DELETE FROM DadosEntidades WHERE CodEntidade=@CodEntidade AND Unidade=@CodEmpresa"
                             comando.Connection = strConn1
                             comando.Parameters.AddWithValue("@CodEntidade", 185)
-                            comando.Parameters.AddWithValue("@CodEmpresa", CInt(Empresa))
+                            comando.Parameters.AddWithValue("@CodEmpresa", Empresa)
                             comando.ExecuteNonQuery()
                         End Using
                     End If
@@ -635,7 +635,7 @@ Partial Public Class FrmConfiguracoesNFSe
                 Else
                     ' Without sharing, the row is keyed by the company code. A CNPJ-keyed row left
                     ' from earlier sharing is not touched here.
-                    If String.IsNullOrWhiteSpace(NZ(pesquisa("Unidade", "DadosEntidades", String.Format("CodEntidade=185 AND Unidade={0}", CInt(Empresa))), "")) Then
+                    If String.IsNullOrWhiteSpace(NZ(pesquisa("Unidade", "DadosEntidades", String.Format("CodEntidade=185 AND Unidade={0}", Empresa)), "")) Then
                         Using comando = New SqlCommand()
                             comando.CommandText = "INSERT INTO DadosEntidades (CodEntidade, Codigo, Descreve, Unidade) VALUES (@CodEntidade, @Codigo, @Descreve, @CodEmpresa)"
                             comando.Connection = strConn1

@@ -1,5 +1,5 @@
 // A stand-in of the EASendMail SMTP component for this program's build and tests: the members that
-// Util/Funcoes.3.vb uses. SmtpClient.SendMail hands the message to System.Net.Mail.SmtpClient.
+// Util/Funcoes.Email.vb uses. SmtpClient.SendMail hands the message to System.Net.Mail.SmtpClient.
 // ConnectNormal sends in plain text, ConnectSTARTTLS with EnableSsl; implicit SSL (ConnectDirectSSL)
 // and XOAUTH2 are not available through System.Net.Mail and are refused. The licence code given to
 // SmtpMail is not checked.

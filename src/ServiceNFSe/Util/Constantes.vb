@@ -9,7 +9,7 @@ End Namespace
 
 Namespace WebSiteFESS.Util
 ''' <summary>
-''' Constants of the mail component (imported by Util/Funcoes.3.vb).
+''' Constants of the mail component (imported by Util/Funcoes.Email.vb).
 ''' </summary>
 Public Class Constantes
     ' Licence code handed to EASendMail's SmtpMail. A placeholder: no licence key is held here.

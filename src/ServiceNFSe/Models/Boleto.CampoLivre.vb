@@ -10,7 +10,7 @@ Partial Public Class Boleto
     Private Function MontaCampoLivre(banco As String, carteira As String, nossoNumero As String, vencimento As Date, Optional empresaDuplicata As Long = 0, Optional formaPagamento As String = "") As String
         Dim SzAgencia, SzConta, SzAuxCed, SzFator As New String("")
         Dim SzDigCedente, SZCedenteUF, SzAuxDV, SzCodServ1 As New String("")
-        Dim CampoLivre, lngSerieFax, SzAux As New String("")
+        Dim CampoLivre, codigoConvenio, SzAux As New String("")
 
         Try
 
@@ -20,27 +20,27 @@ Partial Public Class Boleto
 
                 Case "001"
 
-                    Dim bvar_Car, bvar_Corre As Boolean
+                    Dim usaCrediCacoal, usaCorrespondenteSicoob As Boolean
                     Dim intTipoConv As Integer
                     intTipoConv = Funcoes.NZ(Funcoes.pesquisa("TipoConvênio", "BancosEmpresa WITH (NOLOCK)", "Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento) & " And CodBanco='" & banco & "'"), 6)
                     SzConta = Funcoes.pesquisa("Conta", "BancosEmpresa WITH (NOLOCK)", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento))
-                    bvar_Car = Funcoes.NZ(Funcoes.pesquisa("CrediCacoal", "BancosEmpresa WITH (NOLOCK)", "Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento) & " And CodBanco='" & banco & "'"), 0)
-                    bvar_Corre = Funcoes.NZ(Funcoes.pesquisa("CorrespondenteSicoob", "BancosEmpresa WITH (NOLOCK)", "Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento) & " And CodBanco='" & banco & "'"), 0)
-                    lngSerieFax = Funcoes.NZ(Funcoes.pesquisa("CódigoEmpresa", "BancosEmpresa WITH (NOLOCK)", "Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento) & " And CodBanco='" & banco & "'"), 0).ToString().PadLeft(7, "0")
-                    If Not bvar_Car Then
+                    usaCrediCacoal = Funcoes.NZ(Funcoes.pesquisa("CrediCacoal", "BancosEmpresa WITH (NOLOCK)", "Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento) & " And CodBanco='" & banco & "'"), 0)
+                    usaCorrespondenteSicoob = Funcoes.NZ(Funcoes.pesquisa("CorrespondenteSicoob", "BancosEmpresa WITH (NOLOCK)", "Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento) & " And CodBanco='" & banco & "'"), 0)
+                    codigoConvenio = Funcoes.NZ(Funcoes.pesquisa("CódigoEmpresa", "BancosEmpresa WITH (NOLOCK)", "Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento) & " And CodBanco='" & banco & "'"), 0).ToString().PadLeft(7, "0")
+                    If Not usaCrediCacoal Then
                         If Len(Trim(nossoNumero)) < 17 Then intTipoConv = 6
                         If intTipoConv = 6 Then
                             'Cobrança sem registro
                             CampoLivre = Left(nossoNumero, 11) & SzAgencia & SzConta & Left(carteira, 2)
-                        ElseIf bvar_Corre And Val(lngSerieFax) <> 0 Then
-                            CampoLivre = Right(lngSerieFax, 6) & Left(nossoNumero, 17) & Left(carteira, 2)
+                        ElseIf usaCorrespondenteSicoob And Val(codigoConvenio) <> 0 Then
+                            CampoLivre = Right(codigoConvenio, 6) & Left(nossoNumero, 17) & Left(carteira, 2)
                         Else
                             CampoLivre = "000000" & Left(nossoNumero, 17) & Left(carteira, 2)
                         End If
 
                     Else
-                        If lngSerieFax <> Left(nossoNumero, 7) Then
-                            CampoLivre = "000000" & lngSerieFax & Mid(nossoNumero, 2, 4) & Mid(nossoNumero, 6, 6) & Left(carteira, 2)
+                        If codigoConvenio <> Left(nossoNumero, 7) Then
+                            CampoLivre = "000000" & codigoConvenio & Mid(nossoNumero, 2, 4) & Mid(nossoNumero, 6, 6) & Left(carteira, 2)
                         Else
                             CampoLivre = "000000" & Left(nossoNumero, 17) & Left(carteira, 2)
                         End If
@@ -98,7 +98,7 @@ Partial Public Class Boleto
                     CampoLivre = SzAgencia & SzConta & SzDigCedente & Left(nossoNumero, 8) & SZCedenteUF & "000"
                 Case "033"
                     SzConta = Funcoes.pesquisa("Conta", "BancosEmpresa WITH (NOLOCK)", "CodBanco='033' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)).ToString().PadLeft(7, "0")
-                    CampoLivre = "9" & SzConta & Trim(nossoNumero).ToString().PadLeft(13, "0") & "0" & carteira
+                    CampoLivre = "9" & SzConta & Trim(nossoNumero).PadLeft(13, "0") & "0" & carteira
                 Case "041"
                     SzConta = Left(Funcoes.pesquisa("Conta", "BancosEmpresa WITH (NOLOCK)", "CodBanco='041' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)).ToString().PadLeft(9, "0"), 7)
                     If carteira = "CR" Then
@@ -155,7 +155,7 @@ Partial Public Class Boleto
                     CampoLivre = carteira & SzAux.Replace("-", "").Replace("/", "") & SzAgencia & SzConta & SzAuxDV & "000"
                 Case "356"
                     SzConta = Funcoes.pesquisa("Conta", "BancosEmpresa WITH (NOLOCK)", "CodBanco='356' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)).ToString().PadLeft(7, "0")
-                    nossoNumero = Trim(nossoNumero).ToString().PadLeft(13, "0")
+                    nossoNumero = Trim(nossoNumero).PadLeft(13, "0")
                     CampoLivre = SzAgencia & SzConta & DigitoBoletoReal(Val(nossoNumero), empresaDuplicata) & nossoNumero
                 Case "399"
                     SzConta = Funcoes.pesquisa("Conta", "BancosEmpresa WITH (NOLOCK)", "CodBanco='399' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)).ToString().PadLeft(7, "0")
@@ -169,7 +169,7 @@ Partial Public Class Boleto
                     SzConta = Funcoes.pesquisa("Conta", "BancosEmpresa WITH (NOLOCK)", "CodBanco='748' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)).ToString().PadLeft(5, "0")
 
                     If carteira = "" Then carteira = "C"
-                    CampoLivre = (If(carteira = "C", "3", "1") & "1" & Trim(nossoNumero).ToString().PadLeft(9, "0") & SzAgencia & SzCodServ1 & SzConta & "10") & Modulo11T(If(carteira = "C", "3", "1") & "1" & Trim(nossoNumero).ToString().PadLeft(9, "0") & SzAgencia & SzCodServ1 & SzConta & "10")
+                    CampoLivre = (If(carteira = "C", "3", "1") & "1" & Trim(nossoNumero).PadLeft(9, "0") & SzAgencia & SzCodServ1 & SzConta & "10") & Modulo11T(If(carteira = "C", "3", "1") & "1" & Trim(nossoNumero).PadLeft(9, "0") & SzAgencia & SzCodServ1 & SzConta & "10")
                 Case "756"
                     SzConta = Funcoes.pesquisa("Conta", "BancosEmpresa WITH (NOLOCK)", "CodBanco='756' And Empresa=" & empresaDuplicata & " And FormaPagamento=" & formaPagamento).ToString.PadLeft(7, "0")
                     Dim digitoBenef As String = Convert.ToString(Funcoes.pesquisa("Digito", "BancosEmpresa WITH (NOLOCK)", "CodBanco='756' And Empresa=" & empresaDuplicata & " And FormaPagamento=" & formaPagamento))
@@ -180,18 +180,18 @@ Partial Public Class Boleto
 
                         If tipoModalidade = 0 Then
                             If carteira = 1 Then
-                                CampoLivre = "01" + SzConta + Trim(nossoNumero).ToString().PadLeft(8, "0") + "001"
+                                CampoLivre = "01" + SzConta + Trim(nossoNumero).PadLeft(8, "0") + "001"
                             Else
-                                CampoLivre = "02" + SzConta + Trim(nossoNumero).ToString().PadLeft(8, "0") + "001"
+                                CampoLivre = "02" + SzConta + Trim(nossoNumero).PadLeft(8, "0") + "001"
                             End If
                         Else
-                            CampoLivre = tipoModalidade.ToString.PadLeft(2, "0") + SzConta + Trim(nossoNumero).ToString().PadLeft(8, "0") + "001"
+                            CampoLivre = tipoModalidade.ToString.PadLeft(2, "0") + SzConta + Trim(nossoNumero).PadLeft(8, "0") + "001"
                         End If
                     Else
                         If tipoModalidade = 0 Then
-                            CampoLivre = "01" + SzConta + Trim(nossoNumero).ToString().PadLeft(8, "0") + "001"
+                            CampoLivre = "01" + SzConta + Trim(nossoNumero).PadLeft(8, "0") + "001"
                         Else
-                            CampoLivre = tipoModalidade.ToString.PadLeft(2, "0") + SzConta + Trim(nossoNumero).ToString().PadLeft(8, "0") + "001"
+                            CampoLivre = tipoModalidade.ToString.PadLeft(2, "0") + SzConta + Trim(nossoNumero).PadLeft(8, "0") + "001"
                         End If
                     End If
 
@@ -200,16 +200,16 @@ Partial Public Class Boleto
                 Case "422"
                     If Val(carteira) <> 6 Then
                         SzConta = Funcoes.pesquisa("Agência", "BancosEmpresa WITH (NOLOCK)", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)).ToString().PadLeft(4, "0") & Funcoes.NZ(Funcoes.pesquisa("DígitoAgência", "BancosEmpresa", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)), 0) & Funcoes.pesquisa("Conta", "BancosEmpresa", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)).ToString().PadLeft(8, "0") & Funcoes.NZ(Funcoes.pesquisa("Digito", "BancosEmpresa", "CodBanco='422' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)), 0)
-                        CampoLivre = "7" & SzConta & Trim(nossoNumero).ToString().PadLeft(9, "0") & "2"
+                        CampoLivre = "7" & SzConta & Trim(nossoNumero).PadLeft(9, "0") & "2"
                     Else
                         SzConta = Funcoes.pesquisa("ConvênioDébito", "BancosEmpresa WITH (NOLOCK)", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)).ToString().PadLeft(6, "0")
-                        CampoLivre = "7" & SzConta & AcertoDg(Trim(nossoNumero).ToString().PadLeft(9, "0"), "0", 1, 17) & "4"
+                        CampoLivre = "7" & SzConta & AcertoDg(Trim(nossoNumero).PadLeft(9, "0"), "0", 1, 17) & "4"
                     End If
 
                 Case "003"
                     SzAgencia = Right(SzAgencia, 3) & Funcoes.pesquisa("DígitoAgência", "BancosEmpresa WITH (NOLOCK)", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento))
                     SzConta = Funcoes.pesquisa("ConvênioDébito", "BancosEmpresa WITH (NOLOCK)", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)).ToString().PadLeft(4, "0")
-                    nossoNumero = AcertoDg(Trim(nossoNumero).ToString().PadLeft(8, "0"), "0", 0, 16)
+                    nossoNumero = AcertoDg(Trim(nossoNumero).PadLeft(8, "0"), "0", 0, 16)
                     CampoLivre = SzAgencia & SzConta & nossoNumero & "8"
                 Case "097", "098"
                     CampoLivre = "00000" + nossoNumero
@@ -224,7 +224,7 @@ Partial Public Class Boleto
                 Case "085"
                     SzConta = Funcoes.pesquisa("Conta", "BancosEmpresa WITH (NOLOCK)", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)).ToString().PadLeft(8, "0")
                     SzAgencia = Funcoes.pesquisa("Agência", "BancosEmpresa WITH (NOLOCK)", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)).ToString().PadLeft(6, "0")
-                    CampoLivre = SzAgencia & SzConta & Trim(nossoNumero).ToString().PadLeft(9, "0") & carteira
+                    CampoLivre = SzAgencia & SzConta & Trim(nossoNumero).PadLeft(9, "0") & carteira
                 Case "091"
                     SzConta = Funcoes.pesquisa("Conta", "BancosEmpresa WITH (NOLOCK)", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)).ToString()
                     SzDigCedente = Funcoes.pesquisa("DígitoConta", "BancosEmpresa WITH (NOLOCK)", "CodBanco='" & banco & "' And Empresa=" & empresaDuplicata & String.Format(" And FormaPagamento={0}", formaPagamento)).ToString()

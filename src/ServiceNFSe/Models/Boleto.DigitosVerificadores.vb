@@ -285,9 +285,7 @@ Namespace Models
             Dim vAg As String = Format(pesquisa("Agência", "BancosEmpresa", "CodBanco='356' And Empresa=" & empresaDuplicata), "0000")
             Dim vCc As String = Format(pesquisa("Conta", "BancosEmpresa", "CodBanco='356' And Empresa=" & empresaDuplicata), "0000000")
             Dim vc As String = vNn & vAg & vCc
-            Dim vDig As String = Modulo10(vc)
-
-            Return vDig
+            Return Modulo10(vc)
 
         End Function
 

@@ -223,9 +223,7 @@ Namespace Models
             Try
                 ' codDuplicata and codigoEmpresa arrive as text and are converted implicitly to
                 ' Long and Integer. Non-numeric text throws here, and the exception is rethrown.
-                Dim listaArquivos = RetornaListaBoletos(codDuplicata, planilha, nomeCliente, codigoEmpresa, layoutBoleto, listaBoletosEmitidos, infoEnvio, agrupado, planilhaAgrupada, novoLocalArquivo)
-
-                Return listaArquivos
+                Return RetornaListaBoletos(codDuplicata, planilha, nomeCliente, codigoEmpresa, layoutBoleto, listaBoletosEmitidos, infoEnvio, agrupado, planilhaAgrupada, novoLocalArquivo)
             Catch ex As Exception
                 Throw ex
             End Try
@@ -298,25 +296,25 @@ Namespace Models
 
                     If String.IsNullOrEmpty(boletoEmitido.LinkBoleto) = False Then
 
-                        Dim bdDownloadPJ As String = String.Empty
+                        Dim parametrosUrl As String = String.Empty
 
                         ' Only the Individual and Carne layouts send a format parameter. The
                         ' second parameter is appended for every layout.
                         If tipoBoleto = Enumeradores.TipoBoleto.Individual Then
-                            bdDownloadPJ = "&formato=wl"
+                            parametrosUrl = "&formato=wl"
                         ElseIf tipoBoleto = Enumeradores.TipoBoleto.Carne Then
-                            bdDownloadPJ = "&formato=carne"
+                            parametrosUrl = "&formato=carne"
                         End If
 
-                        bdDownloadPJ = bdDownloadPJ & "&nunca_atualizar_boleto=1"
+                        parametrosUrl = parametrosUrl & "&nunca_atualizar_boleto=1"
 
                         Dim urlBoleto As String = String.Empty
                         ' Absolute links are used as stored. Anything else is treated as a path
                         ' and prefixed with the service host.
                         If boletoEmitido.LinkBoleto.Contains("https://api.pjbank.com.br") Then
-                            urlBoleto = boletoEmitido.LinkBoleto & bdDownloadPJ
+                            urlBoleto = boletoEmitido.LinkBoleto & parametrosUrl
                         Else
-                            urlBoleto = $"https://pjbank.com.br{boletoEmitido.LinkBoleto}{bdDownloadPJ}"
+                            urlBoleto = $"https://pjbank.com.br{boletoEmitido.LinkBoleto}{parametrosUrl}"
                         End If
 
                         ' The whole URL is lower-cased before the download. A failed download

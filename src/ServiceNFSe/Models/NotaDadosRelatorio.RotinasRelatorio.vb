@@ -27,9 +27,7 @@ Partial Public Class NotaDadosRelatorio
         ' the query.
         Dim numeroNota As Long = Long.Parse(ultimaNota, NumberStyles.Integer, CultureInfo.InvariantCulture)
         Dim wheres As String = $"WHERE RPS.CodEmpresa = {empresa.ToString(CultureInfo.InvariantCulture)} AND RPS.NumeroNfse = {numeroNota.ToString(CultureInfo.InvariantCulture)}"
-        Dim lista = ListarNotaDadosRelatorio(empresa, wheres)
-
-        Return lista
+        Return ListarNotaDadosRelatorio(empresa, wheres)
     End Function
 
     Private Shared Function RetornaDescricaoCnae(codigoCnae As String) As String

@@ -28,15 +28,15 @@ Partial Public Class NotaDados
 
         Try
 
-            Dim cv As Integer = 0
+            Dim codEnvioLoteRps As Integer = 0
 
             Dim nLote As Integer = 0
             If Not loteJaGerado Then
                 nLote = ServiceNFSe.Util.Funcoes.UltimoNumeroLoteDisponivel(codEmpresa)
-                cv = NZ(ServiceNFSe.Util.Funcoes.pesquisa("MAX(CodEnvioLoteRPS)", "EnviosLoteRPS", ""), 0) + 1
+                codEnvioLoteRps = NZ(ServiceNFSe.Util.Funcoes.pesquisa("MAX(CodEnvioLoteRPS)", "EnviosLoteRPS", ""), 0) + 1
 
                 'ID sequencial de envio dos RPS
-                vCodEnvioLoteRPS = cv
+                vCodEnvioLoteRPS = codEnvioLoteRps
 
                 'Variável rresponsável por armazenar o número de lote atual antes de importar o xml do governa
                 vNUMEROLOTE = nLote ' Obtendo o mesmo lote para todos os RPS's
@@ -147,7 +147,7 @@ Partial Public Class NotaDados
                             cmdEnvioLoteRPS.Parameters.AddWithValue("@Status", "Enviado")
                             cmdEnvioLoteRPS.Parameters.AddWithValue("@Ambiente", Funcoes.dadosConfigurador.AmbienteProducao)
                             cmdEnvioLoteRPS.Parameters.AddWithValue("@Usuario", vNOMEUsuario)
-                            cmdEnvioLoteRPS.Parameters.AddWithValue("@CodEnvioLoteRPS", cv)
+                            cmdEnvioLoteRPS.Parameters.AddWithValue("@CodEnvioLoteRPS", codEnvioLoteRps)
                             cmdEnvioLoteRPS.ExecuteNonQuery()
                         End Using
                     End If
@@ -454,11 +454,11 @@ Partial Public Class NotaDados
                                                                 removerCaracteresEspeciais(nota("TXT1").ToString.Trim & " " & nota("TXT2").ToString.Trim & " " & nota("TXT3").ToString.Trim & " " & nota("TXT4").ToString.Trim & " " & nota("TXT5").ToString.Trim & " " & nota("TXT6").ToString.Trim & " " & nota("TXT7").ToString.Trim & " " & nota("TXT8").ToString.Trim & " " & nota("TXT9").ToString.Trim & " " & nota("TXT10").ToString.Trim)).ToUpper
                         End If
 
-                        Dim Empresa As String = pesquisa("Unidade", "Empresas", "CodEmpresa=" & vCODEMPRESA).ToString
+                        Dim unidadeEmpresa As String = pesquisa("Unidade", "Empresas", "CodEmpresa=" & vCODEMPRESA).ToString
 
 
                         If dadosConfigurador.SeparaServicosAgrupados AndAlso Not notaLoteRps.Operacao.Contains("FatAvulso") AndAlso Not notaLoteRps.Operacao.Contains("OS") AndAlso
-                            (Empresa = "1149" Or Empresa = "1259" Or Empresa = "1328" Or Empresa = "1356" Or Empresa = "1407" Or Empresa = "1533") Then
+                            (unidadeEmpresa = "1149" Or unidadeEmpresa = "1259" Or unidadeEmpresa = "1328" Or unidadeEmpresa = "1356" Or unidadeEmpresa = "1407" Or unidadeEmpresa = "1533") Then
                             notaLoteRps.ListaServicos = New List(Of String)
                             notaLoteRps.ListaServicos.Add(nota("TXT1").ToString.Trim.ToUpper)
                             notaLoteRps.ListaServicos.Add(nota("TXT2").ToString.Trim.ToUpper)
@@ -542,10 +542,10 @@ Partial Public Class NotaDados
                                 notaLoteRps.ValorServicosDSF = 0
                             End If
 
-                            Dim QuantificaItensOS As Integer = NZ(pesquisa("Planílha", "OSs", "NFServiços=" & CStr(Val(notaLoteRps.NumeroRps)) & " AND SérieServiços='" & notaLoteRps.SerieRps & "' AND Empresa=" & (Val(vCODEMPRESA))), 0)
-                            If QuantificaItensOS = 0 Then QuantificaItensOS = NZ(pesquisa("Planílha", "OSs", "NFServiços=" & CStr(Val(notaLoteRps.NumeroRps)) & " AND SérieServiços='" & notaLoteRps.SerieRps & "' AND PlaService=" & Val(notaLoteRps.Planilha)), 0)
+                            Dim planilhaOS As Integer = NZ(pesquisa("Planílha", "OSs", "NFServiços=" & CStr(Val(notaLoteRps.NumeroRps)) & " AND SérieServiços='" & notaLoteRps.SerieRps & "' AND Empresa=" & (Val(vCODEMPRESA))), 0)
+                            If planilhaOS = 0 Then planilhaOS = NZ(pesquisa("Planílha", "OSs", "NFServiços=" & CStr(Val(notaLoteRps.NumeroRps)) & " AND SérieServiços='" & notaLoteRps.SerieRps & "' AND PlaService=" & Val(notaLoteRps.Planilha)), 0)
 
-                            Dim itensOS As DataRowCollection = Funcoes.retornarResultadoSELECT("SELECT CodServiço, Descrição, Quantidade, Unitário, Total, TotalBruto FROM OSServiços WHERE Planílha=" & QuantificaItensOS & " AND CobraCliente=1")
+                            Dim itensOS As DataRowCollection = Funcoes.retornarResultadoSELECT("SELECT CodServiço, Descrição, Quantidade, Unitário, Total, TotalBruto FROM OSServiços WHERE Planílha=" & planilhaOS & " AND CobraCliente=1")
 
                             notaLoteRps.ListaItensOS = New List(Of ItemOS)
 
@@ -634,7 +634,7 @@ Partial Public Class NotaDados
 
                             If notaLoteRps.ValorMonitoramentoMenosServicosAdicionais >= 0 Then
 
-                                If (dadosConfigurador.SeparaServicosAgrupados AndAlso (Empresa = "1149" Or Empresa = "1259" Or Empresa = "1328" Or Empresa = "1356" Or Empresa = "1407" Or Empresa = "1533")) Then
+                                If (dadosConfigurador.SeparaServicosAgrupados AndAlso (unidadeEmpresa = "1149" Or unidadeEmpresa = "1259" Or unidadeEmpresa = "1328" Or unidadeEmpresa = "1356" Or unidadeEmpresa = "1407" Or unidadeEmpresa = "1533")) Then
                                     If Not notaLoteRps.Operacao.Contains("FatAvulso") Then
                                         itemServicosAdicionais.Descricao = If(notaLoteRps.ListaServicos(0).ToString = "", notaLoteRps.ListaServicos(0).ToString & " ", notaLoteRps.ListaServicos(0).ToString & "', '") &
                                                                     If(notaLoteRps.ListaServicos(1).ToString = "", notaLoteRps.ListaServicos(1).ToString & " ", notaLoteRps.ListaServicos(1).ToString & "', '") &
@@ -724,7 +724,7 @@ Partial Public Class NotaDados
 
                                 If vPrestadora = Enumeradores.Prestadora.SOFTPLAN AndAlso notaLoteRps.ListaItensServicosAdicionais.Count > 0 AndAlso ValorDespesasRecebakvosDoClienteOutraPlanilha > 0 Then
                                     'valor total que deve deduzir dos servicos adicioinais
-                                    Dim vlrTotalServiocsAdicionais As Decimal = notaLoteRps.ListaItensServicosAdicionais.Sum(Function(x) x.ValorTotal)
+                                    Dim vlrTotalServicosAdicionais As Decimal = notaLoteRps.ListaItensServicosAdicionais.Sum(Function(x) x.ValorTotal)
 
                                     Dim maiorValorServicosAdicionais As Decimal = notaLoteRps.ListaItensServicosAdicionais(0).ValorTotal
                                     Dim itemDeMaiorValor As Integer = 0
@@ -740,7 +740,7 @@ Partial Public Class NotaDados
                                             itemDeMaiorValor = j
                                         End If
 
-                                        Dim percentualServico = Math.Round((((itemServico.ValorTotal * 100) / vlrTotalServiocsAdicionais) * ValorDespesasRecebakvosDoClienteOutraPlanilha) / 100, 2)
+                                        Dim percentualServico = Math.Round((((itemServico.ValorTotal * 100) / vlrTotalServicosAdicionais) * ValorDespesasRecebakvosDoClienteOutraPlanilha) / 100, 2)
 
                                         If dadosConfigurador.UtilizaQuantidadeServicosAdicionaisCliente Then
                                             itemServico.ValorMensal -= percentualServico
@@ -859,8 +859,8 @@ Partial Public Class NotaDados
                                 codTributacaoNota.CodigoTributacaoMunicipio = dadosEmpresa.CNAE
                                 codTributacaoNota.Cnae = dadosEmpresa.CNAE
                                 codTributacaoNota.Nbs = String.Empty
-                                codTributacaoNota.LocalTributacaoServico = 0
-                                codTributacaoNota.LocalPrestacaoServico = 0
+                                codTributacaoNota.LocalTributacaoServico = Enumeradores.TipoLocalTributacaoServico.NaoSeAplica
+                                codTributacaoNota.LocalPrestacaoServico = Enumeradores.TipoLocalPrestacaoServico.NaoSeAplica
                                 codTributacaoNota.CodEmpresa = vCODEMPRESA
                                 codTributacaoNota.ItemListaServicoPersonalizado = String.Empty
                                 codTributacaoNota.CodigoTributacaoMunicipioPadraoNacional = String.Empty
@@ -1124,7 +1124,7 @@ Partial Public Class NotaDados
                                         "VALUES (@CodEnvioLoteRPS, @NumeroRps, @SerieRps, @NumeroLote, @StatusRps, @RPSProducao, @CodEmpresa, @DataCancelamento, @TipoIssNFSe, @RegimeEspecial, @OptanteSimples, @CodigoTributacaoMunicipio, @ItemListaServico, @CnaeServico, @NumeroRpsPref)"
                                 cmdBloco.Connection = strConn2
                                 cmdBloco.Transaction = vTRANSACAO
-                                cmdBloco.Parameters.AddWithValue("@CodEnvioLoteRPS", cv)
+                                cmdBloco.Parameters.AddWithValue("@CodEnvioLoteRPS", codEnvioLoteRps)
                                 cmdBloco.Parameters.AddWithValue("@NumeroRPS", Val(notaLoteRps.NumeroRps))
                                 cmdBloco.Parameters.AddWithValue("@SerieRPS", notaLoteRps.SerieRps)
                                 cmdBloco.Parameters.AddWithValue("@NumeroLote", nLote)

@@ -199,7 +199,7 @@ Partial Public Class NotaDadosRelatorio
             .PTXT10 = Texto(oDR("PTXT10"))
             .ClienteTipoISS = Texto(oDR("TpISS"))
             .ClienteInscricaoEstadual = Util.Funcoes.NZ(oDR("InscricaoEstadualCliente"), "**********").ToString()
-            .ClienteEnviaBoleto = Not (Convert.ToInt32(oDR("CliEnviaBoleto")) = 2)
+            .ClienteEnviaBoleto = Not (Convert.ToInt32(oDR("CliEnviaBoleto")) = Enumeradores.TipoEnvioBoleto.Correio)
             .ClienteOptanteSimples = Util.Funcoes.NZ(oDR("GeraCréditoICMS"), False)
 
             .Operacao = Texto(oDR("Operação"))

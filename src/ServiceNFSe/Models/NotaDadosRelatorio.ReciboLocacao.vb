@@ -137,7 +137,7 @@ Namespace Models
                             oDadosRelatorio.PTXT10 = Util.Funcoes.NZ(oDR("PTXT10"), String.Empty).ToString()
                             oDadosRelatorio.ClienteTipoISS = Util.Funcoes.NZ(oDR("TpISS"), String.Empty).ToString()
                             oDadosRelatorio.ClienteInscricaoEstadual = Util.Funcoes.NZ(oDR("InscricaoEstadualCliente"), "**********").ToString()
-                            oDadosRelatorio.ClienteEnviaBoleto = Not (Convert.ToInt32(oDR("CliEnviaBoleto").ToString()) = 2)
+                            oDadosRelatorio.ClienteEnviaBoleto = Not (Convert.ToInt32(oDR("CliEnviaBoleto").ToString()) = Enumeradores.TipoEnvioBoleto.Correio)
 
                             oDadosRelatorio.Operacao = Util.Funcoes.NZ(oDR("Operação"), String.Empty).ToString()
                             oDadosRelatorio.ItemListaServico = Util.Funcoes.NZ(oDR("CodTipoServiço"), String.Empty).ToString()

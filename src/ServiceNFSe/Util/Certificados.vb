@@ -16,11 +16,11 @@ Public Class Certificados
             If Not String.IsNullOrWhiteSpace(dadosConfigurador?.CertificadoBase64) Then
                 Return ConverteBase64X509Certificate(dadosConfigurador.CertificadoBase64, dadosConfigurador.SenhaCertificado)
             Else
-                Dim XX As New X509Store("MY", StoreLocation.CurrentUser)
-                XX.Open(OpenFlags.OpenExistingOnly)
+                Dim repositorio As New X509Store("MY", StoreLocation.CurrentUser)
+                repositorio.Open(OpenFlags.OpenExistingOnly)
                 ' A copy: Mono's Close empties the collection that Certificates returned.
-                Dim certCollection As New X509Certificate2Collection(XX.Certificates)
-                XX.Close()
+                Dim certCollection As New X509Certificate2Collection(repositorio.Certificates)
+                repositorio.Close()
                 Dim sel As X509Certificate2Collection
                 ' The checkbox is read only while a FrmPrincipal is open.
                 If (dadosConfigurador IsNot Nothing AndAlso dadosConfigurador.UtilizaCertificadoDataValidade) OrElse (temController AndAlso FrmPrincipal.cbCertificado.Checked) Then

@@ -109,7 +109,6 @@ Partial Public Class Prefeituras
         ' Also stays empty for any item other than the four address cases below.
         Dim retorno As String = String.Empty
         CriarListaPrefeituras()
-        Dim tempPrefeitura As Prefeituras = New Prefeituras
         Dim _lista As List(Of Prefeituras)
         ' Entries must match the provider exactly, but the IBGE match is a substring test, and
         ' only the first match found in list order is used below.

@@ -191,9 +191,9 @@ Namespace Models
         ''' <summary>
         ''' Fixed list of unit codes; only membership is checked.
         ''' </summary>
-        Private Shared Function EhUnidadeSYNOZA(codUndiade As Integer) As Boolean
+        Private Shared Function EhUnidadeSYNOZA(codUnidade As Integer) As Boolean
             Dim unidadesSYNOZA = New List(Of Integer)({619, 639, 640, 641, 642, 643, 644, 659, 1198, 1199, 1200, 1291, 1309, 1310, 1321})
-            Return unidadesSYNOZA.Contains(codUndiade)
+            Return unidadesSYNOZA.Contains(codUnidade)
         End Function
 
         ''' <summary>
@@ -201,7 +201,7 @@ Namespace Models
         ''' 0 when nothing matches. A null user name is searched as empty.
         ''' </summary>
         Public Shared Function BuscaUnidades(NomeUsuario As String) As Integer
-            Dim codUndiade As Integer
+            Dim codUnidade As Integer
             Using cmd As New SqlCommand
                 cmd.CommandText = "SELECT Unidade FROM Senhas AS S JOIN Empresas AS E ON S.Empresa = E.CodEmpresa where Usuário = @usuario"
                 cmd.Parameters.AddWithValue("@usuario", If(NomeUsuario, String.Empty))
@@ -209,9 +209,9 @@ Namespace Models
                 Using dReader As SqlDataReader = cmd.ExecuteReader
                     If dReader.HasRows Then
                         dReader.Read()
-                        codUndiade = CInt(dReader("Unidade"))
+                        codUnidade = CInt(dReader("Unidade"))
                     End If
-                    Return codUndiade
+                    Return codUnidade
                 End Using
             End Using
         End Function

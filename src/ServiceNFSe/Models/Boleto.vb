@@ -756,24 +756,24 @@ Namespace Models
 
 #Region "Método"
 
-        Public Function GeraImpressaoBoleto(codDuplicata As String, planilhaNFS As String, nomeCliente As String, codigoEmpresa As String, dadosAdicionais As DadosAdicionais, layoutBoleto As Enumeradores.TipoBoleto, listaBoleto As List(Of Boleto), TarefaBackgroundWorker As System.ComponentModel.BackgroundWorker, ByRef infoEnvio As InfoEnvioEmail, Optional reciboLocacaoAvulso As Boolean = False, Optional agrupado As Boolean = False, Optional panilhaAgrupada As String = "", Optional novoLocalArquivo As String = "") As List(Of String)
+        Public Function GeraImpressaoBoleto(codDuplicata As String, planilhaNFS As String, nomeCliente As String, codigoEmpresa As String, dadosAdicionais As DadosAdicionais, layoutBoleto As Enumeradores.TipoBoleto, listaBoleto As List(Of Boleto), TarefaBackgroundWorker As System.ComponentModel.BackgroundWorker, ByRef infoEnvio As InfoEnvioEmail, Optional reciboLocacaoAvulso As Boolean = False, Optional agrupado As Boolean = False, Optional planilhaAgrupada As String = "", Optional novoLocalArquivo As String = "") As List(Of String)
             Dim listaArquivos As New List(Of String)
             Try
                 'Variaveis uteis 
                 Dim dtlNotas As New DataTable
-                Dim ArquivoNota As String
+                Dim planilhaConsulta As String
                 Dim listaDups As List(Of String)
                 'Gerando boletos
 
                 'Executa planilha agrupada
                 If agrupado Then
-                    ArquivoNota = panilhaAgrupada
+                    planilhaConsulta = planilhaAgrupada
                 Else
-                    ArquivoNota = planilhaNFS
+                    planilhaConsulta = planilhaNFS
                 End If
 
                 'Adiciona os dados na Datatable
-                dtlNotas = RetornaConsultaSql(ArquivoNota, agrupado, planilhaNFS)
+                dtlNotas = RetornaConsultaSql(planilhaConsulta, agrupado, planilhaNFS)
 
                 listaDups = New List(Of String)
 

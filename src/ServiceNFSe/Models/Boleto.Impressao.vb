@@ -331,16 +331,16 @@ Namespace Models
         End Function
 
         Private Function BaixarBoletoInside(ByVal urlBoleto As String, ByVal codDuplicata As Long, ByVal codNossoNumero As String, ByVal nomeCliente As String, ByVal codigoEmpresa As Integer, ByRef infoEnvio As Controladores.Emails.InfoEnvioEmail, Optional ByVal novoLocalArquivo As String = "") As String
-            Dim vPastaEmpresa As String = String.Empty
+            Dim pastaDestino As String = String.Empty
             Dim nomeArquivo As String = String.Empty
 
             Try
                 ' A custom location is used as given and must end with a directory separator,
                 ' because the file name is concatenated directly onto it.
-                vPastaEmpresa = If(Not String.IsNullOrWhiteSpace(novoLocalArquivo), novoLocalArquivo, $"{IncluirDelimitadorDiretorio(vPastaBoletos)}BoletoInside\")
+                pastaDestino = If(Not String.IsNullOrWhiteSpace(novoLocalArquivo), novoLocalArquivo, $"{IncluirDelimitadorDiretorio(vPastaBoletos)}BoletoInside\")
 
-                If Not Directory.Exists(vPastaEmpresa) Then
-                    Directory.CreateDirectory(vPastaEmpresa)
+                If Not Directory.Exists(pastaDestino) Then
+                    Directory.CreateDirectory(pastaDestino)
                 End If
 
                 ' For example, duplicate 123, company 4 and nosso número " 987 " give
@@ -359,11 +359,11 @@ Namespace Models
                     ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
 
                     ' DownloadFile overwrites any existing file with the same name.
-                    wrRequestPDF.DownloadFile(urlBoleto, vPastaEmpresa & nomeArquivo)
+                    wrRequestPDF.DownloadFile(urlBoleto, pastaDestino & nomeArquivo)
                 End Using
 
             Catch ex As Exception
-                vPastaEmpresa = String.Empty
+                pastaDestino = String.Empty
                 nomeArquivo = String.Empty
 
                 ' The HTTP status is detected only by the text "(400)" in the exception message. A
@@ -379,7 +379,7 @@ Namespace Models
             End Try
 
             ' On failure both parts were cleared, so the caller receives an empty string.
-            Return vPastaEmpresa & nomeArquivo
+            Return pastaDestino & nomeArquivo
         End Function
 
         Public Shared Function RetornaMensagemLivre(ByVal planilha As String) As String

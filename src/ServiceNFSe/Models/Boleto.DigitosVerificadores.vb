@@ -395,11 +395,11 @@ Fim:
 
             Dim DtBoletos As New DataTable
 
-            Dim verificaoDuplicataAgrupada As String = String.Empty
+            Dim verificacaoDuplicataAgrupada As String = String.Empty
             If dadosConfigurador.NaoEnviarBoletoQuandoAgrupamentoFaturas Then
                 ' When the configuration flag is set, receivables whose company, customer, invoice
                 ' and series appear in ContasReceberAgrupadas are left out of the result.
-                verificaoDuplicataAgrupada = "AND NOT EXISTS (SELECT 'S'
+                verificacaoDuplicataAgrupada = "AND NOT EXISTS (SELECT 'S'
                                                  FROM ContasReceberAgrupadas CRA
                                                  WHERE CRA.Empresa                  = CR.Empresa
                                                    AND CRA.Cliente                  = CR.Cliente
@@ -518,7 +518,7 @@ Fim:
                                           If(agrupado, "LEFT ", "INNER "),
                                           If(Not String.IsNullOrWhiteSpace(planilhaNFS), planilhaNFS, "CR.Planílha"),
                                           If(agrupado, String.Empty, "AND NFS.Status <> 'C'"),
-                                         verificaoDuplicataAgrupada)
+                                         verificacaoDuplicataAgrupada)
 
                 ' BE.Empresa is converted to varchar to match CR.Empresa, which is why the company
                 ' code is sent as text.

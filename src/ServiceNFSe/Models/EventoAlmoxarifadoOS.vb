@@ -62,16 +62,16 @@ Public Class EventoAlmoxarifadoOS
                     With oDR
                         If .HasRows Then
                             Do While oDR.Read
-                                Dim eventoAox = New EventoAlmoxarifadoOS
-                                eventoAox.DataEntrega = CDate(NZ(oDR("Data"), Date.MinValue))
-                                eventoAox.Ocorrencia = oDR("Ocorrência").ToString()
-                                eventoAox.Estoque = oDR("Estoque").ToString()
-                                eventoAox.Nota = oDR("Nota").ToString()
-                                eventoAox.CodProduto = oDR("CodProduto").ToString()
-                                eventoAox.NomeProduto = oDR("NomeProduto").ToString()
-                                eventoAox.Quantidade = CInt(NZ(oDR("Quantidade"), 0))
-                                eventoAox.Usuario = oDR("Usuário").ToString()
-                                lista.Add(eventoAox)
+                                Dim eventoAlmox = New EventoAlmoxarifadoOS
+                                eventoAlmox.DataEntrega = CDate(NZ(oDR("Data"), Date.MinValue))
+                                eventoAlmox.Ocorrencia = oDR("Ocorrência").ToString()
+                                eventoAlmox.Estoque = oDR("Estoque").ToString()
+                                eventoAlmox.Nota = oDR("Nota").ToString()
+                                eventoAlmox.CodProduto = oDR("CodProduto").ToString()
+                                eventoAlmox.NomeProduto = oDR("NomeProduto").ToString()
+                                eventoAlmox.Quantidade = CInt(NZ(oDR("Quantidade"), 0))
+                                eventoAlmox.Usuario = oDR("Usuário").ToString()
+                                lista.Add(eventoAlmox)
                             Loop
                         End If
                     End With

@@ -22,7 +22,7 @@ Partial Public Class NotaDados
         Dim sqlValida As String = String.Empty
         Dim listaNotas As New List(Of NotaDados)
         Dim WhereValidaValorBase As String = String.Empty
-        Dim WhereSubistituirNota As String = String.Empty
+        Dim WhereSubstituirNota As String = String.Empty
         Dim listaProblemasRPS As New List(Of String)
         Dim serieFiltro As String = serie
 
@@ -48,7 +48,7 @@ Partial Public Class NotaDados
                                                     ">=",
                                                     ">"))
 
-            WhereSubistituirNota = If(substituirNfse, "AND NFS.PlaSubstituída IS NOT NULL ", "AND NFS.PlaSubstituída IS NULL ")
+            WhereSubstituirNota = If(substituirNfse, "AND NFS.PlaSubstituída IS NOT NULL ", "AND NFS.PlaSubstituída IS NULL ")
 
             If porLoteComErro Then
                 sql = "SELECT CLI.CodOcupação AS ocupacao, CLI.InscriçãoMunicipal AS InscMunicipal, CLI.GeraCréditoICMS AS GeraCredito, CLI.TpISS, CLI.CGCCPF AS CGCCPFcli, CLI.Endereço AS EnderecoCli, CLI.Bairro AS BairroCli, CLI.Cidade AS CidadeCli, CLI.Estado AS EstadoCli, CLI.CEP AS CEPCli, CLI.NumCasa, CLI.ComplEndereço, CLI.Observações AS ObservacoesCli, CLI.Email, CLI.EmailNotaDigital, CLI.SubstitutoTributário, CLI.MunicípioPrestação As MunicipioPrestacaoCli, CLI.EstadoPrestação As EstadoPrestacaoCli, CAST(NFS.NúmeroNota AS Numeric(18,0)) AS NumeroNota, NFS.CodTipoServiço, CLI.CodTipoServiço AS CodTipoServiçoCliente, " +
@@ -62,7 +62,7 @@ Partial Public Class NotaDados
                       "NFS.TextoNF9 AS TXT9, NFS.TextoNF10 AS TXT10, * " +
                       "From NOTASFISCAISSAÍDA AS NFS INNER JOIN CLIENTES AS CLI ON NFS.Cliente = CLI.CodCliente " +
                       "LEFT JOIN FormasPagto AS FP on FP.CodFormaPagto = NFS.FormaPgto " +
-                      "WHERE NúmeroNota IN (SELECT NumeroRPS FROM RPS WHERE NumeroLote=@NumeroLoteComErro AND RPSProducao='" & Funcoes.dadosConfigurador.AmbienteProducao.ToString() & "' AND CodEmpresa = " & vCODEMPRESA & ") AND NFS.Empresa=" & codEmpresa & " AND NFS.Série =@Serie " & WhereSubistituirNota & "ORDER BY NumeroNota"
+                      "WHERE NúmeroNota IN (SELECT NumeroRPS FROM RPS WHERE NumeroLote=@NumeroLoteComErro AND RPSProducao='" & Funcoes.dadosConfigurador.AmbienteProducao.ToString() & "' AND CodEmpresa = " & vCODEMPRESA & ") AND NFS.Empresa=" & codEmpresa & " AND NFS.Série =@Serie " & WhereSubstituirNota & "ORDER BY NumeroNota"
             Else
                 If Not porLoteComErro Then
 
@@ -71,14 +71,14 @@ Partial Public Class NotaDados
                         notaDataInicial = Format(CDate(notaDataInicial), "yyyy/MM/dd 00:00:00")
                         notaDataFinal = Format(CDate(notaDataFinal), "yyyy/MM/dd 23:59:59")
 
-                        sqlP = " DataEmissão>='" & notaDataInicial & "' AND DataEmissão<='" & notaDataFinal & "' AND " & WhereValidaValorBase & "AND NFS.Empresa=" & Val(codEmpresa) & " AND NFS.Série=@Serie AND " & If(FrmPrincipal.cbListarRpsCancelado.Checked OrElse statusAtivoECancelado, "(NFS.Status='A' Or NFS.Status='C') ", "NFS.Status='A' ") & WhereSubistituirNota & "ORDER BY NumeroNota"
-                        restringirPeriodo = WhereValidaValorBase & "AND DataEmissão>='" & notaDataInicial & "' AND DataEmissão<='" & notaDataFinal & "' AND NFS.Série=@Serie AND " & If(FrmPrincipal.cbListarRpsCancelado.Checked OrElse statusAtivoECancelado, "(NFS.Status='A' Or NFS.Status='C') ", "NFS.Status='A' ") & WhereSubistituirNota & "AND NFS.Empresa=" & codEmpresa
+                        sqlP = " DataEmissão>='" & notaDataInicial & "' AND DataEmissão<='" & notaDataFinal & "' AND " & WhereValidaValorBase & "AND NFS.Empresa=" & Val(codEmpresa) & " AND NFS.Série=@Serie AND " & If(FrmPrincipal.cbListarRpsCancelado.Checked OrElse statusAtivoECancelado, "(NFS.Status='A' Or NFS.Status='C') ", "NFS.Status='A' ") & WhereSubstituirNota & "ORDER BY NumeroNota"
+                        restringirPeriodo = WhereValidaValorBase & "AND DataEmissão>='" & notaDataInicial & "' AND DataEmissão<='" & notaDataFinal & "' AND NFS.Série=@Serie AND " & If(FrmPrincipal.cbListarRpsCancelado.Checked OrElse statusAtivoECancelado, "(NFS.Status='A' Or NFS.Status='C') ", "NFS.Status='A' ") & WhereSubstituirNota & "AND NFS.Empresa=" & codEmpresa
                     Else
                         notaDataInicial = Val(notaDataInicial)
                         notaDataFinal = Val(notaDataFinal)
 
-                        sqlP = " NúmeroNota>=" & notaDataInicial & " AND NúmeroNota<=" & notaDataFinal & " AND " & WhereValidaValorBase & "AND NFS.Empresa=" & Val(codEmpresa) & " AND NFS.Série=@Serie AND " & If(FrmPrincipal.cbListarRpsCancelado.Checked OrElse statusAtivoECancelado, "(NFS.Status='A' Or NFS.Status='C') ", "NFS.Status='A' ") & WhereSubistituirNota & "ORDER BY NumeroNota"
-                        restringirPeriodo = WhereValidaValorBase & "AND NúmeroNota>=" & notaDataInicial & " AND NúmeroNota<=" & notaDataFinal & " AND NFS.Série=@Serie AND " & If(FrmPrincipal.cbListarRpsCancelado.Checked OrElse statusAtivoECancelado, "(NFS.Status='A' Or NFS.Status='C') ", "NFS.Status='A' ") & WhereSubistituirNota & "AND NFS.Empresa=" & codEmpresa
+                        sqlP = " NúmeroNota>=" & notaDataInicial & " AND NúmeroNota<=" & notaDataFinal & " AND " & WhereValidaValorBase & "AND NFS.Empresa=" & Val(codEmpresa) & " AND NFS.Série=@Serie AND " & If(FrmPrincipal.cbListarRpsCancelado.Checked OrElse statusAtivoECancelado, "(NFS.Status='A' Or NFS.Status='C') ", "NFS.Status='A' ") & WhereSubstituirNota & "ORDER BY NumeroNota"
+                        restringirPeriodo = WhereValidaValorBase & "AND NúmeroNota>=" & notaDataInicial & " AND NúmeroNota<=" & notaDataFinal & " AND NFS.Série=@Serie AND " & If(FrmPrincipal.cbListarRpsCancelado.Checked OrElse statusAtivoECancelado, "(NFS.Status='A' Or NFS.Status='C') ", "NFS.Status='A' ") & WhereSubstituirNota & "AND NFS.Empresa=" & codEmpresa
                     End If
 
                 End If

@@ -308,9 +308,8 @@ Partial Public Class NotaDados
 
                         notaLoteRps.Status = If(nota("Status").ToString.Trim = "A", "1", "2")
 
-                        'alterado em 15/03/2019 a pedido de cliente que é obrigado a mandar a data de emissão da nota e está atrasado ao enviar a nota
-                        'e o cancelamento está reformado para recusar cancelamento com data menor que da prestação
-                        'com isso, se for atrasada a nota, o cancelamento está sendo recusado
+                        'Com UtilizarDataEmissaoRpsAtual vai a data e hora atuais em vez da data da nota: o cancelamento é recusado
+                        'quando a data é menor que a da prestação, o que acontece com uma nota enviada com atraso.
                         notaLoteRps.DataEmissao = If(Not dadosConfigurador.UtilizarDataEmissaoRpsAtual,
                                           Format(NZ(nota("DataEmissão"), Date.MinValue), "yyyy-MM-dd") & "T00:00:00",
                                           Date.Now.ToString("yyyy-MM-ddTHH:mm:ss"))
@@ -329,7 +328,6 @@ Partial Public Class NotaDados
 
                         notaLoteRps.ValorServicosDSF = notaLoteRps.ValorServicos.ToString(CultureInfoBr)
 
-                        'coloquei neste lugar para entrar no validaitem
                         notaLoteRps.ValorPIS = Convert.ToDouble(NZ(nota("VPIS"), 0), CultureInfo.InvariantCulture)
                         notaLoteRps.ValorCOFINS = Convert.ToDouble(NZ(nota("VCOFINS"), 0), CultureInfo.InvariantCulture)
                         notaLoteRps.ValorINSS = Convert.ToDouble(NZ(nota("VINSS"), 0), CultureInfo.InvariantCulture)
@@ -1068,12 +1066,7 @@ Partial Public Class NotaDados
                             vPrestadora = Enumeradores.Prestadora.GOIANIA Then
 
                             If notaLoteRps.Status = "2" Then
-                                '02/01/2020 conforme foi liberado manifestação em cancelar a nota com serviços o problema não é mais validado
-                                'para softplan na unidade Ituiutaba-MG segundo chamado 1028976 49600 não pode ser enviado a nota cancelada.
-                                'conforme a solução é de não gerar redundacia na base ficou definido não poder enviar a nota cancelada apartir desta data para todos os
-                                'municípios impactados com a validação para gerar notas, e para a Softplan tbm devido o problema, se preferir outra solução por favor informar criando uma caixa de serviço
-                                'e não faltando pois se ficar de suspenso certamente ficará esquecido, criado em 02/01/2020
-                                'inclusão de cuiaba em 02/01/2020
+                                'Para estes provedores o RPS cancelado (Status 2) não é enviado: ele entra na lista de problemas do lote.
                                 listaProblemasRPS.Add(msgLogCliente2)
                             End If
 

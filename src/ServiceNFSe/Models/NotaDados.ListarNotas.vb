@@ -971,7 +971,7 @@ Partial Public Class NotaDados
                         Dim msgCodigoTOMNaoEncontrado As String = "- Código TOM não encontrado!"
                         Dim msgCodigoIBGENaoEncontrado As String = "- Código IBGE não encontrado!"
 
-                        If Not dadosConfigurador.AliquotaISSZerada AndAlso CDbl(notaLoteRps.AliquotaISS) = 0 Then
+                        If Not dadosConfigurador.AliquotaISSZerada AndAlso notaLoteRps.AliquotaISS = 0 Then
                             listaProblemasRPS.Add("- Alíquota do ISS zerada.")
                         End If
 

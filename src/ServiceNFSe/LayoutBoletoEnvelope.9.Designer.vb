@@ -1,4 +1,0 @@
-Partial Class LayoutBoletoEnvelope
-    Inherits DevExpress.XtraReports.UI.XtraReport
-
-End Class

@@ -25,7 +25,7 @@ Namespace Controladores.Emails
         ''' message box is shown and only the groups built so far are returned.
         ''' </summary>
         Public Shared Function ListarPlanilhasContasReceberAgrupadas(filtroSQL As String, codEmpresa As Integer, ListarDocumentosCancelados As Boolean) As List(Of ContasReceberAgrupadas)
-            Dim lstErrors As New List(Of ContasReceberAgrupadas)
+            Dim lstGrupos As New List(Of ContasReceberAgrupadas)
 
             Dim nomeEmpresa = Funcoes.pesquisa("Codigo", "DadosEntidades", $"CodEntidade = 131 AND Unidade = {dadosEmpresa.Unidade}").ToString.Trim
 
@@ -42,17 +42,17 @@ Namespace Controladores.Emails
                                             {filtroSQL}) SELECT Planílha, DuplAgrupada, Número, NúmeroNota, PlaService FROM CTE_Combined WHERE RN = 1
                                             ORDER BY DuplAgrupada ASC, NúmeroNota ASC", strConn1)
                     cmd.CommandTimeout = 300
-                    Dim dtsWell = cmd.ExecuteReader()
+                    Dim dr = cmd.ExecuteReader()
                     Try
-                        If dtsWell.HasRows Then
+                        If dr.HasRows Then
                             Dim planilhaAtual As Integer = 0
                             Dim contadorSequencia As Integer = 0
 
-                            While dtsWell.Read()
-                                Dim planilhaContasReceber As Integer = CInt(dtsWell("DuplAgrupada"))
-                                Dim planilhaNotaServico As String = dtsWell("Planílha").ToString()
-                                Dim planilhaServico As String = dtsWell("PlaService").ToString()
-                                Dim numeroCtas As Integer = CInt(dtsWell("Número"))
+                            While dr.Read()
+                                Dim planilhaContasReceber As Integer = CInt(dr("DuplAgrupada"))
+                                Dim planilhaNotaServico As String = dr("Planílha").ToString()
+                                Dim planilhaServico As String = dr("PlaService").ToString()
+                                Dim numeroCtas As Integer = CInt(dr("Número"))
 
                                 ' Grouping relies on the ORDER BY DuplAgrupada, which keeps each
                                 ' group's rows together. Any change of value starts a new group.
@@ -67,10 +67,10 @@ Namespace Controladores.Emails
                                     planilha.Sequencia = contadorSequencia
                                     ' The Número comes from the group's first row only.
                                     planilha.NumeroDuplicata = numeroCtas
-                                    lstErrors.Add(planilha)
+                                    lstGrupos.Add(planilha)
                                 Else
-                                    Dim iFind As Integer = lstErrors.FindIndex(Function(x) x.PlanilhaContasReceber = planilhaContasReceber)
-                                    lstErrors(iFind).PlanilhasNotasDeServico.Add(If(Not String.IsNullOrWhiteSpace(planilhaServico), planilhaServico, planilhaNotaServico))
+                                    Dim iFind As Integer = lstGrupos.FindIndex(Function(x) x.PlanilhaContasReceber = planilhaContasReceber)
+                                    lstGrupos(iFind).PlanilhasNotasDeServico.Add(If(Not String.IsNullOrWhiteSpace(planilhaServico), planilhaServico, planilhaNotaServico))
                                 End If
                             End While
                         End If
@@ -78,12 +78,12 @@ Namespace Controladores.Emails
                         Throw ex
                     Finally
                         ' This closes the reader on both success and failure.
-                        If Not dtsWell.IsClosed Then dtsWell.Close()
+                        If Not dr.IsClosed Then dr.Close()
                     End Try
                 End Using
 
-                For Each dtsWell In lstErrors
-                    With dtsWell
+                For Each grupo In lstGrupos
+                    With grupo
                         ' Same lookup twice, and only the final flag differs. True fills the
                         ' consumer-invoice list.
                         .NotasProduto = NotaProduto.ObtemNotasProduto(codEmpresa, .PlanilhaContasReceber, .PlanilhasNotasDeServico, False)
@@ -112,11 +112,11 @@ Namespace Controladores.Emails
                         ' valid SQL. RecibosLocacao then stays an empty list.
                         If .PlanilhasRecibosLocacao.Count > 0 Then .RecibosLocacao = NotaDadosRelatorio.ListarReciboLocacaoAvulso($"WHERE NFS.Planílha IN ({String.Join(", ", .PlanilhasRecibosLocacao)})", usaPlanilhaVinculada)
 
-                        Dim statusPesquisaNota = pesquisa("TOP(1) DataEmissão", "ContasReceber", $"Planílha = {.PlanilhaContasReceber} AND Empresa = {codEmpresa} ORDER BY DataEmissão DESC").ToString
+                        Dim ultimaDataEmissao = pesquisa("TOP(1) DataEmissão", "ContasReceber", $"Planílha = {.PlanilhaContasReceber} AND Empresa = {codEmpresa} ORDER BY DataEmissão DESC").ToString
                         ' With no receivable found, DataEmissaoDuplicata keeps its default Date
                         ' value.
-                        If Not String.IsNullOrWhiteSpace(statusPesquisaNota) Then
-                            .DataEmissaoDuplicata = CDate(statusPesquisaNota)
+                        If Not String.IsNullOrWhiteSpace(ultimaDataEmissao) Then
+                            .DataEmissaoDuplicata = CDate(ultimaDataEmissao)
                         End If
                     End With
                 Next
@@ -124,7 +124,7 @@ Namespace Controladores.Emails
                 MsgBox(GetExceptionInfo(ex, "ListarPlanilhasContasReceberAgrupadas"), vbInformation, "Atenção")
             End Try
 
-            Return lstErrors
+            Return lstGrupos
         End Function
 
         ''' <summary>
@@ -143,12 +143,12 @@ Namespace Controladores.Emails
                     cmd.Parameters.AddWithValue("@CodEmpresa", codEmpresa)
                     cmd.Parameters.AddWithValue("@PlanilhaContasReceber", planilhaContasReceber)
                     cmd.Parameters.AddWithValue("@Serie", If(dadosConfigurador.UsaSerieEspecialNfLocacao, dadosConfigurador.SerieEspecialNfLocacao, dadosConfigurador.SerieRps))
-                    Dim dtsWell = cmd.ExecuteReader
+                    Dim dr = cmd.ExecuteReader
                     Try
-                        If dtsWell.HasRows Then
-                            While dtsWell.Read()
-                                Dim planilhaAvulsaNotaLocacao = dtsWell("Planílha").ToString
-                                Dim planilhaVinculadaNotaLocacao = dtsWell("PlaRPSVinculada").ToString
+                        If dr.HasRows Then
+                            While dr.Read()
+                                Dim planilhaAvulsaNotaLocacao = dr("Planílha").ToString
+                                Dim planilhaVinculadaNotaLocacao = dr("PlaRPSVinculada").ToString
                                 ' This is overwritten on each row, so the last row read decides
                                 ' the value.
                                 usaPlanilhaVinculada = Not String.IsNullOrWhiteSpace(planilhaVinculadaNotaLocacao)
@@ -158,7 +158,7 @@ Namespace Controladores.Emails
                     Catch ex As Exception
                         Throw ex
                     Finally
-                        If Not dtsWell.IsClosed Then dtsWell.Close()
+                        If Not dr.IsClosed Then dr.Close()
                     End Try
                 End Using
             Catch ex As Exception

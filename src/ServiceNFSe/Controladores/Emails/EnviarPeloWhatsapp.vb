@@ -69,10 +69,10 @@ Namespace Controladores.Emails
                         }
 
                         ' The client code and name come from the first service note only.
-                        Dim laco = item.NotasServico(0)
+                        Dim primeiraNota = item.NotasServico(0)
 
-                        _infoEnvioEmail.CodigoCliente = CInt(laco.ClienteCodigo)
-                        _infoEnvioEmail.RazaoSocial = laco.ClienteRazao
+                        _infoEnvioEmail.CodigoCliente = CInt(primeiraNota.ClienteCodigo)
+                        _infoEnvioEmail.RazaoSocial = primeiraNota.ClienteRazao
 
                         If Me.ModeloEmail IsNot Nothing Then
                             _infoEnvioEmail.AssuntoEmail = Me.ModeloEmail.Assunto
@@ -191,7 +191,7 @@ Namespace Controladores.Emails
                     ' The lookup relies on the grouped list loaded by the last FiltrarDocumentos
                     ' call on this instance.
                     Dim itemListaNotasSelecionadas = Me._listaContasReceberAgrupadas.Find(Function(x) x.Sequencia = itemEnvioEmail.SequeciaDocumento)
-                    Dim laco As NotaDadosRelatorio = itemListaNotasSelecionadas.NotasServico.Item(0)
+                    Dim primeiraNota As NotaDadosRelatorio = itemListaNotasSelecionadas.NotasServico.Item(0)
                     Dim listaBoletos As List(Of Boleto) = New List(Of Boleto)
                     Dim listaCelulares As List(Of String) = New List(Of String)
 
@@ -225,9 +225,9 @@ Namespace Controladores.Emails
                         ' uses the ContasReceber row whose Número is the RPS number. When that is
                         ' empty, the fallback finds the row whose Planílha is the grouped
                         ' duplicate of that number.
-                        Dim _planilha = Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("codinterno", "ContasReceber", String.Format("Número = Convert(varchar, (select NumeroRPS from RPS where NumeroRPS = {0} and CodEmpresa = {1}))", laco.NumeroRPS, Me.CodEmpresa)).ToString.Trim)
+                        Dim _planilha = Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("codinterno", "ContasReceber", String.Format("Número = Convert(varchar, (select NumeroRPS from RPS where NumeroRPS = {0} and CodEmpresa = {1}))", primeiraNota.NumeroRPS, Me.CodEmpresa)).ToString.Trim)
 
-                        _planilha = If(Not String.IsNullOrEmpty(_planilha), _planilha, Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("CodInterno", "ContasReceber", String.Format("Planílha in (Select DuplAgrupada From ContasReceberAgrupadas Where Número = (Select NumeroRPS From RPS Where NumeroRPS = {0} and CodEmpresa = {1}))", laco.NumeroRPS, Me.CodEmpresa)).ToString.Trim))
+                        _planilha = If(Not String.IsNullOrEmpty(_planilha), _planilha, Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("CodInterno", "ContasReceber", String.Format("Planílha in (Select DuplAgrupada From ContasReceberAgrupadas Where Número = (Select NumeroRPS From RPS Where NumeroRPS = {0} and CodEmpresa = {1}))", primeiraNota.NumeroRPS, Me.CodEmpresa)).ToString.Trim))
 
                         ' Everything from here down to SemPasta runs once for each distinct
                         ' number. If the client has two different numbers, two SMSControle rows
@@ -254,9 +254,9 @@ Namespace Controladores.Emails
                             ' so CodDuplicata must be the same value that was inserted.
                             Dim CodSms As String = Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("CodInterno", "SMSControle", String.Format("CodCliente = {0} And Celular = '{1}' And CodDuplicata = '{2}' Order by DataGeração Desc", itemEnvioEmail.CodigoCliente, Celular, _planilha)).ToString.Trim)
 
-                            Dim camminhoSalvarXML = ServiceNFSe.Util.Funcoes.removerCaracteresEspeciais(ServiceNFSe.Util.Funcoes.pesquisa("descreve", "DadosEntidades", "CodEntidade = 252").ToString.Trim)
+                            Dim caminhoSalvarXML = ServiceNFSe.Util.Funcoes.removerCaracteresEspeciais(ServiceNFSe.Util.Funcoes.pesquisa("descreve", "DadosEntidades", "CodEntidade = 252").ToString.Trim)
 
-                            If String.IsNullOrWhiteSpace(camminhoSalvarXML) Then
+                            If String.IsNullOrWhiteSpace(caminhoSalvarXML) Then
                                 itemEnvioEmail.AdicionarMensagem(Enumeradores.TipoInfoEnvioEmail.Alerta, "O caminho da pasta não foi localizado.")
 
                                 ' The SMSControle row for this number has already been inserted at
@@ -270,10 +270,10 @@ Namespace Controladores.Emails
                             ' digits. For example, base "D:\Envio" and CodSms "123" give
                             ' "D:\Envio\Whats0000000123\". The Replace applies only to the
                             ' formatted suffix, not to the base path.
-                            camminhoSalvarXML = camminhoSalvarXML + String.Format("\Whats{0}\", CodSms.PadLeft(10, "0"c)).Replace("\\", "\")
+                            caminhoSalvarXML = caminhoSalvarXML + String.Format("\Whats{0}\", CodSms.PadLeft(10, "0"c)).Replace("\\", "\")
 
-                            If Not Directory.Exists(camminhoSalvarXML) Then
-                                Directory.CreateDirectory(camminhoSalvarXML)
+                            If Not Directory.Exists(caminhoSalvarXML) Then
+                                Directory.CreateDirectory(caminhoSalvarXML)
                             End If
 
                             For Each NotaServico In itemListaNotasSelecionadas.NotasServico
@@ -293,24 +293,24 @@ Namespace Controladores.Emails
                                 ' In the grouped branch, the XML and the espelho are generated for
                                 ' every service note whatever EnviarXML and EnviarEspelhoNFSe say.
                                 ' The single-document branch below checks those flags.
-                                Me.GerarArquivoXML(camminhoSalvarXML, numeroArquivos, NotaServico)
+                                Me.GerarArquivoXML(caminhoSalvarXML, numeroArquivos, NotaServico)
 
-                                Me.GerarEspelhoPDF(itemEnvioEmail, camminhoSalvarXML, numeroArquivos, NotaServico, False)
+                                Me.GerarEspelhoPDF(itemEnvioEmail, caminhoSalvarXML, numeroArquivos, NotaServico, False)
 
-                                Me.GerarRelatorioGestaoRisco(camminhoSalvarXML, NotaServico, itemEnvioEmail)
+                                Me.GerarRelatorioGestaoRisco(caminhoSalvarXML, NotaServico, itemEnvioEmail)
 
-                                Me.GerarRelatorioCriticaOS(camminhoSalvarXML, NotaServico, itemEnvioEmail)
+                                Me.GerarRelatorioCriticaOS(caminhoSalvarXML, NotaServico, itemEnvioEmail)
                             Next
 
-                            For Each reciboLocacao In itemListaNotasSelecionadas.RecibosLocacao : Me.GerarLayoutReciboPDF(itemEnvioEmail, reciboLocacao, camminhoSalvarXML) : Next
+                            For Each reciboLocacao In itemListaNotasSelecionadas.RecibosLocacao : Me.GerarLayoutReciboPDF(itemEnvioEmail, reciboLocacao, caminhoSalvarXML) : Next
 
-                            Me.GerarLayoutBoleto(itemEnvioEmail, laco, listaBoletos, itemListaNotasSelecionadas.PlanilhaContasReceber, camminhoSalvarXML)
+                            Me.GerarLayoutBoleto(itemEnvioEmail, primeiraNota, listaBoletos, itemListaNotasSelecionadas.PlanilhaContasReceber, caminhoSalvarXML)
 
                             'Danfe 
-                            Models.NotaProduto.GerarDanfe(itemListaNotasSelecionadas.NotasProduto, camminhoSalvarXML)
+                            Models.NotaProduto.GerarDanfe(itemListaNotasSelecionadas.NotasProduto, caminhoSalvarXML)
 
                             'Danfce 
-                            Models.NotaProduto.GerarDanfce(itemListaNotasSelecionadas.NotasProdutoConsumidor, camminhoSalvarXML)
+                            Models.NotaProduto.GerarDanfce(itemListaNotasSelecionadas.NotasProdutoConsumidor, caminhoSalvarXML)
 
                             Me.AtualizarWorkerProcessamentoNotas(String.Format("Atualizando informações.{0}{1}Item {2}", vbCrLf, vbCrLf, itemEnvioEmail.SequeciaDocumento))
 
@@ -427,18 +427,18 @@ SemPasta:
 
                                         Dim CodSms As String = Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("CodInterno", "SMSControle", String.Format("CodCliente = {0} And Celular = '{1}' And CodDuplicata = '{2}' Order by DataGeração Desc", itemEnvioEmail.CodigoCliente, Celular, _planilha)).ToString.Trim)
 
-                                        Dim camminhoSalvarXML = Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("descreve", "DadosEntidades", "CodEntidade = 252").ToString.Trim)
+                                        Dim caminhoSalvarXML = Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("descreve", "DadosEntidades", "CodEntidade = 252").ToString.Trim)
 
-                                        If String.IsNullOrWhiteSpace(camminhoSalvarXML) Then
+                                        If String.IsNullOrWhiteSpace(caminhoSalvarXML) Then
                                             itemEnvioEmail.AdicionarMensagem(Enumeradores.TipoInfoEnvioEmail.Alerta, "O caminho da pasta não foi localizado.")
 
                                             GoTo SemPasta
                                         End If
 
-                                        camminhoSalvarXML += String.Format("\Whats{0}\", CodSms.PadLeft(10, "0"c)).Replace("\\", "\")
+                                        caminhoSalvarXML += String.Format("\Whats{0}\", CodSms.PadLeft(10, "0"c)).Replace("\\", "\")
 
-                                        If Not Directory.Exists(camminhoSalvarXML) Then
-                                            Directory.CreateDirectory(camminhoSalvarXML)
+                                        If Not Directory.Exists(caminhoSalvarXML) Then
+                                            Directory.CreateDirectory(caminhoSalvarXML)
                                         End If
 
                                         ' These files are generated only when the flags set in
@@ -446,26 +446,26 @@ SemPasta:
                                         ' for DocumentoReciboLocacaoAvulso.
                                         If itemEnvioEmail.EnviarXML Then
                                             'Enviar XML
-                                            Me.GerarArquivoXML(camminhoSalvarXML, numeroArquivos, itemListaNotasSelecionadas)
+                                            Me.GerarArquivoXML(caminhoSalvarXML, numeroArquivos, itemListaNotasSelecionadas)
                                         End If
 
                                         If itemEnvioEmail.EnviarEspelhoNFSe Then
                                             'Enviar Espelho NFSe
-                                            Me.GerarEspelhoPDF(itemEnvioEmail, camminhoSalvarXML, numeroArquivos, itemListaNotasSelecionadas, processoGerado)
+                                            Me.GerarEspelhoPDF(itemEnvioEmail, caminhoSalvarXML, numeroArquivos, itemListaNotasSelecionadas, processoGerado)
                                         End If
 
                                         If itemEnvioEmail.EnviarReciboLocacao OrElse Me.Processo.Equals(Enumeradores.ProcessoEmailWhatsapp.DocumentoReciboLocacaoAvulso) Then
                                             'Enviar Recibo Locação
-                                            Me.GerarLayoutReciboPDF(itemEnvioEmail, itemListaNotasSelecionadas, camminhoSalvarXML)
+                                            Me.GerarLayoutReciboPDF(itemEnvioEmail, itemListaNotasSelecionadas, caminhoSalvarXML)
                                         End If
 
                                         ' The risk report, the OS report and the boleto are
                                         ' requested for every number whatever the flags.
-                                        Me.GerarRelatorioGestaoRisco(camminhoSalvarXML, itemListaNotasSelecionadas, itemEnvioEmail)
+                                        Me.GerarRelatorioGestaoRisco(caminhoSalvarXML, itemListaNotasSelecionadas, itemEnvioEmail)
 
-                                        Me.GerarRelatorioCriticaOS(camminhoSalvarXML, itemListaNotasSelecionadas, itemEnvioEmail)
+                                        Me.GerarRelatorioCriticaOS(caminhoSalvarXML, itemListaNotasSelecionadas, itemEnvioEmail)
 
-                                        Me.GerarLayoutBoleto(itemEnvioEmail, itemListaNotasSelecionadas, opcoes, String.Empty, camminhoSalvarXML)
+                                        Me.GerarLayoutBoleto(itemEnvioEmail, itemListaNotasSelecionadas, opcoes, String.Empty, caminhoSalvarXML)
 
                                         Me.AtualizarWorkerProcessamentoNotas(String.Format("Atualizando informações.{0}{1}{2}", vbCrLf, vbCrLf, itemListaNotasSelecionadas))
 

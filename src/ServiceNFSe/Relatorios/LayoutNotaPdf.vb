@@ -121,7 +121,7 @@ Public Class LayoutNotaPdf
             ' result from the count leaves the query as it is, so every note in the range is
             ' listed.
             If rpsComLote IsNot Nothing AndAlso rpsComLote(0)("Registros") > 0 Then
-                Dim film As String = " AND NFS.NúmeroNota NOT IN (SELECT TOP 1 NumeroRPS FROM RPS " &
+                Dim filtroExcluiRps As String = " AND NFS.NúmeroNota NOT IN (SELECT TOP 1 NumeroRPS FROM RPS " &
                        "WHERE NumeroRPS=NFS.NúmeroNota AND SerieRPS=NFS.Série AND RPS.CodEmpresa=" & codEmpresa & " " &
                        "AND RPS.RPSProducao='" & Funcoes.dadosConfigurador.AmbienteProducao.ToString & "') " &
                        "ORDER BY NumeroNota"
@@ -131,7 +131,7 @@ Public Class LayoutNotaPdf
                 ' company and environment, then puts the ORDER BY back at the end. If the filter's
                 ' tail ever changes, this Replace finds nothing and the exclusion is silently
                 ' skipped.
-                strSQL = strSQL.Replace("ORDER BY NumeroNota", film)
+                strSQL = strSQL.Replace("ORDER BY NumeroNota", filtroExcluiRps)
             End If
 
             Using Comm As New SqlClient.SqlCommand
@@ -192,7 +192,7 @@ Public Class LayoutNotaPdf
 
                             '-+- VALIDAR VALOR APROXIMADO TRIBUTOS -+-'
                             Dim retorno As String = ""
-                            Dim retipi As String = ""
+                            Dim valorAproximadoTributos As String = ""
                             Dim ibpt As New Models.Ibpt
 
                             ' The tax base is BaseISS when the company adds the financial
@@ -200,18 +200,18 @@ Public Class LayoutNotaPdf
                             ' repeated wherever the value is read again below.
                             retorno = TansparenciaTributaria(Funcoes.dadosEmpresa.Unidade, CStr(If(Funcoes.dadosEmpresa.AdicionaAcrescimoFinanceiroBaseISS = True, row("BaseISS"), row("ValorNF"))))
 
-                            ' An empty code leaves retipi as "".
+                            ' An empty code leaves valorAproximadoTributos as "".
                             If retorno.Length <> 0 Then
                                 ' Only two prefixes are handled. "10" applies the percentage
                                 ' carried in the string itself, and "11" asks Models.Ibpt by
-                                ' service code. Any other prefix leaves retipi empty and the tax
+                                ' service code. Any other prefix leaves valorAproximadoTributos empty and the tax
                                 ' cell blank.
                                 If Mid(retorno, 1, 1) = "1" And Mid(retorno, 2, 1) = "0" Then
                                     ' The characters from the third onward are a percentage
                                     ' applied to the base. "." becomes "," before CDbl, which
                                     ' reads the text in the current culture. Example: a percentage
                                     ' of 13,45 on a base of 200,00 gives 26,90.
-                                    retipi = (CDbl(Mid(retorno, 3, retorno.Length).Replace(".", ",")) / 100 * CDbl(If(Funcoes.dadosEmpresa.AdicionaAcrescimoFinanceiroBaseISS = True, row("BaseISS"), row("ValorNF")).ToString.Replace(".", ","))).ToString("#,##0.00")
+                                    valorAproximadoTributos = (CDbl(Mid(retorno, 3, retorno.Length).Replace(".", ",")) / 100 * CDbl(If(Funcoes.dadosEmpresa.AdicionaAcrescimoFinanceiroBaseISS = True, row("BaseISS"), row("ValorNF")).ToString.Replace(".", ","))).ToString("#,##0.00")
                                 ElseIf Mid(retorno, 1, 1) = "1" And Mid(retorno, 2, 1) = "1" Then
                                     ' The service code comes from the note's CodTipoServiço, or
                                     ' from ParametrosNFSe for the company when that is blank. CInt
@@ -223,7 +223,7 @@ Public Class LayoutNotaPdf
                                     Dim fonteIbpt As String = ""
                                     ' ValorLiquido of the IBPT result is the figure shown,
                                     ' formatted with two decimals and group separators.
-                                    retipi = Models.Ibpt.ObtemDescricao(codigoServico, valorServico, descricaoIbpt, fonteIbpt, True).ValorLiquido.ToString("#,##0.00")
+                                    valorAproximadoTributos = Models.Ibpt.ObtemDescricao(codigoServico, valorServico, descricaoIbpt, fonteIbpt, True).ValorLiquido.ToString("#,##0.00")
                                 End If
                             End If
                             '-+- VALIDAR VALOR APROXIMADO TRIBUTOS -+-'
@@ -596,9 +596,9 @@ Public Class LayoutNotaPdf
                                 tabServicos.AddCell(cellHead)
                             End If
 
-                            ' retipi is the text computed at the start of the row. It is blank
+                            ' valorAproximadoTributos is the text computed at the start of the row. It is blank
                             ' when no tax rule applied.
-                            cellHead = New PdfPCell(New Phrase(retipi, fntNegrito))
+                            cellHead = New PdfPCell(New Phrase(valorAproximadoTributos, fntNegrito))
                             cellHead.HorizontalAlignment = 2
                             cellHead.PaddingBottom = 200
                             cellHead.Border = 2

@@ -268,10 +268,10 @@ Namespace Controladores.Emails
                                     Next
 
                                     Dim diretorioCriticaOsBucket As String() = Directory.GetFiles(vPastaRelatorioCriticaOS)
-                                    For Each fileGestoRiscoBucket As String In diretorioCriticaOsBucket
-                                        ValidaRegistroArquivo(fileGestoRiscoBucket, fileGestoRiscoBucket, True)
-                                        If File.Exists(fileGestoRiscoBucket) Then
-                                            File.Delete(fileGestoRiscoBucket)
+                                    For Each fileCriticaOsBucket As String In diretorioCriticaOsBucket
+                                        ValidaRegistroArquivo(fileCriticaOsBucket, fileCriticaOsBucket, True)
+                                        If File.Exists(fileCriticaOsBucket) Then
+                                            File.Delete(fileCriticaOsBucket)
                                         End If
                                     Next
                                 End If

@@ -141,8 +141,8 @@ Public Class EnvioEmailBoletoAgrupado
 
             ' In RPS mode files go to the RPS folder. If the chosen folder is empty, ArquivosNFSe
             ' under the application folder is used instead.
-            Dim direcioArquivosNFSe = If(dadosConfigurador.EmailRps, vPastaRPS, vPastaNFSe)
-            Dim diretorio = If(Not String.IsNullOrWhiteSpace(direcioArquivosNFSe), direcioArquivosNFSe, Path.Combine(Application.StartupPath, "ArquivosNFSe"))
+            Dim diretorioArquivosNFSe = If(dadosConfigurador.EmailRps, vPastaRPS, vPastaNFSe)
+            Dim diretorio = If(Not String.IsNullOrWhiteSpace(diretorioArquivosNFSe), diretorioArquivosNFSe, Path.Combine(Application.StartupPath, "ArquivosNFSe"))
 
             If Not Directory.Exists(diretorio) Then
                 Directory.CreateDirectory(diretorio)

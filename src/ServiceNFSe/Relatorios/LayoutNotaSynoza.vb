@@ -1189,7 +1189,7 @@ Namespace Relatorios
                     ' At 0 only the additional services are listed. Below 0 the whole text becomes
                     ' one line at the note total.
                     ValorServConta = nota.ValorTotalNota - Funcoes.CalcularValorServicosAdicionais(nota.Planilha)
-                    Dim itemAdional As New ItemServicosAdicionais
+                    Dim itemAdicional As New ItemServicosAdicionais
                     ListaServicosAdicionais = New ArrayList
 
                     ' This reads as ValorServConta >= 0.
@@ -1198,32 +1198,32 @@ Namespace Relatorios
                         Dim dr As DataRowCollection = Funcoes.ObterServicosAdicionaisNota(nota.Planilha)
                         'Add o valor de servico do contrato diferente de zero
                         If ValorServConta > 0 Then
-                            itemAdional.Descricao = Funcoes.RemoveAcentos(
+                            itemAdicional.Descricao = Funcoes.RemoveAcentos(
                                                 listaDescricao(0).ToString() + " " + listaDescricao(1).ToString() + " " + listaDescricao(2).ToString() + " " +
                                                 listaDescricao(3).ToString() + " " + listaDescricao(4).ToString() + " " + listaDescricao(5).ToString() + " " +
                                                 listaDescricao(6).ToString() + " " + listaDescricao(7).ToString() + " " + listaDescricao(8).ToString() + " " +
                                                 listaDescricao(9).ToString())
-                            itemAdional.Quantidade = 1
-                            itemAdional.ValorUnitario = ValorServConta
-                            ListaServicosAdicionais.Add(itemAdional)
+                            itemAdicional.Quantidade = 1
+                            itemAdicional.ValorUnitario = ValorServConta
+                            ListaServicosAdicionais.Add(itemAdicional)
                         End If
                         'Add Serviços adicionais
                         For Each row As DataRow In dr
-                            itemAdional = New ItemServicosAdicionais
+                            itemAdicional = New ItemServicosAdicionais
                             ' Each additional service's description is looked up by its code, with
                             ' accents and special characters removed.
-                            itemAdional.Descricao = Funcoes.removerCaracteresEspeciais(Funcoes.RemoveAcentos(Funcoes.pesquisa("Descrição", "ServiçosAdicionais", "CodInterno=" & row("CodServiço")))).Trim.ToUpper
+                            itemAdicional.Descricao = Funcoes.removerCaracteresEspeciais(Funcoes.RemoveAcentos(Funcoes.pesquisa("Descrição", "ServiçosAdicionais", "CodInterno=" & row("CodServiço")))).Trim.ToUpper
 
-                            itemAdional.Quantidade = 1
-                            itemAdional.ValorUnitario = CDec(row("ValorServiço"))
-                            ListaServicosAdicionais.Add(itemAdional)
+                            itemAdicional.Quantidade = 1
+                            itemAdicional.ValorUnitario = CDec(row("ValorServiço"))
+                            ListaServicosAdicionais.Add(itemAdicional)
                         Next
                     Else
-                        itemAdional = New ItemServicosAdicionais
-                        itemAdional.Descricao = textoDiscriminacao
-                        itemAdional.Quantidade = 1
-                        itemAdional.ValorUnitario = nota.ValorTotalNota
-                        ListaServicosAdicionais.Add(itemAdional)
+                        itemAdicional = New ItemServicosAdicionais
+                        itemAdicional.Descricao = textoDiscriminacao
+                        itemAdicional.Quantidade = 1
+                        itemAdicional.ValorUnitario = nota.ValorTotalNota
+                        ListaServicosAdicionais.Add(itemAdicional)
                     End If
                 End If
 

@@ -47,16 +47,16 @@ Public Class HistoricoEnvioEmail
 			.SpacingAfter = 0
 			.SpacingBefore = 0
 		End With
-		cTable.AddCell(ITextSharpHelper.GerarCelulaPdfFrase(If(EnviaWhatsapp, "Histórico do Envio de E-Mail", "Histórico do Envio de Mensagens"), 1, 1, 10, 10, 0, CType(ITextSharpHelper.FonteCabecalho, iTextSharp.text.Font), 0, 0))
+		cTable.AddCell(ITextSharpHelper.GerarCelulaPdfFrase(If(EnviaWhatsapp, "Histórico do Envio de E-Mail", "Histórico do Envio de Mensagens"), 1, 1, 10, 10, 0, ITextSharpHelper.FonteCabecalho, 0, 0))
 		doc.Add(cTable)
 
 		' An empty list still yields a PDF holding only the title.
 		For Each historico In listaEnvioEmail
 
 
-			Dim FeitoPor = New PdfPTable(4)
+			Dim tabelaHistorico = New PdfPTable(4)
 			Dim campos = String.Empty
-			With FeitoPor
+			With tabelaHistorico
 				.SetWidths(New Single() {12, 28, 30, 30})
 				.WidthPercentage = 100
 				.SpacingAfter = 1
@@ -78,10 +78,10 @@ Public Class HistoricoEnvioEmail
 				campos += String.Format("{0}Status: {1} - {2}", vbNewLine, historico.TipoMensagem, historico.DescreveArquivosEnviados.Replace(vbNewLine, ", "))
 				campos += String.Format(" || {0} - {1}", historico.ProcessoFinalizado, historico.MensagemEmail)
 
-				.AddCell(ITextSharpHelper.GerarCelulaPdfFrase(campos, 0, 1, 4, 4, TamanhoFonteGeral, CType(ITextSharpHelper.FontePequenaNegrito, iTextSharp.text.Font), 4, 0))
+				.AddCell(ITextSharpHelper.GerarCelulaPdfFrase(campos, 0, 1, 4, 4, TamanhoFonteGeral, ITextSharpHelper.FontePequenaNegrito, 4, 0))
 			End With
 
-			doc.Add(FeitoPor)
+			doc.Add(tabelaHistorico)
 
 		Next
 

@@ -13,9 +13,9 @@ Public Class DadosCliente
 
         Dim dados As New List(Of DadosCliente)
 
-        Using cn As New SqlClient.SqlCommand("SELECT CodCliente, Nome, ContatoJurídica1, ContatoJurídica2, Representante FROM Clientes WHERE CodCliente=@CodCliente", Util.strConn1)
-            cn.Parameters.AddWithValue("@CodCliente", codCliente)
-            Dim dr As SqlClient.SqlDataReader = cn.ExecuteReader
+        Using cmd As New SqlClient.SqlCommand("SELECT CodCliente, Nome, ContatoJurídica1, ContatoJurídica2, Representante FROM Clientes WHERE CodCliente=@CodCliente", Util.strConn1)
+            cmd.Parameters.AddWithValue("@CodCliente", codCliente)
+            Dim dr As SqlClient.SqlDataReader = cmd.ExecuteReader
             Try
                 If dr.HasRows Then
                     While dr.Read

@@ -11,13 +11,13 @@ Public Class DadosNotaFiscal
     Public Shared Function ListarDadosNotaFiscal(codCliente As Integer, numeroNota As Integer, codEmpresa As Integer) As List(Of DadosNotaFiscal)
 
         Dim dados As New List(Of DadosNotaFiscal)
-        Using cn As New SqlClient.SqlCommand("SELECT dataemissão, VencimentoNota, ValorNF FROM NotasFiscaisSaída WHERE Cliente=@Codcliente AND Empresa=@CodEmpresa AND NúmeroNota=@NumeroNota", Util.strConn1)
-            cn.Parameters.AddWithValue("@Codcliente", codCliente)
-            cn.Parameters.AddWithValue("@CodEmpresa", codEmpresa)
-            cn.Parameters.AddWithValue("@NumeroNota", numeroNota)
+        Using cmd As New SqlClient.SqlCommand("SELECT dataemissão, VencimentoNota, ValorNF FROM NotasFiscaisSaída WHERE Cliente=@Codcliente AND Empresa=@CodEmpresa AND NúmeroNota=@NumeroNota", Util.strConn1)
+            cmd.Parameters.AddWithValue("@Codcliente", codCliente)
+            cmd.Parameters.AddWithValue("@CodEmpresa", codEmpresa)
+            cmd.Parameters.AddWithValue("@NumeroNota", numeroNota)
 
 
-            Dim dr As SqlClient.SqlDataReader = cn.ExecuteReader
+            Dim dr As SqlClient.SqlDataReader = cmd.ExecuteReader
             Try
                 If dr.HasRows Then
                     While dr.Read

@@ -46,7 +46,7 @@ Public Class DadosServicosMensal
 
         ' Add-ons are grouped by text and price, so one service at two prices gives two lines.
         ' Only active vehicles included strictly before periodoFinal are counted.
-        Using cn As New SqlClient.SqlCommand("SELECT ST.Texto AS Descricao,
+        Using cmd As New SqlClient.SqlCommand("SELECT ST.Texto AS Descricao,
                                            COUNT(ST.Texto) AS Quantidade,
                                            GRVSA.ValorServiço AS PrecoUnitario
                                       FROM GRVeículos AS GRV 
@@ -54,12 +54,12 @@ Public Class DadosServicosMensal
                                       JOIN ServiçosTextos AS ST ON ST.CodServiço = GRVSA.CodServiço
                                      WHERE GRV.Cliente=@CodCliente AND GRV.Ativo = 1 AND GRV.Inclusão < @PeriodoFinal  AND ST.Empresa = @CodEmpresa
                                      GROUP BY ST.Texto, ValorServiço", Util.strConn1)
-            cn.Parameters.AddWithValue("@CodCliente", codCliente)
-            cn.Parameters.AddWithValue("@PeriodoFinal", periodoFinal)
-            cn.Parameters.AddWithValue("@CodEmpresa", codEmpresa)
+            cmd.Parameters.AddWithValue("@CodCliente", codCliente)
+            cmd.Parameters.AddWithValue("@PeriodoFinal", periodoFinal)
+            cmd.Parameters.AddWithValue("@CodEmpresa", codEmpresa)
 
 
-            Dim dr As SqlClient.SqlDataReader = cn.ExecuteReader
+            Dim dr As SqlClient.SqlDataReader = cmd.ExecuteReader
             Try
                 If dr.HasRows Then
                     While dr.Read

@@ -7,10 +7,9 @@ Public Class DadosServicosMensal
     Public Shared Function ListarDadosServicosMensal(codCliente As Integer, periodoFinal As DateTime, ByRef veiculos As List(Of DadosVeiculo), codEmpresa As Integer) As List(Of DadosServicosMensal)
 
         Dim dados As New List(Of DadosServicosMensal)
-        Dim dadosVeiculos = veiculos
         ' Vehicles with an empty or blank system are grouped under the "{ServicoPadrao}"
         ' description.
-        Dim grupoServico = dadosVeiculos.GroupBy(Function(x) x.SistemaRastreamento)
+        Dim grupoServico = veiculos.GroupBy(Function(x) x.SistemaRastreamento)
 
         For Each grupo In grupoServico
             ' A vehicle is billed in full when DiasUtilizados equals the last day of the period,

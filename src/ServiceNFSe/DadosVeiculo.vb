@@ -46,7 +46,7 @@ Public Class DadosVeiculo
             Try
                 If dr.HasRows Then
                     Dim sumFaturadoTotal = Nothing
-                    Dim sumFaturado = Nothing
+                    Dim sumFaturadoProRata = Nothing
                     Dim countVeiculosPossuiProRata = 0
                     Dim countVeiculosFaturados = 0
                     While dr.Read()
@@ -75,7 +75,7 @@ Public Class DadosVeiculo
                         ' Only part-month vehicles add to this sum, so ValorTotalProRata holds the
                         ' part-month total while ValorFaturadoTotal holds every vehicle's billed
                         ' value.
-                        sumFaturado += If(dados.PossuiProRata, CDec(Funcoes.NZ(dr("ValorFaturado"), 0)), 0D)
+                        sumFaturadoProRata += If(dados.PossuiProRata, CDec(Funcoes.NZ(dr("ValorFaturado"), 0)), 0D)
 
                         Result.Add(dados)
                     End While
@@ -84,7 +84,7 @@ Public Class DadosVeiculo
                     ' must read them from Result(0). With no rows, the list stays empty and no
                     ' totals exist.
                     Result.Item(0).ValorFaturadoTotal = sumFaturadoTotal
-                    Result.Item(0).ValorTotalProRata = sumFaturado
+                    Result.Item(0).ValorTotalProRata = sumFaturadoProRata
                     Result.Item(0).QuantidadeVeiculosFaturados = countVeiculosFaturados
                     Result.Item(0).QuantidadeVeiculosProRataFaturados = countVeiculosPossuiProRata
                 End If

@@ -28,25 +28,25 @@ Public Class SigIssWeb
 
     Private Shared Function MontarTxt(ByVal listaNotas As List(Of Models.NotaDados), path As String) As Boolean
         Try
-            Dim fileContent As String = String.Empty
+            Dim cabecalho As String = String.Empty
             'INDICADOR D AMBIENTE
-            fileContent = If(Funcoes.dadosConfigurador.AmbienteProducao, "0", "X")
-            fileContent &= "SIGISSWEB "
+            cabecalho = If(Funcoes.dadosConfigurador.AmbienteProducao, "0", "X")
+            cabecalho &= "SIGISSWEB "
             Dim dadosPrefeitura = retornaNomeCnpjPrefeitura(Funcoes.dadosEmpresa.Cidade)
             ' Cities with no entry get no name or CNPJ fields at all, instead of blank-padded
             ' ones.
             If dadosPrefeitura IsNot Nothing Then
                 Dim firstDado = dadosPrefeitura.FirstOrDefault
-                fileContent &= Funcoes.FormatarTexto(firstDado.Value, 48, " ", True) 'NOME DO MUNICIPIO
-                fileContent &= Funcoes.FormatarTexto(firstDado.Key, 14, " ", True) 'CNPJ DO MUNICIPIO
+                cabecalho &= Funcoes.FormatarTexto(firstDado.Value, 48, " ", True) 'NOME DO MUNICIPIO
+                cabecalho &= Funcoes.FormatarTexto(firstDado.Key, 14, " ", True) 'CNPJ DO MUNICIPIO
             End If
             ' Both dates come from the clock when the file is built, not from the invoices.
-            fileContent &= Now.ToString("ddMMyyyy")
-            fileContent &= Now.ToString("MMyyyy")
-            fileContent &= "Service NFSE   "
-            fileContent &= "20"
+            cabecalho &= Now.ToString("ddMMyyyy")
+            cabecalho &= Now.ToString("MMyyyy")
+            cabecalho &= "Service NFSE   "
+            cabecalho &= "20"
             ' This gives 43 spaces followed by "0".
-            fileContent &= "0".PadLeft(44, Chr(32))
+            cabecalho &= "0".PadLeft(44, Chr(32))
             'REGISTRO 01
             Dim registro1 As String = String.Empty
             registro1 = "1"
@@ -145,7 +145,7 @@ Public Class SigIssWeb
             registro9 &= Funcoes.FormatarTexto(CStr(listaNotas.Count), 6, " ", True)
 
             Dim conteudoArquivo As String = String.Empty
-            conteudoArquivo = fileContent & vbNewLine
+            conteudoArquivo = cabecalho & vbNewLine
             conteudoArquivo &= registro1 & vbNewLine
             conteudoArquivo &= registro2
             conteudoArquivo &= registro9

@@ -118,7 +118,7 @@ Public Class TextBoxNumeros
 
         If utilizaMascara = True Then
             ' Home, End and the arrow keys are blocked to keep the caret at the end while masked.
-            If e.KeyCode >= 35 And e.KeyCode <= 40 And e.KeyCode <> Windows.Forms.Keys.Delete Then
+            If e.KeyCode >= Windows.Forms.Keys.End And e.KeyCode <= Windows.Forms.Keys.Down And e.KeyCode <> Windows.Forms.Keys.Delete Then
                 e.Handled = True
             End If
 

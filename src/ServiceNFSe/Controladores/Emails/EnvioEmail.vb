@@ -95,7 +95,7 @@ Namespace Controladores.Emails
 
             ' Zero means no delivery-type filter. Otherwise the condition needs the client table
             ' aliased as Cli in the query.
-            If TipoEnvioDoBoleto = 0 Then Return
+            If TipoEnvioDoBoleto = Enumeradores.TipoEnvioBoleto.Ambos Then Return
 
             filtroSql.Add($" Cli.EnvioBoleto = {CInt(TipoEnvioDoBoleto)} ")
 

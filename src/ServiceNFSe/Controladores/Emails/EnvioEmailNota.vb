@@ -143,7 +143,7 @@ Namespace Controladores.Emails
                             ' just the number.
                             Dim arquivoNomeAtualizadoNumeroNotaNomeFantasiaCliente = If(dadosConfigurador.EmailRps AndAlso String.IsNullOrWhiteSpace(RPS.NumeroNFSe), RPS.NumeroNota, RPS.NumeroNFSe)
                             Select Case dadosConfigurador.NomenclaturaDosArquivos
-                                Case 0
+                                Case Enumeradores.NomenclaturaDosArquivos.NumeroNotaRazaoSocialCliente
                                     arquivoNomeAtualizadoNumeroNotaNomeFantasiaCliente += $"_{Left(CorrigeNomeArquivo(RPS.ClienteRazaoSocial), 100)}"
                                 Case Enumeradores.NomenclaturaDosArquivos.NumeroNotaNomeFantasiaCliente
                                     'Numero da nota + Nome Fantasia do cliente

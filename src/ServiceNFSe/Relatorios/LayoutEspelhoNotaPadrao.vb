@@ -1413,10 +1413,10 @@ Namespace Relatorios
                                     ElseIf Mid(Transparencia, 1, 1) = "1" And Mid(Transparencia, 2, 1) = "1" Then
                                         Dim CODNBS As Integer = CInt(CStr(If(Funcoes.NZ(Trim(row("CodigoServico").ToString), "") <> String.Empty, row("CodigoServico").ToString.Trim, Funcoes.pesquisa("CodItemListaServico", "ParametrosNFSe", "CodEmpresa=" & codEmpresa))))
                                         Dim VlrCalc As Decimal = If(dadosEmpresa.AdicionaAcrescimoFinanceiroBaseISS, row("ValorBaseISS"), row("ValorTotal"))
-                                        Dim Descricao As String = ""
-                                        Dim DescricaoCompleta As String = ""
+                                        Dim aliquotaIbptMunicipal As String = ""
+                                        Dim aliquotaIbptNacional As String = ""
 
-                                        Transparencia = Models.Ibpt.ObtemDescricao(CODNBS, VlrCalc, Descricao, DescricaoCompleta, True).ValorLiquido.ToString("#,##0.00")
+                                        Transparencia = Models.Ibpt.ObtemDescricao(CODNBS, VlrCalc, aliquotaIbptMunicipal, aliquotaIbptNacional, True).ValorLiquido.ToString("#,##0.00")
                                     End If
                                 End If
 

@@ -219,11 +219,11 @@ Public Class LayoutNotaPdf
                                     ' in the Catch.
                                     Dim codigoServico As Integer = CInt(CStr(If(Funcoes.NZ(Trim(row("CodTipoServiço").ToString), "") <> String.Empty, row("CodTipoServiço").ToString.Trim, Funcoes.pesquisa("CodItemListaServico", "ParametrosNFSe", "CodEmpresa=" & codEmpresa))))
                                     Dim valorServico As Decimal = CDec(If(Funcoes.dadosEmpresa.AdicionaAcrescimoFinanceiroBaseISS = True, row("BaseISS"), row("ValorNF")))
-                                    Dim descricaoIbpt As String = ""
-                                    Dim fonteIbpt As String = ""
+                                    Dim aliquotaIbptMunicipal As String = ""
+                                    Dim aliquotaIbptNacional As String = ""
                                     ' ValorLiquido of the IBPT result is the figure shown,
                                     ' formatted with two decimals and group separators.
-                                    valorAproximadoTributos = Models.Ibpt.ObtemDescricao(codigoServico, valorServico, descricaoIbpt, fonteIbpt, True).ValorLiquido.ToString("#,##0.00")
+                                    valorAproximadoTributos = Models.Ibpt.ObtemDescricao(codigoServico, valorServico, aliquotaIbptMunicipal, aliquotaIbptNacional, True).ValorLiquido.ToString("#,##0.00")
                                 End If
                             End If
                             '-+- VALIDAR VALOR APROXIMADO TRIBUTOS -+-'

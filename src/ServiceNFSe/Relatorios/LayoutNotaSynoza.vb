@@ -1288,9 +1288,9 @@ Namespace Relatorios
                                           nota.ItemListaServico.Trim(),
                                           Funcoes.dadosConfigurador.ItemListaServico)
                         Dim ValorTotal As Decimal = nota.ValorTotalNota
-                        Dim valorCalc As String = ""
-                        Dim diferente As String = ""
-                        valorTrib = Ibpt.ObtemDescricao(_codTributacao, ValorTotal, valorCalc, diferente, True).ValorLiquido.ToString("#,##0.00")
+                        Dim aliquotaIbptMunicipal As String = ""
+                        Dim aliquotaIbptNacional As String = ""
+                        valorTrib = Ibpt.ObtemDescricao(_codTributacao, ValorTotal, aliquotaIbptMunicipal, aliquotaIbptNacional, True).ValorLiquido.ToString("#,##0.00")
                     End If
                 End If
 

@@ -34,7 +34,7 @@ Namespace Controladores.Emails
       If Me.EnviarEmail Then
         Dim listaEmailsTomador As New List(Of String)
         Dim listaEmailInvalido As New List(Of String)
-        listaEmailsTomador.AddRange(Me.EmailTomador.Split(CChar(";")))
+        listaEmailsTomador.AddRange(Me.EmailTomador.Split(";"c))
 
         If Not listaEmailsTomador.Any(Function(x) x <> "") Then
           infoEnvio.TipoInformacao = Enumeradores.TipoInfoEnvioEmail.Erro

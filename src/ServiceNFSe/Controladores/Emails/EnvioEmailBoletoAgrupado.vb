@@ -180,18 +180,18 @@ Public Class EnvioEmailBoletoAgrupado
                 ' In RPS mode, a note without an NFS-e number yet is named by its note number.
                 ' Example: note 123 with the NumeroNotaNomeCliente option gives "123_" plus at
                 ' most 100 characters of the cleaned company name.
-                Dim numeroRPS = If(dadosConfigurador.EmailRps AndAlso String.IsNullOrWhiteSpace(notaFiscalServico.NumeroNFSe), notaFiscalServico.NumeroNota, notaFiscalServico.NumeroNFSe)
+                Dim nomeArquivo = If(dadosConfigurador.EmailRps AndAlso String.IsNullOrWhiteSpace(notaFiscalServico.NumeroNFSe), notaFiscalServico.NumeroNota, notaFiscalServico.NumeroNFSe)
                 Select Case dadosConfigurador.NomenclaturaDosArquivos
                 Case Enumeradores.NomenclaturaDosArquivos.NumeroNotaNomeCliente
-                    numeroRPS &= $"_{Left(CorrigeNomeArquivo(notaFiscalServico.ClienteRazaoSocial), 100)}"
+                    nomeArquivo &= $"_{Left(CorrigeNomeArquivo(notaFiscalServico.ClienteRazaoSocial), 100)}"
 
                 Case Enumeradores.NomenclaturaDosArquivos.NumeroNotaNomeFantasiaCliente
-                    numeroRPS &= $"_{Left(CorrigeNomeArquivo(notaFiscalServico.ClienteNomeFantasia), 100)}"
+                    nomeArquivo &= $"_{Left(CorrigeNomeArquivo(notaFiscalServico.ClienteNomeFantasia), 100)}"
                 End Select
 
 
-                listaArquivosEmail.Add(GerarArquivoXML(diretorio, numeroRPS, notaFiscalServico))
-                listaArquivosEmail.Add(GerarEspelhoPDF(infoEnvioEmailBoleto, diretorio, numeroRPS, notaFiscalServico, False))
+                listaArquivosEmail.Add(GerarArquivoXML(diretorio, nomeArquivo, notaFiscalServico))
+                listaArquivosEmail.Add(GerarEspelhoPDF(infoEnvioEmailBoleto, diretorio, nomeArquivo, notaFiscalServico, False))
 
                 listaArquivosEmail.Add(GerarRelatorioGestaoRisco(vPastaRelatorioGestaoRisco, notaFiscalServico, infoEnvioEmailBoleto))
 

@@ -225,9 +225,9 @@ Namespace Controladores.Emails
                         ' uses the ContasReceber row whose Número is the RPS number. When that is
                         ' empty, the fallback finds the row whose Planílha is the grouped
                         ' duplicate of that number.
-                        Dim _planilha = Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("codinterno", "ContasReceber", String.Format("Número = Convert(varchar, (select NumeroRPS from RPS where NumeroRPS = {0} and CodEmpresa = {1}))", primeiraNota.NumeroRPS, Me.CodEmpresa)).ToString.Trim)
+                        Dim _codDuplicata = Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("codinterno", "ContasReceber", String.Format("Número = Convert(varchar, (select NumeroRPS from RPS where NumeroRPS = {0} and CodEmpresa = {1}))", primeiraNota.NumeroRPS, Me.CodEmpresa)).ToString.Trim)
 
-                        _planilha = If(Not String.IsNullOrEmpty(_planilha), _planilha, Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("CodInterno", "ContasReceber", String.Format("Planílha in (Select DuplAgrupada From ContasReceberAgrupadas Where Número = (Select NumeroRPS From RPS Where NumeroRPS = {0} and CodEmpresa = {1}))", primeiraNota.NumeroRPS, Me.CodEmpresa)).ToString.Trim))
+                        _codDuplicata = If(Not String.IsNullOrEmpty(_codDuplicata), _codDuplicata, Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("CodInterno", "ContasReceber", String.Format("Planílha in (Select DuplAgrupada From ContasReceberAgrupadas Where Número = (Select NumeroRPS From RPS Where NumeroRPS = {0} and CodEmpresa = {1}))", primeiraNota.NumeroRPS, Me.CodEmpresa)).ToString.Trim))
 
                         ' Everything from here down to SemPasta runs once for each distinct
                         ' number. If the client has two different numbers, two SMSControle rows
@@ -241,7 +241,7 @@ Namespace Controladores.Emails
                             {"@Mensagem", itemEnvioEmail.MensagemEmail},
                             {"@DataGeração", Now},
                             {"@Status", "A"},
-                            {"@CodDuplicata", _planilha},
+                            {"@CodDuplicata", _codDuplicata},
                             {"@Whats", "1"},
                             {"@Empresa", Funcoes.vCODEMPRESA},
                             {"@PrioridadeEnvio", "3"}
@@ -252,7 +252,7 @@ Namespace Controladores.Emails
                             ' The result of the insert is not used. The new row's CodInterno is
                             ' read back by client, number and duplicate, newest DataGeração first,
                             ' so CodDuplicata must be the same value that was inserted.
-                            Dim CodSms As String = Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("CodInterno", "SMSControle", String.Format("CodCliente = {0} And Celular = '{1}' And CodDuplicata = '{2}' Order by DataGeração Desc", itemEnvioEmail.CodigoCliente, Celular, _planilha)).ToString.Trim)
+                            Dim CodSms As String = Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("CodInterno", "SMSControle", String.Format("CodCliente = {0} And Celular = '{1}' And CodDuplicata = '{2}' Order by DataGeração Desc", itemEnvioEmail.CodigoCliente, Celular, _codDuplicata)).ToString.Trim)
 
                             Dim caminhoSalvarXML = ServiceNFSe.Util.Funcoes.removerCaracteresEspeciais(ServiceNFSe.Util.Funcoes.pesquisa("descreve", "DadosEntidades", "CodEntidade = 252").ToString.Trim)
 
@@ -279,23 +279,23 @@ Namespace Controladores.Emails
                             For Each NotaServico In itemListaNotasSelecionadas.NotasServico
                                 ' The file base name is the NFSe number. When EmailRps is on and
                                 ' the NFSe number is still blank, NumeroNota is used instead.
-                                Dim numeroArquivos = If(Funcoes.dadosConfigurador.EmailRps AndAlso String.IsNullOrWhiteSpace(NotaServico.NumeroNFSe), NotaServico.NumeroNota, NotaServico.NumeroNFSe)
+                                Dim nomeArquivo = If(Funcoes.dadosConfigurador.EmailRps AndAlso String.IsNullOrWhiteSpace(NotaServico.NumeroNFSe), NotaServico.NumeroNota, NotaServico.NumeroNFSe)
 
                                 ' The NumeroNota option appends the company name (razão social)
                                 ' and the other option appends the trade name (nome fantasia),
                                 ' both cut to 100 characters. For example, "150" becomes
                                 ' "150_<razão social>". Any other setting leaves the number alone.
                                 Select Case Funcoes.dadosConfigurador.NomenclaturaDosArquivos
-                                    Case Enumeradores.NomenclaturaDosArquivos.NumeroNota : numeroArquivos += String.Format("_{0}", Strings.Left(Funcoes.CorrigeNomeArquivo(NotaServico.ClienteRazaoSocial), 100))
-                                    Case Enumeradores.NomenclaturaDosArquivos.NumeroNotaNomeFantasiaCliente : numeroArquivos += String.Format("_{0}", Strings.Left(Funcoes.CorrigeNomeArquivo(NotaServico.ClienteNomeFantasia), 100))
+                                    Case Enumeradores.NomenclaturaDosArquivos.NumeroNota : nomeArquivo += String.Format("_{0}", Strings.Left(Funcoes.CorrigeNomeArquivo(NotaServico.ClienteRazaoSocial), 100))
+                                    Case Enumeradores.NomenclaturaDosArquivos.NumeroNotaNomeFantasiaCliente : nomeArquivo += String.Format("_{0}", Strings.Left(Funcoes.CorrigeNomeArquivo(NotaServico.ClienteNomeFantasia), 100))
                                 End Select
 
                                 ' In the grouped branch, the XML and the espelho are generated for
                                 ' every service note whatever EnviarXML and EnviarEspelhoNFSe say.
                                 ' The single-document branch below checks those flags.
-                                Me.GerarArquivoXML(caminhoSalvarXML, numeroArquivos, NotaServico)
+                                Me.GerarArquivoXML(caminhoSalvarXML, nomeArquivo, NotaServico)
 
-                                Me.GerarEspelhoPDF(itemEnvioEmail, caminhoSalvarXML, numeroArquivos, NotaServico, False)
+                                Me.GerarEspelhoPDF(itemEnvioEmail, caminhoSalvarXML, nomeArquivo, NotaServico, False)
 
                                 Me.GerarRelatorioGestaoRisco(caminhoSalvarXML, NotaServico, itemEnvioEmail)
 
@@ -356,7 +356,7 @@ SemPasta:
                             itemEnvioEmail.LimparMensagem()
                             Dim processoGerado As Boolean = False
 
-                            Dim opcoes As New List(Of ServiceNFSe.Models.Boleto)
+                            Dim listaBoletos As New List(Of ServiceNFSe.Models.Boleto)
 
                             'Separado aqui o objetivo é localizar nos dados já baixados e entao processar as informações
                             Dim itemListaNotasSelecionadas = Me._listaNotas.Where(Function(dadosNota) dadosNota.Sequencia = itemEnvioEmail.SequeciaDocumento).FirstOrDefault()
@@ -370,11 +370,11 @@ SemPasta:
                             If itemListaNotasSelecionadas Is Nothing Then
                                 itemEnvioEmail.AdicionarMensagem(Enumeradores.TipoInfoEnvioEmail.Alerta, "O registro não foi encontrado na lista.")
                             Else
-                                Dim numeroArquivos = If(Funcoes.dadosConfigurador.EmailRps AndAlso String.IsNullOrWhiteSpace(itemListaNotasSelecionadas.NumeroNFSe), itemListaNotasSelecionadas.NumeroNota, itemListaNotasSelecionadas.NumeroNFSe)
+                                Dim nomeArquivo = If(Funcoes.dadosConfigurador.EmailRps AndAlso String.IsNullOrWhiteSpace(itemListaNotasSelecionadas.NumeroNFSe), itemListaNotasSelecionadas.NumeroNota, itemListaNotasSelecionadas.NumeroNFSe)
 
                                 Select Case Funcoes.dadosConfigurador.NomenclaturaDosArquivos
-                                    Case Enumeradores.NomenclaturaDosArquivos.NumeroNota : numeroArquivos += String.Format("_{0}", Strings.Left(Funcoes.CorrigeNomeArquivo(itemListaNotasSelecionadas.ClienteRazaoSocial), 100))
-                                    Case Enumeradores.NomenclaturaDosArquivos.NumeroNotaNomeFantasiaCliente : numeroArquivos += String.Format("_{0}", Strings.Left(Funcoes.CorrigeNomeArquivo(itemListaNotasSelecionadas.ClienteNomeFantasia), 100))
+                                    Case Enumeradores.NomenclaturaDosArquivos.NumeroNota : nomeArquivo += String.Format("_{0}", Strings.Left(Funcoes.CorrigeNomeArquivo(itemListaNotasSelecionadas.ClienteRazaoSocial), 100))
+                                    Case Enumeradores.NomenclaturaDosArquivos.NumeroNotaNomeFantasiaCliente : nomeArquivo += String.Format("_{0}", Strings.Left(Funcoes.CorrigeNomeArquivo(itemListaNotasSelecionadas.ClienteNomeFantasia), 100))
                                 End Select
 
                                 Dim listaCelulares As New List(Of String)
@@ -405,9 +405,9 @@ SemPasta:
 
                                     ' The lookup is limited to this company. Quotes in the series
                                     ' are doubled for the SQL literal.
-                                    Dim _planilha = Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("codinterno", "ContasReceber", String.Format("Planílha = (select Planílha from NotasFiscaisSaída where NúmeroNota = {0} and Série = '{1}' and Empresa = {2})", itemEnvioEmail.NumeroRPS, Replace(itemEnvioEmail.SerieRPS, "'", "''"), Me.CodEmpresa)).ToString.Trim)
+                                    Dim _codDuplicata = Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("codinterno", "ContasReceber", String.Format("Planílha = (select Planílha from NotasFiscaisSaída where NúmeroNota = {0} and Série = '{1}' and Empresa = {2})", itemEnvioEmail.NumeroRPS, Replace(itemEnvioEmail.SerieRPS, "'", "''"), Me.CodEmpresa)).ToString.Trim)
 
-                                    _planilha = If(Not String.IsNullOrEmpty(_planilha), _planilha, Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("CodInterno", "ContasReceber", String.Format("Planílha in (Select DuplAgrupada From ContasReceberAgrupadas Where Número = (Select NumeroRPS From RPS Where NumeroRPS = {0} and CodEmpresa = {1}))", itemEnvioEmail.NumeroRPS, Me.CodEmpresa)).ToString.Trim))
+                                    _codDuplicata = If(Not String.IsNullOrEmpty(_codDuplicata), _codDuplicata, Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("CodInterno", "ContasReceber", String.Format("Planílha in (Select DuplAgrupada From ContasReceberAgrupadas Where Número = (Select NumeroRPS From RPS Where NumeroRPS = {0} and CodEmpresa = {1}))", itemEnvioEmail.NumeroRPS, Me.CodEmpresa)).ToString.Trim))
 
                                     For Each Celular In listaCelulares.Distinct()
                                         Dim _colunasValores As New Dictionary(Of String, Object) From
@@ -417,7 +417,7 @@ SemPasta:
                                         {"@Mensagem", itemEnvioEmail.MensagemEmail},
                                         {"@DataGeração", Now},
                                         {"@Status", "A"},
-                                        {"@CodDuplicata", _planilha},
+                                        {"@CodDuplicata", _codDuplicata},
                                         {"@Whats", "1"},
                                         {"@Empresa", Funcoes.vCODEMPRESA},
                                         {"@PrioridadeEnvio", "3"}
@@ -425,7 +425,7 @@ SemPasta:
 
                                         ServiceNFSe.Util.Funcoes.InsereValoresTabela(_colunasValores, "SMSControle", ServiceNFSe.Util.Funcoes.strConn1)
 
-                                        Dim CodSms As String = Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("CodInterno", "SMSControle", String.Format("CodCliente = {0} And Celular = '{1}' And CodDuplicata = '{2}' Order by DataGeração Desc", itemEnvioEmail.CodigoCliente, Celular, _planilha)).ToString.Trim)
+                                        Dim CodSms As String = Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("CodInterno", "SMSControle", String.Format("CodCliente = {0} And Celular = '{1}' And CodDuplicata = '{2}' Order by DataGeração Desc", itemEnvioEmail.CodigoCliente, Celular, _codDuplicata)).ToString.Trim)
 
                                         Dim caminhoSalvarXML = Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("descreve", "DadosEntidades", "CodEntidade = 252").ToString.Trim)
 
@@ -446,12 +446,12 @@ SemPasta:
                                         ' for DocumentoReciboLocacaoAvulso.
                                         If itemEnvioEmail.EnviarXML Then
                                             'Enviar XML
-                                            Me.GerarArquivoXML(caminhoSalvarXML, numeroArquivos, itemListaNotasSelecionadas)
+                                            Me.GerarArquivoXML(caminhoSalvarXML, nomeArquivo, itemListaNotasSelecionadas)
                                         End If
 
                                         If itemEnvioEmail.EnviarEspelhoNFSe Then
                                             'Enviar Espelho NFSe
-                                            Me.GerarEspelhoPDF(itemEnvioEmail, caminhoSalvarXML, numeroArquivos, itemListaNotasSelecionadas, processoGerado)
+                                            Me.GerarEspelhoPDF(itemEnvioEmail, caminhoSalvarXML, nomeArquivo, itemListaNotasSelecionadas, processoGerado)
                                         End If
 
                                         If itemEnvioEmail.EnviarReciboLocacao OrElse Me.Processo.Equals(Enumeradores.ProcessoEmailWhatsapp.DocumentoReciboLocacaoAvulso) Then
@@ -465,7 +465,7 @@ SemPasta:
 
                                         Me.GerarRelatorioCriticaOS(caminhoSalvarXML, itemListaNotasSelecionadas, itemEnvioEmail)
 
-                                        Me.GerarLayoutBoleto(itemEnvioEmail, itemListaNotasSelecionadas, opcoes, String.Empty, caminhoSalvarXML)
+                                        Me.GerarLayoutBoleto(itemEnvioEmail, itemListaNotasSelecionadas, listaBoletos, String.Empty, caminhoSalvarXML)
 
                                         Me.AtualizarWorkerProcessamentoNotas(String.Format("Atualizando informações.{0}{1}{2}", vbCrLf, vbCrLf, itemListaNotasSelecionadas))
 

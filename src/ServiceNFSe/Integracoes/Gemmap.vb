@@ -208,7 +208,7 @@ Namespace Integracoes
                     If Not String.IsNullOrWhiteSpace(ResultadoRequisicao) Then
 
                         ResultadoRequisicao = NormalizaXml(ResultadoRequisicao, True, False)
-                        '#220121 Homologação do ISSMap não está retornando em camelCase. Tarefa #73435
+                        'Homologação do ISSMap não está retornando em camelCase.
                         If Not dadosConfigurador.AmbienteProducao Then
                             ' In the test environment the tags are renamed, and the order matters.
                             ' For example, "<resposta><codigo>100</codigo></resposta>" becomes
@@ -420,11 +420,11 @@ Namespace Integracoes
                 Dim val = nodeNavigator.Value
                 Dim lsNames As String() = {"key", "resposta"}
                 Dim node As Object = nodeNavigator.UnderlyingObject
-                Dim camponosXmlKey = node?.ParentNode.Name
+                Dim nomeCampo = node?.ParentNode.Name
                 ' key and resposta come back unencrypted and are left as they are. Every other
                 ' text node must be Base64 ciphertext. Any other value makes TextoAesBase64 show a
                 ' message and throw.
-                If Not lsNames.Contains(CStr(camponosXmlKey)) Then nodeNavigator.SetValue(TextoAesBase64(val, False))
+                If Not lsNames.Contains(CStr(nomeCampo)) Then nodeNavigator.SetValue(TextoAesBase64(val, False))
             Next
             Return navigator.OuterXml
         End Function

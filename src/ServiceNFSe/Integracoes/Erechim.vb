@@ -40,7 +40,7 @@ Namespace Integracoes
                         .WriteStartElement("InfDeclaracaoPrestacaoServico")
                         ' The RPS number is left-padded with zeros to ten characters, e.g. 123
                         ' becomes "0000000123".
-                        .WriteAttributeString("Id", CType(nota.NumeroRps, String).PadLeft(10, "0"c))
+                        .WriteAttributeString("Id", nota.NumeroRps.PadLeft(10, "0"c))
 
                         .WriteStartElement("Rps")
 
@@ -127,9 +127,9 @@ Namespace Integracoes
                                 ' Left caps the whole text at 2000 characters, including the
                                 ' tax-estimate suffix. Index type "0" uses the default percentage,
                                 ' and any other type uses the service percentage and cites IBPT.
-                                .WriteElementString("Discriminacao", Microsoft.VisualBasic.Left(nota.DiscriminacaoServico & " Valor aproximado dos tributos: R$ " & CType(nota.percentualPadrao.ToString(), String), 2000))
+                                .WriteElementString("Discriminacao", Microsoft.VisualBasic.Left(nota.DiscriminacaoServico & " Valor aproximado dos tributos: R$ " & nota.percentualPadrao.ToString(), 2000))
                             Else
-                                .WriteElementString("Discriminacao", Microsoft.VisualBasic.Left(nota.DiscriminacaoServico & " Valor aproximado dos tributos: R$ " & CType(nota.percentualServico.ToString(), String) & " Fonte IBPT", 2000))
+                                .WriteElementString("Discriminacao", Microsoft.VisualBasic.Left(nota.DiscriminacaoServico & " Valor aproximado dos tributos: R$ " & nota.percentualServico.ToString() & " Fonte IBPT", 2000))
                             End If
                         Else
                             .WriteElementString("Discriminacao", Microsoft.VisualBasic.Left(nota.DiscriminacaoServico, 2000))

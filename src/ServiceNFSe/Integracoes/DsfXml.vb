@@ -44,27 +44,27 @@ Namespace Integracoes
                 dataInicio = Format(CType(listaNotas.First.DataEmissao, DateTime), "yyyy-MM-dd")
                 dataFim = Format(CType(listaNotas.Last.DataEmissao, DateTime), "yyyy-MM-dd")
 
-                Dim intValorTotalServicos As Decimal = 0
-                Dim intValorTotalDeducoes As Decimal = 0
+                Dim totalServicos As Decimal = 0
+                Dim totalDeducoes As Decimal = 0
 
                 'Somatória do Valor Total de Serviços
                 For Each nota As NotaDados In listaNotas
                     ' Each value is rounded to two decimals through a string before summing. This
                     ' keeps the header totals equal to the sum of the per-invoice amounts as
                     ' written.
-                    intValorTotalServicos = intValorTotalServicos + CDec(nota.ValorServicos.ToString("F2"))
-                    intValorTotalDeducoes = intValorTotalDeducoes + CDec(nota.ValorTotalNotasDeducaoISS.ToString("F2"))
-                    If nota.DeduzIR Then intValorTotalDeducoes += CDec(nota.ValorIR.ToString("F2"))
-                    If nota.DeduzINSS Then intValorTotalDeducoes += CDec(nota.ValorINSS.ToString("F2"))
-                    If nota.DeduzPIS Then intValorTotalDeducoes += CDec(nota.ValorPIS.ToString("F2"))
-                    If nota.DeduzCOFINS Then intValorTotalDeducoes += CDec(nota.ValorCOFINS.ToString("F2"))
-                    If nota.DeduzCSLL Then intValorTotalDeducoes += CDec(nota.ValorCSLL.ToString("F2"))
+                    totalServicos = totalServicos + CDec(nota.ValorServicos.ToString("F2"))
+                    totalDeducoes = totalDeducoes + CDec(nota.ValorTotalNotasDeducaoISS.ToString("F2"))
+                    If nota.DeduzIR Then totalDeducoes += CDec(nota.ValorIR.ToString("F2"))
+                    If nota.DeduzINSS Then totalDeducoes += CDec(nota.ValorINSS.ToString("F2"))
+                    If nota.DeduzPIS Then totalDeducoes += CDec(nota.ValorPIS.ToString("F2"))
+                    If nota.DeduzCOFINS Then totalDeducoes += CDec(nota.ValorCOFINS.ToString("F2"))
+                    If nota.DeduzCSLL Then totalDeducoes += CDec(nota.ValorCSLL.ToString("F2"))
                 Next
 
                 ' Format follows the current culture, so a decimal comma is turned into a dot. For
                 ' example, "1500,50" becomes "1500.50".
-                valorTotalServicos = Format(intValorTotalServicos, "0.00").Replace(",", ".")
-                valorTotalDeducoes = Format(intValorTotalDeducoes, "0.00").Replace(",", ".")
+                valorTotalServicos = Format(totalServicos, "0.00").Replace(",", ".")
+                valorTotalDeducoes = Format(totalDeducoes, "0.00").Replace(",", ".")
 
                 file.WriteStartDocument()
                 ' Prefixes are written literally in the element name and declared by hand in the
@@ -114,7 +114,7 @@ Namespace Integracoes
                     Dim valorTotal As String = ""
                     Dim valorServicos As String = ""
                     Dim tomadorDocumento As String = nota.CnpjCpf
-                    Dim codigoSevico As String = ""
+                    Dim codigoServico As String = ""
                     Dim anoMes As String = ""
                     Dim numeroRps As String = ""
                     Dim tipoRps As String = ""
@@ -163,7 +163,7 @@ Namespace Integracoes
                     ' This uses the same digits-only, 15-wide encoding as valorTotal. If no branch
                     ' above set valorServicos, the empty string becomes fifteen zeros.
                     valorServicos = valorServicos.Replace(".", "").Replace(",", "").PadLeft(15, "0")
-                    codigoSevico = nota.CodigoTributacaoMunicipio.PadLeft(10, "0")
+                    codigoServico = nota.CodigoTributacaoMunicipio.PadLeft(10, "0")
                     ' CnpjCpf carries a "Cpf" or "Cnpj" tag in front of the number. A CPF is
                     ' padded to 14 for the hash only, so "Cpf12345678901" gives "00012345678901".
                     ' A CNPJ goes into the hash as stored.
@@ -174,7 +174,7 @@ Namespace Integracoes
                     ' status, S/N incentivador, valorServicos (15), valorTotal (15), service code
                     ' (10), then the customer document. Changing any padding or order changes the
                     ' hash.
-                    assinatura = inscricaoEmpresa & tipoRps & anoMes & dataEmissaoRps & tipoExigibilidadeISS & If(nota.Status = "1", "N", "C") & incentivador & valorServicos & valorTotal & codigoSevico & (tomadorDocumento)
+                    assinatura = inscricaoEmpresa & tipoRps & anoMes & dataEmissaoRps & tipoExigibilidadeISS & If(nota.Status = "1", "N", "C") & incentivador & valorServicos & valorTotal & codigoServico & (tomadorDocumento)
                     file.WriteStartElement("RPS")
                     ' The Id uses the same Val-normalised number as the hash.
                     file.WriteAttributeString("Id", "rps:" & Val(nota.NumeroRps))
@@ -308,16 +308,16 @@ Namespace Integracoes
                     ' Deducoes is always written, and it is empty when there is no deduction list.
                     file.WriteStartElement("Deducoes")
                     If nota.ListaNotasDeducaoISS IsNot Nothing Then
-                        For Each deduzISS As NotaDeducaoISS In nota.ListaNotasDeducaoISS
+                        For Each deducaoIss As NotaDeducaoISS In nota.ListaNotasDeducaoISS
                             file.WriteStartElement("Deducao")
-                            file.WriteElementString("DeducaoPor", deduzISS.DeducaoPor)
+                            file.WriteElementString("DeducaoPor", deducaoIss.DeducaoPor)
 
                             ' A DeducaoPor of 0 sends an empty TipoDeducao. Other values whose
                             ' TipoDeducao matches neither case write no TipoDeducao element.
-                            If deduzISS.DeducaoPor = 0 Then
+                            If deducaoIss.DeducaoPor = 0 Then
                                 file.WriteElementString("TipoDeducao", String.Empty)
                             Else
-                                Select Case deduzISS.TipoDeducao
+                                Select Case deducaoIss.TipoDeducao
                                     Case Enumeradores.TipoNotaDeducao.DespesasMateriais
                                         file.WriteElementString("TipoDeducao", "Despesas com Materiais")
                                     Case Enumeradores.TipoNotaDeducao.DespesasSubEmpreitada
@@ -325,11 +325,11 @@ Namespace Integracoes
                                 End Select
                             End If
 
-                            file.WriteElementString("CPFCNPJReferencia", deduzISS.CPFCNPJReferencia)
-                            file.WriteElementString("NumeroNFReferencia", deduzISS.NumeroNFReferencia)
-                            file.WriteElementString("ValorTotalReferencia", deduzISS.ValorTotalReferencia.ToString("F2", CultureInfo.InvariantCulture))
-                            file.WriteElementString("PercentualDeduzir", deduzISS.PercentualDeduzir.ToString("F2", CultureInfo.InvariantCulture))
-                            file.WriteElementString("ValorDeduzir", deduzISS.ValorDeduzir.ToString("F2", CultureInfo.InvariantCulture))
+                            file.WriteElementString("CPFCNPJReferencia", deducaoIss.CPFCNPJReferencia)
+                            file.WriteElementString("NumeroNFReferencia", deducaoIss.NumeroNFReferencia)
+                            file.WriteElementString("ValorTotalReferencia", deducaoIss.ValorTotalReferencia.ToString("F2", CultureInfo.InvariantCulture))
+                            file.WriteElementString("PercentualDeduzir", deducaoIss.PercentualDeduzir.ToString("F2", CultureInfo.InvariantCulture))
+                            file.WriteElementString("ValorDeduzir", deducaoIss.ValorDeduzir.ToString("F2", CultureInfo.InvariantCulture))
                             file.WriteEndElement()
                         Next
                     End If

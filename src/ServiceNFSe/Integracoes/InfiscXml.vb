@@ -7,7 +7,7 @@ Imports ServiceNFSe.Util.Funcoes
 Namespace Integracoes
 Public Class InfiscXml
 
-    Private Shared ReadOnly zGeradorAleatorio As New Random()
+    Private Shared ReadOnly geradorAleatorio As New Random()
 
     ''' <summary>
     ''' Writes one envioLote file with one NFS-e element per note, in list order. Returns True on
@@ -16,19 +16,19 @@ Public Class InfiscXml
     Private Shared Function MontarXml(ByVal listaNotas As List(Of NotaDados), ByVal path As String) As Boolean
         ' The encoding is UTF-8 without a byte order mark. The writer is opened outside the Try,
         ' so a failure to open the file goes to the caller.
-        Dim zWriter As New Xml.XmlTextWriter(path, New UTF8Encoding(False))
-        zWriter.Formatting = System.Xml.Formatting.Indented
+        Dim writer As New Xml.XmlTextWriter(path, New UTF8Encoding(False))
+        writer.Formatting = System.Xml.Formatting.Indented
 
         Try
-            zWriter.WriteStartDocument()
+            writer.WriteStartDocument()
 
-            zWriter.WriteStartElement("envioLote")
-            zWriter.WriteAttributeString("versao", "1.0")
-            zWriter.WriteElementString("CNPJ", dadosEmpresa.CNPJ)
+            writer.WriteStartElement("envioLote")
+            writer.WriteAttributeString("versao", "1.0")
+            writer.WriteElementString("CNPJ", dadosEmpresa.CNPJ)
             ' The transmission time is the local clock at the moment of writing.
-            zWriter.WriteElementString("dhTrans", Format(Date.Now, "yyyy-MM-dd HH:mm:ss"))
+            writer.WriteElementString("dhTrans", Format(Date.Now, "yyyy-MM-dd HH:mm:ss"))
             For Each item As NotaDados In listaNotas
-                With zWriter
+                With writer
                     .WriteStartElement("NFS-e")
                     .WriteStartElement("infNFSe")
                     .WriteAttributeString("versao", "1.1")
@@ -36,7 +36,7 @@ Public Class InfiscXml
                     ' Next excludes its upper bound, so this is always a 9-digit number from
                     ' 100000000 to 999999998. A new draw is made for every note and on every call,
                     ' so the batch file and each stored copy get different cNFS-e values.
-                    Dim numAleatorio As String = zGeradorAleatorio.Next(100000000, 999999999)
+                    Dim numAleatorio As String = geradorAleatorio.Next(100000000, 999999999)
                     .WriteElementString("cNFS-e", numAleatorio)
                     .WriteElementString("mod", "98")
                     .WriteElementString("serie", "S")
@@ -131,24 +131,24 @@ Public Class InfiscXml
                             ' method returns. Only OS and FatLote/FatAvulso operations rebuild the
                             ' text from their item lists.
                             item.DiscriminacaoServico = ""
-                            Dim zItemOS As New ItemOS
+                            Dim itemOS As New ItemOS
                             For i As Integer = 0 To item.ListaItensOS.Count - 1 Step 1
-                                zItemOS = item.ListaItensOS.Item(i)
-                                item.DiscriminacaoServico += zItemOS.Descricao + " - R$ " + Format(zItemOS.ValorTotal, "0.00") + "#BR#"
+                                itemOS = item.ListaItensOS.Item(i)
+                                item.DiscriminacaoServico += itemOS.Descricao + " - R$ " + Format(itemOS.ValorTotal, "0.00") + "#BR#"
                             Next
 
                         ElseIf item.Operacao.Contains("FatLote") Or item.Operacao.Contains("FatAvulso") Then
                             item.DiscriminacaoServico = ""
-                            Dim zItemAdicional As New ItemServicosAdicionais
+                            Dim itemAdicional As New ItemServicosAdicionais
                             For i As Integer = 0 To item.ListaItensServicosAdicionais.Count - 1 Step 1
-                                zItemAdicional = item.ListaItensServicosAdicionais.Item(i)
+                                itemAdicional = item.ListaItensServicosAdicionais.Item(i)
                                 ' With exactly one additional item only its description is
                                 ' written. With two or more, each line also carries its unit
                                 ' value, e.g. "Install - R$: 150.00#BR#".
                                 If item.ListaItensServicosAdicionais.Count - 1 = 0 Then
-                                    item.DiscriminacaoServico += zItemAdicional.Descricao + "#BR#"
+                                    item.DiscriminacaoServico += itemAdicional.Descricao + "#BR#"
                                 Else
-                                    item.DiscriminacaoServico += zItemAdicional.Descricao + " - R$: " + Format(zItemAdicional.ValorUnitario, "0.00") + "#BR#"
+                                    item.DiscriminacaoServico += itemAdicional.Descricao + " - R$: " + Format(itemAdicional.ValorUnitario, "0.00") + "#BR#"
                                 End If
                             Next
 
@@ -314,12 +314,12 @@ Public Class InfiscXml
                     .WriteEndElement()
                 End With
             Next
-            zWriter.WriteEndElement()
-            zWriter.Close()
+            writer.WriteEndElement()
+            writer.Close()
         Catch ex As Exception
             ' The file is closed so its handle is released. Whatever part was already written
             ' stays at the path.
-            zWriter.Close()
+            writer.Close()
             finalizarSqlTransaction()
             MsgBox(GetExceptionInfo(ex, "MontarXml"), vbInformation, "Informacao")
             ' The error has already been shown, so callers only check the result.

@@ -7,10 +7,10 @@ Imports ServiceNFSe.Util.Funcoes
 
 Namespace Integracoes
     Public Class Isaneto
-        Private Shared Property Namespace0 As String = "http://nfse.abrasf.org.br"
-        Private Shared Property Xmlns0 As String = "xmlns:nfse"
-        Private Shared Property Namespace1 As String = "http://www.abrasf.org.br/nfse.xsd"
-        Private Shared Property Xmlns1 As String = "xmlns"
+        Private Shared Property NamespaceNfse As String = "http://nfse.abrasf.org.br"
+        Private Shared Property XmlnsNfse As String = "xmlns:nfse"
+        Private Shared Property NamespacePadrao As String = "http://www.abrasf.org.br/nfse.xsd"
+        Private Shared Property XmlnsPadrao As String = "xmlns"
         ''' <summary>
         ''' Writes the batch file for the current batch and returns its path. It also writes one
         ''' temporary single-RPS file per note with the same layout, stores it through GravarXmlRps,
@@ -467,12 +467,12 @@ Namespace Integracoes
                                     Dim dtRow As DataRow = dtRetorno.NewRow
                                     dtRow.Item("NumeroLote") = vNUMEROLOTE
 
-                                    Dim numeroRps2 As String = retornarCampoXml(dsRetorno, "IdentificacaoRps", y, "Numero")
+                                    Dim numeroRpsRetorno As String = retornarCampoXml(dsRetorno, "IdentificacaoRps", y, "Numero")
                                     ' Removes the four-character year prefix text, and CInt drops
                                     ' the padding, so the year plus "00000000057" becomes "57".
                                     ' CInt throws on a non-numeric remainder.
-                                    numeroRps2 = CInt(numeroRps2.Replace(Left(numeroRps2, 4), "")).ToString
-                                    dtRow.Item("NumeroRPS") = numeroRps2
+                                    numeroRpsRetorno = CInt(numeroRpsRetorno.Replace(Left(numeroRpsRetorno, 4), "")).ToString
+                                    dtRow.Item("NumeroRPS") = numeroRpsRetorno
 
                                     ' The series comes from vSERIE, not from the reply, because
                                     ' "99" is what is sent.
@@ -534,8 +534,8 @@ Namespace Integracoes
         ''' called right after WriteStartElement, before any child is written.
         ''' </summary>
         Private Shared Sub AdicionarAtributosXmlns(ByVal xml As XmlTextWriter)
-            xml.WriteAttributeString(Xmlns0, Namespace0)
-            xml.WriteAttributeString(Xmlns1, Namespace1)
+            xml.WriteAttributeString(XmlnsNfse, NamespaceNfse)
+            xml.WriteAttributeString(XmlnsPadrao, NamespacePadrao)
         End Sub
         Public Shared Function RetornaUrlNfse(ByVal numeroNfse As String, ByVal codigoVerificacao As String) As String
             ' Fills the {CNPJ}, {NFSE}, {IM} and {CV} placeholders in the configured URL.

@@ -249,15 +249,15 @@ Public Class Abaco
 
                     If (RPS.usaTransparenciaImpostos = "1") Then
                         If (RPS.tipoIndiceUtilizado = "0") Then
-                            Dim pdecimal As String = CStr(pesquisa("Descreve", "dadosEntidades", "CodEntidade='227' AND Codigo='" & Val(vCODEMPRESA) & "'"))
+                            Dim percentual As String = CStr(pesquisa("Descreve", "dadosEntidades", "CodEntidade='227' AND Codigo='" & Val(vCODEMPRESA) & "'"))
                             ' The stored percentage is turned into dot form and parsed with the
                             ' invariant culture. Under a comma-decimal culture, "16.5" becomes
                             ' 16.5 and is shown as "16,50".
-                            pdecimal = Format(Decimal.Parse(pdecimal.Replace(",", "."), NumberStyles.Number, CultureInfo.InvariantCulture), "0.00")
+                            percentual = Format(Decimal.Parse(percentual.Replace(",", "."), NumberStyles.Number, CultureInfo.InvariantCulture), "0.00")
                             ' The 2000-character cut is applied after the tax sentence is
                             ' appended, so a long description can lose part or all of that
                             ' sentence.
-                            .WriteElementString("Discriminacao", Left(RemoveAcentos(removerCaracteresEspeciais(RPS.DiscriminacaoServico) & " Valor aproximado dos tributos: R$ " & RPS.percentualPadrao.ToString & " (" & pdecimal & "%) - Lei N. 12.741/2012"), 2000))
+                            .WriteElementString("Discriminacao", Left(RemoveAcentos(removerCaracteresEspeciais(RPS.DiscriminacaoServico) & " Valor aproximado dos tributos: R$ " & RPS.percentualPadrao.ToString & " (" & percentual & "%) - Lei N. 12.741/2012"), 2000))
                         ElseIf Not String.IsNullOrWhiteSpace(RPS.textoIbpt) Then
                             .WriteElementString("Discriminacao", Left(RemoveAcentos(removerCaracteresEspeciais(RPS.DiscriminacaoServico) & RPS.textoIbpt), 2000))
                         Else

@@ -103,11 +103,11 @@ Public Class Abase
                         If nota.tipoIndiceUtilizado = "0" Then 'Se for utilizar o percentualPadrao
                             ' The rate is read from entity 227 for this company. Val drops leading
                             ' zeros from the code, so "0012" is looked up as 12.
-                            Dim alirq As String = pesquisa("Descreve", "dadosEntidades", "CodEntidade='227' AND Codigo='" & Val(vCODEMPRESA) & "'")
+                            Dim percentual As String = pesquisa("Descreve", "dadosEntidades", "CodEntidade='227' AND Codigo='" & Val(vCODEMPRESA) & "'")
                             ' The stored rate is turned into dot form and parsed with the invariant
                             ' culture. Under a comma-decimal culture, "16.5" becomes "16,50".
-                            alirq = Format(Decimal.Parse(alirq.Replace(",", "."), NumberStyles.Number, CultureInfo.InvariantCulture), "0.00")
-                            textoIbpt = " Valor aproximado dos tributos R$ " & nota.percentualPadrao.ToString() & " (" & alirq & "%) - Lei N. 12.741/2012"
+                            percentual = Format(Decimal.Parse(percentual.Replace(",", "."), NumberStyles.Number, CultureInfo.InvariantCulture), "0.00")
+                            textoIbpt = " Valor aproximado dos tributos R$ " & nota.percentualPadrao.ToString() & " (" & percentual & "%) - Lei N. 12.741/2012"
                         ElseIf nota.textoIbpt <> String.Empty Then
                             textoIbpt = nota.textoIbpt
                         Else

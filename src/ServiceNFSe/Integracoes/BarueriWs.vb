@@ -506,11 +506,11 @@ Public Class BarueriWs
         Dim i = 1
         Dim Pos = 0
         While (Pos < descricao.Length And i <= linha)
-            Dim taminLinha = Math.Min(Tamanho, descricao.Length - Pos)
-            Dim linhaAtual = descricao.Substring(Pos, taminLinha)
+            Dim tamanhoLinha = Math.Min(Tamanho, descricao.Length - Pos)
+            Dim linhaAtual = descricao.Substring(Pos, tamanhoLinha)
             result += linhaAtual
 
-            Pos += taminLinha
+            Pos += tamanhoLinha
             If (Pos < descricao.Length And i < linha) Then result += "|"
             i += 1
         End While

@@ -496,12 +496,12 @@ FINALIZAR:
             If corpo.Contains("<codigo_html>") AndAlso corpo.Contains("</codigo_html>") Then
                 startIndex = corpo.IndexOf("<codigo_html>")
                 endIndex = corpo.IndexOf("</codigo_html>") + "</codigo_html>".Length
-                Dim nodeSemAcentos As String = corpo.Substring(startIndex, endIndex - startIndex)
-                corpo = corpo.Replace(nodeSemAcentos, "")
+                Dim nodeCodigoHtml As String = corpo.Substring(startIndex, endIndex - startIndex)
+                corpo = corpo.Replace(nodeCodigoHtml, "")
             End If
 
-            Const REGEX_XMLNS As String = "(<!--.*?--\>\s+)"
-            corpo = CodificarText_Em_ISO88591(Regex.Replace(corpo, REGEX_XMLNS, String.Empty, RegexOptions.Singleline))
+            Const REGEX_COMENTARIOS As String = "(<!--.*?--\>\s+)"
+            corpo = CodificarText_Em_ISO88591(Regex.Replace(corpo, REGEX_COMENTARIOS, String.Empty, RegexOptions.Singleline))
 
             '' Se o retorno estiver vazio não teve resposta, nâo gera o arquivo
             If String.IsNullOrWhiteSpace(corpo) Then

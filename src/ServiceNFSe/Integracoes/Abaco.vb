@@ -29,32 +29,30 @@ Public Class Abaco
             xmlWt = New XmlTextWriter(path, Encoding.UTF8)
             xmlWt.Formatting = Formatting.Indented
 
-            Dim xmlw = xmlWt
+            xmlWt.WriteStartDocument()
 
-            xmlw.WriteStartDocument()
-
-            xmlw.WriteStartElement("EnviarLoteRpsEnvio")
+            xmlWt.WriteStartElement("EnviarLoteRpsEnvio")
             ' The namespace attribute is left out only when the city is exactly "MANAUS" (Equals
             ' is case-sensitive).
             If Not dadosEmpresa.Cidade.Equals("MANAUS") Then
-                xmlw.WriteAttributeString("xmlns", "http://www.e-nfs.com.br")
+                xmlWt.WriteAttributeString("xmlns", "http://www.e-nfs.com.br")
             End If
-            xmlw.WriteStartElement("LoteRps")
+            xmlWt.WriteStartElement("LoteRps")
 
             ' CInt throws on a non-numeric lot number. Lot text "0012" yields the id "id12LOTE",
             ' while NumeroLote below keeps "0012".
-            xmlw.WriteAttributeString("id", "id" & CInt(vNUMEROLOTE) & "LOTE")
+            xmlWt.WriteAttributeString("id", "id" & CInt(vNUMEROLOTE) & "LOTE")
 
-            xmlw.WriteElementString("NumeroLote", vNUMEROLOTE)
-            xmlw.WriteElementString("Cnpj", dadosEmpresa.CNPJ)
-            xmlw.WriteElementString("InscricaoMunicipal", Left(dadosEmpresa.IM, 15))
-            xmlw.WriteElementString("QuantidadeRps", lista.Count.ToString)
+            xmlWt.WriteElementString("NumeroLote", vNUMEROLOTE)
+            xmlWt.WriteElementString("Cnpj", dadosEmpresa.CNPJ)
+            xmlWt.WriteElementString("InscricaoMunicipal", Left(dadosEmpresa.IM, 15))
+            xmlWt.WriteElementString("QuantidadeRps", lista.Count.ToString)
 
-            xmlw.WriteStartElement("ListaRps")
+            xmlWt.WriteStartElement("ListaRps")
 
             For Each RPS As NotaDados In lista
 
-                With xmlw
+                With xmlWt
                     .WriteStartElement("Rps")
                     .WriteStartElement("InfRps")
 
@@ -594,27 +592,26 @@ Public Class Abaco
 
         Try
             xmlWt = New XmlTextWriter(path, Encoding.UTF8)
-            Dim xmlw = xmlWt
-            xmlw.Formatting = Formatting.Indented
-            xmlw.WriteStartDocument()
-            xmlw.WriteStartElement("CancelarNfseEnvio")
+            xmlWt.Formatting = Formatting.Indented
+            xmlWt.WriteStartDocument()
+            xmlWt.WriteStartElement("CancelarNfseEnvio")
             If dadosEmpresa.Cidade <> "MANAUS" Then
-                xmlw.WriteAttributeString("xmlns", "http://www.e-nfs.com.br")
+                xmlWt.WriteAttributeString("xmlns", "http://www.e-nfs.com.br")
             End If
-            xmlw.WriteStartElement("Pedido")
-            xmlw.WriteStartElement("InfPedidoCancelamento")
-            xmlw.WriteAttributeString("id", "id" & numeroNfSe.ToString())
-            xmlw.WriteStartElement("IdentificacaoNfse")
-            xmlw.WriteElementString("Numero", numeroNfSe.ToString())
-            xmlw.WriteElementString("Cnpj", dadosEmpresa.CNPJ)
-            xmlw.WriteElementString("InscricaoMunicipal", dadosEmpresa.IM)
-            xmlw.WriteElementString("CodigoMunicipio", dadosEmpresa.IBGE)
-            xmlw.WriteEndElement() '  IdentificacaoNfse
-            xmlw.WriteElementString("CodigoCancelamento", codCancelamento.ToString())
+            xmlWt.WriteStartElement("Pedido")
+            xmlWt.WriteStartElement("InfPedidoCancelamento")
+            xmlWt.WriteAttributeString("id", "id" & numeroNfSe.ToString())
+            xmlWt.WriteStartElement("IdentificacaoNfse")
+            xmlWt.WriteElementString("Numero", numeroNfSe.ToString())
+            xmlWt.WriteElementString("Cnpj", dadosEmpresa.CNPJ)
+            xmlWt.WriteElementString("InscricaoMunicipal", dadosEmpresa.IM)
+            xmlWt.WriteElementString("CodigoMunicipio", dadosEmpresa.IBGE)
+            xmlWt.WriteEndElement() '  IdentificacaoNfse
+            xmlWt.WriteElementString("CodigoCancelamento", codCancelamento.ToString())
             ' Pedido and CancelarNfseEnvio are left open here; Close writes their end tags.
-            xmlw.WriteEndElement() '  InfPedidoCancelamento
-            xmlw.Close()
-            xmlw = Nothing
+            xmlWt.WriteEndElement() '  InfPedidoCancelamento
+            xmlWt.Close()
+            xmlWt = Nothing
         Catch ex As Exception
             If xmlWt IsNot Nothing Then
                 xmlWt.Close()

@@ -77,27 +77,27 @@ Public Class Actcon
                     If dadosConfigurador.SeparaServicos Then
                         If notaDados.Operacao.Contains("OS") Then
                             notaDados.DiscriminacaoServico = ""
-                            Dim oItens As New ItemOS
+                            Dim itemOS As New ItemOS
                             For index = 0 To notaDados.ListaItensOS.Count - 1
-                                oItens = notaDados.ListaItensOS.Item(index)
+                                itemOS = notaDados.ListaItensOS.Item(index)
 
                                 ' Format uses the current culture, so this decimal separator
                                 ' follows the Windows locale, unlike the invariant-culture amounts
                                 ' in Valores.
-                                notaDados.DiscriminacaoServico = notaDados.DiscriminacaoServico & oItens.Descricao + " - R$ " + Format(oItens.ValorTotal, "0.00") + "#BR#"
+                                notaDados.DiscriminacaoServico = notaDados.DiscriminacaoServico & itemOS.Descricao + " - R$ " + Format(itemOS.ValorTotal, "0.00") + "#BR#"
                             Next
                         ElseIf notaDados.Operacao.Contains("FatLote") Or notaDados.Operacao.Contains("FatAvulso") Then
                             notaDados.DiscriminacaoServico = ""
-                            Dim oItens As New ItemServicosAdicionais
+                            Dim itemAdicional As New ItemServicosAdicionais
                             For index = 0 To notaDados.ListaItensServicosAdicionais.Count - 1
-                                oItens = notaDados.ListaItensServicosAdicionais.Item(index)
+                                itemAdicional = notaDados.ListaItensServicosAdicionais.Item(index)
 
                                 ' With exactly one item, only its description is written, without
                                 ' the unit price.
                                 If notaDados.ListaItensServicosAdicionais.Count - 1 = 0 Then
-                                    notaDados.DiscriminacaoServico = notaDados.DiscriminacaoServico & oItens.Descricao + "#BR#"
+                                    notaDados.DiscriminacaoServico = notaDados.DiscriminacaoServico & itemAdicional.Descricao + "#BR#"
                                 Else
-                                    notaDados.DiscriminacaoServico = notaDados.DiscriminacaoServico & oItens.Descricao + " - R$: " + Format(oItens.ValorUnitario, "0.00") + "#BR#"
+                                    notaDados.DiscriminacaoServico = notaDados.DiscriminacaoServico & itemAdicional.Descricao + " - R$: " + Format(itemAdicional.ValorUnitario, "0.00") + "#BR#"
                                 End If
                             Next
                         End If

@@ -238,7 +238,7 @@ Public Class Aspec
     ''' </summary>
     Public Shared Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRps As String = "", Optional serieRps As String = "", Optional numeroNfse As String = "") As DataTable
 
-        Dim tmp As New DataTable
+        Dim dtRetorno As New DataTable
 
         Dim ds As New DataSet
 
@@ -263,16 +263,16 @@ Public Class Aspec
                     ' the table without a row.
                     vNumeroRps = model.RPS_NUM.ToString
                     vErrorMessage = model.msg.ToString
-                    If Not tmp.Columns.Contains("Número RPS") Then
-                        tmp.Columns.Add("Número RPS", GetType(String))
+                    If Not dtRetorno.Columns.Contains("Número RPS") Then
+                        dtRetorno.Columns.Add("Número RPS", GetType(String))
                     End If
-                    If Not tmp.Columns.Contains("Mensagem") Then
-                        tmp.Columns.Add("Mensagem", GetType(String))
+                    If Not dtRetorno.Columns.Contains("Mensagem") Then
+                        dtRetorno.Columns.Add("Mensagem", GetType(String))
                     End If
-                    Row = tmp.NewRow
+                    Row = dtRetorno.NewRow
                     Row("Número RPS") = vNumeroRps
                     Row("Mensagem") = vErrorMessage
-                    tmp.Rows.Add(Row) 'Leio os nós do xml e grava no datatable tmp
+                    dtRetorno.Rows.Add(Row) 'Leio os nós do xml e grava no datatable dtRetorno
                 End Using
                 'no sucess response error happens. This response changes according to the function initiated. 
             Else
@@ -288,25 +288,25 @@ Public Class Aspec
                                 Dim vCompetencia As String = model.Competencia.ToString
                                 Dim vErrorMessage As String = model.msg.ToString
                                 Dim vCodigoVerificacao As String = model.codigoVerificacao.ToString
-                                If Not tmp.Columns.Contains("NumeroNFSe") Then
-                                    tmp.Columns.Add("NumeroNFSe", GetType(String))
+                                If Not dtRetorno.Columns.Contains("NumeroNFSe") Then
+                                    dtRetorno.Columns.Add("NumeroNFSe", GetType(String))
                                 End If
-                                If Not tmp.Columns.Contains("Número RPS") Then
-                                    tmp.Columns.Add("Número RPS", GetType(String))
+                                If Not dtRetorno.Columns.Contains("Número RPS") Then
+                                    dtRetorno.Columns.Add("Número RPS", GetType(String))
                                 End If
-                                If Not tmp.Columns.Contains("Série RPS") Then
-                                    tmp.Columns.Add("Série RPS", GetType(String))
+                                If Not dtRetorno.Columns.Contains("Série RPS") Then
+                                    dtRetorno.Columns.Add("Série RPS", GetType(String))
                                 End If
-                                If Not tmp.Columns.Contains("Código Verificação") Then
-                                    tmp.Columns.Add("Código Verificação", GetType(String))
+                                If Not dtRetorno.Columns.Contains("Código Verificação") Then
+                                    dtRetorno.Columns.Add("Código Verificação", GetType(String))
                                 End If
-                                If Not tmp.Columns.Contains("Competencia") Then
-                                    tmp.Columns.Add("Competencia", GetType(String))
+                                If Not dtRetorno.Columns.Contains("Competencia") Then
+                                    dtRetorno.Columns.Add("Competencia", GetType(String))
                                 End If
-                                If Not tmp.Columns.Contains("Mensagem") Then
-                                    tmp.Columns.Add("Mensagem", GetType(String))
+                                If Not dtRetorno.Columns.Contains("Mensagem") Then
+                                    dtRetorno.Columns.Add("Mensagem", GetType(String))
                                 End If
-                                Row = tmp.NewRow
+                                Row = dtRetorno.NewRow
                                 Row("NumeroNFSe") = vNumeroNFSe
                                 ' The RPS number comes from the argument and the series from
                                 ' vSERIE, not from the reply.
@@ -315,9 +315,9 @@ Public Class Aspec
                                 Row("Código Verificação") = vCodigoVerificacao
                                 Row("Competencia") = vCompetencia
                                 Row("Mensagem") = vErrorMessage
-                                tmp.Rows.Add(Row) 'Leio os nós do xml e grava no datatable tmp
+                                dtRetorno.Rows.Add(Row) 'Leio os nós do xml e grava no datatable dtRetorno
                                 ' The round trip through a string drops fractional seconds. The
-                                ' row is already in tmp, so it is still returned if this update
+                                ' row is already in dtRetorno, so it is still returned if this update
                                 ' throws.
                                 UPDATE_RPS(Row("NumeroNFSe"), vCodigoVerificacao, String.Empty, CDate(Date.Now.ToString), Row("Competencia"), numeroRps, vSERIE)
                                 UPDATE_EnviosLoteRpsPorCodigo(vCodEnvioLoteRPS, DateTime.Now, vPROTOCOLO, "NFS-e Gerada", vErrorMessage, False) 'Atualiza (sucesso) na tabela de controle de envio.
@@ -331,13 +331,13 @@ Public Class Aspec
 
             End If
 
-            Return tmp
+            Return dtRetorno
         Catch ex As Exception
             MsgBox(GetExceptionInfo(ex, "ProcessarRespostas. Serviço: " & servico), MsgBoxStyle.Critical, "Erro")
         End Try
 
         ' Reached only after an exception. It returns whatever rows were built before the failure.
-        Return tmp
+        Return dtRetorno
     End Function
 
     Private Shared Function ObtemComplementoUrl(operacao As Enumeradores.Servicos, numeroNfse As String, numeroRps As String) As String

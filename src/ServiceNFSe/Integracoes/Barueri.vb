@@ -162,19 +162,19 @@ Public Class Barueri
 
                 'Feita a adaptação conforme o padrão estabelecido para discriminação onde a cada 99 caracteres deve ser colocado um pipe |
                 Dim quant As Integer = 0
-                Dim str1 As String = ""
-                Dim strSub As Integer = 0
+                Dim discriminacao As String = ""
+                Dim inicio As Integer = 0
                 ' Inserts "|" after every 99 characters. Example: 250 characters give 99 + "|" +
                 ' 99 + "|" + 52 = 252. A length that is an exact multiple of 99 ends with "|".
                 ' Empty text yields an empty string.
                 For pos As Integer = 0 To nota.DiscriminacaoServico.Length
                     If quant = 99 Then
-                        str1 &= nota.DiscriminacaoServico.Substring(strSub, 99) & "|"
-                        strSub = pos
+                        discriminacao &= nota.DiscriminacaoServico.Substring(inicio, 99) & "|"
+                        inicio = pos
                         quant = 1
                     Else
                         If pos = nota.DiscriminacaoServico.Length Then
-                            str1 &= nota.DiscriminacaoServico.Substring(strSub, quant)
+                            discriminacao &= nota.DiscriminacaoServico.Substring(inicio, quant)
                         End If
 
                         quant += 1
@@ -183,8 +183,8 @@ Public Class Barueri
 
                 ' The description field is exactly 1000 characters, pipes included. It is cut or
                 ' space-padded to fit.
-                str1 = Left(str1, 1000).PadRight(1000, " ")
-                str &= str1
+                discriminacao = Left(discriminacao, 1000).PadRight(1000, " ")
+                str &= discriminacao
                 str &= vbNewLine
                 qtdRegistros += 1
                 'DEDUOES

@@ -26,14 +26,14 @@ Public Class BarueriWs
         'HEADER DO TXT
         txt.AppendLine(String.Format("1{0}PMB002{1}", dadosEmpresa.IM.PadLeft(7).Substring(0, 7), vNUMEROLOTE.PadLeft(11, "0"c)))
 
-        For Each i As Models.NotaDados In lista
+        For Each nota As Models.NotaDados In lista
             txt.Append("2")
             txt.Append("RPS".PadRight(5))
             'Serie do RPS ?
-            txt.Append(i.SerieRps.PadRight(4).Substring(0, 4))
+            txt.Append(nota.SerieRps.PadRight(4).Substring(0, 4))
             txt.Append(" ".PadLeft(5))
             'Numero RPS
-            txt.Append(i.NumeroRps.PadLeft(10, "0"c))
+            txt.Append(nota.NumeroRps.PadLeft(10, "0"c))
             'Data emissao RPS
             txt.Append(DateTime.Now.ToString("yyyyMMdd"))
             'Hora emissao
@@ -50,29 +50,29 @@ Public Class BarueriWs
             txt.Append(" ".PadLeft(8))
             txt.Append(" ".PadRight(180))
             'Codigo IBGE Servico de Barueri
-            txt.Append(i.CodigoTributacaoMunicipio.PadLeft(9, "0"c))
+            txt.Append(nota.CodigoTributacaoMunicipio.PadLeft(9, "0"c))
             ' "1" when the place of service is empty or equal to 3505708, otherwise "2".
-            txt.Append(If(Not String.IsNullOrEmpty(i.IbgePrestacaoServico) AndAlso Not i.IbgePrestacaoServico.Equals("3505708"), "2", "1"))
+            txt.Append(If(Not String.IsNullOrEmpty(nota.IbgePrestacaoServico) AndAlso Not nota.IbgePrestacaoServico.Equals("3505708"), "2", "1"))
             ''TOMADOR
             txt.Append("2")
             ' PadRight(n).Substring(0, n) fixes a field at exactly n characters, cutting longer
             ' text. Fields that are only padded, such as NumeroRps, Estado and Cep, keep longer
             ' values whole and move every later column.
-            txt.Append(i.Endereco.PadRight(75).Substring(0, 75))
-            txt.Append(i.EnderecoNumero.PadRight(9).Substring(0, 9))
-            txt.Append(i.ComplementoEndereco.PadRight(30).Substring(0, 30))
-            txt.Append(i.Bairro.PadRight(40).Substring(0, 40))
-            txt.Append(i.Cidade.PadRight(40).Substring(0, 40))
-            txt.Append(i.Estado.PadRight(2))
-            txt.Append(i.Cep.Replace("-", "").PadRight(8))
+            txt.Append(nota.Endereco.PadRight(75).Substring(0, 75))
+            txt.Append(nota.EnderecoNumero.PadRight(9).Substring(0, 9))
+            txt.Append(nota.ComplementoEndereco.PadRight(30).Substring(0, 30))
+            txt.Append(nota.Bairro.PadRight(40).Substring(0, 40))
+            txt.Append(nota.Cidade.PadRight(40).Substring(0, 40))
+            txt.Append(nota.Estado.PadRight(2))
+            txt.Append(nota.Cep.Replace("-", "").PadRight(8))
             'ORIGEM CES OU AR
             txt.Append("000001")
             ' Amounts become cents with no separator, zero-padded to 15: 1234.5 gives "1234.50",
             ' then "123450", then "000000000123450". The deduction and trailer totals use the same
             ' rule.
-            txt.Append(i.ValorServicos.ToString("F2", Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0"c))
+            txt.Append(nota.ValorServicos.ToString("F2", Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0"c))
             txt.Append(" ".PadRight(5))
-            txt.Append(i.ValorTotalRetencoes.ToString("F2", Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0"c))
+            txt.Append(nota.ValorTotalRetencoes.ToString("F2", Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0"c))
             txt.Append("2") 'INDICA CLIENTE INSCRITO PMB (NÃO)
 
             'INSCRICAO MUNICIPAL
@@ -80,45 +80,45 @@ Public Class BarueriWs
             txt.Append(" ".PadRight(1))
             ' CnpjCpf carries a "Cpf" or "Cnpj" marker. A CPF gets "1" and anything else "2", then
             ' the digits are padded to 14: "Cpf12345678901" gives "1" + "00012345678901".
-            txt.Append((If(i.CnpjCpf.Contains("Cpf"), "1", "2")) + i.CnpjCpf.Replace("Cpf", "").Replace("Cnpj", "").PadLeft(14, "0"c))
-            txt.Append(i.ClienteRazao.PadRight(60).Substring(0, 60))
+            txt.Append((If(nota.CnpjCpf.Contains("Cpf"), "1", "2")) + nota.CnpjCpf.Replace("Cpf", "").Replace("Cnpj", "").PadLeft(14, "0"c))
+            txt.Append(nota.ClienteRazao.PadRight(60).Substring(0, 60))
             ' The address block is written a second time here for the customer.
-            txt.Append(i.Endereco.PadRight(75).Substring(0, 75))
-            txt.Append(i.EnderecoNumero.PadRight(9).Substring(0, 9))
-            txt.Append(i.ComplementoEndereco.PadRight(30).Substring(0, 30))
-            txt.Append(i.Bairro.PadRight(40).Substring(0, 40))
-            txt.Append(i.Cidade.PadRight(40).Substring(0, 40))
-            txt.Append(i.Estado.PadRight(2))
-            txt.Append(i.Cep.Replace("-", "").PadLeft(8))
+            txt.Append(nota.Endereco.PadRight(75).Substring(0, 75))
+            txt.Append(nota.EnderecoNumero.PadRight(9).Substring(0, 9))
+            txt.Append(nota.ComplementoEndereco.PadRight(30).Substring(0, 30))
+            txt.Append(nota.Bairro.PadRight(40).Substring(0, 40))
+            txt.Append(nota.Cidade.PadRight(40).Substring(0, 40))
+            txt.Append(nota.Estado.PadRight(2))
+            txt.Append(nota.Cep.Replace("-", "").PadLeft(8))
             ' Multiple e-mail addresses are kept, with ";" replaced by "|".
-            txt.Append(i.ClienteEmailNotaDigital.Replace(";", "|").PadRight(152).Substring(0, 152))
+            txt.Append(nota.ClienteEmailNotaDigital.Replace(";", "|").PadRight(152).Substring(0, 152))
             txt.Append(" ".PadRight(6))
             txt.Append(" ".PadRight(15))
             txt.Append(" ".PadRight(15))
             ' The description is the last field and has variable length, so it ends the record
             ' line.
-            txt.AppendLine(obtemDescricao(i.DiscriminacaoServico))
-            sumServicos += i.ValorServicos
-            sumRetencoes += i.ValorTotalRetencoes
+            txt.AppendLine(obtemDescricao(nota.DiscriminacaoServico))
+            sumServicos += nota.ValorServicos
+            sumRetencoes += nota.ValorTotalRetencoes
             sequence += 1
 
             'Inserir os dados de dedução
-            If i.DeduzIR Then
+            If nota.DeduzIR Then
                 ' Deduction records: 301 IR, 302 PIS, 303 COFINS, 304 CSLL. Each adds one line to
                 ' the trailer count.
-                txt.AppendLine(String.Format("301{0}", i.ValorIR.ToString("F2", Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0"c)))
+                txt.AppendLine(String.Format("301{0}", nota.ValorIR.ToString("F2", Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0"c)))
                 sequence += 1
             End If
-            If i.DeduzPIS Then
-                txt.AppendLine(String.Format("302{0}", i.ValorPIS.ToString("F2", Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0"c)))
+            If nota.DeduzPIS Then
+                txt.AppendLine(String.Format("302{0}", nota.ValorPIS.ToString("F2", Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0"c)))
                 sequence += 1
             End If
-            If i.DeduzCOFINS Then
-                txt.AppendLine(String.Format("303{0}", i.ValorCOFINS.ToString("F2", Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0"c)))
+            If nota.DeduzCOFINS Then
+                txt.AppendLine(String.Format("303{0}", nota.ValorCOFINS.ToString("F2", Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0"c)))
                 sequence += 1
             End If
-            If i.DeduzCSLL Then
-                txt.AppendLine(String.Format("304{0}", i.ValorCSLL.ToString("F2", Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0"c)))
+            If nota.DeduzCSLL Then
+                txt.AppendLine(String.Format("304{0}", nota.ValorCSLL.ToString("F2", Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0"c)))
                 sequence += 1
             End If
         Next

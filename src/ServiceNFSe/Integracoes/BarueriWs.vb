@@ -136,7 +136,7 @@ Public Class BarueriWs
         Try
             ' The whole fixed-width text, line breaks included, is sent as UTF-8 Base64 inside the
             ' XML.
-            Dim base64SoapBody = Convert.ToBase64String(Encoding.UTF8.GetBytes(txt.ToString()))
+            Dim arquivoRpsBase64 = Convert.ToBase64String(Encoding.UTF8.GetBytes(txt.ToString()))
 
             xmlTextWriter.WriteStartDocument()
             xmlTextWriter.WriteStartElement("NFeLoteEnviarArquivo")
@@ -148,7 +148,7 @@ Public Class BarueriWs
             ' method returns False.
             xmlTextWriter.WriteElementString("NomeArquivoRPS", $"EnvioRps{lista.First().NumeroRps}.txt")
             xmlTextWriter.WriteElementString("ApenasValidaArq", "false")
-            xmlTextWriter.WriteElementString("ArquivoRPSBase64", base64SoapBody)
+            xmlTextWriter.WriteElementString("ArquivoRPSBase64", arquivoRpsBase64)
             xmlTextWriter.WriteEndElement()
             xmlTextWriter.WriteEndDocument()
 
@@ -260,10 +260,10 @@ Public Class BarueriWs
             ' and a trailer over that invoice only, and stored per RPS. The temporary file is
             ' deleted afterwards.
             listaNotas.ForEach(Sub(x)
-                                   Dim pathPrivate = $"{Application.StartupPath}\TempBarueriWs{x.NumeroRps}_{x.SerieRps}.xml"
-                                   MontarXml(New List(Of Models.NotaDados) From {x}, pathPrivate)
-                                   GravarXmlRps(pathPrivate, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
-                                   File.Delete(pathPrivate)
+                                   Dim pathRps = $"{Application.StartupPath}\TempBarueriWs{x.NumeroRps}_{x.SerieRps}.xml"
+                                   MontarXml(New List(Of Models.NotaDados) From {x}, pathRps)
+                                   GravarXmlRps(pathRps, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
+                                   File.Delete(pathRps)
                                End Sub)
 
 

@@ -225,10 +225,10 @@ Public Class Actcon
             ' Each note is written again on its own into a temporary file in the startup folder,
             ' stored via GravarXmlRps, then deleted.
             listaNotas.ForEach(Sub(x)
-                                   Dim pathLote As String = $"{Application.StartupPath}\TempActcon{x.NumeroRps}_{x.SerieRps}.xml"
-                                   MontarXml(New List(Of NotaDados) From {x}, pathLote)
-                                   GravarXmlRps(pathLote, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
-                                   IO.File.Delete(pathLote)
+                                   Dim pathRps As String = $"{Application.StartupPath}\TempActcon{x.NumeroRps}_{x.SerieRps}.xml"
+                                   MontarXml(New List(Of NotaDados) From {x}, pathRps)
+                                   GravarXmlRps(pathRps, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
+                                   IO.File.Delete(pathRps)
                                End Sub)
 
         Catch ex As Exception

@@ -254,10 +254,10 @@ Public Class CamposDoJordao
                     listaNotas(i).DiscriminacaoServico = descricoes(i)
                 Next
                 listaNotas.ForEach(Sub(x)
-                                       Dim path2 As String = String.Format("{0}\TempCamposDoJordao{1}_{2}.xml", Application.StartupPath, x.NumeroRps, x.SerieRps)
-                                       MontarXml(New List(Of NotaDados) From {x}, path2)
-                                       Funcoes.GravarXmlRps(path2, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
-                                       File.Delete(path2)
+                                       Dim pathRps As String = String.Format("{0}\TempCamposDoJordao{1}_{2}.xml", Application.StartupPath, x.NumeroRps, x.SerieRps)
+                                       MontarXml(New List(Of NotaDados) From {x}, pathRps)
+                                       Funcoes.GravarXmlRps(pathRps, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
+                                       File.Delete(pathRps)
                                    End Sub)
             End If
 

@@ -456,16 +456,16 @@ Namespace Integracoes
                 listaNotas.ForEach(Sub(x)
                                        ' The name uses both number and series, so invoices in one
                                        ' batch don't overwrite each other's temporary file.
-                                       Dim sFilePath2 As String = $"{Application.StartupPath}\TempDsfXml{x.NumeroRps}_{x.SerieRps}.xml"
+                                       Dim pathRps As String = $"{Application.StartupPath}\TempDsfXml{x.NumeroRps}_{x.SerieRps}.xml"
                                        ' Each single-invoice file has its own header, with QtdRPS
                                        ' 1 and that invoice's totals, and the same signature as in
                                        ' the batch.
-                                       MontarXml(New List(Of NotaDados) From {x}, sFilePath2)
+                                       MontarXml(New List(Of NotaDados) From {x}, pathRps)
 
-                                       Funcoes.GravarXmlRps(sFilePath2, Funcoes.dadosEmpresa.CodEmpresa, Funcoes.vNUMEROLOTE, x.NumeroRps, x.SerieRps)
+                                       Funcoes.GravarXmlRps(pathRps, Funcoes.dadosEmpresa.CodEmpresa, Funcoes.vNUMEROLOTE, x.NumeroRps, x.SerieRps)
                                        ' The temporary file is removed only after GravarXmlRps has
                                        ' stored it.
-                                       File.Delete(sFilePath2)
+                                       File.Delete(pathRps)
                                    End Sub)
 
             Catch ex As Exception

@@ -221,22 +221,18 @@ Namespace Integracoes
 
                         If servico = Servicos.EnviarLoteRps Then
                             Dim locObj As New CONAM_TaboaoSerra_H.Sdt_ProcessarpsIn
-                            Dim locObjRet As New CONAM_TaboaoSerra_H.Sdt_ProcessarpsOut
                             obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                             retorno = Funcoes.transformarObject_em_stringXML(wsHomol.PROCESSARPS(obj))
                         ElseIf servico = Servicos.ConsultarSituacao Then
                             Dim locObj As New CONAM_TaboaoSerra_H.SDT_ConsultaProtocoloIn
-                            Dim locObjRet As New CONAM_TaboaoSerra_H.SDT_ConsultaProtocoloOut
                             obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                             retorno = Funcoes.transformarObject_em_stringXML(wsHomol.CONSULTAPROTOCOLO(obj))
                         ElseIf servico = Servicos.ConsultarLoteRps Then
                             Dim locObj As New CONAM_TaboaoSerra_H.SDT_ConsultaProtocoloIn
-                            Dim locObjRet As New CONAM_TaboaoSerra_H.SDT_ConsultaNotasProtocoloOut
                             obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                             retorno = Funcoes.transformarObject_em_stringXML(wsHomol.CONSULTANOTASPROTOCOLO(obj))
                         ElseIf servico = Servicos.CancelarNfse Then
                             Dim locObj As New CONAM_TaboaoSerra_H.Sdt_CancelaNFE
-                            Dim locObjRet As New CONAM_TaboaoSerra_H.Sdt_RetornoCancelaNFE
                             obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                             retorno = Funcoes.transformarObject_em_stringXML(wsHomol.CANCELANOTAELETRONICA(obj))
                         End If
@@ -251,22 +247,18 @@ Namespace Integracoes
 
                             If servico = Servicos.EnviarLoteRps Then
                                 Dim locObj As New CONAM_TaboaoSerra_P.Sdt_ProcessarpsIn
-                                Dim locObjRet As New CONAM_TaboaoSerra_P.Sdt_ProcessarpsOut
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsProducao.PROCESSARPS(obj))
                             ElseIf servico = Servicos.ConsultarSituacao Then
                                 Dim locObj As New CONAM_TaboaoSerra_P.SDT_ConsultaProtocoloIn
-                                Dim locObjRet As New CONAM_TaboaoSerra_P.SDT_ConsultaProtocoloOut
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsProducao.CONSULTAPROTOCOLO(obj))
                             ElseIf servico = Servicos.ConsultarLoteRps Then
                                 Dim locObj As New CONAM_TaboaoSerra_P.SDT_ConsultaProtocoloIn
-                                Dim locObjRet As New CONAM_TaboaoSerra_P.SDT_ConsultaNotasProtocoloOut
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsProducao.CONSULTANOTASPROTOCOLO(obj))
                             ElseIf servico = Servicos.CancelarNfse Then
                                 Dim locObj As New CONAM_TaboaoSerra_P.Sdt_CancelaNFE
-                                Dim locObjRet As New CONAM_TaboaoSerra_P.Sdt_RetornoCancelaNFE
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsProducao.CANCELANOTAELETRONICA(obj))
                             End If
@@ -285,22 +277,18 @@ Namespace Integracoes
 
                         If servico = Servicos.EnviarLoteRps Then
                             Dim locObj As New CONAM_Mairipora_H.Sdt_ProcessarpsIn
-                            Dim locObjRet As New CONAM_Mairipora_H.Sdt_ProcessarpsOut
                             obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                             retorno = Funcoes.transformarObject_em_stringXML(wsHomol.PROCESSARPS(obj))
                         ElseIf servico = Servicos.ConsultarSituacao Then
                             Dim locObj As New CONAM_Mairipora_H.SDT_ConsultaProtocoloIn
-                            Dim locObjRet As New CONAM_Mairipora_H.SDT_ConsultaProtocoloOut
                             obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                             retorno = Funcoes.transformarObject_em_stringXML(wsHomol.CONSULTAPROTOCOLO(obj))
                         ElseIf servico = Servicos.ConsultarLoteRps Then
                             Dim locObj As New CONAM_Mairipora_H.SDT_ConsultaProtocoloIn
-                            Dim locObjRet As New CONAM_Mairipora_H.SDT_ConsultaNotasProtocoloOut
                             obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                             retorno = Funcoes.transformarObject_em_stringXML(wsHomol.CONSULTANOTASPROTOCOLO(obj))
                         ElseIf servico = Servicos.CancelarNfse Then
                             Dim locObj As New CONAM_Mairipora_H.Sdt_CancelaNFE
-                            Dim locObjRet As New CONAM_Mairipora_H.Sdt_RetornoCancelaNFE
                             obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                             retorno = Funcoes.transformarObject_em_stringXML(wsHomol.CANCELANOTAELETRONICA(obj))
                         End If
@@ -314,22 +302,18 @@ Namespace Integracoes
 
                             If servico = Servicos.EnviarLoteRps Then
                                 Dim locObj As New CONAM_Mairipora_P.Sdt_ProcessarpsIn
-                                Dim locObjRet As New CONAM_Mairipora_P.Sdt_ProcessarpsOut
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsProducao.PROCESSARPS(obj))
                             ElseIf servico = Servicos.ConsultarSituacao Then
                                 Dim locObj As New CONAM_Mairipora_P.SDT_ConsultaProtocoloIn
-                                Dim locObjRet As New CONAM_Mairipora_P.SDT_ConsultaProtocoloOut
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsProducao.CONSULTAPROTOCOLO(obj))
                             ElseIf servico = Servicos.ConsultarLoteRps Then
                                 Dim locObj As New CONAM_Mairipora_P.SDT_ConsultaProtocoloIn
-                                Dim locObjRet As New CONAM_Mairipora_P.SDT_ConsultaNotasProtocoloOut
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsProducao.CONSULTANOTASPROTOCOLO(obj))
                             ElseIf servico = Servicos.CancelarNfse Then
                                 Dim locObj As New CONAM_Mairipora_P.Sdt_CancelaNFE
-                                Dim locObjRet As New CONAM_Mairipora_P.Sdt_RetornoCancelaNFE
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsProducao.CANCELANOTAELETRONICA(obj))
                             End If
@@ -348,22 +332,18 @@ Namespace Integracoes
 
                             If servico = Servicos.EnviarLoteRps Then
                                 Dim locObj As New CONAM_Itapeva_H.Sdt_ProcessarpsIn
-                                Dim locObjRet As New CONAM_Itapeva_H.Sdt_ProcessarpsOut
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsHomol.PROCESSARPS(obj))
                             ElseIf servico = Servicos.ConsultarSituacao Then
                                 Dim locObj As New CONAM_Itapeva_H.SDT_ConsultaProtocoloIn
-                                Dim locObjRet As New CONAM_Itapeva_H.SDT_ConsultaProtocoloOut
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsHomol.CONSULTAPROTOCOLO(obj))
                             ElseIf servico = Servicos.ConsultarLoteRps Then
                                 Dim locObj As New CONAM_Itapeva_H.SDT_ConsultaProtocoloIn
-                                Dim locObjRet As New CONAM_Itapeva_H.SDT_ConsultaNotasProtocoloOut
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsHomol.CONSULTANOTASPROTOCOLO(obj))
                             ElseIf servico = Servicos.CancelarNfse Then
                                 Dim locObj As New CONAM_Itapeva_H.Sdt_CancelaNFE
-                                Dim locObjRet As New CONAM_Itapeva_H.Sdt_RetornoCancelaNFE
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsHomol.CANCELANOTAELETRONICA(obj))
                             End If
@@ -380,22 +360,18 @@ Namespace Integracoes
 
                             If servico = Servicos.EnviarLoteRps Then
                                 Dim locObj As New CONAM_Itapeva_P.Sdt_ProcessarpsIn
-                                Dim locObjRet As New CONAM_Itapeva_P.Sdt_ProcessarpsOut
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsProducao.PROCESSARPS(obj))
                             ElseIf servico = Servicos.ConsultarSituacao Then
                                 Dim locObj As New CONAM_Itapeva_P.SDT_ConsultaProtocoloIn
-                                Dim locObjRet As New CONAM_Itapeva_P.SDT_ConsultaProtocoloOut
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsProducao.CONSULTAPROTOCOLO(obj))
                             ElseIf servico = Servicos.ConsultarLoteRps Then
                                 Dim locObj As New CONAM_Itapeva_P.SDT_ConsultaProtocoloIn
-                                Dim locObjRet As New CONAM_Itapeva_P.SDT_ConsultaNotasProtocoloOut
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsProducao.CONSULTANOTASPROTOCOLO(obj))
                             ElseIf servico = Servicos.CancelarNfse Then
                                 Dim locObj As New CONAM_Itapeva_P.Sdt_CancelaNFE
-                                Dim locObjRet As New CONAM_Itapeva_P.Sdt_RetornoCancelaNFE
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsProducao.CANCELANOTAELETRONICA(obj))
                             End If
@@ -414,22 +390,18 @@ Namespace Integracoes
 
                             If servico = Servicos.EnviarLoteRps Then
                                 Dim locObj As New CONAM_BragancaPaulista_H.Sdt_ProcessarpsIn
-                                Dim locObjRet As New CONAM_BragancaPaulista_H.Sdt_ProcessarpsOut
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsHomol.PROCESSARPS(obj))
                             ElseIf servico = Servicos.ConsultarSituacao Then
                                 Dim locObj As New CONAM_BragancaPaulista_H.SDT_ConsultaProtocoloIn
-                                Dim locObjRet As New CONAM_BragancaPaulista_H.SDT_ConsultaProtocoloOut
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsHomol.CONSULTAPROTOCOLO(obj))
                             ElseIf servico = Servicos.ConsultarLoteRps Then
                                 Dim locObj As New CONAM_BragancaPaulista_H.SDT_ConsultaProtocoloIn
-                                Dim locObjRet As New CONAM_BragancaPaulista_H.SDT_ConsultaNotasProtocoloOut
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsHomol.CONSULTANOTASPROTOCOLO(obj))
                             ElseIf servico = Servicos.CancelarNfse Then
                                 Dim locObj As New CONAM_BragancaPaulista_H.Sdt_CancelaNFE
-                                Dim locObjRet As New CONAM_BragancaPaulista_H.Sdt_RetornoCancelaNFE
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsHomol.CANCELANOTAELETRONICA(obj))
                             End If
@@ -444,22 +416,18 @@ Namespace Integracoes
 
                             If servico = Servicos.EnviarLoteRps Then
                                 Dim locObj As New CONAM_BragancaPaulista_P.Sdt_ProcessarpsIn
-                                Dim locObjRet As New CONAM_BragancaPaulista_P.Sdt_ProcessarpsOut
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsProducao.PROCESSARPS(obj))
                             ElseIf servico = Servicos.ConsultarSituacao Then
                                 Dim locObj As New CONAM_BragancaPaulista_P.SDT_ConsultaProtocoloIn
-                                Dim locObjRet As New CONAM_BragancaPaulista_P.SDT_ConsultaProtocoloOut
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsProducao.CONSULTAPROTOCOLO(obj))
                             ElseIf servico = Servicos.ConsultarLoteRps Then
                                 Dim locObj As New CONAM_BragancaPaulista_P.SDT_ConsultaProtocoloIn
-                                Dim locObjRet As New CONAM_BragancaPaulista_P.SDT_ConsultaNotasProtocoloOut
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsProducao.CONSULTANOTASPROTOCOLO(obj))
                             ElseIf servico = Servicos.CancelarNfse Then
                                 Dim locObj As New CONAM_BragancaPaulista_P.Sdt_CancelaNFE
-                                Dim locObjRet As New CONAM_BragancaPaulista_P.Sdt_RetornoCancelaNFE
                                 obj = Funcoes.TransformarStringXML_Em_OBJ(xml, locObj.GetType)
                                 retorno = Funcoes.transformarObject_em_stringXML(wsProducao.CANCELANOTAELETRONICA(obj))
                             End If

@@ -461,9 +461,9 @@ Public Class Abase
                 ds.Tables.Contains("ListaMensagemRetorno") AndAlso
                 String.IsNullOrWhiteSpace(retornarCampoXml(ds, "Confirmacao", 0, "DataHoraCancelamento", False)) Then
 
-                Dim codigoMensagem As String = New String("")
-                Dim mensagem As String = New String("")
-                Dim correcao As String = New String("")
+                Dim codigoMensagem As String = ""
+                Dim mensagem As String = ""
+                Dim correcao As String = ""
 
                 If Not dt.Columns.Contains("NumeroLote") Then : dt.Columns.Add("NumeroLote", GetType(String)) : End If
                 If Not dt.Columns.Contains("Situacao") Then : dt.Columns.Add("Situacao", GetType(String)) : End If
@@ -475,7 +475,7 @@ Public Class Abase
                 ' below and the table is returned with its columns but no rows.
                 Dim cont As Integer = ds.Tables("MensagemRetorno").Rows.Count - 1
 
-                Dim textoLogMensagem As String = New String("")
+                Dim textoLogMensagem As String = ""
                 For x As Integer = 0 To cont
                     If ds.Tables("MensagemRetorno").Columns.Contains("Codigo") Then
                         codigoMensagem = retornarCampoXml(ds, "MensagemRetorno", x, "Codigo", False)

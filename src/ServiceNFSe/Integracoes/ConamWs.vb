@@ -484,17 +484,14 @@ Namespace Integracoes
                     Dim dtRow As DataRow = Nothing
                     Dim xrt As XmlTextReader = New XmlTextReader(arquivoResposta)
                     xrt.WhitespaceHandling = WhitespaceHandling.None
-                    Dim tags As New Dictionary(Of String, String)
 
-                    Dim vCODLOTE As String = New String("")
-                    Dim vTIPOLOTE As String = New String("")
-                    Dim vCODCODIGO As String = New String("")
-                    Dim vCODTIPO As String = New String("")
-                    Dim vCODDESCR As String = New String("")
-                    Dim vCODLIN As String = New String("")
-                    Dim vERRORS As String = New String("")
-                    Dim vRETORNO As String = New String("")
-                    Dim vSITUACAO As String = New String("")
+                    Dim vCODCODIGO As String = ""
+                    Dim vCODTIPO As String = ""
+                    Dim vCODDESCR As String = ""
+                    Dim vCODLIN As String = ""
+                    Dim vERRORS As String = ""
+                    Dim vRETORNO As String = ""
+                    Dim vSITUACAO As String = ""
 
                     ' ReadXml maps each repeated element to a table named after it. Message,
                     ' Reg20Item and the *Out roots are therefore looked up by element name.

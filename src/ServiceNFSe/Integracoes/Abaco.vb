@@ -645,7 +645,6 @@ Public Class Abaco
             '
             Dim operacao As String = String.Empty
             Dim servicoHeader As String = String.Empty
-            Dim envelopeBody As String = String.Empty
             Dim servicoFooter As String = String.Empty
 
             '

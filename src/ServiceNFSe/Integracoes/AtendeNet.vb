@@ -32,8 +32,6 @@ Public Class AtendeNet
         End If
         Dim vbWIISS_CampoGrande As Boolean = ehWiissCampoGrande
 
-        Dim vbINFOISS As Boolean = dadosEmpresa.Unidade = "12"
-
         Dim ehCampoNormal1 As Integer
         If dadosEmpresa.Unidade = "488" Then
             ehCampoNormal1 = 1
@@ -577,7 +575,6 @@ FINALIZAR:
             End If
             DS.ReadXml(arquivoResposta)
 
-            Dim Sucesso As Boolean
             Dim Codigo As String = String.Empty
             Dim Mensagem As String = String.Empty
             Dim CodMensagem As String = String.Empty

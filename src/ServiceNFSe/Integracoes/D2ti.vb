@@ -230,7 +230,6 @@ Namespace Integracoes
             Dim resposta As String = ""
             ' The reply file takes the signed file's name inside the replies folder.
             Dim pathResposta As String = PATH_Respostas & System.IO.Path.GetFileName(pathArquivoAssinado)
-            Dim producao As Boolean = dadosConfigurador.AmbienteProducao
 
             Dim xml As New XmlDocument
 

@@ -87,8 +87,6 @@ Public Class DsfNew
                     End If
 
                     Dim vCODIGO_OPERACAO = nota.ClienteNaturezaOperacao
-                    Dim vNATUREZA_OPERACAO As String = String.Empty
-                    Dim vCIDADE As String = dadosEmpresa.CodigoSiafi
                     Dim vUF As String = dadosEmpresa.Cidade
 
                     ' PadLeft changes the note in place, and it also runs again during the

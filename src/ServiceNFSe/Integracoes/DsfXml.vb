@@ -35,8 +35,6 @@ Namespace Integracoes
                 ' Unit 377 gives 1, which becomes True when assigned to the Boolean below.
                 Dim usarCNAE As Integer = If(Funcoes.dadosEmpresa.Unidade = "377", 1, 0)
                 Dim deduzDedutivelINSSFixoZero As Boolean = usarCNAE
-                Dim deduzDedutivelISSFixoZero As Boolean = Funcoes.dadosEmpresa.Unidade = "492"
-                Dim NaoCalculaEncargos As Boolean = Funcoes.dadosEmpresa.Unidade = "513"
 
                 ' The period is taken from the first and last invoice, so the list is expected in
                 ' emission order. An empty list throws here and ends in the Catch, returning

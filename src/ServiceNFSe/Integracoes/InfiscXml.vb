@@ -45,8 +45,6 @@ Public Class InfiscXml
                     .WriteElementString("hEmi", Format(CDate(item.DataEmissao), "HH:mm"))
                     .WriteElementString("tpNF", "1")
 
-                    Dim chaveNfs As String = Left(dadosEmpresa.IBGE, 2) & dadosEmpresa.CNPJ & "98" & Left(item.SerieRps, 3).PadLeft(3, "0") & Left(item.NumeroRps, 9).PadLeft(9, "0") & numAleatorio
-
                     .WriteElementString("refNF", "")
                     .WriteElementString("tpImp", "1")
                     .WriteElementString("tpEmis", "N")

@@ -10,7 +10,6 @@ Public Class Ipm
 #Region "Gerar XML"
 
     Public Shared Function GerarXml(nota As Models.NotaDados, Optional numeroNfseCancelamento As String = "", Optional motivoCancelamento As String = "") As String
-        Dim arquivoXML As String = String.Empty
         Dim nomeArquivo As String = String.Empty
 
         If String.IsNullOrWhiteSpace(numeroNfseCancelamento) Then

@@ -66,11 +66,11 @@ Partial Public Class ElIssOnline
                     ' exist and hold well-formed XML or the load throws into the outer Catch.
                     xmlRetorno.Load(pathArquivoAssinado)
 
-                    Dim loteRpsResposta1 As New EL_ISSONLINE_Colatina.loteRpsResposta
+                    Dim loteRpsResposta As New EL_ISSONLINE_Colatina.loteRpsResposta
 
-                    loteRpsResposta1 = elissonline.ValidarLoteRps(usuario, xmlRetorno.OuterXml)
-                    cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta1)
-                    If loteRpsResposta1.mensagens IsNot Nothing Then
+                    loteRpsResposta = elissonline.ValidarLoteRps(usuario, xmlRetorno.OuterXml)
+                    cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta)
+                    If loteRpsResposta.mensagens IsNot Nothing Then
                         ' Columns are added only if missing. Each call builds its own table, so
                         ' the column set returned reflects just the branch that ran: NumeroLote
                         ' and Mensagem when there are messages, and the success columns otherwise.
@@ -82,13 +82,13 @@ Partial Public Class ElIssOnline
                             tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                         End If
 
-                        For i As Integer = 0 To loteRpsResposta1.mensagens.Length - 1
+                        For i As Integer = 0 To loteRpsResposta.mensagens.Length - 1
                             linha = tabelaRetorno.NewRow
                             ' Every row is tagged with the batch number from shared state, not
                             ' with a value from the reply.
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("Mensagem") = loteRpsResposta1.mensagens(i)
-                            erros = erros & loteRpsResposta1.mensagens(i) & "|"
+                            linha.Item("Mensagem") = loteRpsResposta.mensagens(i)
+                            erros = erros & loteRpsResposta.mensagens(i) & "|"
                             tabelaRetorno.Rows.Add(linha)
                         Next
 
@@ -119,8 +119,8 @@ Partial Public Class ElIssOnline
                         ' the date and time in yyyy-MM-ddTHH:mm:ss form. Any offset or fraction
                         ' after them is dropped, and the T becomes a space. A shorter value is
                         ' kept whole.
-                        linha.Item("DataRecebimento") = Left(loteRpsResposta1.dataRecebimento, 19).Replace("T", " ")
-                        linha.Item("Protocolo") = loteRpsResposta1.numeroProtocolo
+                        linha.Item("DataRecebimento") = Left(loteRpsResposta.dataRecebimento, 19).Replace("T", " ")
+                        linha.Item("Protocolo") = loteRpsResposta.numeroProtocolo
                         tabelaRetorno.Rows.Add(linha)
                     End If
 
@@ -132,12 +132,12 @@ Partial Public Class ElIssOnline
                         Case Enumeradores.Servicos.EnviarLoteRpsEnvio
                             xmlRetorno.Load(pathArquivoAssinado)
 
-                            Dim loteRpsResposta1 As New EL_ISSONLINE_Colatina.loteRpsResposta
+                            Dim loteRpsResposta As New EL_ISSONLINE_Colatina.loteRpsResposta
 
                             ' The send passes the user, the authentication token and the whole
                             ' signed XML as one string.
-                            loteRpsResposta1 = elissonline.EnviarLoteRpsEnvio(usuario, transacao, xmlRetorno.OuterXml)
-                            cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta1)
+                            loteRpsResposta = elissonline.EnviarLoteRpsEnvio(usuario, transacao, xmlRetorno.OuterXml)
+                            cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta)
                             ' The transaction is confirmed as soon as the service replies, before
                             ' its messages are checked. Batches the service rejects are therefore
                             ' committed as well. If EnviarLoteRpsEnvio throws, this line is not
@@ -146,7 +146,7 @@ Partial Public Class ElIssOnline
 
                             ' A reply that carries messages is treated as rejected. Only a reply
                             ' with no messages is recorded as sent and has its protocol stored.
-                            If loteRpsResposta1.mensagens IsNot Nothing Then
+                            If loteRpsResposta.mensagens IsNot Nothing Then
                                 If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                     tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                                 End If
@@ -155,14 +155,14 @@ Partial Public Class ElIssOnline
                                     tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                                 End If
 
-                                For i As Integer = 0 To loteRpsResposta1.mensagens.Length - 1
+                                For i As Integer = 0 To loteRpsResposta.mensagens.Length - 1
                                     linha = tabelaRetorno.NewRow
                                     linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                    linha.Item("Mensagem") = loteRpsResposta1.mensagens(i)
+                                    linha.Item("Mensagem") = loteRpsResposta.mensagens(i)
                                     ' Messages are joined with a trailing "|" after each one. For
                                     ' example, messages "A" and "B" give "A|B|". This joined text
                                     ' is what the EL code test checks and what the log receives.
-                                    erros = erros & loteRpsResposta1.mensagens(i) & "|"
+                                    erros = erros & loteRpsResposta.mensagens(i) & "|"
                                     tabelaRetorno.Rows.Add(linha)
                                 Next
 
@@ -196,29 +196,29 @@ Partial Public Class ElIssOnline
                                 ' reception time trimmed to seconds and the protocol.
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("DataRecebimento") = Left(loteRpsResposta1.dataRecebimento, 19).Replace("T", " ")
-                                linha.Item("Protocolo") = loteRpsResposta1.numeroProtocolo
+                                linha.Item("DataRecebimento") = Left(loteRpsResposta.dataRecebimento, 19).Replace("T", " ")
+                                linha.Item("Protocolo") = loteRpsResposta.numeroProtocolo
                                 tabelaRetorno.Rows.Add(linha)
 
                                 ' The protocol is kept in shared state so that later
                                 ' ConsultarSituacao and ConsultarLoteRps calls for this batch can
                                 ' use it. Only a send with no messages sets it.
-                                Util.Funcoes.vPROTOCOLO = loteRpsResposta1.numeroProtocolo
+                                Util.Funcoes.vPROTOCOLO = loteRpsResposta.numeroProtocolo
                                 'Gravar Log
-                                UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, Left(loteRpsResposta1.dataRecebimento, 19).Replace("T", " "), loteRpsResposta1.numeroProtocolo, "Enviado")
+                                UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, Left(loteRpsResposta.dataRecebimento, 19).Replace("T", " "), loteRpsResposta.numeroProtocolo, "Enviado")
                             End If
                         ' A status reply with messages is logged as an error. A reply without
                         ' messages adds only the situation to the table and writes no log.
                         Case Enumeradores.Servicos.ConsultarSituacao
-                            Dim situacaoLoteRps1 As New EL_ISSONLINE_Colatina.situacaoLoteRps
+                            Dim situacaoLoteRps As New EL_ISSONLINE_Colatina.situacaoLoteRps
 
                             ' Status and batch lookups always use the protocol held in
                             ' Util.Funcoes.vPROTOCOLO, not a parameter. It must hold the protocol
                             ' of the batch named by vNUMEROLOTE, either from an earlier send or
                             ' set by the caller.
-                            situacaoLoteRps1 = elissonline.ConsultarSituacaoLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
-                            cabecalho = Util.Funcoes.transformarObject_em_stringXML(situacaoLoteRps1)
-                            If situacaoLoteRps1.mensagens IsNot Nothing Then
+                            situacaoLoteRps = elissonline.ConsultarSituacaoLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
+                            cabecalho = Util.Funcoes.transformarObject_em_stringXML(situacaoLoteRps)
+                            If situacaoLoteRps.mensagens IsNot Nothing Then
                                 If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                     tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                                 End If
@@ -227,11 +227,11 @@ Partial Public Class ElIssOnline
                                     tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                                 End If
 
-                                For i As Integer = 0 To situacaoLoteRps1.mensagens.Length - 1
+                                For i As Integer = 0 To situacaoLoteRps.mensagens.Length - 1
                                     linha = tabelaRetorno.NewRow
                                     linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                    linha.Item("Mensagem") = situacaoLoteRps1.mensagens(i)
-                                    erros = erros & situacaoLoteRps1.mensagens(i) & "|"
+                                    linha.Item("Mensagem") = situacaoLoteRps.mensagens(i)
+                                    erros = erros & situacaoLoteRps.mensagens(i) & "|"
                                     tabelaRetorno.Rows.Add(linha)
                                 Next
 
@@ -255,24 +255,24 @@ Partial Public Class ElIssOnline
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
                                 ' The situation value is copied as the service returns it, with no
                                 ' translation of its code.
-                                linha.Item("Situacao") = situacaoLoteRps1.situacaoLoteRps1
+                                linha.Item("Situacao") = situacaoLoteRps.situacaoLoteRps1
                                 tabelaRetorno.Rows.Add(linha)
                             End If
 
                         ' A lot lookup returns either a list of notes or a list of messages; notes
                         ' are checked first.
                         Case Enumeradores.Servicos.ConsultarLoteRps
-                            Dim nfseResposta1 As New EL_ISSONLINE_Colatina.nfseResposta
+                            Dim nfseResposta As New EL_ISSONLINE_Colatina.nfseResposta
 
                             ' Uses the protocol in vPROTOCOLO. If no batch has been sent or loaded
                             ' in this session, the lookup goes out with whatever value that field
                             ' already holds.
-                            nfseResposta1 = elissonline.ConsultarLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
-                            cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseResposta1)
+                            nfseResposta = elissonline.ConsultarLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
+                            cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseResposta)
                             ' When notasFiscais is present, any messages in the same reply are
                             ' ignored. When neither notes nor messages come back, the table has no
                             ' columns, but the reply is still saved to file.
-                            If nfseResposta1.notasFiscais IsNot Nothing Then
+                            If nfseResposta.notasFiscais IsNot Nothing Then
                                 If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                     tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                                 End If
@@ -314,16 +314,16 @@ Partial Public Class ElIssOnline
 
                                 ' One row is added per note returned, in the order the service
                                 ' sends them.
-                                For i As Integer = 0 To nfseResposta1.notasFiscais.Length - 1
+                                For i As Integer = 0 To nfseResposta.notasFiscais.Length - 1
                                     linha = tabelaRetorno.NewRow
                                     linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                    linha.Item("DataProcessamento") = Left(nfseResposta1.notasFiscais(i).dataProcessamento, 19).Replace("T", " ")
-                                    linha.Item("ID NFS-e Cancelada") = nfseResposta1.notasFiscais(i).idNfseCancelada
-                                    linha.Item("ID Nota") = nfseResposta1.notasFiscais(i).idNota
-                                    linha.Item("ID Rps") = nfseResposta1.notasFiscais(i).idRps
-                                    linha.Item("Numero") = nfseResposta1.notasFiscais(i).numero
-                                    linha.Item("Rps Numero") = nfseResposta1.notasFiscais(i).rpsNumero
-                                    linha.Item("Situacao") = nfseResposta1.notasFiscais(i).situacao
+                                    linha.Item("DataProcessamento") = Left(nfseResposta.notasFiscais(i).dataProcessamento, 19).Replace("T", " ")
+                                    linha.Item("ID NFS-e Cancelada") = nfseResposta.notasFiscais(i).idNfseCancelada
+                                    linha.Item("ID Nota") = nfseResposta.notasFiscais(i).idNota
+                                    linha.Item("ID Rps") = nfseResposta.notasFiscais(i).idRps
+                                    linha.Item("Numero") = nfseResposta.notasFiscais(i).numero
+                                    linha.Item("Rps Numero") = nfseResposta.notasFiscais(i).rpsNumero
+                                    linha.Item("Situacao") = nfseResposta.notasFiscais(i).situacao
 
                                     tabelaRetorno.Rows.Add(linha)
                                 Next
@@ -351,7 +351,7 @@ Partial Public Class ElIssOnline
                                         Util.Funcoes.RegistraEventoEmissaoNFSeOS(linha.Item("Numero"), Util.Funcoes.vSERIE, linha.Item("Rps Numero"), dataCan)
                                     End If
                                 Next
-                            ElseIf nfseResposta1.mensagens IsNot Nothing Then
+                            ElseIf nfseResposta.mensagens IsNot Nothing Then
                                 ' This branch runs only when the reply has no notes; its messages
                                 ' are logged the same way as a rejected send.
                                 If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
@@ -362,11 +362,11 @@ Partial Public Class ElIssOnline
                                     tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                                 End If
 
-                                For i As Integer = 0 To nfseResposta1.mensagens.Length - 1
+                                For i As Integer = 0 To nfseResposta.mensagens.Length - 1
                                     linha = tabelaRetorno.NewRow
                                     linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                    linha.Item("Mensagem") = nfseResposta1.mensagens(i)
-                                    erros = erros & nfseResposta1.mensagens(i) & "|"
+                                    linha.Item("Mensagem") = nfseResposta.mensagens(i)
+                                    erros = erros & nfseResposta.mensagens(i) & "|"
                                     tabelaRetorno.Rows.Add(linha)
                                 Next
 
@@ -383,13 +383,13 @@ Partial Public Class ElIssOnline
                         ' Cancelling uses the nfse argument as given and needs no batch file or
                         ' authentication token.
                         Case Enumeradores.Servicos.CancelarNfse
-                            Dim nfseRpsResposta1 As New EL_ISSONLINE_Colatina.nfseRpsResposta
+                            Dim nfseRpsResposta As New EL_ISSONLINE_Colatina.nfseRpsResposta
 
                             ' Only nfse and the user are sent; vNUMEROLOTE is used later only to
                             ' find the RPS row to mark.
-                            nfseRpsResposta1 = elissonline.CancelarNfseEnvio(usuario, nfse)
-                            cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta1)
-                            If nfseRpsResposta1.mensagens IsNot Nothing Then
+                            nfseRpsResposta = elissonline.CancelarNfseEnvio(usuario, nfse)
+                            cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta)
+                            If nfseRpsResposta.mensagens IsNot Nothing Then
                                 If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                     tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                                 End If
@@ -398,15 +398,15 @@ Partial Public Class ElIssOnline
                                     tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                                 End If
 
-                                For i As Integer = 0 To nfseRpsResposta1.mensagens.Length - 1
+                                For i As Integer = 0 To nfseRpsResposta.mensagens.Length - 1
                                     linha = tabelaRetorno.NewRow
                                     linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                    linha.Item("Mensagem") = nfseRpsResposta1.mensagens(i)
+                                    linha.Item("Mensagem") = nfseRpsResposta.mensagens(i)
                                     ' Cancellation messages are joined with no separator, unlike
                                     ' the other services, so several messages run together in
                                     ' erros. The EL code test below still finds the codes, because
                                     ' it only searches for substrings.
-                                    erros += nfseRpsResposta1.mensagens(i)
+                                    erros += nfseRpsResposta.mensagens(i)
                                     tabelaRetorno.Rows.Add(linha)
                                 Next
 
@@ -454,15 +454,15 @@ Partial Public Class ElIssOnline
                                 ' exactly one row is added.
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("DataProcessamento") = Left(nfseRpsResposta1.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
-                                linha.Item("ID NFS-e Cancelada") = nfseRpsResposta1.nfeRpsNotaFiscal.idNfseCancelada
-                                linha.Item("ID Nota") = nfseRpsResposta1.nfeRpsNotaFiscal.idNota
-                                linha.Item("ID Rps") = nfseRpsResposta1.nfeRpsNotaFiscal.idRps
-                                linha.Item("Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.numero
-                                linha.Item("Rps Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero
+                                linha.Item("DataProcessamento") = Left(nfseRpsResposta.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
+                                linha.Item("ID NFS-e Cancelada") = nfseRpsResposta.nfeRpsNotaFiscal.idNfseCancelada
+                                linha.Item("ID Nota") = nfseRpsResposta.nfeRpsNotaFiscal.idNota
+                                linha.Item("ID Rps") = nfseRpsResposta.nfeRpsNotaFiscal.idRps
+                                linha.Item("Numero") = nfseRpsResposta.nfeRpsNotaFiscal.numero
+                                linha.Item("Rps Numero") = nfseRpsResposta.nfeRpsNotaFiscal.rpsNumero
                                 ' A situacao of "C" is shown as "Cancelada"; any other code passes
                                 ' through unchanged.
-                                linha.Item("Situacao") = If(nfseRpsResposta1.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta1.nfeRpsNotaFiscal.situacao)
+                                linha.Item("Situacao") = If(nfseRpsResposta.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta.nfeRpsNotaFiscal.situacao)
                                 tabelaRetorno.Rows.Add(linha)
 
                                 ' A failure anywhere in this update, including date parsing or the
@@ -473,7 +473,7 @@ Partial Public Class ElIssOnline
                                     ' The RPS table is touched only when the service reports the
                                     ' note as cancelled ("C"). A reply with any other situacao
                                     ' only adds the row to the returned table.
-                                    If nfseRpsResposta1.nfeRpsNotaFiscal.situacao = "C" Then
+                                    If nfseRpsResposta.nfeRpsNotaFiscal.situacao = "C" Then
                                         Using sqlcmd As New SqlClient.SqlCommand
                                             ' Only an RPS row that matches the current batch, RPS
                                             ' number, NFS-e number, company and environment all at
@@ -492,15 +492,15 @@ Partial Public Class ElIssOnline
                                             ' HH:mm:ss form. The slash in the format is the
                                             ' culture's date separator. A value CDate cannot read
                                             ' throws here and is caught by the empty Catch below.
-                                            sqlcmd.Parameters.AddWithValue("@DataCancelamento", Format(CDate(Left(nfseRpsResposta1.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")), "yyyy/MM/dd HH:mm:ss"))
+                                            sqlcmd.Parameters.AddWithValue("@DataCancelamento", Format(CDate(Left(nfseRpsResposta.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")), "yyyy/MM/dd HH:mm:ss"))
                                             sqlcmd.Parameters.AddWithValue("@Status", "C")
                                             sqlcmd.Parameters.AddWithValue("@NumeroLote", Util.Funcoes.vNUMEROLOTE)
                                             ' Turns the returned RPS number back into the number
                                             ' stored in the RPS table. Val reads what follows the
                                             ' four-digit year prefix, whatever year it carries. For
                                             ' example, "YYYY0000123" becomes "0000123" and then 123.
-                                            sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(Mid(nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero, 5)))
-                                            sqlcmd.Parameters.AddWithValue("@NumeroNFSe", nfseRpsResposta1.nfeRpsNotaFiscal.numero)
+                                            sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(Mid(nfseRpsResposta.nfeRpsNotaFiscal.rpsNumero, 5)))
+                                            sqlcmd.Parameters.AddWithValue("@NumeroNFSe", nfseRpsResposta.nfeRpsNotaFiscal.numero)
                                             ' Val keeps only the leading numeric part of
                                             ' vCODEMPRESA and returns 0 if it has none. For
                                             ' example, "12" gives 12.
@@ -521,15 +521,15 @@ Partial Public Class ElIssOnline
                         ' unlike ConsultarLoteRps it does not check the service order.
                         Case Enumeradores.Servicos.ConsultarNfsePorRps
 
-                            Dim nfseRpsResposta1 As New EL_ISSONLINE_Colatina.nfseRpsResposta
+                            Dim nfseRpsResposta As New EL_ISSONLINE_Colatina.nfseRpsResposta
 
                             ' Colatina looks up an RPS by a key made of the current year followed
                             ' by vNOTAi padded to seven digits. For example, vNOTAi "123" gives
                             ' "0000123" and then "YYYY0000123". A vNOTAi of seven digits or more
                             ' is not padded. The user goes in the second argument, not the first.
-                            nfseRpsResposta1 = elissonline.ConsultarNfseRpsEnvio(Date.Now.Year & Util.Funcoes.vNOTAi.PadLeft(7, "0"), usuario)
-                            cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta1)
-                            If nfseRpsResposta1.mensagens IsNot Nothing Then
+                            nfseRpsResposta = elissonline.ConsultarNfseRpsEnvio(Date.Now.Year & Util.Funcoes.vNOTAi.PadLeft(7, "0"), usuario)
+                            cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta)
+                            If nfseRpsResposta.mensagens IsNot Nothing Then
                                 If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                     tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                                 End If
@@ -538,11 +538,11 @@ Partial Public Class ElIssOnline
                                     tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                                 End If
 
-                                For i As Integer = 0 To nfseRpsResposta1.mensagens.Length - 1
+                                For i As Integer = 0 To nfseRpsResposta.mensagens.Length - 1
                                     linha = tabelaRetorno.NewRow
                                     linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                    linha.Item("Mensagem") = nfseRpsResposta1.mensagens(i)
-                                    erros = erros & nfseRpsResposta1.mensagens(i) & "|"
+                                    linha.Item("Mensagem") = nfseRpsResposta.mensagens(i)
+                                    erros = erros & nfseRpsResposta.mensagens(i) & "|"
                                     tabelaRetorno.Rows.Add(linha)
                                 Next
                                 If erros.Contains("EL52") = True Or erros.Contains("EL53") = True Or erros.Contains("EL54") = True Then
@@ -593,13 +593,13 @@ Partial Public Class ElIssOnline
                                 ' stays empty here.
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("DataProcessamento") = Left(nfseRpsResposta1.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
-                                linha.Item("ID NFS-e Cancelada") = nfseRpsResposta1.nfeRpsNotaFiscal.idNfseCancelada
-                                linha.Item("ID Nota") = nfseRpsResposta1.nfeRpsNotaFiscal.idNota
-                                linha.Item("ID Rps") = nfseRpsResposta1.nfeRpsNotaFiscal.idRps
-                                linha.Item("Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.numero
-                                linha.Item("Rps Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero
-                                linha.Item("Situacao") = If(nfseRpsResposta1.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta1.nfeRpsNotaFiscal.situacao)
+                                linha.Item("DataProcessamento") = Left(nfseRpsResposta.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
+                                linha.Item("ID NFS-e Cancelada") = nfseRpsResposta.nfeRpsNotaFiscal.idNfseCancelada
+                                linha.Item("ID Nota") = nfseRpsResposta.nfeRpsNotaFiscal.idNota
+                                linha.Item("ID Rps") = nfseRpsResposta.nfeRpsNotaFiscal.idRps
+                                linha.Item("Numero") = nfseRpsResposta.nfeRpsNotaFiscal.numero
+                                linha.Item("Rps Numero") = nfseRpsResposta.nfeRpsNotaFiscal.rpsNumero
+                                linha.Item("Situacao") = If(nfseRpsResposta.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta.nfeRpsNotaFiscal.situacao)
                                 tabelaRetorno.Rows.Add(linha)
 
                                 ' A successful RPS lookup marks the whole batch in vNUMEROLOTE as
@@ -638,15 +638,15 @@ Partial Public Class ElIssOnline
                     Case Enumeradores.Servicos.EnviarLoteRpsEnvio
                         xmlRetorno.Load(pathArquivoAssinado)
 
-                        Dim loteRpsResposta1 As New EL_ISSONLINE_Valenca.loteRpsResposta
+                        Dim loteRpsResposta As New EL_ISSONLINE_Valenca.loteRpsResposta
 
-                        loteRpsResposta1 = elissonline.EnviarLoteRpsEnvio(usuario, transacao, xmlRetorno.OuterXml)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta1)
+                        loteRpsResposta = elissonline.EnviarLoteRpsEnvio(usuario, transacao, xmlRetorno.OuterXml)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta)
                         ' As for Colatina, the commit happens before the reply is inspected, so it
                         ' covers both accepted and rejected batches.
                         Util.Funcoes.confirmarSqlTransaction()
 
-                        If loteRpsResposta1.mensagens IsNot Nothing Then
+                        If loteRpsResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -655,11 +655,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To loteRpsResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To loteRpsResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = loteRpsResposta1.mensagens(i)
-                                erros = erros & loteRpsResposta1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = loteRpsResposta.mensagens(i)
+                                erros = erros & loteRpsResposta.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -686,22 +686,22 @@ Partial Public Class ElIssOnline
 
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("DataRecebimento") = Left(loteRpsResposta1.dataRecebimento, 19).Replace("T", " ")
-                            linha.Item("Protocolo") = loteRpsResposta1.numeroProtocolo
+                            linha.Item("DataRecebimento") = Left(loteRpsResposta.dataRecebimento, 19).Replace("T", " ")
+                            linha.Item("Protocolo") = loteRpsResposta.numeroProtocolo
                             tabelaRetorno.Rows.Add(linha)
 
                             ' The Valença send keeps the protocol in shared state for the later
                             ' status and lookup calls.
-                            Util.Funcoes.vPROTOCOLO = loteRpsResposta1.numeroProtocolo
+                            Util.Funcoes.vPROTOCOLO = loteRpsResposta.numeroProtocolo
                             'Gravar Log
-                            UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, Left(loteRpsResposta1.dataRecebimento, 19).Replace("T", " "), loteRpsResposta1.numeroProtocolo, "Enviado")
+                            UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, Left(loteRpsResposta.dataRecebimento, 19).Replace("T", " "), loteRpsResposta.numeroProtocolo, "Enviado")
                         End If
                     Case Enumeradores.Servicos.ConsultarSituacao
-                        Dim situacaoLoteRps1 As New EL_ISSONLINE_Valenca.situacaoLoteRps
+                        Dim situacaoLoteRps As New EL_ISSONLINE_Valenca.situacaoLoteRps
 
-                        situacaoLoteRps1 = elissonline.ConsultarSituacaoLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(situacaoLoteRps1)
-                        If situacaoLoteRps1.mensagens IsNot Nothing Then
+                        situacaoLoteRps = elissonline.ConsultarSituacaoLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(situacaoLoteRps)
+                        If situacaoLoteRps.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -710,11 +710,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To situacaoLoteRps1.mensagens.Length - 1
+                            For i As Integer = 0 To situacaoLoteRps.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = situacaoLoteRps1.mensagens(i)
-                                erros = erros & situacaoLoteRps1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = situacaoLoteRps.mensagens(i)
+                                erros = erros & situacaoLoteRps.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -736,18 +736,18 @@ Partial Public Class ElIssOnline
 
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("Situacao") = situacaoLoteRps1.situacaoLoteRps1
+                            linha.Item("Situacao") = situacaoLoteRps.situacaoLoteRps1
                             tabelaRetorno.Rows.Add(linha)
                         End If
 
                     Case Enumeradores.Servicos.ConsultarLoteRps
-                        Dim nfseResposta1 As New EL_ISSONLINE_Valenca.nfseResposta
+                        Dim nfseResposta As New EL_ISSONLINE_Valenca.nfseResposta
 
                         ' Uses vPROTOCOLO, so it depends on a prior send or on the caller setting
                         ' that field.
-                        nfseResposta1 = elissonline.ConsultarLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseResposta1)
-                        If nfseResposta1.notasFiscais IsNot Nothing Then
+                        nfseResposta = elissonline.ConsultarLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseResposta)
+                        If nfseResposta.notasFiscais IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -787,20 +787,20 @@ Partial Public Class ElIssOnline
                             End If
 
 
-                            For i As Integer = 0 To nfseResposta1.notasFiscais.Length - 1
+                            For i As Integer = 0 To nfseResposta.notasFiscais.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("DataProcessamento") = Left(nfseResposta1.notasFiscais(i).dataProcessamento, 19).Replace("T", " ")
-                                linha.Item("ID NFS-e Cancelada") = nfseResposta1.notasFiscais(i).idNfseCancelada
-                                linha.Item("ID Nota") = nfseResposta1.notasFiscais(i).idNota
-                                linha.Item("ID Rps") = nfseResposta1.notasFiscais(i).idRps
-                                linha.Item("Numero") = nfseResposta1.notasFiscais(i).numero
-                                linha.Item("Rps Numero") = nfseResposta1.notasFiscais(i).rpsNumero
-                                linha.Item("Situacao") = nfseResposta1.notasFiscais(i).situacao
+                                linha.Item("DataProcessamento") = Left(nfseResposta.notasFiscais(i).dataProcessamento, 19).Replace("T", " ")
+                                linha.Item("ID NFS-e Cancelada") = nfseResposta.notasFiscais(i).idNfseCancelada
+                                linha.Item("ID Nota") = nfseResposta.notasFiscais(i).idNota
+                                linha.Item("ID Rps") = nfseResposta.notasFiscais(i).idRps
+                                linha.Item("Numero") = nfseResposta.notasFiscais(i).numero
+                                linha.Item("Rps Numero") = nfseResposta.notasFiscais(i).rpsNumero
+                                linha.Item("Situacao") = nfseResposta.notasFiscais(i).situacao
                                 ' The authenticity URL comes from a configured template. {CNPJ}
                                 ' becomes the company CNPJ and {CV} becomes the note's idNota. A
                                 ' template without these markers is used unchanged.
-                                linha.Item("URL NFS-e") = Util.Funcoes.dadosConfigurador.UrlAutenticidade.Replace("{CNPJ}", Util.Funcoes.dadosEmpresa.CNPJ).Replace("{CV}", nfseResposta1.notasFiscais(i).idNota)
+                                linha.Item("URL NFS-e") = Util.Funcoes.dadosConfigurador.UrlAutenticidade.Replace("{CNPJ}", Util.Funcoes.dadosEmpresa.CNPJ).Replace("{CV}", nfseResposta.notasFiscais(i).idNota)
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -810,7 +810,7 @@ Partial Public Class ElIssOnline
 
                             UPDATE_RPS(tabelaRetorno)
 
-                        ElseIf nfseResposta1.mensagens IsNot Nothing Then
+                        ElseIf nfseResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -819,11 +819,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To nfseResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To nfseResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = nfseResposta1.mensagens(i)
-                                erros = erros & nfseResposta1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = nfseResposta.mensagens(i)
+                                erros = erros & nfseResposta.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -838,13 +838,13 @@ Partial Public Class ElIssOnline
                         End If
 
                     Case Enumeradores.Servicos.CancelarNfse
-                        Dim nfseRpsResposta1 As New EL_ISSONLINE_Valenca.nfseRpsResposta
+                        Dim nfseRpsResposta As New EL_ISSONLINE_Valenca.nfseRpsResposta
 
                         ' The Valença cancellation follows the Colatina rules: messages run
                         ' together with no separator and are never logged.
-                        nfseRpsResposta1 = elissonline.CancelarNfseEnvio(usuario, nfse)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta1)
-                        If nfseRpsResposta1.mensagens IsNot Nothing Then
+                        nfseRpsResposta = elissonline.CancelarNfseEnvio(usuario, nfse)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta)
+                        If nfseRpsResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -853,11 +853,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To nfseRpsResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To nfseRpsResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = nfseRpsResposta1.mensagens(i)
-                                erros += nfseRpsResposta1.mensagens(i)
+                                linha.Item("Mensagem") = nfseRpsResposta.mensagens(i)
+                                erros += nfseRpsResposta.mensagens(i)
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -900,31 +900,31 @@ Partial Public Class ElIssOnline
 
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("DataProcessamento") = Left(nfseRpsResposta1.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
-                            linha.Item("ID NFS-e Cancelada") = nfseRpsResposta1.nfeRpsNotaFiscal.idNfseCancelada
-                            linha.Item("ID Nota") = nfseRpsResposta1.nfeRpsNotaFiscal.idNota
-                            linha.Item("ID Rps") = nfseRpsResposta1.nfeRpsNotaFiscal.idRps
-                            linha.Item("Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.numero
-                            linha.Item("Rps Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero
-                            linha.Item("Situacao") = If(nfseRpsResposta1.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta1.nfeRpsNotaFiscal.situacao)
+                            linha.Item("DataProcessamento") = Left(nfseRpsResposta.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
+                            linha.Item("ID NFS-e Cancelada") = nfseRpsResposta.nfeRpsNotaFiscal.idNfseCancelada
+                            linha.Item("ID Nota") = nfseRpsResposta.nfeRpsNotaFiscal.idNota
+                            linha.Item("ID Rps") = nfseRpsResposta.nfeRpsNotaFiscal.idRps
+                            linha.Item("Numero") = nfseRpsResposta.nfeRpsNotaFiscal.numero
+                            linha.Item("Rps Numero") = nfseRpsResposta.nfeRpsNotaFiscal.rpsNumero
+                            linha.Item("Situacao") = If(nfseRpsResposta.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta.nfeRpsNotaFiscal.situacao)
                             tabelaRetorno.Rows.Add(linha)
 
                             Try
-                                If nfseRpsResposta1.nfeRpsNotaFiscal.situacao = "C" Then
+                                If nfseRpsResposta.nfeRpsNotaFiscal.situacao = "C" Then
                                     Using sqlcmd As New SqlClient.SqlCommand
                                         sqlcmd.CommandText = "UPDATE RPS SET DataCancelamento=@DataCancelamento, StatusRps=@Status WHERE NumeroLote=@NumeroLote AND NumeroRPS=@NumeroRPS AND NumeroNFSe=@NumeroNFSe AND CodEmpresa=@CodEmpresa AND RPSProducao=@Ambiente"
                                         sqlcmd.Connection = Util.Funcoes.strConn1
                                         ' As for Colatina, the date text is parsed under the
                                         ' current culture and any failure is dropped by the empty
                                         ' Catch.
-                                        sqlcmd.Parameters.AddWithValue("@DataCancelamento", Format(CDate(Left(nfseRpsResposta1.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")), "yyyy/MM/dd HH:mm:ss"))
+                                        sqlcmd.Parameters.AddWithValue("@DataCancelamento", Format(CDate(Left(nfseRpsResposta.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")), "yyyy/MM/dd HH:mm:ss"))
                                         sqlcmd.Parameters.AddWithValue("@Status", "C")
                                         sqlcmd.Parameters.AddWithValue("@NumeroLote", Util.Funcoes.vNUMEROLOTE)
                                         ' Strips the four-digit year prefix from the RPS number
                                         ' before Val reads it. For example, "YYYY0000045" becomes
                                         ' 45 whatever year YYYY is.
-                                        sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(Mid(nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero, 5)))
-                                        sqlcmd.Parameters.AddWithValue("@NumeroNFSe", nfseRpsResposta1.nfeRpsNotaFiscal.numero)
+                                        sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(Mid(nfseRpsResposta.nfeRpsNotaFiscal.rpsNumero, 5)))
+                                        sqlcmd.Parameters.AddWithValue("@NumeroNFSe", nfseRpsResposta.nfeRpsNotaFiscal.numero)
                                         ' The company code is read with Val, so a non-numeric code
                                         ' matches company 0.
                                         sqlcmd.Parameters.AddWithValue("@CodEmpresa", Val(Util.Funcoes.vCODEMPRESA))
@@ -937,14 +937,14 @@ Partial Public Class ElIssOnline
 
                         End If
                     Case Enumeradores.Servicos.ConsultarNfsePorRps
-                        Dim nfseRpsResposta1 As New EL_ISSONLINE_Valenca.nfseRpsResposta
+                        Dim nfseRpsResposta As New EL_ISSONLINE_Valenca.nfseRpsResposta
 
                         ' Valença sends vNOTAi unchanged as the RPS key, with no year prefix and
                         ' no zero padding. This differs from Colatina and Castelo, which prepend
                         ' the current year and pad to seven digits.
-                        nfseRpsResposta1 = elissonline.ConsultarNfseRpsEnvio(Util.Funcoes.vNOTAi, usuario)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta1)
-                        If nfseRpsResposta1.mensagens IsNot Nothing Then
+                        nfseRpsResposta = elissonline.ConsultarNfseRpsEnvio(Util.Funcoes.vNOTAi, usuario)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta)
+                        If nfseRpsResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -953,11 +953,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To nfseRpsResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To nfseRpsResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = nfseRpsResposta1.mensagens(i)
-                                erros = erros & nfseRpsResposta1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = nfseRpsResposta.mensagens(i)
+                                erros = erros & nfseRpsResposta.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -1005,13 +1005,13 @@ Partial Public Class ElIssOnline
                             ' does not update RPS rows, unlike Aracruz and Castelo.
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("DataProcessamento") = Left(nfseRpsResposta1.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
-                            linha.Item("ID NFS-e Cancelada") = nfseRpsResposta1.nfeRpsNotaFiscal.idNfseCancelada
-                            linha.Item("ID Nota") = nfseRpsResposta1.nfeRpsNotaFiscal.idNota
-                            linha.Item("ID Rps") = nfseRpsResposta1.nfeRpsNotaFiscal.idRps
-                            linha.Item("Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.numero
-                            linha.Item("Rps Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero
-                            linha.Item("Situacao") = If(nfseRpsResposta1.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta1.nfeRpsNotaFiscal.situacao)
+                            linha.Item("DataProcessamento") = Left(nfseRpsResposta.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
+                            linha.Item("ID NFS-e Cancelada") = nfseRpsResposta.nfeRpsNotaFiscal.idNfseCancelada
+                            linha.Item("ID Nota") = nfseRpsResposta.nfeRpsNotaFiscal.idNota
+                            linha.Item("ID Rps") = nfseRpsResposta.nfeRpsNotaFiscal.idRps
+                            linha.Item("Numero") = nfseRpsResposta.nfeRpsNotaFiscal.numero
+                            linha.Item("Rps Numero") = nfseRpsResposta.nfeRpsNotaFiscal.rpsNumero
+                            linha.Item("Situacao") = If(nfseRpsResposta.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta.nfeRpsNotaFiscal.situacao)
                             tabelaRetorno.Rows.Add(linha)
                         End If
                     ' The test send only validates the batch. It commits nothing, keeps no
@@ -1019,13 +1019,13 @@ Partial Public Class ElIssOnline
                     Case Enumeradores.Servicos.TesteEnviarLoteRps
                         xmlRetorno.Load(pathArquivoAssinado)
 
-                        Dim loteRpsResposta1 As New EL_ISSONLINE_Valenca.loteRpsResposta
+                        Dim loteRpsResposta As New EL_ISSONLINE_Valenca.loteRpsResposta
 
                         ' The signed XML goes to ValidarLoteRps with the user only; no
                         ' authentication token is sent.
-                        loteRpsResposta1 = elissonline.ValidarLoteRps(usuario, xmlRetorno.OuterXml)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta1)
-                        If loteRpsResposta1.mensagens IsNot Nothing Then
+                        loteRpsResposta = elissonline.ValidarLoteRps(usuario, xmlRetorno.OuterXml)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta)
+                        If loteRpsResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -1034,11 +1034,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To loteRpsResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To loteRpsResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = loteRpsResposta1.mensagens(i)
-                                erros = erros & loteRpsResposta1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = loteRpsResposta.mensagens(i)
+                                erros = erros & loteRpsResposta.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -1063,8 +1063,8 @@ Partial Public Class ElIssOnline
                             ' the protocol is not kept in vPROTOCOLO.
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("DataRecebimento") = Left(loteRpsResposta1.dataRecebimento, 19).Replace("T", " ")
-                            linha.Item("Protocolo") = loteRpsResposta1.numeroProtocolo
+                            linha.Item("DataRecebimento") = Left(loteRpsResposta.dataRecebimento, 19).Replace("T", " ")
+                            linha.Item("Protocolo") = loteRpsResposta.numeroProtocolo
                             tabelaRetorno.Rows.Add(linha)
                         End If
                 End Select
@@ -1094,15 +1094,15 @@ Partial Public Class ElIssOnline
                     Case Enumeradores.Servicos.EnviarLoteRpsEnvio
                         xmlRetorno.Load(pathArquivoAssinado)
 
-                        Dim loteRpsResposta1 As New EL_ISSONLINE_SimoesFilho.loteRpsResposta
+                        Dim loteRpsResposta As New EL_ISSONLINE_SimoesFilho.loteRpsResposta
 
-                        loteRpsResposta1 = elissonline.EnviarLoteRpsEnvio(usuario, transacao, xmlRetorno.OuterXml)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta1)
+                        loteRpsResposta = elissonline.EnviarLoteRpsEnvio(usuario, transacao, xmlRetorno.OuterXml)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta)
                         ' The commit happens right after the reply, before the messages decide
                         ' whether the batch counts as sent.
                         Util.Funcoes.confirmarSqlTransaction()
 
-                        If loteRpsResposta1.mensagens IsNot Nothing Then
+                        If loteRpsResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -1111,11 +1111,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To loteRpsResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To loteRpsResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = loteRpsResposta1.mensagens(i)
-                                erros = erros & loteRpsResposta1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = loteRpsResposta.mensagens(i)
+                                erros = erros & loteRpsResposta.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -1142,22 +1142,22 @@ Partial Public Class ElIssOnline
 
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("DataRecebimento") = Left(loteRpsResposta1.dataRecebimento, 19).Replace("T", " ")
-                            linha.Item("Protocolo") = loteRpsResposta1.numeroProtocolo
+                            linha.Item("DataRecebimento") = Left(loteRpsResposta.dataRecebimento, 19).Replace("T", " ")
+                            linha.Item("Protocolo") = loteRpsResposta.numeroProtocolo
                             tabelaRetorno.Rows.Add(linha)
 
                             ' The protocol is kept in shared state only when the send came back
                             ' without messages.
-                            Util.Funcoes.vPROTOCOLO = loteRpsResposta1.numeroProtocolo
+                            Util.Funcoes.vPROTOCOLO = loteRpsResposta.numeroProtocolo
                             'Gravar Log
-                            UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, Left(loteRpsResposta1.dataRecebimento, 19).Replace("T", " "), loteRpsResposta1.numeroProtocolo, "Enviado")
+                            UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, Left(loteRpsResposta.dataRecebimento, 19).Replace("T", " "), loteRpsResposta.numeroProtocolo, "Enviado")
                         End If
                     Case Enumeradores.Servicos.ConsultarSituacao
-                        Dim situacaoLoteRps1 As New EL_ISSONLINE_SimoesFilho.situacaoLoteRps
+                        Dim situacaoLoteRps As New EL_ISSONLINE_SimoesFilho.situacaoLoteRps
 
-                        situacaoLoteRps1 = elissonline.ConsultarSituacaoLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(situacaoLoteRps1)
-                        If situacaoLoteRps1.mensagens IsNot Nothing Then
+                        situacaoLoteRps = elissonline.ConsultarSituacaoLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(situacaoLoteRps)
+                        If situacaoLoteRps.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -1166,11 +1166,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To situacaoLoteRps1.mensagens.Length - 1
+                            For i As Integer = 0 To situacaoLoteRps.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = situacaoLoteRps1.mensagens(i)
-                                erros = erros & situacaoLoteRps1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = situacaoLoteRps.mensagens(i)
+                                erros = erros & situacaoLoteRps.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -1192,18 +1192,18 @@ Partial Public Class ElIssOnline
 
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("Situacao") = situacaoLoteRps1.situacaoLoteRps1
+                            linha.Item("Situacao") = situacaoLoteRps.situacaoLoteRps1
                             tabelaRetorno.Rows.Add(linha)
                         End If
 
                     Case Enumeradores.Servicos.ConsultarLoteRps
-                        Dim nfseResposta1 As New EL_ISSONLINE_SimoesFilho.nfseResposta
+                        Dim nfseResposta As New EL_ISSONLINE_SimoesFilho.nfseResposta
 
-                        nfseResposta1 = elissonline.ConsultarLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseResposta1)
+                        nfseResposta = elissonline.ConsultarLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseResposta)
                         ' For Simões Filho no "URL NFS-e" column is created, so this table has one
                         ' column fewer than Valença's or Castelo's.
-                        If nfseResposta1.notasFiscais IsNot Nothing Then
+                        If nfseResposta.notasFiscais IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -1236,16 +1236,16 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Situacao", GetType(String))
                             End If
 
-                            For i As Integer = 0 To nfseResposta1.notasFiscais.Length - 1
+                            For i As Integer = 0 To nfseResposta.notasFiscais.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("DataProcessamento") = Left(nfseResposta1.notasFiscais(i).dataProcessamento, 19).Replace("T", " ")
-                                linha.Item("ID NFS-e Cancelada") = nfseResposta1.notasFiscais(i).idNfseCancelada
-                                linha.Item("ID Nota") = nfseResposta1.notasFiscais(i).idNota
-                                linha.Item("ID Rps") = nfseResposta1.notasFiscais(i).idRps
-                                linha.Item("Numero") = nfseResposta1.notasFiscais(i).numero
-                                linha.Item("Rps Numero") = nfseResposta1.notasFiscais(i).rpsNumero
-                                linha.Item("Situacao") = nfseResposta1.notasFiscais(i).situacao
+                                linha.Item("DataProcessamento") = Left(nfseResposta.notasFiscais(i).dataProcessamento, 19).Replace("T", " ")
+                                linha.Item("ID NFS-e Cancelada") = nfseResposta.notasFiscais(i).idNfseCancelada
+                                linha.Item("ID Nota") = nfseResposta.notasFiscais(i).idNota
+                                linha.Item("ID Rps") = nfseResposta.notasFiscais(i).idRps
+                                linha.Item("Numero") = nfseResposta.notasFiscais(i).numero
+                                linha.Item("Rps Numero") = nfseResposta.notasFiscais(i).rpsNumero
+                                linha.Item("Situacao") = nfseResposta.notasFiscais(i).situacao
 
                                 tabelaRetorno.Rows.Add(linha)
                             Next
@@ -1256,7 +1256,7 @@ Partial Public Class ElIssOnline
 
                             UPDATE_RPS(tabelaRetorno)
 
-                        ElseIf nfseResposta1.mensagens IsNot Nothing Then
+                        ElseIf nfseResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -1265,11 +1265,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To nfseResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To nfseResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = nfseResposta1.mensagens(i)
-                                erros = erros & nfseResposta1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = nfseResposta.mensagens(i)
+                                erros = erros & nfseResposta.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -1283,11 +1283,11 @@ Partial Public Class ElIssOnline
                         End If
 
                     Case Enumeradores.Servicos.CancelarNfse
-                        Dim nfseRpsResposta1 As New EL_ISSONLINE_SimoesFilho.nfseRpsResposta
+                        Dim nfseRpsResposta As New EL_ISSONLINE_SimoesFilho.nfseRpsResposta
 
-                        nfseRpsResposta1 = elissonline.CancelarNfseEnvio(usuario, nfse)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta1)
-                        If nfseRpsResposta1.mensagens IsNot Nothing Then
+                        nfseRpsResposta = elissonline.CancelarNfseEnvio(usuario, nfse)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta)
+                        If nfseRpsResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -1296,13 +1296,13 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To nfseRpsResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To nfseRpsResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = nfseRpsResposta1.mensagens(i)
+                                linha.Item("Mensagem") = nfseRpsResposta.mensagens(i)
                                 ' The messages are joined with no separator, and a cancellation
                                 ' with messages is never logged.
-                                erros += nfseRpsResposta1.mensagens(i)
+                                erros += nfseRpsResposta.mensagens(i)
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -1345,29 +1345,29 @@ Partial Public Class ElIssOnline
 
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("DataProcessamento") = Left(nfseRpsResposta1.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
-                            linha.Item("ID NFS-e Cancelada") = nfseRpsResposta1.nfeRpsNotaFiscal.idNfseCancelada
-                            linha.Item("ID Nota") = nfseRpsResposta1.nfeRpsNotaFiscal.idNota
-                            linha.Item("ID Rps") = nfseRpsResposta1.nfeRpsNotaFiscal.idRps
-                            linha.Item("Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.numero
-                            linha.Item("Rps Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero
-                            linha.Item("Situacao") = If(nfseRpsResposta1.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta1.nfeRpsNotaFiscal.situacao)
+                            linha.Item("DataProcessamento") = Left(nfseRpsResposta.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
+                            linha.Item("ID NFS-e Cancelada") = nfseRpsResposta.nfeRpsNotaFiscal.idNfseCancelada
+                            linha.Item("ID Nota") = nfseRpsResposta.nfeRpsNotaFiscal.idNota
+                            linha.Item("ID Rps") = nfseRpsResposta.nfeRpsNotaFiscal.idRps
+                            linha.Item("Numero") = nfseRpsResposta.nfeRpsNotaFiscal.numero
+                            linha.Item("Rps Numero") = nfseRpsResposta.nfeRpsNotaFiscal.rpsNumero
+                            linha.Item("Situacao") = If(nfseRpsResposta.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta.nfeRpsNotaFiscal.situacao)
                             tabelaRetorno.Rows.Add(linha)
 
                             Try
-                                If nfseRpsResposta1.nfeRpsNotaFiscal.situacao = "C" Then
+                                If nfseRpsResposta.nfeRpsNotaFiscal.situacao = "C" Then
                                     Using sqlcmd As New SqlClient.SqlCommand
                                         sqlcmd.CommandText = "UPDATE RPS SET DataCancelamento=@DataCancelamento, StatusRps=@Status WHERE NumeroLote=@NumeroLote AND NumeroRPS=@NumeroRPS AND NumeroNFSe=@NumeroNFSe AND CodEmpresa=@CodEmpresa AND RPSProducao=@Ambiente"
                                         sqlcmd.Connection = Util.Funcoes.strConn1
                                         ' The date is parsed with CDate and written as yyyy/MM/dd
                                         ' HH:mm:ss. Any parse error is dropped by the Catch below.
-                                        sqlcmd.Parameters.AddWithValue("@DataCancelamento", Format(CDate(Left(nfseRpsResposta1.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")), "yyyy/MM/dd HH:mm:ss"))
+                                        sqlcmd.Parameters.AddWithValue("@DataCancelamento", Format(CDate(Left(nfseRpsResposta.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")), "yyyy/MM/dd HH:mm:ss"))
                                         sqlcmd.Parameters.AddWithValue("@Status", "C")
                                         sqlcmd.Parameters.AddWithValue("@NumeroLote", Util.Funcoes.vNUMEROLOTE)
                                         ' The year prefix is removed before Val reads the RPS
                                         ' number, as in the other cities.
-                                        sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(Mid(nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero, 5)))
-                                        sqlcmd.Parameters.AddWithValue("@NumeroNFSe", nfseRpsResposta1.nfeRpsNotaFiscal.numero)
+                                        sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(Mid(nfseRpsResposta.nfeRpsNotaFiscal.rpsNumero, 5)))
+                                        sqlcmd.Parameters.AddWithValue("@NumeroNFSe", nfseRpsResposta.nfeRpsNotaFiscal.numero)
                                         sqlcmd.Parameters.AddWithValue("@CodEmpresa", Val(Util.Funcoes.vCODEMPRESA))
                                         sqlcmd.Parameters.AddWithValue("@Ambiente", Util.Funcoes.dadosConfigurador.AmbienteProducao)
                                         sqlcmd.ExecuteNonQuery()
@@ -1378,13 +1378,13 @@ Partial Public Class ElIssOnline
 
                         End If
                     Case Enumeradores.Servicos.ConsultarNfsePorRps
-                        Dim nfseRpsResposta1 As New EL_ISSONLINE_SimoesFilho.nfseRpsResposta
+                        Dim nfseRpsResposta As New EL_ISSONLINE_SimoesFilho.nfseRpsResposta
 
                         ' Simões Filho passes vNOTAi exactly as held in Util.Funcoes, with no year
                         ' prefix or padding, followed by the user.
-                        nfseRpsResposta1 = elissonline.ConsultarNfseRpsEnvio(Util.Funcoes.vNOTAi, usuario)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta1)
-                        If nfseRpsResposta1.mensagens IsNot Nothing Then
+                        nfseRpsResposta = elissonline.ConsultarNfseRpsEnvio(Util.Funcoes.vNOTAi, usuario)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta)
+                        If nfseRpsResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -1393,11 +1393,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To nfseRpsResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To nfseRpsResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = nfseRpsResposta1.mensagens(i)
-                                erros = erros & nfseRpsResposta1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = nfseRpsResposta.mensagens(i)
+                                erros = erros & nfseRpsResposta.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -1445,24 +1445,24 @@ Partial Public Class ElIssOnline
 
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("DataProcessamento") = Left(nfseRpsResposta1.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
-                            linha.Item("ID NFS-e Cancelada") = nfseRpsResposta1.nfeRpsNotaFiscal.idNfseCancelada
-                            linha.Item("ID Nota") = nfseRpsResposta1.nfeRpsNotaFiscal.idNota
-                            linha.Item("ID Rps") = nfseRpsResposta1.nfeRpsNotaFiscal.idRps
-                            linha.Item("Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.numero
-                            linha.Item("Rps Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero
-                            linha.Item("Situacao") = If(nfseRpsResposta1.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta1.nfeRpsNotaFiscal.situacao)
+                            linha.Item("DataProcessamento") = Left(nfseRpsResposta.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
+                            linha.Item("ID NFS-e Cancelada") = nfseRpsResposta.nfeRpsNotaFiscal.idNfseCancelada
+                            linha.Item("ID Nota") = nfseRpsResposta.nfeRpsNotaFiscal.idNota
+                            linha.Item("ID Rps") = nfseRpsResposta.nfeRpsNotaFiscal.idRps
+                            linha.Item("Numero") = nfseRpsResposta.nfeRpsNotaFiscal.numero
+                            linha.Item("Rps Numero") = nfseRpsResposta.nfeRpsNotaFiscal.rpsNumero
+                            linha.Item("Situacao") = If(nfseRpsResposta.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta.nfeRpsNotaFiscal.situacao)
                             tabelaRetorno.Rows.Add(linha)
                         End If
                     ' As for the other cities, the test send validates only and keeps no protocol.
                     Case Enumeradores.Servicos.TesteEnviarLoteRps
                         xmlRetorno.Load(pathArquivoAssinado)
 
-                        Dim loteRpsResposta1 As New EL_ISSONLINE_SimoesFilho.loteRpsResposta
+                        Dim loteRpsResposta As New EL_ISSONLINE_SimoesFilho.loteRpsResposta
 
-                        loteRpsResposta1 = elissonline.ValidarLoteRps(usuario, xmlRetorno.OuterXml)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta1)
-                        If loteRpsResposta1.mensagens IsNot Nothing Then
+                        loteRpsResposta = elissonline.ValidarLoteRps(usuario, xmlRetorno.OuterXml)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta)
+                        If loteRpsResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -1471,11 +1471,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To loteRpsResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To loteRpsResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = loteRpsResposta1.mensagens(i)
-                                erros = erros & loteRpsResposta1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = loteRpsResposta.mensagens(i)
+                                erros = erros & loteRpsResposta.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -1498,8 +1498,8 @@ Partial Public Class ElIssOnline
 
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("DataRecebimento") = Left(loteRpsResposta1.dataRecebimento, 19).Replace("T", " ")
-                            linha.Item("Protocolo") = loteRpsResposta1.numeroProtocolo
+                            linha.Item("DataRecebimento") = Left(loteRpsResposta.dataRecebimento, 19).Replace("T", " ")
+                            linha.Item("Protocolo") = loteRpsResposta.numeroProtocolo
                             tabelaRetorno.Rows.Add(linha)
                         End If
                 End Select
@@ -1525,15 +1525,15 @@ Partial Public Class ElIssOnline
                     Case Enumeradores.Servicos.EnviarLoteRpsEnvio
                         xmlRetorno.Load(pathArquivoAssinado)
 
-                        Dim loteRpsResposta1 As New EL_ISSONLINE_Aracruz.loteRpsResposta
+                        Dim loteRpsResposta As New EL_ISSONLINE_Aracruz.loteRpsResposta
 
-                        loteRpsResposta1 = elissonline.EnviarLoteRpsEnvio(usuario, transacao, xmlRetorno.OuterXml)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta1)
+                        loteRpsResposta = elissonline.EnviarLoteRpsEnvio(usuario, transacao, xmlRetorno.OuterXml)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta)
                         ' Confirmed before the reply's messages are checked, so rejected batches
                         ' are committed too.
                         Util.Funcoes.confirmarSqlTransaction()
 
-                        If loteRpsResposta1.mensagens IsNot Nothing Then
+                        If loteRpsResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -1542,11 +1542,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To loteRpsResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To loteRpsResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = loteRpsResposta1.mensagens(i)
-                                erros = erros & loteRpsResposta1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = loteRpsResposta.mensagens(i)
+                                erros = erros & loteRpsResposta.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -1573,22 +1573,22 @@ Partial Public Class ElIssOnline
 
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("DataRecebimento") = Left(loteRpsResposta1.dataRecebimento, 19).Replace("T", " ")
-                            linha.Item("Protocolo") = loteRpsResposta1.numeroProtocolo
+                            linha.Item("DataRecebimento") = Left(loteRpsResposta.dataRecebimento, 19).Replace("T", " ")
+                            linha.Item("Protocolo") = loteRpsResposta.numeroProtocolo
                             tabelaRetorno.Rows.Add(linha)
 
                             ' The protocol is stored for later status and lookup calls only when
                             ' no messages came back.
-                            Util.Funcoes.vPROTOCOLO = loteRpsResposta1.numeroProtocolo
+                            Util.Funcoes.vPROTOCOLO = loteRpsResposta.numeroProtocolo
                             'Gravar Log
-                            UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, Left(loteRpsResposta1.dataRecebimento, 19).Replace("T", " "), loteRpsResposta1.numeroProtocolo, "Enviado")
+                            UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, Left(loteRpsResposta.dataRecebimento, 19).Replace("T", " "), loteRpsResposta.numeroProtocolo, "Enviado")
                         End If
                     Case Enumeradores.Servicos.ConsultarSituacao
-                        Dim situacaoLoteRps1 As New EL_ISSONLINE_Aracruz.situacaoLoteRps
+                        Dim situacaoLoteRps As New EL_ISSONLINE_Aracruz.situacaoLoteRps
 
-                        situacaoLoteRps1 = elissonline.ConsultarSituacaoLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(situacaoLoteRps1)
-                        If situacaoLoteRps1.mensagens IsNot Nothing Then
+                        situacaoLoteRps = elissonline.ConsultarSituacaoLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(situacaoLoteRps)
+                        If situacaoLoteRps.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -1597,11 +1597,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To situacaoLoteRps1.mensagens.Length - 1
+                            For i As Integer = 0 To situacaoLoteRps.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = situacaoLoteRps1.mensagens(i)
-                                erros = erros & situacaoLoteRps1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = situacaoLoteRps.mensagens(i)
+                                erros = erros & situacaoLoteRps.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -1623,17 +1623,17 @@ Partial Public Class ElIssOnline
 
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("Situacao") = situacaoLoteRps1.situacaoLoteRps1
+                            linha.Item("Situacao") = situacaoLoteRps.situacaoLoteRps1
                             tabelaRetorno.Rows.Add(linha)
                         End If
 
                     Case Enumeradores.Servicos.ConsultarLoteRps
-                        Dim nfseResposta1 As New EL_ISSONLINE_Aracruz.nfseResposta
+                        Dim nfseResposta As New EL_ISSONLINE_Aracruz.nfseResposta
 
-                        nfseResposta1 = elissonline.ConsultarLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseResposta1)
+                        nfseResposta = elissonline.ConsultarLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseResposta)
                         ' Aracruz creates no "URL NFS-e" column for lot lookups.
-                        If nfseResposta1.notasFiscais IsNot Nothing Then
+                        If nfseResposta.notasFiscais IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -1666,16 +1666,16 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Situacao", GetType(String))
                             End If
 
-                            For i As Integer = 0 To nfseResposta1.notasFiscais.Length - 1
+                            For i As Integer = 0 To nfseResposta.notasFiscais.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("DataProcessamento") = Left(nfseResposta1.notasFiscais(i).dataProcessamento, 19).Replace("T", " ")
-                                linha.Item("ID NFS-e Cancelada") = nfseResposta1.notasFiscais(i).idNfseCancelada
-                                linha.Item("ID Nota") = nfseResposta1.notasFiscais(i).idNota
-                                linha.Item("ID Rps") = nfseResposta1.notasFiscais(i).idRps
-                                linha.Item("Numero") = nfseResposta1.notasFiscais(i).numero
-                                linha.Item("Rps Numero") = nfseResposta1.notasFiscais(i).rpsNumero
-                                linha.Item("Situacao") = nfseResposta1.notasFiscais(i).situacao
+                                linha.Item("DataProcessamento") = Left(nfseResposta.notasFiscais(i).dataProcessamento, 19).Replace("T", " ")
+                                linha.Item("ID NFS-e Cancelada") = nfseResposta.notasFiscais(i).idNfseCancelada
+                                linha.Item("ID Nota") = nfseResposta.notasFiscais(i).idNota
+                                linha.Item("ID Rps") = nfseResposta.notasFiscais(i).idRps
+                                linha.Item("Numero") = nfseResposta.notasFiscais(i).numero
+                                linha.Item("Rps Numero") = nfseResposta.notasFiscais(i).rpsNumero
+                                linha.Item("Situacao") = nfseResposta.notasFiscais(i).situacao
 
                                 tabelaRetorno.Rows.Add(linha)
                             Next
@@ -1684,7 +1684,7 @@ Partial Public Class ElIssOnline
                             UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, "", Util.Funcoes.vPROTOCOLO, "NFS-e Gerada", "", True)
 
                             UPDATE_RPS(tabelaRetorno)
-                        ElseIf nfseResposta1.mensagens IsNot Nothing Then
+                        ElseIf nfseResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -1693,11 +1693,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To nfseResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To nfseResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = nfseResposta1.mensagens(i)
-                                erros = erros & nfseResposta1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = nfseResposta.mensagens(i)
+                                erros = erros & nfseResposta.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -1711,11 +1711,11 @@ Partial Public Class ElIssOnline
                         End If
 
                     Case Enumeradores.Servicos.CancelarNfse
-                        Dim nfseRpsResposta1 As New EL_ISSONLINE_Aracruz.nfseRpsResposta
+                        Dim nfseRpsResposta As New EL_ISSONLINE_Aracruz.nfseRpsResposta
 
-                        nfseRpsResposta1 = elissonline.CancelarNfseEnvio(usuario, nfse)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta1)
-                        If nfseRpsResposta1.mensagens IsNot Nothing Then
+                        nfseRpsResposta = elissonline.CancelarNfseEnvio(usuario, nfse)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta)
+                        If nfseRpsResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -1724,13 +1724,13 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To nfseRpsResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To nfseRpsResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = nfseRpsResposta1.mensagens(i)
+                                linha.Item("Mensagem") = nfseRpsResposta.mensagens(i)
                                 ' Messages are joined with no separator; a cancellation with
                                 ' messages is not logged.
-                                erros += nfseRpsResposta1.mensagens(i)
+                                erros += nfseRpsResposta.mensagens(i)
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -1773,30 +1773,30 @@ Partial Public Class ElIssOnline
 
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("DataProcessamento") = Left(nfseRpsResposta1.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
-                            linha.Item("ID NFS-e Cancelada") = nfseRpsResposta1.nfeRpsNotaFiscal.idNfseCancelada
-                            linha.Item("ID Nota") = nfseRpsResposta1.nfeRpsNotaFiscal.idNota
-                            linha.Item("ID Rps") = nfseRpsResposta1.nfeRpsNotaFiscal.idRps
-                            linha.Item("Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.numero
-                            linha.Item("Rps Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero
-                            linha.Item("Situacao") = If(nfseRpsResposta1.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta1.nfeRpsNotaFiscal.situacao)
+                            linha.Item("DataProcessamento") = Left(nfseRpsResposta.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
+                            linha.Item("ID NFS-e Cancelada") = nfseRpsResposta.nfeRpsNotaFiscal.idNfseCancelada
+                            linha.Item("ID Nota") = nfseRpsResposta.nfeRpsNotaFiscal.idNota
+                            linha.Item("ID Rps") = nfseRpsResposta.nfeRpsNotaFiscal.idRps
+                            linha.Item("Numero") = nfseRpsResposta.nfeRpsNotaFiscal.numero
+                            linha.Item("Rps Numero") = nfseRpsResposta.nfeRpsNotaFiscal.rpsNumero
+                            linha.Item("Situacao") = If(nfseRpsResposta.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta.nfeRpsNotaFiscal.situacao)
                             tabelaRetorno.Rows.Add(linha)
 
                             Try
-                                If nfseRpsResposta1.nfeRpsNotaFiscal.situacao = "C" Then
+                                If nfseRpsResposta.nfeRpsNotaFiscal.situacao = "C" Then
                                     Using sqlcmd As New SqlClient.SqlCommand
                                         sqlcmd.CommandText = "UPDATE RPS SET DataCancelamento=@DataCancelamento, StatusRps=@Status WHERE NumeroLote=@NumeroLote AND NumeroRPS=@NumeroRPS AND NumeroNFSe=@NumeroNFSe AND CodEmpresa=@CodEmpresa AND RPSProducao=@Ambiente"
                                         sqlcmd.Connection = Util.Funcoes.strConn1
                                         ' Same date conversion as the other cities. A parse
                                         ' failure leaves the RPS row unchanged and raises no
                                         ' error.
-                                        sqlcmd.Parameters.AddWithValue("@DataCancelamento", Format(CDate(Left(nfseRpsResposta1.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")), "yyyy/MM/dd HH:mm:ss"))
+                                        sqlcmd.Parameters.AddWithValue("@DataCancelamento", Format(CDate(Left(nfseRpsResposta.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")), "yyyy/MM/dd HH:mm:ss"))
                                         sqlcmd.Parameters.AddWithValue("@Status", "C")
                                         sqlcmd.Parameters.AddWithValue("@NumeroLote", Util.Funcoes.vNUMEROLOTE)
                                         ' Removing the first four characters drops the year
                                         ' prefix, whatever year it carries.
-                                        sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(Mid(nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero, 5)))
-                                        sqlcmd.Parameters.AddWithValue("@NumeroNFSe", nfseRpsResposta1.nfeRpsNotaFiscal.numero)
+                                        sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(Mid(nfseRpsResposta.nfeRpsNotaFiscal.rpsNumero, 5)))
+                                        sqlcmd.Parameters.AddWithValue("@NumeroNFSe", nfseRpsResposta.nfeRpsNotaFiscal.numero)
                                         sqlcmd.Parameters.AddWithValue("@CodEmpresa", Val(Util.Funcoes.vCODEMPRESA))
                                         sqlcmd.Parameters.AddWithValue("@Ambiente", Util.Funcoes.dadosConfigurador.AmbienteProducao)
                                         sqlcmd.ExecuteNonQuery()
@@ -1807,13 +1807,13 @@ Partial Public Class ElIssOnline
 
                         End If
                     Case Enumeradores.Servicos.ConsultarNfsePorRps
-                        Dim nfseRpsResposta1 As New EL_ISSONLINE_Aracruz.nfseRpsResposta
+                        Dim nfseRpsResposta As New EL_ISSONLINE_Aracruz.nfseRpsResposta
 
                         ' Aracruz passes vNOTAi unchanged as the RPS key. Any formatting the
                         ' service needs must already be in vNOTAi.
-                        nfseRpsResposta1 = elissonline.ConsultarNfseRpsEnvio(Util.Funcoes.vNOTAi, usuario)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta1)
-                        If nfseRpsResposta1.mensagens IsNot Nothing Then
+                        nfseRpsResposta = elissonline.ConsultarNfseRpsEnvio(Util.Funcoes.vNOTAi, usuario)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta)
+                        If nfseRpsResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -1822,11 +1822,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To nfseRpsResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To nfseRpsResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = nfseRpsResposta1.mensagens(i)
-                                erros = erros & nfseRpsResposta1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = nfseRpsResposta.mensagens(i)
+                                erros = erros & nfseRpsResposta.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -1872,13 +1872,13 @@ Partial Public Class ElIssOnline
 
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("DataProcessamento") = Left(nfseRpsResposta1.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
-                            linha.Item("ID NFS-e Cancelada") = nfseRpsResposta1.nfeRpsNotaFiscal.idNfseCancelada
-                            linha.Item("ID Nota") = nfseRpsResposta1.nfeRpsNotaFiscal.idNota
-                            linha.Item("ID Rps") = nfseRpsResposta1.nfeRpsNotaFiscal.idRps
-                            linha.Item("Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.numero
-                            linha.Item("Rps Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero
-                            linha.Item("Situacao") = If(nfseRpsResposta1.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta1.nfeRpsNotaFiscal.situacao)
+                            linha.Item("DataProcessamento") = Left(nfseRpsResposta.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
+                            linha.Item("ID NFS-e Cancelada") = nfseRpsResposta.nfeRpsNotaFiscal.idNfseCancelada
+                            linha.Item("ID Nota") = nfseRpsResposta.nfeRpsNotaFiscal.idNota
+                            linha.Item("ID Rps") = nfseRpsResposta.nfeRpsNotaFiscal.idRps
+                            linha.Item("Numero") = nfseRpsResposta.nfeRpsNotaFiscal.numero
+                            linha.Item("Rps Numero") = nfseRpsResposta.nfeRpsNotaFiscal.rpsNumero
+                            linha.Item("Situacao") = If(nfseRpsResposta.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta.nfeRpsNotaFiscal.situacao)
                             tabelaRetorno.Rows.Add(linha)
 
                             ' On success, an Aracruz RPS lookup marks the batch as generated and
@@ -1891,11 +1891,11 @@ Partial Public Class ElIssOnline
                     Case Enumeradores.Servicos.TesteEnviarLoteRps
                         xmlRetorno.Load(pathArquivoAssinado)
 
-                        Dim loteRpsResposta1 As New EL_ISSONLINE_Aracruz.loteRpsResposta
+                        Dim loteRpsResposta As New EL_ISSONLINE_Aracruz.loteRpsResposta
 
-                        loteRpsResposta1 = elissonline.ValidarLoteRps(usuario, xmlRetorno.OuterXml)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta1)
-                        If loteRpsResposta1.mensagens IsNot Nothing Then
+                        loteRpsResposta = elissonline.ValidarLoteRps(usuario, xmlRetorno.OuterXml)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta)
+                        If loteRpsResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -1904,11 +1904,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To loteRpsResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To loteRpsResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = loteRpsResposta1.mensagens(i)
-                                erros = erros & loteRpsResposta1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = loteRpsResposta.mensagens(i)
+                                erros = erros & loteRpsResposta.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -1931,8 +1931,8 @@ Partial Public Class ElIssOnline
 
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("DataRecebimento") = Left(loteRpsResposta1.dataRecebimento, 19).Replace("T", " ")
-                            linha.Item("Protocolo") = loteRpsResposta1.numeroProtocolo
+                            linha.Item("DataRecebimento") = Left(loteRpsResposta.dataRecebimento, 19).Replace("T", " ")
+                            linha.Item("Protocolo") = loteRpsResposta.numeroProtocolo
                             tabelaRetorno.Rows.Add(linha)
                         End If
                 End Select
@@ -1957,14 +1957,14 @@ Partial Public Class ElIssOnline
                     Case Enumeradores.Servicos.EnviarLoteRpsEnvio
                         xmlRetorno.Load(pathArquivoAssinado)
 
-                        Dim loteRpsResposta1 As New EL_ISSONLINE_Castelo.loteRpsResposta
+                        Dim loteRpsResposta As New EL_ISSONLINE_Castelo.loteRpsResposta
 
-                        loteRpsResposta1 = elissonline.EnviarLoteRpsEnvio(usuario, transacao, xmlRetorno.OuterXml)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta1)
+                        loteRpsResposta = elissonline.EnviarLoteRpsEnvio(usuario, transacao, xmlRetorno.OuterXml)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta)
                         ' Committed as soon as the reply arrives, whatever messages it carries.
                         Util.Funcoes.confirmarSqlTransaction()
 
-                        If loteRpsResposta1.mensagens IsNot Nothing Then
+                        If loteRpsResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -1973,11 +1973,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To loteRpsResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To loteRpsResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = loteRpsResposta1.mensagens(i)
-                                erros = erros & loteRpsResposta1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = loteRpsResposta.mensagens(i)
+                                erros = erros & loteRpsResposta.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -2004,22 +2004,22 @@ Partial Public Class ElIssOnline
 
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("DataRecebimento") = Left(loteRpsResposta1.dataRecebimento, 19).Replace("T", " ")
-                            linha.Item("Protocolo") = loteRpsResposta1.numeroProtocolo
+                            linha.Item("DataRecebimento") = Left(loteRpsResposta.dataRecebimento, 19).Replace("T", " ")
+                            linha.Item("Protocolo") = loteRpsResposta.numeroProtocolo
                             tabelaRetorno.Rows.Add(linha)
 
                             ' The protocol is kept for the next status or lookup call only after a
                             ' send with no messages.
-                            Util.Funcoes.vPROTOCOLO = loteRpsResposta1.numeroProtocolo
+                            Util.Funcoes.vPROTOCOLO = loteRpsResposta.numeroProtocolo
                             'Gravar Log
-                            UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, Left(loteRpsResposta1.dataRecebimento, 19).Replace("T", " "), loteRpsResposta1.numeroProtocolo, "Enviado")
+                            UPDATE_EnviosLoteRps(Util.Funcoes.vNUMEROLOTE, Left(loteRpsResposta.dataRecebimento, 19).Replace("T", " "), loteRpsResposta.numeroProtocolo, "Enviado")
                         End If
                     Case Enumeradores.Servicos.ConsultarSituacao
-                        Dim situacaoLoteRps1 As New EL_ISSONLINE_Castelo.situacaoLoteRps
+                        Dim situacaoLoteRps As New EL_ISSONLINE_Castelo.situacaoLoteRps
 
-                        situacaoLoteRps1 = elissonline.ConsultarSituacaoLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(situacaoLoteRps1)
-                        If situacaoLoteRps1.mensagens IsNot Nothing Then
+                        situacaoLoteRps = elissonline.ConsultarSituacaoLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(situacaoLoteRps)
+                        If situacaoLoteRps.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -2028,11 +2028,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To situacaoLoteRps1.mensagens.Length - 1
+                            For i As Integer = 0 To situacaoLoteRps.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = situacaoLoteRps1.mensagens(i)
-                                erros = erros & situacaoLoteRps1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = situacaoLoteRps.mensagens(i)
+                                erros = erros & situacaoLoteRps.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -2054,16 +2054,16 @@ Partial Public Class ElIssOnline
 
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("Situacao") = situacaoLoteRps1.situacaoLoteRps1
+                            linha.Item("Situacao") = situacaoLoteRps.situacaoLoteRps1
                             tabelaRetorno.Rows.Add(linha)
                         End If
 
                     Case Enumeradores.Servicos.ConsultarLoteRps
-                        Dim nfseResposta1 As New EL_ISSONLINE_Castelo.nfseResposta
+                        Dim nfseResposta As New EL_ISSONLINE_Castelo.nfseResposta
 
-                        nfseResposta1 = elissonline.ConsultarLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseResposta1)
-                        If nfseResposta1.notasFiscais IsNot Nothing Then
+                        nfseResposta = elissonline.ConsultarLoteRpsEnvio(usuario, Util.Funcoes.vPROTOCOLO)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseResposta)
+                        If nfseResposta.notasFiscais IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -2100,19 +2100,19 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("URL NFS-e")
                             End If
 
-                            For i As Integer = 0 To nfseResposta1.notasFiscais.Length - 1
+                            For i As Integer = 0 To nfseResposta.notasFiscais.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("DataProcessamento") = Left(nfseResposta1.notasFiscais(i).dataProcessamento, 19).Replace("T", " ")
-                                linha.Item("ID NFS-e Cancelada") = nfseResposta1.notasFiscais(i).idNfseCancelada
-                                linha.Item("ID Nota") = nfseResposta1.notasFiscais(i).idNota
-                                linha.Item("ID Rps") = nfseResposta1.notasFiscais(i).idRps
-                                linha.Item("Numero") = nfseResposta1.notasFiscais(i).numero
-                                linha.Item("Rps Numero") = nfseResposta1.notasFiscais(i).rpsNumero
-                                linha.Item("Situacao") = nfseResposta1.notasFiscais(i).situacao
+                                linha.Item("DataProcessamento") = Left(nfseResposta.notasFiscais(i).dataProcessamento, 19).Replace("T", " ")
+                                linha.Item("ID NFS-e Cancelada") = nfseResposta.notasFiscais(i).idNfseCancelada
+                                linha.Item("ID Nota") = nfseResposta.notasFiscais(i).idNota
+                                linha.Item("ID Rps") = nfseResposta.notasFiscais(i).idRps
+                                linha.Item("Numero") = nfseResposta.notasFiscais(i).numero
+                                linha.Item("Rps Numero") = nfseResposta.notasFiscais(i).rpsNumero
+                                linha.Item("Situacao") = nfseResposta.notasFiscais(i).situacao
                                 ' The URL is built from the configured template, with the company
                                 ' CNPJ in {CNPJ} and the note's idNota in {CV}.
-                                linha.Item("URL NFS-e") = Util.Funcoes.dadosConfigurador.UrlAutenticidade.Replace("{CNPJ}", Util.Funcoes.dadosEmpresa.CNPJ).Replace("{CV}", nfseResposta1.notasFiscais(i).idNota)
+                                linha.Item("URL NFS-e") = Util.Funcoes.dadosConfigurador.UrlAutenticidade.Replace("{CNPJ}", Util.Funcoes.dadosEmpresa.CNPJ).Replace("{CV}", nfseResposta.notasFiscais(i).idNota)
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -2122,7 +2122,7 @@ Partial Public Class ElIssOnline
 
                             UPDATE_RPS(tabelaRetorno)
 
-                        ElseIf nfseResposta1.mensagens IsNot Nothing Then
+                        ElseIf nfseResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -2131,11 +2131,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To nfseResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To nfseResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = nfseResposta1.mensagens(i)
-                                erros = erros & nfseResposta1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = nfseResposta.mensagens(i)
+                                erros = erros & nfseResposta.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -2150,11 +2150,11 @@ Partial Public Class ElIssOnline
                         End If
 
                     Case Enumeradores.Servicos.CancelarNfse
-                        Dim nfseRpsResposta1 As New EL_ISSONLINE_Castelo.nfseRpsResposta
+                        Dim nfseRpsResposta As New EL_ISSONLINE_Castelo.nfseRpsResposta
 
-                        nfseRpsResposta1 = elissonline.CancelarNfseEnvio(usuario, nfse)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta1)
-                        If nfseRpsResposta1.mensagens IsNot Nothing Then
+                        nfseRpsResposta = elissonline.CancelarNfseEnvio(usuario, nfse)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta)
+                        If nfseRpsResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -2163,13 +2163,13 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To nfseRpsResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To nfseRpsResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = nfseRpsResposta1.mensagens(i)
+                                linha.Item("Mensagem") = nfseRpsResposta.mensagens(i)
                                 ' Cancellation messages are joined with no separator and never
                                 ' logged.
-                                erros += nfseRpsResposta1.mensagens(i)
+                                erros += nfseRpsResposta.mensagens(i)
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -2212,30 +2212,30 @@ Partial Public Class ElIssOnline
 
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("DataProcessamento") = Left(nfseRpsResposta1.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
-                            linha.Item("ID NFS-e Cancelada") = nfseRpsResposta1.nfeRpsNotaFiscal.idNfseCancelada
-                            linha.Item("ID Nota") = nfseRpsResposta1.nfeRpsNotaFiscal.idNota
-                            linha.Item("ID Rps") = nfseRpsResposta1.nfeRpsNotaFiscal.idRps
-                            linha.Item("Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.numero
-                            linha.Item("Rps Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero
-                            linha.Item("Situacao") = If(nfseRpsResposta1.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta1.nfeRpsNotaFiscal.situacao)
+                            linha.Item("DataProcessamento") = Left(nfseRpsResposta.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
+                            linha.Item("ID NFS-e Cancelada") = nfseRpsResposta.nfeRpsNotaFiscal.idNfseCancelada
+                            linha.Item("ID Nota") = nfseRpsResposta.nfeRpsNotaFiscal.idNota
+                            linha.Item("ID Rps") = nfseRpsResposta.nfeRpsNotaFiscal.idRps
+                            linha.Item("Numero") = nfseRpsResposta.nfeRpsNotaFiscal.numero
+                            linha.Item("Rps Numero") = nfseRpsResposta.nfeRpsNotaFiscal.rpsNumero
+                            linha.Item("Situacao") = If(nfseRpsResposta.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta.nfeRpsNotaFiscal.situacao)
                             tabelaRetorno.Rows.Add(linha)
 
                             Try
-                                If nfseRpsResposta1.nfeRpsNotaFiscal.situacao = "C" Then
+                                If nfseRpsResposta.nfeRpsNotaFiscal.situacao = "C" Then
                                     Using sqlcmd As New SqlClient.SqlCommand
                                         sqlcmd.CommandText = "UPDATE RPS SET DataCancelamento=@DataCancelamento, StatusRps=@Status WHERE NumeroLote=@NumeroLote AND NumeroRPS=@NumeroRPS AND NumeroNFSe=@NumeroNFSe AND CodEmpresa=@CodEmpresa AND RPSProducao=@Ambiente"
                                         sqlcmd.Connection = Util.Funcoes.strConn1
                                         ' The cancellation date is parsed under the current
                                         ' culture. Any failure is dropped by the surrounding
                                         ' Catch.
-                                        sqlcmd.Parameters.AddWithValue("@DataCancelamento", Format(CDate(Left(nfseRpsResposta1.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")), "yyyy/MM/dd HH:mm:ss"))
+                                        sqlcmd.Parameters.AddWithValue("@DataCancelamento", Format(CDate(Left(nfseRpsResposta.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")), "yyyy/MM/dd HH:mm:ss"))
                                         sqlcmd.Parameters.AddWithValue("@Status", "C")
                                         sqlcmd.Parameters.AddWithValue("@NumeroLote", Util.Funcoes.vNUMEROLOTE)
                                         ' The year prefix is stripped before Val. For
                                         ' example, "YYYY0000007" becomes 7.
-                                        sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(Mid(nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero, 5)))
-                                        sqlcmd.Parameters.AddWithValue("@NumeroNFSe", nfseRpsResposta1.nfeRpsNotaFiscal.numero)
+                                        sqlcmd.Parameters.AddWithValue("@NumeroRPS", Val(Mid(nfseRpsResposta.nfeRpsNotaFiscal.rpsNumero, 5)))
+                                        sqlcmd.Parameters.AddWithValue("@NumeroNFSe", nfseRpsResposta.nfeRpsNotaFiscal.numero)
                                         sqlcmd.Parameters.AddWithValue("@CodEmpresa", Val(Util.Funcoes.vCODEMPRESA))
                                         sqlcmd.Parameters.AddWithValue("@Ambiente", Util.Funcoes.dadosConfigurador.AmbienteProducao)
                                         sqlcmd.ExecuteNonQuery()
@@ -2246,15 +2246,15 @@ Partial Public Class ElIssOnline
 
                         End If
                     Case Enumeradores.Servicos.ConsultarNfsePorRps
-                        Dim nfseRpsResposta1 As New EL_ISSONLINE_Castelo.nfseRpsResposta
+                        Dim nfseRpsResposta As New EL_ISSONLINE_Castelo.nfseRpsResposta
 
                         ' Castelo builds the same key as Colatina: the current year followed by
                         ' vNOTAi left-padded with zeros to seven characters. Valença, Simões Filho
                         ' and Aracruz send vNOTAi unchanged, so the caller must already supply it
                         ' in the form those services expect.
-                        nfseRpsResposta1 = elissonline.ConsultarNfseRpsEnvio(Date.Now.Year & Util.Funcoes.vNOTAi.PadLeft(7, "0"), usuario)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta1)
-                        If nfseRpsResposta1.mensagens IsNot Nothing Then
+                        nfseRpsResposta = elissonline.ConsultarNfseRpsEnvio(Date.Now.Year & Util.Funcoes.vNOTAi.PadLeft(7, "0"), usuario)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(nfseRpsResposta)
+                        If nfseRpsResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -2263,11 +2263,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To nfseRpsResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To nfseRpsResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = nfseRpsResposta1.mensagens(i)
-                                erros = erros & nfseRpsResposta1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = nfseRpsResposta.mensagens(i)
+                                erros = erros & nfseRpsResposta.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
                             If erros.Contains("EL52") = True Or erros.Contains("EL53") = True Or erros.Contains("EL54") = True Then
@@ -2316,13 +2316,13 @@ Partial Public Class ElIssOnline
 
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("DataProcessamento") = Left(nfseRpsResposta1.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
-                            linha.Item("ID NFS-e Cancelada") = nfseRpsResposta1.nfeRpsNotaFiscal.idNfseCancelada
-                            linha.Item("ID Nota") = nfseRpsResposta1.nfeRpsNotaFiscal.idNota
-                            linha.Item("ID Rps") = nfseRpsResposta1.nfeRpsNotaFiscal.idRps
-                            linha.Item("Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.numero
-                            linha.Item("Rps Numero") = nfseRpsResposta1.nfeRpsNotaFiscal.rpsNumero
-                            linha.Item("Situacao") = If(nfseRpsResposta1.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta1.nfeRpsNotaFiscal.situacao)
+                            linha.Item("DataProcessamento") = Left(nfseRpsResposta.nfeRpsNotaFiscal.dataProcessamento, 19).Replace("T", " ")
+                            linha.Item("ID NFS-e Cancelada") = nfseRpsResposta.nfeRpsNotaFiscal.idNfseCancelada
+                            linha.Item("ID Nota") = nfseRpsResposta.nfeRpsNotaFiscal.idNota
+                            linha.Item("ID Rps") = nfseRpsResposta.nfeRpsNotaFiscal.idRps
+                            linha.Item("Numero") = nfseRpsResposta.nfeRpsNotaFiscal.numero
+                            linha.Item("Rps Numero") = nfseRpsResposta.nfeRpsNotaFiscal.rpsNumero
+                            linha.Item("Situacao") = If(nfseRpsResposta.nfeRpsNotaFiscal.situacao = "C", "Cancelada", nfseRpsResposta.nfeRpsNotaFiscal.situacao)
                             tabelaRetorno.Rows.Add(linha)
 
                             ' On success, a Castelo RPS lookup marks the whole batch in
@@ -2337,11 +2337,11 @@ Partial Public Class ElIssOnline
                     Case Enumeradores.Servicos.TesteEnviarLoteRps
                         xmlRetorno.Load(pathArquivoAssinado)
 
-                        Dim loteRpsResposta1 As New EL_ISSONLINE_Castelo.loteRpsResposta
+                        Dim loteRpsResposta As New EL_ISSONLINE_Castelo.loteRpsResposta
 
-                        loteRpsResposta1 = elissonline.ValidarLoteRps(usuario, xmlRetorno.OuterXml)
-                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta1)
-                        If loteRpsResposta1.mensagens IsNot Nothing Then
+                        loteRpsResposta = elissonline.ValidarLoteRps(usuario, xmlRetorno.OuterXml)
+                        cabecalho = Util.Funcoes.transformarObject_em_stringXML(loteRpsResposta)
+                        If loteRpsResposta.mensagens IsNot Nothing Then
                             If Not tabelaRetorno.Columns.Contains("NumeroLote") Then
                                 tabelaRetorno.Columns.Add("NumeroLote", GetType(String))
                             End If
@@ -2350,11 +2350,11 @@ Partial Public Class ElIssOnline
                                 tabelaRetorno.Columns.Add("Mensagem", GetType(String))
                             End If
 
-                            For i As Integer = 0 To loteRpsResposta1.mensagens.Length - 1
+                            For i As Integer = 0 To loteRpsResposta.mensagens.Length - 1
                                 linha = tabelaRetorno.NewRow
                                 linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                                linha.Item("Mensagem") = loteRpsResposta1.mensagens(i)
-                                erros = erros & loteRpsResposta1.mensagens(i) & "|"
+                                linha.Item("Mensagem") = loteRpsResposta.mensagens(i)
+                                erros = erros & loteRpsResposta.mensagens(i) & "|"
                                 tabelaRetorno.Rows.Add(linha)
                             Next
 
@@ -2377,8 +2377,8 @@ Partial Public Class ElIssOnline
 
                             linha = tabelaRetorno.NewRow
                             linha.Item("NumeroLote") = Util.Funcoes.vNUMEROLOTE
-                            linha.Item("DataRecebimento") = Left(loteRpsResposta1.dataRecebimento, 19).Replace("T", " ")
-                            linha.Item("Protocolo") = loteRpsResposta1.numeroProtocolo
+                            linha.Item("DataRecebimento") = Left(loteRpsResposta.dataRecebimento, 19).Replace("T", " ")
+                            linha.Item("Protocolo") = loteRpsResposta.numeroProtocolo
                             tabelaRetorno.Rows.Add(linha)
                         End If
                 End Select

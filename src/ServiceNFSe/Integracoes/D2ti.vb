@@ -109,11 +109,11 @@ Namespace Integracoes
                     .WriteElementString("p1:exterior", "2")
 
                     .WriteStartElement("p1:endereco")
-                    Dim n As String = ""
+                    Dim numeroEndereco As String = ""
                     ' The street number is appended unless configured not to send it, giving "Rua
                     ' A, 10".
-                    If dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then n = $", {nota.EnderecoNumero}"
-                    .WriteElementString("p1:logradouro", nota.Endereco & n)
+                    If dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then numeroEndereco = $", {nota.EnderecoNumero}"
+                    .WriteElementString("p1:logradouro", nota.Endereco & numeroEndereco)
                     .WriteElementString("p1:complemento", nota.ComplementoEndereco)
                     .WriteElementString("p1:bairro", nota.Bairro)
                     .WriteElementString("p1:cep", nota.Cep)

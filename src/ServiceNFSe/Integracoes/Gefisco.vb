@@ -13,13 +13,13 @@ Public Class Gefisco
         If System.IO.File.Exists(path) Then
             System.IO.File.Delete(path)
         End If
-        Dim strPath As System.IO.FileStream = Nothing
+        Dim fs As System.IO.FileStream = Nothing
         Dim sw As System.IO.StreamWriter = Nothing
         Dim LinhaAtual As String = ""
         Dim nota As ServiceNFSe.Models.NotaDados = Nothing
         Try
-            strPath = New System.IO.FileStream(path, System.IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
-            sw = New System.IO.StreamWriter(strPath)
+            fs = New System.IO.FileStream(path, System.IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
+            sw = New System.IO.StreamWriter(fs)
             nota = New ServiceNFSe.Models.NotaDados
             Dim vSomaValor = CStr(lista.Sum(Function(soma) CDec(soma.ValorServicos)))
             Dim vSomaISS = CStr(lista.Sum(Function(soma) CDec(soma.ValorISS)))
@@ -101,21 +101,21 @@ Public Class Gefisco
                 LinhaAtual &= vbNewLine
             Next
 
-            strPath.Position = 0
-            strPath.SetLength(LinhaAtual.Length)
+            fs.Position = 0
+            fs.SetLength(LinhaAtual.Length)
             sw.Write(LinhaAtual)
             sw.Flush()
             ' The header file is closed before the second file is opened.
             sw.Close()
-            strPath.Close()
+            fs.Close()
 
             DadosSalvar = "RD" & ServiceNFSe.Util.Funcoes.dadosEmpresa.CNPJ & ".txt"
             pathFinal = ServiceNFSe.Util.Funcoes.PATH_EnviosLoteRps & DadosSalvar
             If System.IO.File.Exists(pathFinal) Then
                 System.IO.File.Delete(pathFinal)
             End If
-            strPath = New System.IO.FileStream(pathFinal, System.IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
-            sw = New System.IO.StreamWriter(strPath)
+            fs = New System.IO.FileStream(pathFinal, System.IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
+            sw = New System.IO.StreamWriter(fs)
 
             LinhaAtual = String.Empty
             For i As Integer = 0 To lista.Count - 1
@@ -137,17 +137,17 @@ Public Class Gefisco
                 LinhaAtual &= vbNewLine
             Next
 
-            strPath.Position = 0
-            strPath.SetLength(LinhaAtual.Length)
+            fs.Position = 0
+            fs.SetLength(LinhaAtual.Length)
             sw.Write(LinhaAtual)
             sw.Flush()
             sw.Close()
-            strPath.Close()
+            fs.Close()
         Catch ex As Exception
             ' Any failure, including in the second file, shows the error and returns an empty
             ' string. A header file already written stays on disk.
             If sw IsNot Nothing Then sw.Dispose()
-            If strPath IsNot Nothing Then strPath.Dispose()
+            If fs IsNot Nothing Then fs.Dispose()
             MsgBox(ServiceNFSe.Util.Funcoes.GetExceptionInfo(ex, "gerarArquivo"), MsgBoxStyle.Critical, "Erro")
             Return String.Empty
         End Try

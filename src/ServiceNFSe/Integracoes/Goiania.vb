@@ -267,19 +267,19 @@ Public Class Goiania
 
             listaNotas.ForEach(
             Sub(x)
-                Dim pathUnica As String
+                Dim pathRps As String
 
                 ' Each note is also written alone to a temporary file in the startup folder,
                 ' stored in the database, and then deleted. For example, RPS 15 with series 1
                 ' gives TempGoiania15_1.xml.
                 If falhaNota Then Return
-                pathUnica = String.Format("{0}\TempGoiania{1}_{2}.xml", Application.StartupPath, x.NumeroRps, x.SerieRps)
-                If Not MontarXml(New List(Of NotaDados) From {x}, pathUnica) Then
+                pathRps = String.Format("{0}\TempGoiania{1}_{2}.xml", Application.StartupPath, x.NumeroRps, x.SerieRps)
+                If Not MontarXml(New List(Of NotaDados) From {x}, pathRps) Then
                     falhaNota = True
                     Return
                 End If
-                GravarXmlRps(pathUnica, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
-                File.Delete(pathUnica)
+                GravarXmlRps(pathRps, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
+                File.Delete(pathRps)
             End Sub)
 
             If falhaNota Then Return String.Empty

@@ -369,9 +369,9 @@ Public Class Ipm
             If xmlRetorno.Contains("<codigo_html>") AndAlso xmlRetorno.Contains("</codigo_html>") Then
                 'Neste tipo de erro, o HTML é retornado dentro do XML e gera quebra de linha ao tratar o XML, neste caso 
                 'é removido o HTML e salvo o XML de resposta.
-                Dim strInicial As Integer = xmlRetorno.IndexOf("<codigo_html>")
-                Dim strFinal As Integer = xmlRetorno.IndexOf("</codigo_html>") + "</codigo_html>".Length
-                Dim textoRemover As String = xmlRetorno.Substring(strInicial, strFinal - strInicial)
+                Dim indiceInicial As Integer = xmlRetorno.IndexOf("<codigo_html>")
+                Dim indiceFinal As Integer = xmlRetorno.IndexOf("</codigo_html>") + "</codigo_html>".Length
+                Dim textoRemover As String = xmlRetorno.Substring(indiceInicial, indiceFinal - indiceInicial)
                 xmlRetorno = xmlRetorno.Replace(textoRemover, "").Trim
             End If
 

@@ -749,7 +749,7 @@ FINALIZAR:
 
             End Using
         Catch ex As Exception
-            MsgBox(ex.Message.ToString & vbNewLine & "Método: UPDATE_EnviosLoteRps", MsgBoxStyle.Critical, "Informação")
+            MsgBox(ex.Message & vbNewLine & "Método: UPDATE_EnviosLoteRps", MsgBoxStyle.Critical, "Informação")
         End Try
     End Sub
 
@@ -802,7 +802,7 @@ FINALIZAR:
 
             End Using
         Catch ex As Exception
-            MsgBox(ex.Message.ToString & vbNewLine & "Método: UPDATE_RPS", MsgBoxStyle.Critical, "Informação")
+            MsgBox(ex.Message & vbNewLine & "Método: UPDATE_RPS", MsgBoxStyle.Critical, "Informação")
         End Try
     End Sub
 

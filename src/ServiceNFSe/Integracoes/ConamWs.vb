@@ -192,7 +192,7 @@ Namespace Integracoes
 
                     ' The phrase check reads doc, which holds the reply saved above.
                     If (servico.Equals(Servicos.CancelarNfse)) Then
-                        RegistraSequenciaRpsCancelada(doc.OuterXml.ToString, numeroRps)
+                        RegistraSequenciaRpsCancelada(doc.OuterXml, numeroRps)
                     End If
 
                     ' This branch returns True once the post succeeded. The outcome is read later

@@ -347,7 +347,7 @@ Public Class El
                 ' The CDATA sections carry the header and the signed XML as literal text instead
                 ' of escaped markup. The empty xmlns on the Request element keeps its children out
                 ' of the operation's namespace.
-                Dim RequestEnvioLoteRps As String = String.Format("<Envelope xmlns=""http://schemas.xmlsoap.org/soap/envelope/"">
+                Dim envelopeSoap As String = String.Format("<Envelope xmlns=""http://schemas.xmlsoap.org/soap/envelope/"">
                                 <Body>
                                     <{0} xmlns=""http://nfse.abrasf.org.br"">
                                         <{1}Request xmlns="""">
@@ -361,7 +361,7 @@ Public Class El
                 ' The SOAPAction is the abrasf namespace plus the method name. A false return is
                 ' turned into an exception so the catch decides between saving the reply and
                 ' showing the error.
-                If Not Util.Funcoes.RequisicaoWebServiceRestSharp(servico, String.Format("http://nfse.abrasf.org.br/{0}", nomeMetodo), Util.Funcoes.dadosConfigurador.UrlWebService, RequestEnvioLoteRps, Retorno, certificado, True, Nothing, True, False, False, False, Nothing, "") Then Throw New Exception("Falha ao realizar requisição.")
+                If Not Util.Funcoes.RequisicaoWebServiceRestSharp(servico, String.Format("http://nfse.abrasf.org.br/{0}", nomeMetodo), Util.Funcoes.dadosConfigurador.UrlWebService, envelopeSoap, Retorno, certificado, True, Nothing, True, False, False, False, Nothing, "") Then Throw New Exception("Falha ao realizar requisição.")
 
                 ' A successful call with no body is reported as a connectivity problem. This exit
                 ' returns False without going through the catch.

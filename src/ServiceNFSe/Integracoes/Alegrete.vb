@@ -114,15 +114,15 @@ Namespace Integracoes
                                 Next
                             ElseIf nota.Operacao.Contains("FatLote") Or nota.Operacao.Contains("FatAvulso") Then
                                 nota.DiscriminacaoServico = ""
-                                Dim itensFatLote As New ItemServicosAdicionais
+                                Dim itemAdicional As New ItemServicosAdicionais
                                 For i As Integer = 0 To nota.ListaItensServicosAdicionais.Count - 1
-                                    itensFatLote = nota.ListaItensServicosAdicionais.Item(i)
+                                    itemAdicional = nota.ListaItensServicosAdicionais.Item(i)
                                     ' A single additional item is written by its description
                                     ' alone; with several items, each one carries its unit value.
                                     If nota.ListaItensServicosAdicionais.Count - 1 = 0 Then
-                                        nota.DiscriminacaoServico += itensFatLote.Descricao & "#BR#"
+                                        nota.DiscriminacaoServico += itemAdicional.Descricao & "#BR#"
                                     Else
-                                        nota.DiscriminacaoServico += itensFatLote.Descricao & " - R$: " & Format(itensFatLote.ValorUnitario, "0.00") & "#BR#"
+                                        nota.DiscriminacaoServico += itemAdicional.Descricao & " - R$: " & Format(itemAdicional.ValorUnitario, "0.00") & "#BR#"
                                     End If
                                 Next
                             End If

@@ -89,31 +89,31 @@ Public Class Goiania
                         ' sees the changed text.
                         nota.DiscriminacaoServico = ""
 
-                        Dim itens As New ItemOS
+                        Dim itemOS As New ItemOS
 
                         'LÓGICA NOVA PARA RODAR PELAS OS FILHAS DO CUPOM/ORÇAMENTO (ITENSOS)
                         For i As Integer = 0 To nota.ListaItensOS.Count - 1
-                            itens = nota.ListaItensOS(i)
+                            itemOS = nota.ListaItensOS(i)
                             ' "\s\n" is four literal characters, not an escape, because VB strings
                             ' have no escape sequences. Every piece of the description here ends
                             ' with that separator.
-                            nota.DiscriminacaoServico += itens.Descricao & " - R$: " & Format(itens.ValorTotal, "0.00") & "\s\n"
+                            nota.DiscriminacaoServico += itemOS.Descricao & " - R$: " & Format(itemOS.ValorTotal, "0.00") & "\s\n"
                         Next
 
                     ElseIf nota.Operacao.Contains("FatLote") Or nota.Operacao.Contains("FatAvulso") Then
                         nota.DiscriminacaoServico = ""
 
-                        Dim adicionais As New ItemServicosAdicionais
+                        Dim itemAdicional As New ItemServicosAdicionais
 
                         For i As Integer = 0 To nota.ListaItensServicosAdicionais.Count - 1
-                            adicionais = nota.ListaItensServicosAdicionais(i)
+                            itemAdicional = nota.ListaItensServicosAdicionais(i)
 
                             ' When there is a single additional item, only its description is
                             ' listed, without a price.
                             If nota.ListaItensServicosAdicionais.Count - 1 = 0 Then
-                                nota.DiscriminacaoServico += adicionais.Descricao & "\s\n"
+                                nota.DiscriminacaoServico += itemAdicional.Descricao & "\s\n"
                             Else
-                                nota.DiscriminacaoServico += adicionais.Descricao & " - R$: " & Format(adicionais.ValorUnitario, "0.00") & "\s\n"
+                                nota.DiscriminacaoServico += itemAdicional.Descricao & " - R$: " & Format(itemAdicional.ValorUnitario, "0.00") & "\s\n"
                             End If
                         Next
                     End If

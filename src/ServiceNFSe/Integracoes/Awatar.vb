@@ -11,8 +11,8 @@ Namespace Integracoes
         Public Shared Function GerarArquivo(lista As List(Of NotaDados)) As String
             Dim path As String = RetornaPathPorServico(Enumeradores.Servicos.EnviarLoteRps, True, vNUMEROLOTE, vNOTAi, vNOTAf, vSERIE, vCODEMPRESA, "", False)
             ' OpenOrCreate keeps an existing file's contents; the length is reset before writing.
-            Dim File As System.IO.FileStream = New System.IO.FileStream(path, System.IO.FileMode.OpenOrCreate, System.IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
-            Dim reader As System.IO.StreamWriter = New System.IO.StreamWriter(File)
+            Dim fs As System.IO.FileStream = New System.IO.FileStream(path, System.IO.FileMode.OpenOrCreate, System.IO.FileAccess.ReadWrite, IO.FileShare.ReadWrite)
+            Dim sw As System.IO.StreamWriter = New System.IO.StreamWriter(fs)
             Dim arquivo = ""
 
             Try
@@ -154,17 +154,17 @@ Namespace Integracoes
                     End With
                 Next
 
-                File.Position = 0
+                fs.Position = 0
                 ' Cuts off leftovers of a longer earlier file. The writer still extends the file
                 ' when the UTF-8 output has more bytes than characters.
-                File.SetLength(arquivo.Length)
-                reader.Write(arquivo)
-                reader.Flush()
-                reader.Close()
-                File.Close()
+                fs.SetLength(arquivo.Length)
+                sw.Write(arquivo)
+                sw.Flush()
+                sw.Close()
+                fs.Close()
 
             Catch ex As Exception
-                File.Close()
+                fs.Close()
                 finalizarSqlTransaction()
                 path = String.Empty
                 MsgBox(ex.Message + vbNewLine + "Método: gerarArquivo.", MsgBoxStyle.Critical, "Informação")

@@ -154,12 +154,12 @@ Public Class DeIss
         Return valor.Replace(".", ",")
     End Function
 
-    Private Shared Function CodificarText(ByVal [Str] As String) As String
+    Private Shared Function CodificarText(ByVal texto As String) As String
 
         Dim utf8 As Encoding = Encoding.GetEncoding("UTF-8")
-        Dim ansi As Encoding = System.Text.Encoding.ASCII
-        Dim bytes As Byte() = ansi.GetBytes([Str])
-        Dim bytesConverted As Byte() = Encoding.Convert(ansi, utf8, bytes)
+        Dim ascii As Encoding = System.Text.Encoding.ASCII
+        Dim bytes As Byte() = ascii.GetBytes(texto)
+        Dim bytesConverted As Byte() = Encoding.Convert(ascii, utf8, bytes)
         Dim newString As String = utf8.GetString(bytesConverted)
         Return newString.Replace("&", "E")
     End Function

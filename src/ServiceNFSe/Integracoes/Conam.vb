@@ -18,7 +18,7 @@ Namespace Integracoes
 
             Dim nota As Models.NotaDados = lista.Item(0)
 
-            Dim conteudoImposto As Integer = 0
+            Dim qtdRegistrosImposto As Integer = 0
 
             Dim vlrImpostoTotal As Decimal = 0
 
@@ -100,10 +100,10 @@ Namespace Integracoes
                             ' Index type "0" reads the tax percentage from entity 227 for the
                             ' current company. It is read in dot form with the invariant culture,
                             ' e.g. "12.5" is formatted as "12,50".
-                            Dim dados As String = Util.Funcoes.pesquisa("Descreve", "dadosEntidades", "CodEntidade='227' AND Codigo='" & CStr(Val(Util.Funcoes.vCODEMPRESA)) & "'")
-                            dados = Format(Decimal.Parse(dados.Replace(",", "."), System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture), "0.00")
+                            Dim percentual As String = Util.Funcoes.pesquisa("Descreve", "dadosEntidades", "CodEntidade='227' AND Codigo='" & CStr(Val(Util.Funcoes.vCODEMPRESA)) & "'")
+                            percentual = Format(Decimal.Parse(percentual.Replace(",", "."), System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture), "0.00")
 
-                            listaDescricao = " Valor aproximado dos tributos R$ " & nota.percentualPadrao.ToString() & " (" & dados & "%) - Lei N. 12.741/2012"
+                            listaDescricao = " Valor aproximado dos tributos R$ " & nota.percentualPadrao.ToString() & " (" & percentual & "%) - Lei N. 12.741/2012"
 
                         Else
                             If nota.textoIbpt <> String.Empty Then
@@ -295,7 +295,7 @@ Namespace Integracoes
 
                     conteudo += vbNewLine
 
-                    Dim impostosNota As Integer = conteudoImposto
+                    Dim qtdRegistrosImpostoAntes As Integer = qtdRegistrosImposto
 
                     ' Each withheld tax adds a 30 record on its own line after the invoice
                     ' record: tax name, rate and value.
@@ -307,13 +307,13 @@ Namespace Integracoes
 
                         vlrImpostoTotal += nota.ValorIR.ToString("F2", Util.Funcoes.CultureInfoBr)
 
-                        ' conteudoImposto counts tax records across the whole file, and the footer
-                        ' writes this total.
-                        conteudoImposto += 1
+                        ' qtdRegistrosImposto counts tax records across the whole file, and the
+                        ' footer writes this total.
+                        qtdRegistrosImposto += 1
                     End If
 
                     If nota.DeduzPIS Then
-                        If conteudoImposto > impostosNota Then conteudo += vbNewLine
+                        If qtdRegistrosImposto > qtdRegistrosImpostoAntes Then conteudo += vbNewLine
                         conteudo += "30|"
                         conteudo += "PIS|"
                         conteudo += Format(CDec(nota.AliquotaPIS.ToString("F4", System.Globalization.CultureInfo.InvariantCulture)) / 100, "0.00").Replace(".", ",") & "|"
@@ -321,11 +321,11 @@ Namespace Integracoes
 
                         vlrImpostoTotal += nota.ValorPIS.ToString("F2", Util.Funcoes.CultureInfoBr)
 
-                        conteudoImposto += 1
+                        qtdRegistrosImposto += 1
                     End If
 
                     If nota.DeduzCOFINS Then
-                        If conteudoImposto > impostosNota Then conteudo += vbNewLine
+                        If qtdRegistrosImposto > qtdRegistrosImpostoAntes Then conteudo += vbNewLine
                         conteudo += "30|"
                         conteudo += "COFINS|"
                         conteudo += Format(CDec(nota.AliquotaCOFINS.ToString("F4", System.Globalization.CultureInfo.InvariantCulture)) / 100, "0.00").Replace(".", ",") & "|"
@@ -333,11 +333,11 @@ Namespace Integracoes
 
                         vlrImpostoTotal += nota.ValorCOFINS.ToString("F2", Util.Funcoes.CultureInfoBr)
 
-                        conteudoImposto += 1
+                        qtdRegistrosImposto += 1
                     End If
 
                     If nota.DeduzCSLL Then
-                        If conteudoImposto > impostosNota Then conteudo += vbNewLine
+                        If qtdRegistrosImposto > qtdRegistrosImpostoAntes Then conteudo += vbNewLine
                         conteudo += "30|"
                         conteudo += "CSLL|"
                         conteudo += Format(CDec(nota.AliquotaCSLL.ToString("F4", System.Globalization.CultureInfo.InvariantCulture)) / 100, "0.00").Replace(".", ",") & "|"
@@ -345,11 +345,11 @@ Namespace Integracoes
 
                         vlrImpostoTotal += nota.ValorCSLL.ToString("F2", Util.Funcoes.CultureInfoBr)
 
-                        conteudoImposto += 1
+                        qtdRegistrosImposto += 1
                     End If
 
                     If nota.DeduzINSS Then
-                        If conteudoImposto > impostosNota Then conteudo += vbNewLine
+                        If qtdRegistrosImposto > qtdRegistrosImpostoAntes Then conteudo += vbNewLine
                         conteudo += "30|"
                         conteudo += "INSS|"
                         conteudo += Format(CDec(nota.AliquotaINSS.ToString("F4", System.Globalization.CultureInfo.InvariantCulture)) / 100, "0.00").Replace(".", ",") & "|"
@@ -357,11 +357,11 @@ Namespace Integracoes
 
                         vlrImpostoTotal += nota.ValorINSS.ToString("F2", Util.Funcoes.CultureInfoBr)
 
-                        conteudoImposto += 1
+                        qtdRegistrosImposto += 1
                     End If
 
                     ' The line break ends the last tax record of this invoice, if it has any.
-                    If conteudoImposto > impostosNota Then
+                    If qtdRegistrosImposto > qtdRegistrosImpostoAntes Then
                         conteudo += vbNewLine
                     End If
 
@@ -386,7 +386,7 @@ Namespace Integracoes
 
                 conteudo += "0,00|"
                 conteudo += Format(vlrTotRet_imp, "0.00").Replace(".", ",") & "|"
-                conteudo += conteudoImposto & "|"
+                conteudo += qtdRegistrosImposto & "|"
                 conteudo += Format(vlrImpostoTotal, "0.00").Replace(".", ",") & "|"
 
                 ' Rewinding and setting the length keeps an older, longer file from leaving

@@ -509,11 +509,11 @@ Namespace Integracoes
         ''' failure.
         ''' </summary>
         Public Shared Function GerarXml(listaNotas As List(Of NotaDados)) As String
-            Dim pathRps As String = RetornaPathPorServico(Enumeradores.Servicos.EnviarLoteRps, False, vNUMEROLOTE, vNOTAi, vNOTAf, vSERIE, vCODEMPRESA, "", False)
-            If System.IO.File.Exists(pathRps) Then System.IO.File.Delete(pathRps)
+            Dim pathLote As String = RetornaPathPorServico(Enumeradores.Servicos.EnviarLoteRps, False, vNUMEROLOTE, vNOTAi, vNOTAf, vSERIE, vCODEMPRESA, "", False)
+            If System.IO.File.Exists(pathLote) Then System.IO.File.Delete(pathLote)
 
             Try
-                If Not MontarXml(listaNotas, pathRps) Then
+                If Not MontarXml(listaNotas, pathLote) Then
                     Return String.Empty
                 End If
 
@@ -523,23 +523,23 @@ Namespace Integracoes
                         If falhou Then Return
                         ' The temporary name includes the RPS number and series, so notes of one
                         ' batch do not collide.
-                        Dim auxPath As String = $"{Application.StartupPath}\TempD2ti{x.NumeroRps}_{x.SerieRps}.xml"
-                        If Not MontarXml(New List(Of NotaDados) From {x}, auxPath) Then
+                        Dim pathRps As String = $"{Application.StartupPath}\TempD2ti{x.NumeroRps}_{x.SerieRps}.xml"
+                        If Not MontarXml(New List(Of NotaDados) From {x}, pathRps) Then
                             falhou = True
-                            If System.IO.File.Exists(auxPath) Then System.IO.File.Delete(auxPath)
+                            If System.IO.File.Exists(pathRps) Then System.IO.File.Delete(pathRps)
                             Return
                         End If
-                        GravarXmlRps(auxPath, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
-                        System.IO.File.Delete(auxPath)
+                        GravarXmlRps(pathRps, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
+                        System.IO.File.Delete(pathRps)
                     End Sub)
                 If falhou Then Return String.Empty
             Catch ex As Exception
-                pathRps = ""
+                pathLote = ""
                 finalizarSqlTransaction()
                 MsgBox(GetExceptionInfo(ex, "GerarXml"), MsgBoxStyle.Critical, "Erro")
             End Try
 
-            Return pathRps
+            Return pathLote
         End Function
 
         ''' <summary>

@@ -471,14 +471,14 @@ Namespace Integracoes
                 ' saved.
                 listaNotas.ForEach(
                     Sub(x)
-                        Dim pathAux As String = String.Format("{0}\TempGefisco{1}_{2}.xml", Application.StartupPath, x.NumeroRps, x.SerieRps)
+                        Dim pathRps As String = String.Format("{0}\TempGefisco{1}_{2}.xml", Application.StartupPath, x.NumeroRps, x.SerieRps)
                         x.DiscriminacaoServico = descricoesOriginais(indiceNota)
                         indiceNota += 1
                         Try
-                            MontarXml(New List(Of NotaDados) From {x}, pathAux)
-                            GravarXmlRps(pathAux, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
+                            MontarXml(New List(Of NotaDados) From {x}, pathRps)
+                            GravarXmlRps(pathRps, dadosEmpresa.CodEmpresa, vNUMEROLOTE, x.NumeroRps, x.SerieRps)
                         Finally
-                            IO.File.Delete(pathAux)
+                            IO.File.Delete(pathRps)
                         End Try
                     End Sub)
 

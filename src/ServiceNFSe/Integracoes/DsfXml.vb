@@ -351,8 +351,8 @@ Namespace Integracoes
                             nota.DiscriminacaoServico = ""
                             Dim item As New ItemOS
 
-                            For itens As Integer = 0 To nota.ListaItensOS.Count - 1
-                                item = nota.ListaItensOS(itens)
+                            For i As Integer = 0 To nota.ListaItensOS.Count - 1
+                                item = nota.ListaItensOS(i)
 
                                 file.WriteStartElement("Item")
 
@@ -366,9 +366,9 @@ Namespace Integracoes
                                     file.WriteElementString("DiscriminacaoServico", Left($"{item.Descricao}", 250))
                                 End If
 
-                                file.WriteElementString("Quantidade", Format(CDec(item.Quantidade), "0.0000").Replace(",", "."))
-                                file.WriteElementString("ValorUnitario", Format(CDec(item.ValorUnitario), "0.0000").Replace(",", "."))
-                                file.WriteElementString("ValorTotal", Format(CDec(item.ValorTotal), "0.00").Replace(",", "."))
+                                file.WriteElementString("Quantidade", Format(item.Quantidade, "0.0000").Replace(",", "."))
+                                file.WriteElementString("ValorUnitario", Format(item.ValorUnitario, "0.0000").Replace(",", "."))
+                                file.WriteElementString("ValorTotal", Format(item.ValorTotal, "0.00").Replace(",", "."))
                                 file.WriteElementString("Tributavel", "S")
                                 file.WriteEndElement()
                             Next
@@ -376,8 +376,8 @@ Namespace Integracoes
                             nota.DiscriminacaoServico = ""
                             Dim item As New ItemServicosAdicionais
 
-                            For itens As Integer = 0 To nota.ListaItensServicosAdicionais.Count - 1
-                                item = nota.ListaItensServicosAdicionais(itens)
+                            For i As Integer = 0 To nota.ListaItensServicosAdicionais.Count - 1
+                                item = nota.ListaItensServicosAdicionais(i)
 
                                 file.WriteStartElement("Item")
 
@@ -391,9 +391,9 @@ Namespace Integracoes
                                     file.WriteElementString("DiscriminacaoServico", Left($"{item.Descricao}", 250))
                                 End If
 
-                                file.WriteElementString("Quantidade", Format(CDec(item.Quantidade), "0.0000").Replace(",", "."))
-                                file.WriteElementString("ValorUnitario", Format(CDec(item.ValorUnitario), "0.0000").Replace(",", "."))
-                                file.WriteElementString("ValorTotal", Format(CDec(item.ValorTotal), "0.00").Replace(",", "."))
+                                file.WriteElementString("Quantidade", Format(item.Quantidade, "0.0000").Replace(",", "."))
+                                file.WriteElementString("ValorUnitario", Format(item.ValorUnitario, "0.0000").Replace(",", "."))
+                                file.WriteElementString("ValorTotal", Format(item.ValorTotal, "0.00").Replace(",", "."))
                                 file.WriteElementString("Tributavel", "S")
                                 file.WriteEndElement()
                             Next

@@ -218,7 +218,7 @@ Public Class Iss
 
                                 If nota.Status = "1" Then
                                     txtNota &= Format(item.ValorUnitario, "0.00") & "|"
-                                    txtNota &= Format(CDec(item.ValorUnitario) * CDec(item.Quantidade), "0.00") & "|"
+                                    txtNota &= Format(item.ValorUnitario * item.Quantidade, "0.00") & "|"
                                 Else
                                     txtNota &= "0,00|"
                                     txtNota &= "0,00|"

@@ -15,23 +15,23 @@ Public Class Osasco
         Dim nomeArq As String = ""
         Dim strCGC As String = ""
         Dim strSimples As String = ""
-        Dim strDiscriminacao As String = ""
+        Dim strCodItemListaServico As String = ""
         Dim strComplServico As String = ""
-        Dim strComplEndereco As String = ""
-        Dim strXBairro As String = ""
-        Dim strCMun As String = ""
-        Dim strXAbrevLogradouro As String = ""
-        Dim strXLogradouro As String = ""
-        Dim strNroEnderTomador As String = ""
+        Dim strEmailTomador As String = ""
+        Dim strNumeroEndereco As String = ""
+        Dim strCidadeTomador As String = ""
+        Dim strLogradouro As String = ""
+        Dim strBairroTomador As String = ""
+        Dim strNumeroNota As String = ""
         Dim strDataEmissao As String = ""
-        Dim strXComplementoEnderTomador As String = ""
-        Dim strXBairroEnderTomador As String = ""
-        Dim strCMunEnderTomador As String = ""
-        Dim strCPaisEnderTomador As String = ""
-        Dim strCEPEnderTomador As String = ""
-        Dim strCPAIS As String = ""
+        Dim strAliquota As String = ""
+        Dim strCpfCnpjTomador As String = ""
+        Dim strIssRetido As String = ""
+        Dim strNomeTomador As String = ""
+        Dim strValorServico As String = ""
+        Dim strEstadoTomador As String = ""
         Dim strCEPTomador As String = ""
-        Dim uf As String = ""
+        Dim strCodTipoServico As String = ""
         Dim strCanceladaOSASCO = ""
         Dim stream As FileStream = Nothing
 
@@ -63,7 +63,7 @@ Public Class Osasco
 
             '============================================================================================
             '=> CONSULTA NO BD OS DADOS DOS SERVIÇOS
-            strDiscriminacao = NZ(pesquisa("CodItemListaServico", "ParametrosNFSe", "CodEmpresa=" & Val(vCODEMPRESA)), "")
+            strCodItemListaServico = NZ(pesquisa("CodItemListaServico", "ParametrosNFSe", "CodEmpresa=" & Val(vCODEMPRESA)), "")
 
             ' Only invoices with BaseISS above zero are read, ordered by number. The trailing *
             ' supplies the other columns read by name below (Status, Nome, DISS, ISS, TextoNF1 to
@@ -117,7 +117,7 @@ Public Class Osasco
                 contNota = contNota + 1
 
                 'Informações da NOTA
-                strNroEnderTomador = row("NúmeroNota")  'NúmeroNota
+                strNumeroNota = row("NúmeroNota")  'NúmeroNota
                 ' Only status "A" is sent as not cancelled. Any other value, including empty, is
                 ' sent as cancelled.
                 strCanceladaOSASCO = If(Trim(row("Status").ToString) = "A", "N", "C")
@@ -125,20 +125,20 @@ Public Class Osasco
                 ' The prefix "Cpf" or "Cnpj" marks which document column the digits go to, and it
                 ' is cut off again when the record is written. For example, 11 digits give
                 ' "Cpf12345678901".
-                strXBairroEnderTomador = If(LimpaCaracteres(Trim(row("CGCCPFcli")).ToString).Length = 11, "Cpf" & LimpaCaracteres(Trim(row("CGCCPFcli").ToString)), "Cnpj" & LimpaCaracteres(Trim(row("CGCCPFcli"))))
+                strCpfCnpjTomador = If(LimpaCaracteres(Trim(row("CGCCPFcli")).ToString).Length = 11, "Cpf" & LimpaCaracteres(Trim(row("CGCCPFcli").ToString)), "Cnpj" & LimpaCaracteres(Trim(row("CGCCPFcli"))))
                 ' The amount is sent in cents with no separators: 1234.5 becomes "1234.50" or
                 ' "1234,50", then "123450".
-                strCEPEnderTomador = Format(NZ(If(dadosEmpresa.AdicionaAcrescimoFinanceiroBaseISS, row("BaseISS"), row("ValorNF")), "0"), "0.00").ToString.Replace(",", "")
-                strCEPEnderTomador = strCEPEnderTomador.Replace(".", "")
-                strCPaisEnderTomador = Left(RemoveAcentos(row("Nome").ToString.Trim), 100).Replace(";", "")
-                strCMunEnderTomador = If(row("DISS") = True, "S", "N")
+                strValorServico = Format(NZ(If(dadosEmpresa.AdicionaAcrescimoFinanceiroBaseISS, row("BaseISS"), row("ValorNF")), "0"), "0.00").ToString.Replace(",", "")
+                strValorServico = strValorServico.Replace(".", "")
+                strNomeTomador = Left(RemoveAcentos(row("Nome").ToString.Trim), 100).Replace(";", "")
+                strIssRetido = If(row("DISS") = True, "S", "N")
                 ' The rate is multiplied by 100 and padded to three digits, so 2.5 becomes "250".
-                strXComplementoEnderTomador = Format(NZ(row("ISS"), 0) * 100, "000")
+                strAliquota = Format(NZ(row("ISS"), 0) * 100, "000")
 
                 ' A zero rate for a company outside the Simples regime aborts the whole batch. The
                 ' partial file is deleted and any delete error is ignored. In production, invoices
                 ' already processed keep their updated customer data.
-                If strSimples = "N" AndAlso strXComplementoEnderTomador = 0 Then
+                If strSimples = "N" AndAlso strAliquota = 0 Then
                     stwriter.Close()
                     stream.Close()
                     Threading.Thread.Sleep(1000)
@@ -146,18 +146,18 @@ Public Class Osasco
                         File.Delete(nomeArq)
                     Catch ex As Exception
                     End Try
-                    MsgBox("Alíquota do ISS ZERADA!" & vbNewLine & "Cliente:  " & row("CodCliente").ToString.PadLeft(6, "0") & vbNewLine & "Nota Fsical:  " & strNroEnderTomador.PadLeft(6, "0") & vbNewLine & "Corrija e tente novamente!", MsgBoxStyle.Critical, "Informação")
+                    MsgBox("Alíquota do ISS ZERADA!" & vbNewLine & "Cliente:  " & row("CodCliente").ToString.PadLeft(6, "0") & vbNewLine & "Nota Fsical:  " & strNumeroNota.PadLeft(6, "0") & vbNewLine & "Corrija e tente novamente!", MsgBoxStyle.Critical, "Informação")
                     Return ""
                 End If
 
                 '=> DEFINE O CÓDIGO DO SERVIÇO
                 '=> PRIMEIRO PREFERE O CODIGO DO SERVIÇO CADASTRADO NA NOTA
-                uf = NZ(Trim(row("CodTipoServiço").ToString), "")
+                strCodTipoServico = NZ(Trim(row("CodTipoServiço").ToString), "")
                 '=> SE NÃO TEM DADOS NA TABELA DA NOTA, VAI EM BUSCAR NOS PARÂMETROS
-                Dim strCodIBGE As String = If(uf <> "", uf, strDiscriminacao).ToString.Trim
+                Dim strCodServico As String = If(strCodTipoServico <> "", strCodTipoServico, strCodItemListaServico).ToString.Trim
 
                 '=> DEFINE LEIAUTE
-                Dim strItemListaServico = If(strCodIBGE.Length = 4, Val(strCodIBGE.Substring(0, 2)).ToString & "." & strCodIBGE.Substring(2), strCodIBGE.Substring(0, 1) & "." & strCodIBGE.Substring(1))
+                Dim strItemListaServico = If(strCodServico.Length = 4, Val(strCodServico.Substring(0, 2)).ToString & "." & strCodServico.Substring(2), strCodServico.Substring(0, 1) & "." & strCodServico.Substring(1))
 
                 Dim strTEXTONF1 As String = row("TextoNF1").ToString.Trim 'TEXTONF1
                 Dim strTEXTONF2 As String = row("TextoNF2").ToString.Trim 'TEXTONF2
@@ -183,20 +183,20 @@ Public Class Osasco
                 If(strTEXTONF9.Trim <> "", "|" & strTEXTONF9, "") &
                 If(strTEXTONF10.Trim <> "", "|" & strTEXTONF10, ""), 2650).Replace(";", "")
 
-                Dim strCORRIGENDEnderTer = Left(RemoveAcentos(NZ(Trim(row("ComplEndereço").ToString), "")), 25).Replace(";", "")
+                Dim strComplementoEndereco = Left(RemoveAcentos(NZ(Trim(row("ComplEndereço").ToString), "")), 25).Replace(";", "")
 
 
                 ' The invoice e-mail is preferred, and the client e-mail is the fallback.
-                strComplEndereco = Left(If(NZ(Trim(row("EmailNotaDigital").ToString), "") = "", Trim(row("Email").ToString), NZ(Trim(row("EmailNotaDigital").ToString), "")), 200)
-                strComplEndereco = RemoveAcentos(strComplEndereco)
+                strEmailTomador = Left(If(NZ(Trim(row("EmailNotaDigital").ToString), "") = "", Trim(row("Email").ToString), NZ(Trim(row("EmailNotaDigital").ToString), "")), 200)
+                strEmailTomador = RemoveAcentos(strEmailTomador)
 
                 ' The e-mail is kept only if at least one part is a valid address. Only the first
                 ' valid address is kept so the value fills one column.
-                Dim emailsStr() As String = strComplEndereco.Split(";"c)
+                Dim emailsStr() As String = strEmailTomador.Split(";"c)
                 If emailsStr.Any(Function(x) IsValidEmail(x)) Then
-                    strComplEndereco = emailsStr.First(Function(x) IsValidEmail(x))
+                    strEmailTomador = emailsStr.First(Function(x) IsValidEmail(x))
                 Else
-                    strComplEndereco = ""
+                    strEmailTomador = ""
                 End If
 
                 '=> ATUALIZAR TABELA DE VENDAS COM OS DADOS DO CLIENTE
@@ -236,39 +236,39 @@ Public Class Osasco
                 ' record instead of the invoice.
                 Dim strEndereco As String = NZ(row("EndereçoNF"), "")
                 command.Parameters("@Endereço").Value = If(strEndereco.Trim = "", row("EndereçoCli"), row("EndereçoNF"))
-                strXAbrevLogradouro = Left(RemoveAcentos(If(strEndereco.Trim = "", row("EndereçoCli").ToString.Trim, row("EndereçoNF").ToString.Trim)), 60).Replace(";", "")
+                strLogradouro = Left(RemoveAcentos(If(strEndereco.Trim = "", row("EndereçoCli").ToString.Trim, row("EndereçoNF").ToString.Trim)), 60).Replace(";", "")
                 command.Parameters("@Número").Value = If(strEndereco.Trim = "", row("NumCasa").ToString.Trim, row("NumCasaNF").ToString.Trim)
-                ' This is the house number, not a district. Values such as "12A" or "0" do not
+                ' The house number. Values such as "12A" or "0" do not
                 ' parse to a positive number and fall back to the configured form.
-                Dim strBairro = Left(If(strEndereco.Trim = "", row("NumCasa").ToString.Trim, row("NumCasaNF").ToString.Trim), 10).Replace(";", "")
+                Dim strNumCasa = Left(If(strEndereco.Trim = "", row("NumCasa").ToString.Trim, row("NumCasaNF").ToString.Trim), 10).Replace(";", "")
                 Dim nValor As Integer = 0
-                Integer.TryParse(strBairro, nValor)
+                Integer.TryParse(strNumCasa, nValor)
 
                 If nValor = 0 Then
                     ' NaoEnviar matches no case. The number column is then sent empty.
                     Select Case dadosConfigurador.FormaEnvioNumeroEndereco
 
                         Case Enumeradores.FormaEnvioNumeroEndereco.EnviarSN
-                            strXBairro = "S/N"
+                            strNumeroEndereco = "S/N"
 
                         Case Enumeradores.FormaEnvioNumeroEndereco.EnviarVazia
-                            strXBairro = ""
+                            strNumeroEndereco = ""
 
                         Case Enumeradores.FormaEnvioNumeroEndereco.EnviarZero
-                            strXBairro = "0"
+                            strNumeroEndereco = "0"
 
                     End Select
 
                 Else
-                    strXBairro = nValor.ToString
+                    strNumeroEndereco = nValor.ToString
                 End If
 
                 command.Parameters("@Bairro").Value = If(strEndereco.Trim = "", row("BairroCli"), row("BairroNF"))
-                strXLogradouro = Left(RemoveAcentos(If(strEndereco.Trim = "", row("BairroCli").ToString.Trim, row("BairroNF").ToString.Trim)), 40).Replace(";", "")
+                strBairroTomador = Left(RemoveAcentos(If(strEndereco.Trim = "", row("BairroCli").ToString.Trim, row("BairroNF").ToString.Trim)), 40).Replace(";", "")
                 command.Parameters("@Cidade").Value = If(strEndereco.Trim = "", row("CidadeCli"), row("CidadeNF"))
-                strCMun = Left(RemoveAcentos(If(strEndereco.Trim = "", row("CidadeCli").ToString.Trim, row("CidadeNF").ToString.Trim)), 50).Replace(";", "")
+                strCidadeTomador = Left(RemoveAcentos(If(strEndereco.Trim = "", row("CidadeCli").ToString.Trim, row("CidadeNF").ToString.Trim)), 50).Replace(";", "")
                 command.Parameters("@Estado").Value = If(strEndereco.Trim = "", row("EstadoCli"), row("EstadoNF"))
-                strCPAIS = Left(If(strEndereco.Trim = "", row("EstadoCli").ToString.Trim, row("EstadoNF").ToString.Trim), 2)
+                strEstadoTomador = Left(If(strEndereco.Trim = "", row("EstadoCli").ToString.Trim, row("EstadoNF").ToString.Trim), 2)
                 command.Parameters("@CEP").Value = If(strEndereco.Trim = "", row("CEPCli"), row("CEPNF"))
                 strCEPTomador = LimpaCaracteres(If(strEndereco.Trim = "", row("CEPCli").ToString.Trim, row("CEPNF").ToString.Trim))
 
@@ -282,37 +282,37 @@ Public Class Osasco
                 End If
                 stArquivoTXT &= "D;"
                 stArquivoTXT &= contNota.ToString & ";"
-                stArquivoTXT &= strNroEnderTomador & ";"
+                stArquivoTXT &= strNumeroNota & ";"
                 stArquivoTXT &= strDataEmissao & ";"
                 stArquivoTXT &= strCanceladaOSASCO & ";"
-                stArquivoTXT &= strCEPEnderTomador & ";"
+                stArquivoTXT &= strValorServico & ";"
                 stArquivoTXT &= strItemListaServico & ";"
-                stArquivoTXT &= strCMunEnderTomador & ";"
+                stArquivoTXT &= strIssRetido & ";"
                 ' The CPF column is filled only for 11-digit documents, and the CNPJ column only
                 ' for the others.
-                stArquivoTXT &= If(strXBairroEnderTomador.Contains("Cpf"), Mid(strXBairroEnderTomador, 4, 14).Trim, "") & ";"
-                stArquivoTXT &= If(strXBairroEnderTomador.Contains("Cpf"), "", Mid(strXBairroEnderTomador, 5, 14).Trim) & ";"
-                stArquivoTXT &= strCPaisEnderTomador & ";"
+                stArquivoTXT &= If(strCpfCnpjTomador.Contains("Cpf"), Mid(strCpfCnpjTomador, 4, 14).Trim, "") & ";"
+                stArquivoTXT &= If(strCpfCnpjTomador.Contains("Cpf"), "", Mid(strCpfCnpjTomador, 5, 14).Trim) & ";"
+                stArquivoTXT &= strNomeTomador & ";"
                 stArquivoTXT &= ";" ' Nome Fantasia
-                stArquivoTXT &= strXAbrevLogradouro & ";"
+                stArquivoTXT &= strLogradouro & ";"
                 If dadosConfigurador.FormaEnvioNumeroEndereco <> Enumeradores.FormaEnvioNumeroEndereco.NaoEnviar Then
-                    stArquivoTXT &= strXBairro & ";"
+                    stArquivoTXT &= strNumeroEndereco & ";"
                 Else
                     stArquivoTXT &= ";"
                 End If
                 stArquivoTXT &= ";"
-                stArquivoTXT &= strXLogradouro & ";"
-                stArquivoTXT &= strCMun & ";"
-                stArquivoTXT &= strCPAIS & ";"
+                stArquivoTXT &= strBairroTomador & ";"
+                stArquivoTXT &= strCidadeTomador & ";"
+                stArquivoTXT &= strEstadoTomador & ";"
                 stArquivoTXT &= strCEPTomador & ";"
-                stArquivoTXT &= strComplEndereco & ";"
-                stArquivoTXT &= strNroEnderTomador & ";"
+                stArquivoTXT &= strEmailTomador & ";"
+                stArquivoTXT &= strNumeroNota & ";"
                 stArquivoTXT &= strComplServico & ";"
                 stArquivoTXT &= "0"
                 ' Both branches add five separators, so every record keeps the same column count.
                 ' The rate is sent only for Simples companies with withheld ISS.
-                If strSimples = "S" And strCMunEnderTomador = "S" Then
-                    stArquivoTXT &= ";" & strXComplementoEnderTomador & ";"
+                If strSimples = "S" And strIssRetido = "S" Then
+                    stArquivoTXT &= ";" & strAliquota & ";"
                     stArquivoTXT &= ";;;"
                 Else
                     stArquivoTXT &= ";;;;;"

@@ -15,7 +15,6 @@ Public Class IssIntel
         Try
 
             For x = 0 To lista.Count - 1
-                nota = New Models.NotaDados
                 nota = lista.Item(x)
 
                 ' “Número do RPS”;

@@ -123,7 +123,7 @@ Namespace Integracoes
                         Dim itemOS As New ItemOS
 
                         For index As Integer = 0 To nota.ListaItensOS.Count - 1
-                            itemOS = CType(nota.ListaItensOS.Item(index), ItemOS)
+                            itemOS = nota.ListaItensOS.Item(index)
                             ' Format uses the current culture, so this free text can show a comma
                             ' decimal, unlike the invariant F2 values in Valores.
                             nota.DiscriminacaoServico += itemOS.Descricao & " - R$: " & Format(itemOS.ValorTotal, "0.00") & vbNewLine
@@ -135,7 +135,7 @@ Namespace Integracoes
                         Dim itemServicosAdicionais As New ItemServicosAdicionais
 
                         For idx As Integer = 0 To nota.ListaItensServicosAdicionais.Count - 1
-                            itemServicosAdicionais = CType(nota.ListaItensServicosAdicionais.Item(idx), ItemServicosAdicionais)
+                            itemServicosAdicionais = nota.ListaItensServicosAdicionais.Item(idx)
                             ' With exactly one item only its description is written. With more,
                             ' each line also carries its unit price.
                             If nota.ListaItensServicosAdicionais.Count - 1 = 0 Then

@@ -26,7 +26,6 @@ Namespace Integracoes
                     Dim itemTemp As ItemOS
                     Dim itemServicosTemp As ItemServicosAdicionais
 
-                    notaTemp = New NotaDados
                     notaTemp = lista.Item(i)
 
                     With XmlGrava

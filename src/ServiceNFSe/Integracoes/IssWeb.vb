@@ -20,8 +20,7 @@ Namespace Integracoes
                 ' does the second loop write the type 31 and type 33 pair for each invoice, so the
                 ' file keeps that order.
                 For i As Integer = 0 To lista.Count - 1
-                    nota = New NotaDados()
-                    nota = DirectCast(lista(i), NotaDados)
+                    nota = lista(i)
                     Linha = ""
 
                     'TIPO DO REGISTRO 1
@@ -133,8 +132,7 @@ Namespace Integracoes
                 For j As Integer = 0 To lista.Count - 1
                     ' Each invoice produces a type 31 line followed right away by its type 33
                     ' line.
-                    nota = New NotaDados()
-                    nota = DirectCast(lista(j), NotaDados)
+                    nota = lista(j)
                     Linha = ""
                     'TIPO DO REGISTRO 2
                     Linha = "31"

@@ -33,7 +33,6 @@ Public Class NfseNacional
         Try
             Texto = ""
             For i As Integer = 0 To lista.Count - 1
-                nota = New Models.NotaDados
                 nota = lista.Item(i)
                 'Somatória
                 If CDec(nota.BaseISS.ToString("F2")) <> 0D Then
@@ -158,7 +157,7 @@ Public Class NfseNacional
 
             Texto += "90"
             ' The record count is eight digits and includes only detail lines.
-            Texto += Format(CInt(TotalRegistros0), "00000000")
+            Texto += Format(TotalRegistros0, "00000000")
             Texto += TotServi.ToString("F2", System.Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0")
             Texto += "000000000000000"
             Texto += "000000000000000"

@@ -245,7 +245,7 @@ Public Class PadraoNFSeNacional
                     .WriteStartElement("vServPrest")
                     ' Amounts use the invariant culture with two decimals and no thousands
                     ' separator, so 1234.5 always becomes "1234.50" whatever the Windows locale.
-                    .WriteElementString("vServ", CDbl(item.ValorServicos).ToString("F2", System.Globalization.CultureInfo.InvariantCulture))
+                    .WriteElementString("vServ", item.ValorServicos.ToString("F2", System.Globalization.CultureInfo.InvariantCulture))
 
                     .WriteEndElement()
 
@@ -286,7 +286,7 @@ Public Class PadraoNFSeNacional
 
                     If Not {"00", "08", "09"}.Contains(cst) Then
 
-                        .WriteElementString("vBCPisCofins", CDbl(item.BasePIS).ToString("F2", System.Globalization.CultureInfo.InvariantCulture))
+                        .WriteElementString("vBCPisCofins", item.BasePIS.ToString("F2", System.Globalization.CultureInfo.InvariantCulture))
                         .WriteElementString("pAliqPis", Format(item.AliquotaPIS * 100, "0.00").Replace(",", "."))
                         .WriteElementString("pAliqCofins", Format(item.AliquotaCOFINS * 100, "0.00").Replace(",", "."))
 

@@ -21,7 +21,6 @@ Public Class PrefeituraModerna
             ' Each invoice becomes one fixed-width record. Every field is padded or cut to its
             ' width, because the importer reads by position.
             For i As Integer = 0 To lista.Count - 1
-                Nota = New NotaDados
                 Nota = lista(i)
 
                 textoRemessa &= "000000000000000"

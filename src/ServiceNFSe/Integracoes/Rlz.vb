@@ -38,7 +38,6 @@ Namespace Integracoes
 
                 For i As Integer = 0 To lista.Count - 1
 
-                    item = New NotaDados()
                     item = lista(i)
 
                     conteudo = conteudo + "1"

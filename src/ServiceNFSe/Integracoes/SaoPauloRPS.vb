@@ -45,7 +45,6 @@ Namespace Integracoes
             Try
                 _Linha = ""
                 For irps As Integer = 0 To lista.Count - 1
-                    _DadosNF = New Models.NotaDados
                     _DadosNF = lista(irps)
 
                     ' Only bases that are non-zero after rounding to 2 decimals are added. The
@@ -340,7 +339,7 @@ Namespace Integracoes
                 _Linha += Format(ctrlinha, "0000000")
                 ' Removing "," gives cents only when the current culture formats with a comma. For
                 ' example, 1500.5 becomes "1500,50", then "000000000150050".
-                _Linha += Format(CDec(ctrSomatorioValor), "0.00").ToString.Replace(",", "").PadLeft(15, "0")
+                _Linha += Format(ctrSomatorioValor, "0.00").ToString.Replace(",", "").PadLeft(15, "0")
                 _Linha += "000000000000000"
                 ' Write rather than WriteLine, so the file ends without a line break after the
                 ' trailer.

@@ -52,7 +52,6 @@ Namespace Integracoes
 
                 Try
                     For i As Integer = 0 To lista.Count - 1
-                        dadosXml = New NotaDados()
                         dadosXml = lista(i)
 
                         ' This exception, like all others in the loop, is caught below and shown

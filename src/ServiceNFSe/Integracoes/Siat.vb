@@ -30,7 +30,6 @@ Namespace Integracoes
                 Linha = ""
                 For i As Integer = 0 To lista.Count - 1
                     Dim sFraseTransparencia As String = ""
-                    nota = New NotaDados
                     nota = lista.Item(i)
                     Notas = Notas + 1
                     Contador = Contador + 1

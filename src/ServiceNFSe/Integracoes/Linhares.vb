@@ -23,7 +23,7 @@ Public Class Linhares
     ''' <param name="notaInicial"></param>
     ''' <param name="notaFinal"></param>
     ''' <returns></returns>
-    Public Shared Function EnviarLoteRpsEnvio(codEmpresa As Integer, serie As String, notaInicial As String, notaFinal As String, Optional numeroLoteComEro As String = "") As String
+    Public Shared Function EnviarLoteRpsEnvio(codEmpresa As Integer, serie As String, notaInicial As String, notaFinal As String, Optional numeroLoteComErro As String = "") As String
 
         ' Builds the file for notes notaInicial to notaFinal of one company and series, skipping
         ' notes already in RPS. Returns the file path, or "" when nothing is found, a note fails

@@ -403,21 +403,21 @@ Namespace Integracoes
 
         Public Shared Function ProcessarRespostas(servico As Enumeradores.Servicos, arquivoResposta As String, Optional numeroRPS As String = "") As DataTable
             Dim dtRetorno As New DataTable
-            Dim dsPublicFault As New DataSet
+            Dim dsResposta As New DataSet
 
             ' This read is outside the Try, so an unreadable reply file throws to the caller
             ' instead of showing a message.
-            dsPublicFault.ReadXml(arquivoResposta)
+            dsResposta.ReadXml(arquivoResposta)
 
             Try
-                Dim TemMensagemRetorno As Boolean = dsPublicFault.Tables.Contains("MensagemRetorno")
+                Dim TemMensagemRetorno As Boolean = dsResposta.Tables.Contains("MensagemRetorno")
 
                 If servico = Enumeradores.Servicos.CancelarNfse Then
                     ' For cancelling, success depends only on whether a Confirmacao element is
                     ' present. Any MensagemRetorno element is ignored when deciding.
-                    TemMensagemRetorno = Not dsPublicFault.Tables.Contains("Confirmacao")
+                    TemMensagemRetorno = Not dsResposta.Tables.Contains("Confirmacao")
                 ElseIf servico = Enumeradores.Servicos.ConsultarLoteRps Then
-                    Dim codSituacaoLoteRps As String = funcoes.retornarCampoXml(dsPublicFault, "ConsultarLoteRpsResposta", 0, "Situacao", False)
+                    Dim codSituacaoLoteRps As String = funcoes.retornarCampoXml(dsResposta, "ConsultarLoteRpsResposta", 0, "Situacao", False)
 
                     ' Only situations 1 and 2, where the batch is not finished yet, return early
                     ' with a single status row and no invoice rows. Any other situation falls
@@ -464,11 +464,11 @@ Namespace Integracoes
                     Dim correcao As String = String.Empty
                     Dim listaErros As String = String.Empty
 
-                    Dim contQtd As Integer = dsPublicFault.Tables("MensagemRetorno").Rows.Count - 1
+                    Dim contQtd As Integer = dsResposta.Tables("MensagemRetorno").Rows.Count - 1
                     For index As Integer = 0 To contQtd
-                        codigo = funcoes.retornarCampoXml(dsPublicFault, "MensagemRetorno", index, "Codigo", False)
-                        mensagem = funcoes.retornarCampoXml(dsPublicFault, "MensagemRetorno", index, "Mensagem", False)
-                        correcao = funcoes.retornarCampoXml(dsPublicFault, "MensagemRetorno", index, "Correcao", False)
+                        codigo = funcoes.retornarCampoXml(dsResposta, "MensagemRetorno", index, "Codigo", False)
+                        mensagem = funcoes.retornarCampoXml(dsResposta, "MensagemRetorno", index, "Mensagem", False)
+                        correcao = funcoes.retornarCampoXml(dsResposta, "MensagemRetorno", index, "Correcao", False)
 
                         ' Each message adds "codigo|mensagem|correcao;" to the list, e.g. two
                         ' messages give "E1|m1|c1;E2|m2|c2;". The Trim removes only leading and
@@ -499,9 +499,9 @@ Namespace Integracoes
                         Case Enumeradores.Servicos.EnviarLoteRps
                             Dim retorno As DataRow = dtRetorno.NewRow
 
-                            retorno("NumeroLote") = funcoes.retornarCampoXml(dsPublicFault, "EnviarLoteRpsResposta", 0, "NumeroLote", False)
+                            retorno("NumeroLote") = funcoes.retornarCampoXml(dsResposta, "EnviarLoteRpsResposta", 0, "NumeroLote", False)
                             retorno("Situacao") = "Enviado"
-                            retorno("Protocolo") = funcoes.retornarCampoXml(dsPublicFault, "EnviarLoteRpsResposta", 0, "Protocolo", False)
+                            retorno("Protocolo") = funcoes.retornarCampoXml(dsResposta, "EnviarLoteRpsResposta", 0, "Protocolo", False)
 
                             ' The protocol is kept in the shared variable because later batch
                             ' updates, such as the one after a consultation, read it from there.
@@ -517,24 +517,24 @@ Namespace Integracoes
                             ' parallel by row index, so row i0 of each must belong to the same
                             ' invoice in the reply. The batch record is updated once, after the
                             ' last invoice.
-                            Dim geradas As Integer = dsPublicFault.Tables("InfNfse").Rows.Count - 1
+                            Dim geradas As Integer = dsResposta.Tables("InfNfse").Rows.Count - 1
 
                             For i0 = 0 To geradas
                                 Dim retorno As DataRow = dtRetorno.NewRow
 
                                 retorno("NumeroLote") = vNUMEROLOTE
-                                retorno("NumeroRPS") = funcoes.retornarCampoXml(dsPublicFault, "IdentificacaoRps", i0, "Numero", False)
-                                retorno("SerieRPS") = funcoes.retornarCampoXml(dsPublicFault, "IdentificacaoRps", i0, "Serie", False)
-                                retorno("NumeroNFSe") = funcoes.retornarCampoXml(dsPublicFault, "InfNfse", i0, "Numero", False)
+                                retorno("NumeroRPS") = funcoes.retornarCampoXml(dsResposta, "IdentificacaoRps", i0, "Numero", False)
+                                retorno("SerieRPS") = funcoes.retornarCampoXml(dsResposta, "IdentificacaoRps", i0, "Serie", False)
+                                retorno("NumeroNFSe") = funcoes.retornarCampoXml(dsResposta, "InfNfse", i0, "Numero", False)
 
 
                                 ' The string converts to Date implicitly, so the date is parsed
                                 ' using the current culture.
-                                Dim dataEmissaoNfse As Date = funcoes.retornarCampoXml(dsPublicFault, "InfNfse", i0, "DataEmissao", False)
+                                Dim dataEmissaoNfse As Date = funcoes.retornarCampoXml(dsResposta, "InfNfse", i0, "DataEmissao", False)
 
                                 retorno("DataEmissaoNFSe") = dataEmissaoNfse.ToString("dd/MM/yyyy HH:mm:ss")
                                 retorno("Competencia") = dataEmissaoNfse.ToString("MM/yyyy")
-                                retorno("CodigoVerificacao") = funcoes.retornarCampoXml(dsPublicFault, "InfNfse", i0, "CodigoVerificacao", False)
+                                retorno("CodigoVerificacao") = funcoes.retornarCampoXml(dsResposta, "InfNfse", i0, "CodigoVerificacao", False)
                                 ' The configured URL template has {NFSE} and {CV} placeholders.
                                 ' For example, ".../{NFSE}/{CV}" with number 123 and code ABC
                                 ' becomes ".../123/ABC".
@@ -542,10 +542,10 @@ Namespace Integracoes
 
                                 dtRetorno.Rows.Add(retorno)
 
-                                Dim cnae As String = funcoes.retornarCampoXml(dsPublicFault, "Servico", i0, "CodigoCnae", False)
-                                Dim exigibilidadeISS As String = funcoes.retornarCampoXml(dsPublicFault, "Servico", i0, "ExigibilidadeISS", False)
-                                Dim itemListaServico As String = funcoes.retornarCampoXml(dsPublicFault, "Servico", i0, "ItemListaServico", False)
-                                Dim CodMunicipio As String = funcoes.retornarCampoXml(dsPublicFault, "Servico", i0, "CodigoMunicipio", False)
+                                Dim cnae As String = funcoes.retornarCampoXml(dsResposta, "Servico", i0, "CodigoCnae", False)
+                                Dim exigibilidadeISS As String = funcoes.retornarCampoXml(dsResposta, "Servico", i0, "ExigibilidadeISS", False)
+                                Dim itemListaServico As String = funcoes.retornarCampoXml(dsResposta, "Servico", i0, "ItemListaServico", False)
+                                Dim CodMunicipio As String = funcoes.retornarCampoXml(dsResposta, "Servico", i0, "CodigoMunicipio", False)
                                 ' The whole reply file is compressed and stored with each invoice,
                                 ' so every invoice from one reply gets the same bytes.
                                 Dim pdfZipado As Byte() = ZipUtil.CompactarArquivoXML(arquivoResposta)
@@ -566,9 +566,9 @@ Namespace Integracoes
                         Case Enumeradores.Servicos.CancelarNfse
 
                             Dim retorno As DataRow = dtRetorno.NewRow
-                            Dim dataCancelamento As Date = funcoes.retornarCampoXml(dsPublicFault, "Confirmacao", 0, "DataHora", False)
+                            Dim dataCancelamento As Date = funcoes.retornarCampoXml(dsResposta, "Confirmacao", 0, "DataHora", False)
 
-                            retorno("NumeroNfse") = funcoes.retornarCampoXml(dsPublicFault, "IdentificacaoNfse", 0, "Numero", False)
+                            retorno("NumeroNfse") = funcoes.retornarCampoXml(dsResposta, "IdentificacaoNfse", 0, "Numero", False)
                             retorno("Status") = "Cancelada com sucesso"
                             retorno("DataCancelamento") = dataCancelamento.ToString("dd/MM/yyyy HH:mm:ss")
 

@@ -29,7 +29,7 @@ Public Class NfseNacional
         Arquivo.WriteLine(Texto)
 
         Dim TotServi As Decimal = 0D
-        Dim TotalRegistros0 As Integer = 0
+        Dim TotalRegistros As Integer = 0
         Try
             Texto = ""
             For i As Integer = 0 To lista.Count - 1
@@ -152,12 +152,12 @@ Public Class NfseNacional
                 Texto += nota.DiscriminacaoServico
                 Arquivo.WriteLine(Texto)
                 Texto = ""
-                TotalRegistros0 += 1
+                TotalRegistros += 1
             Next
 
             Texto += "90"
             ' The record count is eight digits and includes only detail lines.
-            Texto += Format(TotalRegistros0, "00000000")
+            Texto += Format(TotalRegistros, "00000000")
             Texto += TotServi.ToString("F2", System.Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(15, "0")
             Texto += "000000000000000"
             Texto += "000000000000000"

@@ -551,7 +551,7 @@ Public Class PortalFacilWs
                                 Dim codigoCnae As String = retornarCampoXml(ds, "Servico", i, "CodigoCnae", False)
                                 Dim exigibilidadeISS As String = retornarCampoXml(ds, "Servico", i, "ExigibilidadeISS", False)
                                 Dim itemListaServico As String = retornarCampoXml(ds, "Servico", i, "ItemListaServico", False)
-                                Dim codigoMunicipi As String = retornarCampoXml(ds, "Servico", i, "CodigoMunicipio", False)
+                                Dim codigoMunicipio As String = retornarCampoXml(ds, "Servico", i, "CodigoMunicipio", False)
 
                                 Dim RetornoZip = Nothing
                                 ' The response file holds every NFS-e in it, so it is zipped and
@@ -572,7 +572,7 @@ Public Class PortalFacilWs
                                            codigoCnae,
                                            exigibilidadeISS,
                                            itemListaServico,
-                                           codigoMunicipi,
+                                           codigoMunicipio,
                                            RetornoZip,
                                            "")
 

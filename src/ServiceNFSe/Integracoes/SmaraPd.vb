@@ -321,7 +321,7 @@ Public Class SmaraPd
         ' The header version matches the versao written on LoteRps.
         Dim cabecalhoMensagem As String = "<cabecalho xmlns=""http://www.abrasf.org.br/nfse.xsd"" versao=""2.04""><versaoDados>2.04</versaoDados></cabecalho>"
 
-        Dim arquvioAssinadoX As XmlDocument = New XmlDocument()
+        Dim docAssinado As XmlDocument = New XmlDocument()
 
         Dim servicoWeb As String = PadraoAbrasf.ObtemNomeMetodoWebServiceV200(servico)
         Dim RespostaWebService = String.Empty
@@ -331,7 +331,7 @@ Public Class SmaraPd
         Dim nomeArquivoRetorno = String.Empty
 
         Try
-            arquvioAssinadoX.Load(pathArquivoAssinado)
+            docAssinado.Load(pathArquivoAssinado)
 
             ' Usa a validação padrão do sistema para o certificado do webservice
             ServicePointManager.ServerCertificateValidationCallback = Nothing
@@ -346,7 +346,7 @@ Public Class SmaraPd
                           <Body>
                            <{servicoWeb}Request xmlns=""http://nfse.abrasf.org.br"">
                                <nfseCabecMsg xmlns=""""><![CDATA[{cabecalhoMensagem}]]></nfseCabecMsg> 
-                               <nfseDadosMsg xmlns=""""><![CDATA[{arquvioAssinadoX.OuterXml.Replace("<?xml version=""1.0"" encoding=""utf-8""?>", String.Empty)}]]></nfseDadosMsg>
+                               <nfseDadosMsg xmlns=""""><![CDATA[{docAssinado.OuterXml.Replace("<?xml version=""1.0"" encoding=""utf-8""?>", String.Empty)}]]></nfseDadosMsg>
                             </{servicoWeb}Request>
                       </Body>
                   </Envelope>"

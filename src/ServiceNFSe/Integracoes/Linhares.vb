@@ -191,7 +191,7 @@ Public Class Linhares
             ' CNPJ, and the header holds zeros.
             For Each linha In rstEmpresa.Rows
                 vCGC = LimpaCaracteres(linha("CGC").ToString)
-                vInscMun = Left(LimpaCaracteres(NZ(linha("InscriçãoMunicipal"), "")), 26) 'AR247550
+                vInscMun = Left(LimpaCaracteres(NZ(linha("InscriçãoMunicipal"), "")), 26)
                 vCidade = Trim(linha("Município").ToString)
                 vEstado = Trim(linha("Uf").ToString)
                 vSimples = NZ(linha("Simples"), 0)

@@ -344,12 +344,12 @@ Public Class Linhares
                 ' Converting the item code, or the company default when it is empty, to Integer
                 ' throws when it is empty or not numeric. The batch then ends in the Catch below,
                 ' which returns an empty path.
-                Dim cnaeServico As Integer = If(vCodigoItemListaServico <> "", vCodigoItemListaServico, vCodItemListaServico)
-                Dim aliqServico As Decimal = vBaseDosCalc1
-                Dim CodIBPTEmpresa As String = ""
-                Dim descMediaEstadualIBPT As String = ""
+                Dim codigoServico As Integer = If(vCodigoItemListaServico <> "", vCodigoItemListaServico, vCodItemListaServico)
+                Dim valorServicos As Decimal = vBaseDosCalc1
+                Dim aliquotaIbptMunicipal As String = ""
+                Dim aliquotaIbptNacional As String = ""
 
-                oIbpt = Models.Ibpt.ObtemDescricao(cnaeServico, aliqServico, CodIBPTEmpresa, descMediaEstadualIBPT, True)
+                oIbpt = Models.Ibpt.ObtemDescricao(codigoServico, valorServicos, aliquotaIbptMunicipal, aliquotaIbptNacional, True)
                 AliquotaServico_TOTALTRIBUTOS = tansparenciaTributaria(dadosEmpresa.Unidade, vBaseDosCalc1)
 
                 VALOR_TOTALTRIBUTOS = pesquisa("Descreve", "dadosEntidades", "CodEntidade = '227' AND Codigo = '" & codEmpresa & "'")

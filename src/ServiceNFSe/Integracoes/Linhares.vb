@@ -254,7 +254,7 @@ Public Class Linhares
                 ' The "Cpf"/"Cnpj" prefix selects the document type in record 3 and is stripped
                 ' there. Any length other than 11 digits counts as CNPJ.
                 vCPFCNPJTom = If(LimpaCaracteres(Trim(Linha("CGCCPFcli")).ToString).Length = 11, "Cpf" & LimpaCaracteres(Trim(Linha("CGCCPFcli").ToString)), "Cnpj" & LimpaCaracteres(Trim(Linha("CGCCPFcli"))))
-                vValorServico = Format(NZ(If(dadosEmpresa.AdicionaAcrescimoFinanceiroBaseISS, Linha("BaseISS"), Linha("ValorNF")), 0), "0.00") 'SS: 82159
+                vValorServico = Format(NZ(If(dadosEmpresa.AdicionaAcrescimoFinanceiroBaseISS, Linha("BaseISS"), Linha("ValorNF")), 0), "0.00")
                 vVlrPISRetido = Format(NZ(Linha("VPIS"), 0), "0.00")
                 vVlrCOFINSRetido = Format(NZ(Linha("VCOFINS"), 0), "0.00")
                 vVlrINSSRetido = Format(NZ(Linha("VINSS"), 0), "0.00")
@@ -354,7 +354,6 @@ Public Class Linhares
 
                 VALOR_TOTALTRIBUTOS = pesquisa("Descreve", "dadosEntidades", "CodEntidade = '227' AND Codigo = '" & codEmpresa & "'")
                 Dim VLR_AP_TRIB As Decimal
-                ' SS 50126 - INC0004008 - 20/06/2023
                 If AliquotaServico_TOTALTRIBUTOS.Length <> 0 And AliquotaServico_TOTALTRIBUTOS.Replace("0", "").Length <> 0 Then
                     AliquotaServico_NAOTRIBUTADOS = Mid(AliquotaServico_TOTALTRIBUTOS, 1, 1) 'PASSA SE OS TRIBUTOS SÃO RETIDOS OU NAO 1=S  2=N
                     AliquotaServico_SIMPLES = Mid(AliquotaServico_TOTALTRIBUTOS, 2, 1) 'PASSA SE O SERVIÇO VAI TER O SIMPLES NACIONAL 1=S  2=N
@@ -488,7 +487,7 @@ Public Class Linhares
                     juncao = juncao & "1" 'identificador do registro
                     juncao = juncao & "107" 'codigo da mensagem da [transação]
 
-                    juncao = juncao & Left(vInscMun, 26).PadRight(26, " ") '' SS 116308
+                    juncao = juncao & Left(vInscMun, 26).PadRight(26, " ")
                     juncao = juncao & "2" 'codigo da ocorrencia 1=substituição de lote ja enviado com erro 2=novo lote
                     'cpf ou cnpj do prestador com 14 casas
                     juncao = juncao & vCGC.Trim.PadRight(14, "0")

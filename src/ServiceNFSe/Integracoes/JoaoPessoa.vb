@@ -424,7 +424,7 @@ Namespace Integracoes
             Dim xmlReader As New XmlTextReader(arquivoResposta)
             xmlReader.WhitespaceHandling = WhitespaceHandling.None
 
-            Dim variavel As New String("")
+            Dim nomeElemento As New String("")
             Dim valor As New String("")
             Dim codigo As New String("")
             Dim mensagem As New String("")
@@ -475,17 +475,17 @@ Namespace Integracoes
                             Do While xmlReader.Read()
                                 Select Case xmlReader.NodeType
                                     Case XmlNodeType.Element
-                                        variavel = xmlReader.Name.ToString
+                                        nomeElemento = xmlReader.Name.ToString
 
                                     Case XmlNodeType.Text
                                         valor = xmlReader.Value.Trim
-                                        If variavel.Contains("DataRecebimento") Then
+                                        If nomeElemento.Contains("DataRecebimento") Then
                                             ' Replacing T with a space and keeping 19 characters
                                             ' turns "yyyy-MM-ddTHH:mm:ss-03:00" into "yyyy-MM-dd
                                             ' HH:mm:ss".
                                             dataRec = Left(valor.Replace("T", " "), 19)
                                         End If
-                                        If variavel.Contains("Protocolo") Then
+                                        If nomeElemento.Contains("Protocolo") Then
                                             protocolo = valor
                                             ' The protocol is stored globally because the later
                                             ' UPDATE_EnviosLoteRps calls and the lot consultation
@@ -587,18 +587,18 @@ Namespace Integracoes
                             Do While xmlReader.Read()
                                 Select Case xmlReader.NodeType
                                     Case XmlNodeType.Element
-                                        variavel = xmlReader.Name.ToString
+                                        nomeElemento = xmlReader.Name.ToString
                                         ' The database is updated only when the reply has a
                                         ' Confirmacao element. Without it, a row is still
                                         ' returned, but DataHoraCancelamento is empty.
-                                        If variavel.Contains("Confirmacao") Then haDados = True
+                                        If nomeElemento.Contains("Confirmacao") Then haDados = True
                                     Case XmlNodeType.Text
                                         valor = xmlReader.Value.ToString
                                         ' Contains matches any element whose name includes Numero,
                                         ' so tmpNota holds the last such text in the reply. That
                                         ' value is used in the WHERE clause below.
-                                        If variavel.Contains("Numero") Then tmpNota = valor
-                                        If variavel.Contains("DataHora") Then tmpData = valor.Replace("T", " ")
+                                        If nomeElemento.Contains("Numero") Then tmpNota = valor
+                                        If nomeElemento.Contains("DataHora") Then tmpData = valor.Replace("T", " ")
                                 End Select
                             Loop
 

@@ -27,8 +27,8 @@ Namespace Integracoes
             Dim nota As Models.NotaDados = Nothing
             Dim totalizador As TotalizadorArquivo
             With totalizador
-                .QuantideLinhas = 0
-                .ValorSerivcos = 0D
+                .QuantidadeLinhas = 0
+                .ValorServicos = 0D
                 .ValorISSRetido = 0D
                 .ValorDeducoes = 0D
                 .ValorCOFINS = 0D
@@ -287,8 +287,8 @@ Namespace Integracoes
 
             ' These sums use the same conditions as the value columns above, so the validation
             ' line matches the sum of the RPS lines. Change both places together.
-            totalizador.QuantideLinhas += 1
-            totalizador.ValorSerivcos += nota.ValorServicos
+            totalizador.QuantidadeLinhas += 1
+            totalizador.ValorServicos += nota.ValorServicos
             totalizador.ValorISSRetido += If(nota.DeduzISS, nota.ValorISS, 0.0)
             totalizador.ValorDeducoes += 0D
             totalizador.ValorCOFINS += If(nota.DeduzCOFINS, nota.ValorCOFINS, 0.0)
@@ -308,8 +308,8 @@ Namespace Integracoes
             Dim linha As New List(Of String)
 
             linha.Add(QuotedStr(FORMATOLINHA_VERIFICACAO))
-            linha.Add(totalizador.QuantideLinhas.ToString())
-            linha.Add(totalizador.ValorSerivcos.ToString("F2", CultureInfo.InvariantCulture).Replace(".", ","))
+            linha.Add(totalizador.QuantidadeLinhas.ToString())
+            linha.Add(totalizador.ValorServicos.ToString("F2", CultureInfo.InvariantCulture).Replace(".", ","))
             linha.Add(totalizador.ValorISSRetido.ToString("F2", CultureInfo.InvariantCulture).Replace(".", ","))
             linha.Add(totalizador.ValorDeducoes.ToString("F2", CultureInfo.InvariantCulture).Replace(".", ","))
             linha.Add(totalizador.ValorCOFINS.ToString("F2", CultureInfo.InvariantCulture).Replace(".", ","))
@@ -335,8 +335,8 @@ Namespace Integracoes
         ''' One field per total column of the validation line, in the same order.
         ''' </summary>
         Public Structure TotalizadorArquivo
-            Public QuantideLinhas As Integer
-            Public ValorSerivcos As Decimal
+            Public QuantidadeLinhas As Integer
+            Public ValorServicos As Decimal
             Public ValorISSRetido As Decimal
             Public ValorDeducoes As Decimal
             Public ValorCOFINS As Decimal

@@ -633,7 +633,7 @@ Namespace Integracoes
 
             Dim doc = New XmlDocument()
             Dim nome = Path.GetFileName(pathArquivoAssinado)
-            Dim gerarRespostas = PATH_Respostas & nome
+            Dim pathResposta = PATH_Respostas & nome
 
             Dim URL = dadosConfigurador.UrlWebService
             Dim Usuario = LimpaCaracteres(dadosConfigurador.Usuario)
@@ -839,13 +839,13 @@ Namespace Integracoes
                     '-----------------------------------------------------------
                     Dim doc1 = New XmlDocument
                     doc1.LoadXml(retorno)
-                    doc1.Save(gerarRespostas)
+                    doc1.Save(pathResposta)
                     '-----------------------------------------------------------
                 End If
 
             Catch ex As Exception
                 If Not String.IsNullOrWhiteSpace(retorno) Then
-                    GravarRetornoWsXmlPadrao(servico, retorno, gerarRespostas, "MensagemRetorno", "Mensagem", "ListaMensagemRetorno")
+                    GravarRetornoWsXmlPadrao(servico, retorno, pathResposta, "MensagemRetorno", "Mensagem", "ListaMensagemRetorno")
                     Return True
                 Else
                     finalizarSqlTransaction()

@@ -49,7 +49,7 @@ Namespace Integracoes
                 BelvaroXML.WriteEndElement()
                 BelvaroXML.WriteStartElement("itensDeServico")
                 For i As Integer = 0 To lista.Count - 1
-                    Dim nota1 As New NotaDados
+                    Dim nota1 As NotaDados
                     nota1 = lista.Item(i)
 
                     With BelvaroXML

@@ -465,7 +465,7 @@ Public Class Udigital
 
                     '2. Dados da nova NFS-e
 
-                    Dim Nota As New NotaDados
+                    Dim Nota As NotaDados
 
                     ' Only the first note is used; an empty list throws here and surfaces as the
                     ' wrapped exception below.

@@ -4,7 +4,7 @@ Imports System.Web.Script.Serialization
 Namespace Models.Bauhaus
 
     ''' <summary>
-    ''' <para>Descri??o: retorno padr?o com mensagem de erro de servi?o.</para> 
+    ''' <para>Descrição: retorno padrão com mensagem de erro de serviço.</para> 
     ''' </summary>
     Public Class Message
 
@@ -14,32 +14,32 @@ Namespace Models.Bauhaus
         Public Property Kind As String
 
         ''' <summary>
-        ''' C?digo da mensagem de erro.
+        ''' Código da mensagem de erro.
         ''' </summary>
         Public Property Code As String
 
         ''' <summary>
-        ''' Descri??o da mensagem de erro.
+        ''' Descrição da mensagem de erro.
         ''' </summary>
         Public Property axf As String
 
         ''' <summary>
-        ''' Descri??o detalhada da mensagem de erro.
+        ''' Descrição detalhada da mensagem de erro.
         ''' </summary>
         Public Property Detail As String
 
         ''' <summary>
-        ''' Descri??o t?cnica da mensagem de erro.
+        ''' Descrição técnica da mensagem de erro.
         ''' </summary>
         Public Property MessageDev As String
 
         ''' <summary>
-        ''' Descri??o t?cnica detalhada da mensagem de erro.
+        ''' Descrição técnica detalhada da mensagem de erro.
         ''' </summary>
         Public Property DetailDev As String
 
         ''' <summary>
-        ''' Detalhamento de erros (v?rios erros quando existentes)
+        ''' Detalhamento de erros (vários erros quando existentes)
         ''' </summary>
         Public Property DetailError As List(Of String)
 

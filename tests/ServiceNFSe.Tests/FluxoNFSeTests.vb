@@ -149,7 +149,7 @@ Public Class FluxoNFSeTests
         Assert.NotEqual("", Rps("1001", "CodigoVerificacao"))
         Assert.Equal("NFS-e Gerada", Lote("Status"))
 
-        ' Consultar Lote Rps (FrmPrincipal.3) and Consultar NFS-e por Rps (FrmPrincipal.6).
+        ' Consultar Lote Rps (FrmPrincipal.ConsultarLoteRps) and Consultar NFS-e por Rps (FrmPrincipal.ConsultarNfsePorRps).
         SemMensagens(Sub() grid = Executar(RioBranco.ConsultarLoteRps(Funcoes.vCODEMPRESA, numeroLote), Funcoes.PATH_Consultas,
                                            Function(a) RioBranco.TransmitirServicos(Servicos.ConsultarLoteRps, a, Nothing),
                                            Function(r) RioBranco.ProcessarRespostas(Servicos.ConsultarLoteRps, r, "", "", "")))
@@ -160,14 +160,14 @@ Public Class FluxoNFSeTests
                                            Function(r) RioBranco.ProcessarRespostas(Servicos.ConsultarNfsePorRps, r, "", "", "")))
         Assert.Contains(nfse2, Texto(grid))
 
-        ' Cancelar NFS-e (FrmPrincipal.2, ABRASF 2.x group, reason code from FrmMotivoCancela).
+        ' Cancelar NFS-e (FrmPrincipal.CancelarNFSe, ABRASF 2.x group, reason code from FrmMotivoCancela).
         SemMensagens(Sub() grid = Executar(RioBranco.CancelarNfse(Funcoes.dadosEmpresa.CNPJ, nfse1, "1"), Funcoes.PATH_Cancelamentos,
                                            Function(a) RioBranco.TransmitirServicos(Servicos.CancelarNfse, a, Nothing),
                                            Function(r) RioBranco.ProcessarRespostas(Servicos.CancelarNfse, r, "1001", nfse1, "")))
         Assert.Equal("C", Rps("1001", "StatusRps"))
         Assert.NotEqual("", Rps("1001", "DataCancelamento"))
 
-        ' Substituir NFS-e (FrmPrincipal.8): the ERP cancelled note 1002 and made 1003 to replace it.
+        ' Substituir NFS-e (FrmPrincipal.SubstituirNfse): the ERP cancelled note 1002 and made 1003 to replace it.
         BancoTeste.Executar("UPDATE NotasFiscaisSaída SET Status = 'C' WHERE Empresa = 11 AND Planílha = 2")
         InserirNota(11, "1003", 3, 2)
         SemMensagens(
@@ -176,8 +176,8 @@ Public Class FluxoNFSeTests
                 Dim envio = Salvar(RioBranco.SubstituirNfse(notas, Original(2, "NumeroRps"), Original(2, "NumeroNfse"), "1003", "1"), Funcoes.PATH_Substituicao)
                 Assert.True(RioBranco.TransmitirServicos(Servicos.SubstituirNfse, envio, Nothing))
                 Funcoes.confirmarSqlTransaction()
-                ' FrmPrincipal.8 passes ("", notaSubstituta, notaOriginal) here, which lands the new RPS number
-                ' in serieRps and no RPS gets the new NFS-e (reported); the parameters' own order is used.
+                ' FrmPrincipal.SubstituirNfse passes ("", notaSubstituta, notaOriginal) here, which lands the new RPS number
+                ' in serieRps and no RPS gets the new NFS-e; the parameters' own order is used.
                 grid = RioBranco.ProcessarRespostas(Servicos.SubstituirNfse, Resposta(envio), "1002", Funcoes.vSERIE, Original(2, "NumeroNfse"))
             End Sub)
         Dim nfse3 = Rps("1003", "NumeroNfse")
@@ -220,30 +220,30 @@ Public Class FluxoNFSeTests
         Assert.Equal(chave, Lote("Protocolo"))
         Assert.Equal("NFS-e Gerada", Lote("Status"))
 
-        ' Consultar NFS-e (FrmPrincipal.5): the national API's one query, by access key.
+        ' Consultar NFS-e (FrmPrincipal.ConsultarNfse): the national API's one query, by access key.
         SemMensagens(Sub() grid = Executar(PadraoNFSeNacional.ConsultarNfse(chave, nfse), Funcoes.PATH_Consultas,
                                            Function(a) PadraoNFSeNacional.TransmitirServicos(Servicos.ConsultarNfse, a, certificado, chave),
                                            Function(r) PadraoNFSeNacional.ProcessarRespostas(Servicos.ConsultarNfse, r)))
         Assert.Contains(nfse, Texto(grid))
 
-        ' Cancelar NFS-e (FrmPrincipal.2): event e101101 on the key.
+        ' Cancelar NFS-e (FrmPrincipal.CancelarNFSe): event e101101 on the key.
         SemMensagens(Sub() grid = Executar(PadraoNFSeNacional.CancelarNfse(nfse, "1", "Erro na emissao da nota", chave), Funcoes.PATH_Cancelamentos,
                                            Function(a) PadraoNFSeNacional.TransmitirServicos(Servicos.CancelarNfse, a, certificado, chave),
                                            Function(r) PadraoNFSeNacional.ProcessarRespostas(Servicos.CancelarNfse, r, "3001", "", nfse)))
         Assert.Equal("C", Rps("3001", "StatusRps"))
 
-        ' Substituir NFS-e (FrmPrincipal.8): DPS 3003 replaces the NFS-e of 3002 (chSubstda = its key).
+        ' Substituir NFS-e (FrmPrincipal.SubstituirNfse): DPS 3003 replaces the NFS-e of 3002 (chSubstda = its key).
         BancoTeste.Executar("UPDATE NotasFiscaisSaída SET Status = 'C' WHERE Empresa = 13 AND Planílha = 32")
         InserirNota(13, "3003", 33, 32)
         Dim nfse2 = Rps("3002", "NumeroNfse")
         SemMensagens(
             Sub()
                 Dim notas = NotaDados.listarNotas(Funcoes.vCODEMPRESA, "1", "3003", "3003", New List(Of CodigosTributacaoNFSe), "", False, True, False, False)
-                ' FrmPrincipal.8 leaves out InscricaoMunicipal, shifting every later argument (reported).
+                ' FrmPrincipal.SubstituirNfse leaves out InscricaoMunicipal, shifting every later argument.
                 Dim envio = Salvar(PadraoNFSeNacional.GerarXml(notas, certificado, False, False, Original(32, "NumeroRps"), "3003", Original(32, "CodigoVerificacao"), "1"), Funcoes.PATH_Substituicao)
                 Assert.True(PadraoNFSeNacional.TransmitirServicos(Servicos.SubstituirNfse, envio, certificado, ""))
                 Funcoes.confirmarSqlTransaction()
-                ' FrmPrincipal.8 reads no national reply (reported); it is an emission reply.
+                ' FrmPrincipal.SubstituirNfse reads no national reply; it is an emission reply.
                 grid = PadraoNFSeNacional.ProcessarRespostas(Servicos.GerarNfse, Resposta(envio))
             End Sub)
         Dim nfse3 = Rps("3003", "NumeroNfse")

@@ -8,7 +8,7 @@ Imports ServiceNFSe.Util
 
 ''' <summary>
 ''' One test per provider family outside plain ABRASF, through a class of the family as the
-''' dispatch (FrmPrincipal.2-.8) calls it: the request built from NotaDados, then the reply of the
+''' dispatch in FrmPrincipal (CancelarNFSe through SubstituirNfse) calls it: the request built from NotaDados, then the reply of the
 ''' family's format read into the grid's table and the lot/RPS rows. The national standard goes
 ''' through the city stand-in; the families it does not speak get their reply as a file.
 ''' </summary>

@@ -194,7 +194,7 @@ Partial Class FrmPrincipal
                     ' The text of column 8 is converted to Date implicitly. A blank or unparsable
                     ' cell raises InvalidCastException before any request is built, and the outer
                     ' Catch reports it.
-                    Dim subcritividade As Date = listaDados.SelectedItems(0).SubItems(8).Text
+                    Dim dataEmissao As Date = listaDados.SelectedItems(0).SubItems(8).Text
 
                     lbMensagem.Text = "Aguarde, CANCELANDO Nfs-e..."
                     lbMensagem.ForeColor = Color.Red
@@ -224,7 +224,7 @@ Partial Class FrmPrincipal
                         Case Enumeradores.Prestadora.EISSNFE
                             Str = Integracoes.EIssNfe.CancelarNfse(vCODEMPRESA, vNumeroNF)
                         Case Enumeradores.Prestadora.D2TI
-                            Str = Integracoes.D2ti.CancelarNfse(vCODEMPRESA, vNumeroNF, listaDados.SelectedItems(0).SubItems(10).Text, subcritividade)
+                            Str = Integracoes.D2ti.CancelarNfse(vCODEMPRESA, vNumeroNF, listaDados.SelectedItems(0).SubItems(10).Text, dataEmissao)
                         Case Enumeradores.Prestadora.MEMORY
                             Str = Integracoes.Memory.CancelarNfse(vCODEMPRESA, vNumeroNF)
                         Case Enumeradores.Prestadora.BAUHAUS
@@ -1025,8 +1025,8 @@ Partial Class FrmPrincipal
                         ' When the transmit returns False, no failure message is shown. The label
                         ' is cleared below either way.
                         If Integracoes.IssEletronico.TransmitirServicos(Enumeradores.Servicos.CancelarNfse, caminho) Then
-                            Dim tabelaReposta As DataTable = Integracoes.IssEletronico.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, vSerieNfse, "", "")
-                            gridResposta.DataSource = tabelaReposta.DefaultView
+                            Dim tabelaResposta As DataTable = Integracoes.IssEletronico.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, vSerieNfse, "", "")
+                            gridResposta.DataSource = tabelaResposta.DefaultView
                         End If
                     End If
 

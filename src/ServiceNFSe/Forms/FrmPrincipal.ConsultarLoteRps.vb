@@ -40,7 +40,7 @@ Namespace Forms
             Dim dt As New DataTable
             ' Only the FISSLEX build case sets this value. It is passed on to FISSLEX's transmit
             ' call and stays Nothing for every other provider.
-            Dim isso = Nothing
+            Dim dadosFisslex = Nothing
             ' The rest of the method reads these form fields, not the parameters. They keep the
             ' last queried protocol and lot after the call returns, even on failure.
             vPROTOCOLO = pProtocolo
@@ -94,11 +94,11 @@ Namespace Forms
                     ' For example, lot "0012" and company "05" give "ConsultarLoteRps_L12_D" &
                     ' ddMMyyyy & "_E5.xml", with "_H" before ".xml" outside production.
                     Case Enumeradores.Prestadora.EL_ISSONLINE : xmlConsultar = PATH_Consultas & "ConsultarLoteRps_L" & Val(vNUMEROLOTE).ToString() & "_D" & Format(Date.Now, "ddMMyyyy") & "_E" & Val(vCODEMPRESA).ToString() & If(Not dadosConfigurador.AmbienteProducao, "_H", "") & ".xml"
-                    ' FISSLEX keeps the builder's return value in isso and hands it to
+                    ' FISSLEX keeps the builder's return value in dadosFisslex and hands it to
                     ' Fisslex.TransmitirServicos. The query path comes from RetornaPathPorServico
                     ' instead of from the builder. CInt throws on a non-numeric lot number, and
                     ' the outer Catch turns that into a cancelled consult.
-                    Case Enumeradores.Prestadora.FISSLEX : isso = Fisslex.ConsultarLoteRps(vCODEMPRESA, vPROTOCOLO, vNUMEROLOTE) : xmlConsultar = ServiceNFSe.Util.Funcoes.RetornaPathPorServico(Enumeradores.Servicos.ConsultarLoteRps, False, CInt(vNUMEROLOTE), 0, 0, vSERIE, vCODEMPRESA, "", False)
+                    Case Enumeradores.Prestadora.FISSLEX : dadosFisslex = Fisslex.ConsultarLoteRps(vCODEMPRESA, vPROTOCOLO, vNUMEROLOTE) : xmlConsultar = ServiceNFSe.Util.Funcoes.RetornaPathPorServico(Enumeradores.Servicos.ConsultarLoteRps, False, CInt(vNUMEROLOTE), 0, 0, vSERIE, vCODEMPRESA, "", False)
                     Case Enumeradores.Prestadora.ELOTECH : xmlConsultar = Elotech.ConsultarLoteRps(vCODEMPRESA, vNUMEROLOTE)
                     Case Enumeradores.Prestadora.ELOTECH_WS : xmlConsultar = ElotechWs.ConsultarLoteRps(vCODEMPRESA, vNUMEROLOTE)
                     Case Enumeradores.Prestadora.CENTI : xmlConsultar = Centi.ConsultarLoteRps(vCODEMPRESA, vPROTOCOLO, vNUMEROLOTE)
@@ -321,7 +321,7 @@ Namespace Forms
                     Case Enumeradores.Prestadora.CENTI : arquivoGerado = Centi.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta, certificado)
                     Case Enumeradores.Prestadora.RIO_BRANCO : arquivoGerado = RioBranco.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta, certificado)
                     Case Enumeradores.Prestadora.EQUIPLANO : arquivoGerado = Equiplano.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta, certificado)
-                    Case Enumeradores.Prestadora.FISSLEX : arquivoGerado = Fisslex.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta, certificado, isso)
+                    Case Enumeradores.Prestadora.FISSLEX : arquivoGerado = Fisslex.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta, certificado, dadosFisslex)
                     Case Enumeradores.Prestadora.GINFES : arquivoGerado = Ginfes.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta, certificado)
                     Case Enumeradores.Prestadora.SAO_JOSE_DOS_PINHAIS : arquivoGerado = SaoJoseDosPinhais.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta, certificado)
                     Case Enumeradores.Prestadora.GNOTA : arquivoGerado = Gnota.TransmitirServicos(Enumeradores.Servicos.ConsultarLoteRps, arqConsulta, certificado)

@@ -477,8 +477,8 @@ Partial Public Class FrmPrincipal
                     ' ImportRow copies each row into the previous table, keeping its values. If
                     ' the processor returned Nothing, Rows throws and the Catch below handles it.
                     For i = 0 To vDtRespostas.Rows.Count - 1
-                        Dim rowAniversarios As DataRow = vDtRespostas.Rows(i)
-                        tabelaAnterior.ImportRow(rowAniversarios)
+                        Dim linhaResposta As DataRow = vDtRespostas.Rows(i)
+                        tabelaAnterior.ImportRow(linhaResposta)
                     Next
                     gridResposta.DataSource = tabelaAnterior.DefaultView
                     ' The record count label is refreshed only on this append path.

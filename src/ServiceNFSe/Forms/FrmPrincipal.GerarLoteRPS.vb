@@ -1787,9 +1787,9 @@ ProximoLote_1:
                                                 Me.Refresh()
                                                 Threading.Thread.Sleep(10000)
 
-                                                Dim consulto1 As Boolean = ConsultarSituacaoLoteRps(vPROTOCOLO, vNUMEROLOTE, objCertificado)
+                                                Dim consultouSituacao As Boolean = ConsultarSituacaoLoteRps(vPROTOCOLO, vNUMEROLOTE, objCertificado)
 
-                                                If Not consulto1 Then
+                                                If Not consultouSituacao Then
                                                     Exit For
                                                 End If
 
@@ -1915,9 +1915,9 @@ Fallback_0:
                                                 Me.Refresh()
                                                 Threading.Thread.Sleep(10000)
 
-                                                Dim consulto2 As Boolean = ConsultarLoteRps(vPROTOCOLO, vNUMEROLOTE, objCertificado, "")
+                                                Dim consultouLote As Boolean = ConsultarLoteRps(vPROTOCOLO, vNUMEROLOTE, objCertificado, "")
 
-                                                If consulto2 Then
+                                                If consultouLote Then
                                                     If gridResposta.Columns.Contains("MensagemErro/Alerta") Then
                                                         If Not gridResposta.Item("MensagemErro/Alerta", 0).Value.ToString.ToLower.Contains("lote nao processado") AndAlso Not dadosConfigurador.PrestadoraEnviaLoteContinuamente Then
                                                             Exit For
@@ -2160,16 +2160,16 @@ Fallback_0:
                                         Dim oDoc As New XmlDocument
                                         oDoc.Load(vCaminhoXMLResposta)
 
-                                        Dim oselect As New ServiceNFSe.SATURNO_PontesLacerda_P.Nota
+                                        Dim notaSaturno As New ServiceNFSe.SATURNO_PontesLacerda_P.Nota
 
                                         ' The document's LastChild is taken as the root element. A
                                         ' comment or processing instruction after the root would
                                         ' be taken instead.
-                                        oselect = TransformarStringXML_Em_OBJ(oDoc.LastChild.OuterXml, oselect.GetType())
+                                        notaSaturno = TransformarStringXML_Em_OBJ(oDoc.LastChild.OuterXml, notaSaturno.GetType())
 
                                         ' A reply with a message and no number stops the run,
                                         ' unless lots are sent continuously.
-                                        If Not String.IsNullOrWhiteSpace(oselect.mensagem) AndAlso oselect.numero Is Nothing AndAlso Not dadosConfigurador.PrestadoraEnviaLoteContinuamente Then
+                                        If Not String.IsNullOrWhiteSpace(notaSaturno.mensagem) AndAlso notaSaturno.numero Is Nothing AndAlso Not dadosConfigurador.PrestadoraEnviaLoteContinuamente Then
                                             gridResposta.DataSource = dsRetorno.Tables("Nota").DefaultView
                                             lbMensagem.Text = "Processo Cancelado!"
                                             lbMensagem.ForeColor = Color.Red

@@ -277,7 +277,7 @@ Partial Public Class FrmPrincipal
                 ' With no resolver, DTDs and external entities named in the file are not fetched.
                 xmlDoc.XmlResolver = Nothing
                 xmlDoc.WhitespaceHandling = WhitespaceHandling.None
-                Dim IsVarString, VarString As String
+                Dim nomeElemento, valorElemento As String
                 Dim Found As Boolean
                 ' These values are not reset between rows. NumeroLote and DataEnvioLote, read
                 ' once, carry into every row, and a field missing from a later RPS repeats the
@@ -297,25 +297,25 @@ Partial Public Class FrmPrincipal
                     Select Case xmlDoc.NodeType
                         Case XmlNodeType.Element
 
-                            IsVarString = xmlDoc.Name
+                            nomeElemento = xmlDoc.Name
                         Case XmlNodeType.Text
-                            VarString = xmlDoc.Value.Trim
+                            valorElemento = xmlDoc.Value.Trim
 
                             If Not Found Then
-                                If IsVarString = "NumeroLote" Then
-                                    vNumeroLote = VarString
-                                ElseIf IsVarString = "DataEnvioLote" Then
+                                If nomeElemento = "NumeroLote" Then
+                                    vNumeroLote = valorElemento
+                                ElseIf nomeElemento = "DataEnvioLote" Then
                                     ' The T between date and time is replaced so CDate can parse
                                     ' the value.
-                                    vDataEnvioLote = VarString.Replace("T", " ")
-                                ElseIf IsVarString = "NumeroNFe" Then
-                                    vNumeroNFSe = VarString
-                                ElseIf IsVarString = "NumeroRPS" Then
-                                    vNumeroRPS = VarString
-                                ElseIf IsVarString = "SerieRPS" Then
-                                    vSerieRPS = VarString
-                                ElseIf IsVarString = "DataEmissaoRPS" Then
-                                    vDataEmissaoRPS = VarString
+                                    vDataEnvioLote = valorElemento.Replace("T", " ")
+                                ElseIf nomeElemento = "NumeroNFe" Then
+                                    vNumeroNFSe = valorElemento
+                                ElseIf nomeElemento = "NumeroRPS" Then
+                                    vNumeroRPS = valorElemento
+                                ElseIf nomeElemento = "SerieRPS" Then
+                                    vSerieRPS = valorElemento
+                                ElseIf nomeElemento = "DataEmissaoRPS" Then
+                                    vDataEmissaoRPS = valorElemento
                                     Found = True
                                 End If
                             End If

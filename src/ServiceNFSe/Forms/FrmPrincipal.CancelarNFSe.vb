@@ -61,12 +61,12 @@ Partial Class FrmPrincipal
         vSerieNfse = String.Empty
         VMES = String.Empty
 
-        Dim Str, nomeArquivoCanc, StrCanc, vNumeroNF, vNumeroNFSeCanc, vSÉrieNFSeCanc, vMotivoCancelamentoNfse, xmlSubstituta, serieNota, descricaoDoMotivoCancelamento As String
+        Dim Str, nomeArquivoCanc, StrCanc, vNumeroNF, vNumeroNFSeCanc, vServicoCanc, vMotivoCancelamentoNfse, xmlSubstituta, serieNota, descricaoDoMotivoCancelamento As String
         nomeArquivoCanc = String.Empty
         Str = String.Empty
         vNumeroNF = String.Empty
         vNumeroNFSeCanc = String.Empty
-        vSÉrieNFSeCanc = String.Empty
+        vServicoCanc = String.Empty
         xmlSubstituta = String.Empty
         StrCanc = String.Empty
         vMotivoCancelamentoNfse = String.Empty
@@ -228,7 +228,7 @@ Partial Class FrmPrincipal
                         Case Enumeradores.Prestadora.MEMORY
                             Str = Integracoes.Memory.CancelarNfse(vCODEMPRESA, vNumeroNF)
                         Case Enumeradores.Prestadora.BAUHAUS
-                            Str = Integracoes.Bauhaus.CancelarSubstituirNfse(vNumeroNF, descricaoDoMotivoCancelamento, vSÉrieNFSeCanc, vNumeroNFSeCanc)
+                            Str = Integracoes.Bauhaus.CancelarSubstituirNfse(vNumeroNF, descricaoDoMotivoCancelamento, vServicoCanc, vNumeroNFSeCanc)
                         Case Enumeradores.Prestadora.SIG_ISS_WEB_WS
                             Str = Integracoes.SigIssWebWs.CancelarNfse(vNumeroNF, "NFE", descricaoDoMotivoCancelamento)
                         Case Enumeradores.Prestadora.CENTI
@@ -460,10 +460,10 @@ Partial Class FrmPrincipal
                         End If
                     End If
 
-                    ' BAUHAUS cancels by substitution. The user picks the replacing note, and its
-                    ' series and number are sent with the request and used by the transmit and
-                    ' response steps. Closing the picker with ValidaSair True ends the
-                    ' cancellation.
+                    ' BAUHAUS cancels by substitution. The user picks the replacing note, and the
+                    ' chosen service (cancel or substitute) and that note's number are sent with the
+                    ' request and used by the transmit and response steps. Closing the picker with
+                    ' ValidaSair True ends the cancellation.
                     If vPrestadora = Enumeradores.Prestadora.BAUHAUS Then
                         Dim frmSelecionaNotas As New FrmSelecionaNotasParaSubstituir
                         frmSelecionaNotas.LBNCancelada.Text = vNumeroNF
@@ -471,7 +471,7 @@ Partial Class FrmPrincipal
 
 
                         If frmSelecionaNotas.ValidaSair = False Then
-                            vSÉrieNFSeCanc = frmSelecionaNotas.ValidaServico
+                            vServicoCanc = frmSelecionaNotas.ValidaServico
                             vNumeroNFSeCanc = frmSelecionaNotas.retornaNumeroNfse
                         Else
                             lbMensagem.Text = "Processo Cancelado!"
@@ -583,7 +583,7 @@ Partial Class FrmPrincipal
                             Case Enumeradores.Prestadora.EL_NFSE
                                 Str = Integracoes.ElNfse.CancelarNfse(vCODEMPRESA, vNumeroNF, vMotivoCancelamentoNfse)
                             Case Enumeradores.Prestadora.BAUHAUS
-                                Str = Integracoes.Bauhaus.CancelarSubstituirNfse(vNumeroNF, descricaoDoMotivoCancelamento, vSÉrieNFSeCanc, vNumeroNFSeCanc)
+                                Str = Integracoes.Bauhaus.CancelarSubstituirNfse(vNumeroNF, descricaoDoMotivoCancelamento, vServicoCanc, vNumeroNFSeCanc)
                             Case Enumeradores.Prestadora.SIG_ISS_WEB_WS
                                 Str = Integracoes.SigIssWebWs.CancelarNfse(vNumeroNF, "NFE", descricaoDoMotivoCancelamento)
                             Case Enumeradores.Prestadora.CENTI
@@ -803,7 +803,7 @@ Partial Class FrmPrincipal
                             Case Enumeradores.Prestadora.EL_NFSE
                                 retorno = Integracoes.ElNfse.TransmitirServicos(Enumeradores.Servicos.CancelarNfse, caminho, certificado)
                             Case Enumeradores.Prestadora.BAUHAUS
-                                retorno = Integracoes.Bauhaus.TransmitirServicos(vSÉrieNFSeCanc, caminho, certificado, VMES, vSerieNfse)
+                                retorno = Integracoes.Bauhaus.TransmitirServicos(vServicoCanc, caminho, certificado, VMES, vSerieNfse)
                             Case Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL
                                 retorno = Integracoes.PadraoNFSeNacional.TransmitirServicos(Enumeradores.Servicos.CancelarNfse, caminho, certificado, listaDados.SelectedItems(0).SubItems(10).Text)
                             Case Enumeradores.Prestadora.SIG_ISS_WEB_WS
@@ -933,7 +933,7 @@ Partial Class FrmPrincipal
                             Case Enumeradores.Prestadora.EL_NFSE
                                 vTabelaRetorno = Integracoes.ElNfse.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, vSerieNfse, VMES, vNumeroNF)
                             Case Enumeradores.Prestadora.BAUHAUS
-                                vTabelaRetorno = Integracoes.Bauhaus.ProcessarRespostas(vSÉrieNFSeCanc, caminhoResposta, vSerieNfse, VMES, vNumeroNF)
+                                vTabelaRetorno = Integracoes.Bauhaus.ProcessarRespostas(vServicoCanc, caminhoResposta, vSerieNfse, VMES, vNumeroNF)
                             Case Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL
                                 vTabelaRetorno = Integracoes.PadraoNFSeNacional.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse,
                                                                                                    caminhoResposta,

@@ -839,7 +839,7 @@ Partial Class FrmPrincipal
                             Case Enumeradores.Prestadora.LIBRE
                                 vTabelaRetorno = Integracoes.Libre.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, vSerieNfse, VMES, vNumeroNF)
                             Case Enumeradores.Prestadora.FISSLEX
-                                vTabelaRetorno = Integracoes.Fisslex.ProcessarRespostas1(8, caminhoResposta, VMES, vSerieNfse, vNumeroNF)
+                                vTabelaRetorno = Integracoes.Fisslex.ProcessarRespostas1(Enumeradores.Servicos.CancelarNfse, caminhoResposta, VMES, vSerieNfse, vNumeroNF)
                             Case Enumeradores.Prestadora.GIAP
                                 vTabelaRetorno = Integracoes.Giap.ProcessarRespostas(Enumeradores.Servicos.CancelarNfse, caminhoResposta, vSerieNfse)
                             Case Enumeradores.Prestadora.SOFTPLAN

@@ -441,8 +441,8 @@ Namespace Forms
                     Case Enumeradores.Prestadora.RIO_BRANCO : dt = RioBranco.ProcessarRespostas(Enumeradores.Servicos.ConsultarLoteRps, respostaXml, "", "", "")
                     Case Enumeradores.Prestadora.EQUIPLANO : dt = Equiplano.ProcessarRespostas(Enumeradores.Servicos.ConsultarLoteRps, respostaXml, "", "")
                     Case Enumeradores.Prestadora.FISSLEX
-                        ' For these cities the first argument is the number 4, not the service
-                        ' enum, and ProcessarRespostas1 is called. The comparison is an exact,
+                        ' For these cities ProcessarRespostas1 is called, which takes the service
+                        ' as its numeric code. The comparison is an exact,
                         ' case-sensitive match on dadosEmpresa.Cidade, so the stored city name
                         ' must be upper case without accents.
                         If dadosEmpresa.Cidade = "SINOP" _
@@ -451,7 +451,7 @@ Namespace Forms
                             OrElse dadosEmpresa.Cidade = "LUCAS DO RIO VERDE" _
                             OrElse dadosEmpresa.Cidade = "MOGI MIRIM" _
                             OrElse dadosEmpresa.Cidade.Equals("GRAJAU") Then
-                            dt = Fisslex.ProcessarRespostas1(4, respostaXml, "", "", "")
+                            dt = Fisslex.ProcessarRespostas1(Enumeradores.Servicos.ConsultarLoteRps, respostaXml, "", "", "")
                         Else
                             dt = Fisslex.ProcessarRespostas(Enumeradores.Servicos.ConsultarLoteRps, respostaXml, "")
                         End If

@@ -382,7 +382,7 @@ Partial Public Class FrmPrincipal
                     ' returns the table directly or Nothing.
                     vDtRespostas = ElIssOnline.ConsultarNfse(XMLEnvio, vVersao, vDataInicial, vDataFinal, vCPFCNPJPrestador)
                 Case Prestadora.FISSLEX
-                    vDtRespostas = Fisslex.ProcessarRespostas1(6, TempEnvio, "", "", "")
+                    vDtRespostas = Fisslex.ProcessarRespostas1(Servicos.ConsultarNfse, TempEnvio, "", "", "")
                 Case Prestadora.GINFES
                     ' Ginfes, SaoPauloWs and Recife read their reply from PATHTEMP_Resposta. The
                     ' other processors read TempEnvio.

@@ -767,7 +767,7 @@ Partial Public Class FrmPrincipal
                     mensagem = JanelaUnica.TransmitirServicos(Servicos.ConsultarNfsePorRps, caminhoArquivoEnviar, certificado)
                 Case Enumeradores.Prestadora.GEMMAP
                     ' GEMMAP is sent with an empty third argument instead of the certificate.
-                    mensagem = Gemmap.TransmitirServicos(5, caminhoArquivoEnviar, "")
+                    mensagem = Gemmap.TransmitirServicos(Servicos.ConsultarNfsePorRps, caminhoArquivoEnviar, "")
 
                 Case Enumeradores.Prestadora.SINSOFT
                     mensagem = Sinsoft.TransmitirServicos(Servicos.ConsultarNfsePorRps, caminhoArquivoEnviar)
@@ -776,7 +776,7 @@ Partial Public Class FrmPrincipal
                     mensagem = Isaneto.TransmitirServicos(Servicos.ConsultarNfsePorRps, caminhoArquivoEnviar, certificado)
 
                 Case Enumeradores.Prestadora.SIL_TECNOLOGIA
-                    mensagem = SilTecnologia.TransmitirServicos(5, caminhoArquivoEnviar, certificado, "", "", "")
+                    mensagem = SilTecnologia.TransmitirServicos(Servicos.ConsultarNfsePorRps, caminhoArquivoEnviar, certificado, "", "", "")
 
                 Case Enumeradores.Prestadora.SIMPLISS_ABRASF
                     mensagem = SimplissAbrasf.TransmitirServicos(Servicos.ConsultarNfsePorRps, caminhoArquivoEnviar, certificado)
@@ -896,7 +896,7 @@ Partial Public Class FrmPrincipal
                     data = Equiplano.ProcessarRespostas(Servicos.ConsultarNfsePorRps, caminhoArquivoRetornoNome, "", "")
 
                 Case Enumeradores.Prestadora.FISSLEX
-                    data = Fisslex.ProcessarRespostas1(5, caminhoArquivoRetornoNome, "", "", "")
+                    data = Fisslex.ProcessarRespostas1(Servicos.ConsultarNfsePorRps, caminhoArquivoRetornoNome, "", "", "")
 
                 Case Enumeradores.Prestadora.GINFES
                     ' GINFES, together with SAO_PAULO_WS, RECIFE and GISSONLINE further down,
@@ -1092,7 +1092,7 @@ Partial Public Class FrmPrincipal
                     data = Isaneto.ProcessarRespostas(Servicos.ConsultarNfsePorRps, caminhoArquivoRetornoNome, "", "", "")
 
                 Case Enumeradores.Prestadora.SIL_TECNOLOGIA
-                    data = SilTecnologia.ProcessarRespostas(5, caminhoArquivoRetornoNome, "", "", "", "")
+                    data = SilTecnologia.ProcessarRespostas(Servicos.ConsultarNfsePorRps, caminhoArquivoRetornoNome, "", "", "", "")
 
                 Case Enumeradores.Prestadora.SIMPLISS_ABRASF
                     data = SimplissAbrasf.ProcessarRespostas(Servicos.ConsultarNfsePorRps, caminhoArquivoRetornoNome, numeroRps, serie, "")

@@ -308,7 +308,7 @@ Partial Public Class FrmPrincipal
                     ' String.Equals is ordinal and case-sensitive, so the city must match these
                     ' upper-case names exactly. A Nothing city throws and ends in the Catch below.
                     If dadosEmpresa.Cidade.Equals("SINOP") OrElse dadosEmpresa.Cidade.Equals("VILHENA") OrElse dadosEmpresa.Cidade.Equals("SAPEZAL") OrElse dadosEmpresa.Cidade.Equals("LUCAS DO RIO VERDE") OrElse dadosEmpresa.Cidade.Equals("MOGI MIRIM") Then
-                        dtResposta = Fisslex.ProcessarRespostas1(3, arqResposta, "", "", "")
+                        dtResposta = Fisslex.ProcessarRespostas1(Enumeradores.Servicos.ConsultarSituacao, arqResposta, "", "", "")
                     Else
                         dtResposta = Fisslex.ProcessarRespostas(Enumeradores.Servicos.ConsultarSituacao, arqResposta, "")
                     End If

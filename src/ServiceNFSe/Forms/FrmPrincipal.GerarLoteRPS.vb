@@ -1436,10 +1436,10 @@ Partial Public Class FrmPrincipal
                             Case Enumeradores.Prestadora.WEBFISCO
                                 dtRetorno = ServiceNFSe.Integracoes.WebFisco.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, "", "", "")
                             Case Enumeradores.Prestadora.FISSLEX
-                                ' These four cities use ProcessarRespostas1, which takes a numeric
-                                ' service code of 0 in place of the enumerated service.
+                                ' These four cities use ProcessarRespostas1, which takes the service as
+                                ' its numeric code (the Servicos value) rather than as the enum.
                                 If dadosEmpresa.Cidade = "SINOP" OrElse dadosEmpresa.Cidade = "SAPEZAL" OrElse dadosEmpresa.Cidade = "LUCAS DO RIO VERDE" OrElse dadosEmpresa.Cidade = "MOGI MIRIM" Then
-                                    dtRetorno = Integracoes.Fisslex.ProcessarRespostas1(0, vCaminhoXMLResposta, "", "", "")
+                                    dtRetorno = Integracoes.Fisslex.ProcessarRespostas1(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, "", "", "")
                                 Else
                                     dtRetorno = Integracoes.Fisslex.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, vCaminhoXMLResposta, "")
                                 End If

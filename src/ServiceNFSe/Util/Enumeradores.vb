@@ -183,7 +183,7 @@ Namespace Util
             EnviarLoteRps
             EnviarLoteRpsSincrono
             EnviarLoteRpsEnvio
-            ' 0 and 3 to 8 are fixed because some calls pass them by number (to Gemmap, SilTecnologia and Fisslex).
+            ' 0 and 3 to 8 are fixed: Fisslex.ProcessarRespostas1 takes the service as that number.
             ConsultarSituacao = 3
             ConsultarLoteRps
             ConsultarNfsePorRps

@@ -263,6 +263,8 @@ Public Class IntegracoesFamiliasTests
         Dim linhas = File.ReadAllLines(caminho)
         Assert.Contains("000000000100000", linhas(1))
         Assert.Equal("9001000000000100000000000000000000", linhas.Last())
+        ' The rate 5% fills its 4 columns as "0500", just before the ISS-retained flag "2".
+        Assert.Equal("05002", linhas(1).Substring(67, 5))
     End Sub
 
     ''' <summary>

@@ -61,7 +61,8 @@ Public Class Columbia
                 conteudo &= FormataValor(nota.ValorServicos.ToString("F2", Globalization.CultureInfo.InvariantCulture), 15)
                 conteudo &= FormataValor("0", 15)
                 conteudo &= nota.ItemListaServico.PadLeft(5, "0")
-                conteudo &= FormataValor(nota.AliquotaISS.ToString("F4", Globalization.CultureInfo.InvariantCulture), 4)
+                ' The rate is kept as a fraction: 0.05 becomes "5.00" percent, then "0500".
+                conteudo &= FormataValor((nota.AliquotaISS * 100).ToString("F2", Globalization.CultureInfo.InvariantCulture), 4)
                 ' 1 means ISS retained and 2 means not retained.
                 conteudo &= If(nota.DeduzISS, "1", "2")
                 ' The prefix is removed and the digits are zero-padded to 14, so a CPF gets 3

@@ -265,6 +265,8 @@ Public Class IntegracoesFamiliasTests
         Assert.Equal("9001000000000100000000000000000000", linhas.Last())
         ' The rate 5% fills its 4 columns as "0500", just before the ISS-retained flag "2".
         Assert.Equal("05002", linhas(1).Substring(67, 5))
+        ' The 75 columns after the CEP hold the customer's e-mail, before the description.
+        Assert.Contains("01001000" & "cliente@teste.com".PadRight(75) & "Suporte tecnico mensal", linhas(1))
     End Sub
 
     ''' <summary>

@@ -88,7 +88,7 @@ Public Class Columbia
                 conteudo &= Left(nota.ClienteCidade.PadRight(50, " "), 50)
                 conteudo &= nota.ClienteEstado
                 conteudo &= nota.ClienteCEP.PadLeft(8, "0")
-                conteudo &= Left(nota.ClienteComplementoEndereco.PadRight(75, " "), 75)
+                conteudo &= Left(nota.ClienteEmailNotaDigital.Split(";").First.PadRight(75, " "), 75)
                 ' Line breaks become "|" so the record stays on one line.
                 conteudo &= Left(nota.DiscriminacaoServico.Trim.Replace(vbCr, "|").Replace(vbLf, "|"), 1054) & vbCrLf
 

@@ -269,6 +269,19 @@ Public Class IntegracoesFamiliasTests
         Assert.Contains("01001000" & "cliente@teste.com".PadRight(75) & "Suporte tecnico mensal", linhas(1))
     End Sub
 
+    ''' <summary>RLZ's fixed-width file: invoices at 5% and 2.5% write the rate in the same width, so their records keep one length.</summary>
+    <Fact>
+    Public Sub RlzAliquotasDiferentesMantemLarguraDoRegistro()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.RLZ)
+        Dim outra = IntegracaoTeste.Nota(numeroRps)
+        outra.AliquotaISS = 0.025
+        Dim caminho = IntegracaoTeste.Rodar(Function() Rlz.GerarArquivo(New List(Of NotaDados) From {IntegracaoTeste.Nota(numeroRps), outra}))
+        Dim linhas = File.ReadAllLines(caminho)
+        ' After "E" and the item "0107", the rate in hundredths of a percent.
+        Assert.Equal({"00500", "00250"}, {linhas(1).Substring(77, 5), linhas(2).Substring(77, 5)})
+        Assert.Equal(linhas(1).Length, linhas(2).Length)
+    End Sub
+
     ''' <summary>
     ''' Aspec's JSON emission: a description with double quotes goes out as valid JSON, so the city
     ''' stand-in issues the NFS-e.

@@ -58,9 +58,9 @@ Namespace Integracoes
                     ' An empty service item falls back to the configured default.
                     conteudo = conteudo + If(item.ItemListaServico <> String.Empty, item.ItemListaServico, dadosConfigurador.ItemListaServico)
                     Dim aliquota As Double = Double.Parse(item.AliquotaISS.ToString("F4", System.Globalization.CultureInfo.InvariantCulture), System.Globalization.CultureInfo.InvariantCulture) * 100
-                    ' The rate is multiplied by 100 and its separators removed, so this field's
-                    ' width follows the digit count: 0.025 gives 2.5, written "25".
-                    conteudo = conteudo + aliquota.ToString().Replace(",", "").Replace(".", "")
+                    ' The rate is multiplied by 100 and written with two implied decimals in 5
+                    ' digits: 0.025 gives 2.5, written "00250".
+                    conteudo = conteudo + aliquota.ToString("F2", System.Globalization.CultureInfo.InvariantCulture).Replace(".", "").PadLeft(5, "0")
                     conteudo = conteudo + Microsoft.VisualBasic.Left(item.ClienteCEP, 8).PadLeft(8, "0")
                     ' Removes the "Cpf"/"Cnpj" labels; an 11-digit CPF gets three leading zeros.
                     conteudo = conteudo + item.CnpjCpf.Replace("Cpf", "").Replace("Cnpj", "").PadLeft(14, "0")

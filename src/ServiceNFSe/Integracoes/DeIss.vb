@@ -209,27 +209,27 @@ Public Class DeIss
         Dim enderDeTrabalho = RemoveAcentos(logradouro.ToUpper())
         For Each item In ListaTiposLogradouros
             If enderDeTrabalho.StartsWith(item.Value & " ") Then
-                Return enderDeTrabalho.Replace(item.Value & " ", String.Empty)
+                Return enderDeTrabalho.Substring(item.Value.Length + 1)
             End If
         Next
 
         If enderDeTrabalho.StartsWith("AV ") Then
-            enderDeTrabalho = enderDeTrabalho.Replace("AV ", String.Empty)
+            enderDeTrabalho = enderDeTrabalho.Substring(3)
         End If
         If enderDeTrabalho.StartsWith("AV. ") Then
-            enderDeTrabalho = enderDeTrabalho.Replace("AV. ", String.Empty)
+            enderDeTrabalho = enderDeTrabalho.Substring(4)
         End If
         If enderDeTrabalho.StartsWith("ROD ") Then
-            enderDeTrabalho = enderDeTrabalho.Replace("ROD ", String.Empty)
+            enderDeTrabalho = enderDeTrabalho.Substring(4)
         End If
         If enderDeTrabalho.StartsWith("ROD. ") Then
-            enderDeTrabalho = enderDeTrabalho.Replace("ROD. ", String.Empty)
+            enderDeTrabalho = enderDeTrabalho.Substring(5)
         End If
         If enderDeTrabalho.StartsWith("R ") Then
-            enderDeTrabalho = enderDeTrabalho.Replace("R ", String.Empty)
+            enderDeTrabalho = enderDeTrabalho.Substring(2)
         End If
         If enderDeTrabalho.StartsWith("R. ") Then
-            enderDeTrabalho = enderDeTrabalho.Replace("R. ", String.Empty)
+            enderDeTrabalho = enderDeTrabalho.Substring(3)
         End If
         Return enderDeTrabalho
     End Function

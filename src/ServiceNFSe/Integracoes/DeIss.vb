@@ -31,7 +31,7 @@ Public Class DeIss
      {"JD", "JARDIM"},
      {"LD", "LADEIRA"},
      {"LG", "LAGO"},
-     {"PC", "PRAÇA"},
+     {"PC", "PRACA"},
      {"PR", "PRAIA"},
      {"Q", "QUADRA"},
      {"R", "RUA"},

@@ -308,6 +308,25 @@ Public Class IntegracoesFamiliasTests
         Assert.Equal("SP", linha.Substring(linha.LastIndexOf("Rua Um") + 150, 2))
     End Sub
 
+    ''' <summary>
+    ''' DEISS's pipe file: an accented name keeps its letters, the street type is cut from the start
+    ''' of the address only, and a square (PRACA, as listarNotas gives it without the accent) gets PC.
+    ''' </summary>
+    <Fact>
+    Public Sub DeIssGravaNomeSemAcentoETipoDeLogradouro()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.DEISS)
+        Dim rua = IntegracaoTeste.Nota(numeroRps), praca = IntegracaoTeste.Nota(numeroRps)
+        rua.ClienteInscricaoMunicipal = "98765"
+        rua.ClienteRazao = "JOSÉ DA CONCEIÇÃO"
+        rua.Endereco = "R SENADOR FEIJO"
+        praca.ClienteInscricaoMunicipal = "98765"
+        praca.Endereco = "PRACA DA SE"
+        Dim linhas = File.ReadAllLines(IntegracaoTeste.Rodar(Function() DeIss.GerarArquivo(New List(Of NotaDados) From {rua, praca})))
+        ' Customer name, street type and street name are fields 31 to 33.
+        Assert.Equal({"JOSE DA CONCEICAO", "R", "SENADOR FEIJO"}, linhas(0).Split("|"c).Skip(31).Take(3).ToArray())
+        Assert.Equal({"PC", "DA SE"}, linhas(1).Split("|"c).Skip(32).Take(2).ToArray())
+    End Sub
+
     ''' <summary>SigISS Web's fixed-width file: with the address number not sent, record 2 keeps the field as blanks.</summary>
     <Fact>
     Public Sub SigIssWebSemNumeroDoEnderecoMantemAsColunasDoRegistro2()

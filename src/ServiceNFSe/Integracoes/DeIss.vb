@@ -125,8 +125,9 @@ Public Class DeIss
                 conteudoArquivo += "|" & vbCrLf 'NOTA 25/06 Construção civil art
 
             Next
-            ' ASCII encoding turns every non-ASCII character into "?", and converting to UTF-8
-            ' leaves those bytes unchanged. So "PRAÇA & CIA" is written as "PRA?A E CIA".
+            ' Accents are dropped first, then ASCII encoding turns any other non-ASCII character
+            ' into "?", and converting to UTF-8 leaves those bytes unchanged. So "PRAÇA & CIA" is
+            ' written as "PRACA E CIA".
             conteudoArquivo = CodificarText(conteudoArquivo)
             ' OpenOrCreate keeps an older file's bytes. Rewinding and cutting the length to the
             ' new text removes any bytes left from a longer earlier batch.
@@ -158,7 +159,7 @@ Public Class DeIss
 
         Dim utf8 As Encoding = Encoding.GetEncoding("UTF-8")
         Dim ascii As Encoding = System.Text.Encoding.ASCII
-        Dim bytes As Byte() = ascii.GetBytes(texto)
+        Dim bytes As Byte() = ascii.GetBytes(RemoveAcentos(texto))
         Dim bytesConverted As Byte() = Encoding.Convert(ascii, utf8, bytes)
         Dim newString As String = utf8.GetString(bytesConverted)
         Return newString.Replace("&", "E")

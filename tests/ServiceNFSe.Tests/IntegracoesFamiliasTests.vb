@@ -327,6 +327,29 @@ Public Class IntegracoesFamiliasTests
         Assert.Equal({"PC", "DA SE"}, linhas(1).Split("|"c).Skip(32).Take(2).ToArray())
     End Sub
 
+    ''' <summary>
+    ''' ISSWeb's fixed-width file under pt-BR: the withheld INSS, IR, PIS, COFINS and CSLL rates take
+    ''' four digits each, so record 31 keeps its length.
+    ''' </summary>
+    <Fact>
+    Public Sub IssWebGravaAliquotasRetidasEmQuatroPosicoes()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.ISSWEB)
+        Dim nota = IntegracaoTeste.Nota(numeroRps)
+        nota.DeduzINSS = True : nota.AliquotaINSS = 0.11
+        nota.DeduzIR = True : nota.AliquotaIRRF = 0.015
+        nota.DeduzPIS = True : nota.AliquotaPIS = 0.0065
+        nota.DeduzCOFINS = True : nota.AliquotaCOFINS = 0.03
+        nota.DeduzCSLL = True : nota.AliquotaCSLL = 0.01
+        Dim caminho = IntegracaoTeste.Rodar(Function()
+                                                Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("pt-BR")
+                                                Return IssWeb.GerarArquivo(New List(Of NotaDados) From {nota})
+                                            End Function)
+        Dim registro = File.ReadAllLines(caminho)(1)
+        ' INSS at column 75, IR at 93, then PIS, COFINS and CSLL from 241; the record is 598 long.
+        Assert.Equal({"1100", "0150", "006503000100", "598"},
+                     {registro.Substring(75, 4), registro.Substring(93, 4), registro.Substring(241, 12), registro.Length.ToString()})
+    End Sub
+
     ''' <summary>SigISS Web's fixed-width file: with the address number not sent, record 2 keeps the field as blanks.</summary>
     <Fact>
     Public Sub SigIssWebSemNumeroDoEnderecoMantemAsColunasDoRegistro2()

@@ -183,7 +183,7 @@ Namespace Integracoes
                     End If
                     'ALIQUOTA INSS 4 POSIÇÕES
                     If nota.DeduzINSS = True Then
-                        Linha += (Format(nota.AliquotaINSS * 100, "0.00")).Replace(".", "")
+                        Linha += (Format(nota.AliquotaINSS * 100, "0.00")).Replace(",", "").PadLeft(4, "0")
                     Else
                         Linha += "0000"
                     End If
@@ -203,7 +203,7 @@ Namespace Integracoes
                     If nota.DeduzIR = True Then
                         ' The IR rate is rounded to four decimal places before it is multiplied by
                         ' 100, so at most two decimals reach the 4-position field.
-                        Linha += (Format((Decimal.Parse(nota.AliquotaIRRF.ToString("F4", Globalization.CultureInfo.InvariantCulture), Globalization.CultureInfo.InvariantCulture) * 100D), "0.00")).Replace(".", "")
+                        Linha += (Format((Decimal.Parse(nota.AliquotaIRRF.ToString("F4", Globalization.CultureInfo.InvariantCulture), Globalization.CultureInfo.InvariantCulture) * 100D), "0.00")).Replace(",", "").PadLeft(4, "0")
                     Else
                         Linha += "0000"
                     End If
@@ -260,18 +260,18 @@ Namespace Integracoes
                     End If
                     '16, 17, 18 PIS, Cofins e CSLL 4 POSIÇÕES
                     If nota.DeduzPIS Then
-                        Linha += (Format(nota.AliquotaPIS * 100, "0.00")).Replace(".", "")
+                        Linha += (Format(nota.AliquotaPIS * 100, "0.00")).Replace(",", "").PadLeft(4, "0")
                     Else
                         Linha += "0000"
                     End If
                     If nota.DeduzCOFINS Then
-                        Linha += (Format(nota.AliquotaCOFINS * 100, "0.00")).Replace(".", "")
+                        Linha += (Format(nota.AliquotaCOFINS * 100, "0.00")).Replace(",", "").PadLeft(4, "0")
                     Else
                         Linha += "0000"
                     End If
 
                     If nota.DeduzCSLL Then
-                        Linha += (Format(nota.AliquotaCSLL * 100, "0.00")).Replace(".", "")
+                        Linha += (Format(nota.AliquotaCSLL * 100, "0.00")).Replace(",", "").PadLeft(4, "0")
                     Else
                         Linha += "0000"
                     End If

@@ -258,6 +258,26 @@ Public Class FrmEnvioMensagensTests
         Assert.True(CBool(BancoTeste.Executar("SELECT EnviaWhatsapp FROM HistoricoEmailNFSe WHERE CodEmpresa = 71 AND NumeroNFSe = 120")))
     End Sub
 
+    ''' <summary>With only the invoice contact field chosen, WhatsApp goes to the note's phone (the window shows no box for it: the sender's flag is set).</summary>
+    <Fact>
+    Public Sub EnviarPorWhatsappSoComContatoDaNotaUsaOTelefoneDaNota()
+        Preparar()
+        NovaNota(45)
+        BancoTeste.Executar("UPDATE NotasFiscaisSaída SET Fone = '(11) 97777-6666' WHERE Planílha = 7145")
+        Dim mensagens = NaJanela(
+            Sub(frm)
+                frm.TabControl.SelectedIndex = 1
+                Dim envio = GetType(FrmEnvioMensagens).GetField("_envioEmail", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
+                GetType(Controladores.Emails.EnvioEmail).GetProperty("UsaContatoNota", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(envio, True)
+                frm.ChkUsaContatoDadosGerais.Checked = False
+                Filtrar(frm, 145)
+                frm.BtnExecutarWhats.PerformClick()
+                Aguardar(frm.BwkEnviarEmails)
+            End Sub)
+        Assert.Empty(mensagens)
+        Assert.Equal(1, CInt(BancoTeste.Executar("SELECT COUNT(*) FROM SMSControle WHERE CodCliente = 7101 AND Celular = '11977776666' AND Whats = 1")))
+    End Sub
+
     <Fact>
     Public Sub EspacoNaListaDoWhatsappDesmarcaEMarcaODocumento()
         Preparar()

@@ -205,6 +205,12 @@ Namespace Controladores.Emails
                         If Not String.IsNullOrWhiteSpace(_celular) Then listaCelulares.Add(_celular)
                     End If
 
+                    If UsaContatoNota AndAlso Not String.IsNullOrWhiteSpace(primeiraNota.NotaTelefone) Then
+                        Dim _celular = Funcoes.removerCaracteresEspeciais(primeiraNota.NotaTelefone.Replace("(", String.Empty).Replace(")", String.Empty).Replace("-", String.Empty).Replace(" ", String.Empty).Trim)
+
+                        If Not String.IsNullOrWhiteSpace(_celular) Then listaCelulares.Add(_celular)
+                    End If
+
                     If UsaContatoCobrancaCliente Then
                         Dim _celular = Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("CelularCobrança", "clientes", String.Format("CodCliente = '{0}'", itemEnvioEmail.CodigoCliente)).ToString.Replace("(", String.Empty).Replace(")", String.Empty).Replace("-", String.Empty).Replace(" ", String.Empty).Trim)
 
@@ -383,6 +389,13 @@ SemPasta:
                                     Dim celularCliente = Funcoes.removerCaracteresEspeciais(Funcoes.pesquisa("celular", "clientes", String.Format("CodCliente = '{0}'", itemEnvioEmail.CodigoCliente)).ToString.Replace("(", String.Empty).Replace(")", String.Empty).Replace("-", String.Empty).Replace(" ", String.Empty).Trim)
 
                                     If Not String.IsNullOrWhiteSpace(celularCliente) Then listaCelulares.Add(celularCliente)
+
+                                End If
+
+                                If Me.UsaContatoNota AndAlso Not String.IsNullOrWhiteSpace(itemListaNotasSelecionadas.NotaTelefone) Then
+                                    Dim celularNota = Funcoes.removerCaracteresEspeciais(itemListaNotasSelecionadas.NotaTelefone.Replace("(", String.Empty).Replace(")", String.Empty).Replace("-", String.Empty).Replace(" ", String.Empty).Trim)
+
+                                    If Not String.IsNullOrWhiteSpace(celularNota) Then listaCelulares.Add(celularNota)
 
                                 End If
 

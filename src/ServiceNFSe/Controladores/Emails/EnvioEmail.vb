@@ -138,6 +138,12 @@ Namespace Controladores.Emails
                 If Not String.IsNullOrWhiteSpace(telefone) Then listaTelefones.Add(telefone)
             End If
 
+            If UsaContatoNota AndAlso Not String.IsNullOrWhiteSpace(nota.NotaTelefone) Then
+                Dim telefoneNota = Util.Funcoes.removerCaracteresEspeciais(nota.NotaTelefone.Replace("(", String.Empty).Replace(")", String.Empty).Replace("-", String.Empty).Replace(" ", String.Empty).Trim)
+
+                If Not String.IsNullOrWhiteSpace(telefoneNota) Then listaTelefones.Add(telefoneNota)
+            End If
+
             If UsaContatoCobrancaCliente Then
                 Dim telefoneCobranca = Util.Funcoes.removerCaracteresEspeciais(Util.Funcoes.pesquisa("CelularCobrança", "clientes", $"CodCliente = '{nota.ClienteCodigo}'").ToString.Replace("(", String.Empty).Replace(")", String.Empty).Replace("-", String.Empty).Replace(" ", String.Empty).Trim)
 

@@ -243,4 +243,23 @@ Public Class RelatoriosTests
         Assert.Contains("PIS (0,65%)", TextoPdf(caminhoSynoza))
     End Sub
 
+    ''' <summary>The pending-RPS mirror with additional services: Valor Total is the service's total (quantity × unit) less those services, not the unit value less them.</summary>
+    <Fact>
+    Public Sub ValorTotalDoRpsPendenteComServicosAdicionaisEOTotalDoServico()
+        GravarNotas(5141, 41)
+        BancoTeste.Executar("DELETE FROM RPS WHERE NumeroRPS = 41 AND CodEmpresa = @p0", Empresa)
+        BancoTeste.Executar("INSERT INTO OSs (Empresa, NFServiços, SérieServiços, Planílha) VALUES (@p0, 41, 'RPS', 9141)", Empresa)
+        BancoTeste.Executar("INSERT INTO OSServiços (Planílha, Descrição, Quantidade, Unitário, Total) VALUES (9141, 'RONDA NOTURNA', 3, 50.25, 150.75)")
+        BancoTeste.Executar("INSERT INTO NotasServiçosAdicionais (CodServiço, Planílha, ValorServiço) VALUES (1, 5141, 30.75)")
+        Dim arquivo = Path.Combine(Application.StartupPath, "Reports", $"RelRPS_0000000041_0000000041_E{Empresa}.pdf")
+        Directory.CreateDirectory(Path.GetDirectoryName(arquivo))
+        File.Delete(arquivo)
+
+        Janelas.Executar(Sub() Relatorios.LayoutNotaPdf.GerarRelatorioRpsPendente(5141, "RPS", Empresa, True, False, "41", "41"))
+
+        Dim texto = TextoPdf(arquivo)
+        Assert.Contains(" 19,50 ", texto)
+        Assert.Contains(" 120,00 ", texto)
+    End Sub
+
 End Class

@@ -568,15 +568,16 @@ Public Class LayoutNotaPdf
                             cellHead.Border = 2
                             tabServicos.AddCell(cellHead)
 
-                            ' Additional services are taken off the unit value. Example: a unit of
-                            ' 500,00 with 120,00 of additional services shows 380,00.
+                            ' Additional services are taken off the unit value and off the total.
+                            ' Example: a unit of 500,00 with 120,00 of additional services shows
+                            ' 380,00.
                             If valorServicosAdicionais > 0 Then
                                 cellHead = New PdfPCell(New Phrase(Format(CDec(If(Funcoes.dadosEmpresa.AdicionaAcrescimoFinanceiroBaseISS = True, row("ValorUnitarioBaseISS"), row("ValorUnitario"))) - valorServicosAdicionais, "0.00"), fntNegrito))
                                 cellHead.HorizontalAlignment = 2
                                 cellHead.Border = 2
                                 tabServicos.AddCell(cellHead)
 
-                                cellHead = New PdfPCell(New Phrase(Format(CDec(If(Funcoes.dadosEmpresa.AdicionaAcrescimoFinanceiroBaseISS = True, row("ValorUnitarioBaseISS"), row("ValorUnitario"))) - valorServicosAdicionais, "0.00"), fntNegrito))
+                                cellHead = New PdfPCell(New Phrase(Format(CDec(If(Funcoes.dadosEmpresa.AdicionaAcrescimoFinanceiroBaseISS = True, row("ValorBaseISS"), row("ValorTotal"))) - valorServicosAdicionais, "0.00"), fntNegrito))
                                 cellHead.HorizontalAlignment = 2
                                 ' A bottom padding of 200 on one cell sets the height of the whole
                                 ' row, giving the services area a fixed tall block.

@@ -266,4 +266,15 @@ Public Class IntegracoesAbrasfTests
         Assert.NotEqual("C", IntegracaoTeste.Rps(numeroRps)("StatusRps").ToString())
     End Sub
 
+    ''' <summary>ACTCON's lot: CodigoCnae carries the note's CNAE, and CodigoTributacaoMunicipio the municipal code.</summary>
+    <Fact>
+    Public Sub ActconEnviaCnaeDaNota()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.ACTCON)
+        Dim nota = IntegracaoTeste.Nota(numeroRps)
+        nota.CodigoCnae = "6201501"
+        Dim xml As New XmlDocument
+        xml.Load(IntegracaoTeste.Rodar(Function() Actcon.GerarXml(New List(Of NotaDados) From {nota})))
+        Assert.Equal({"6201501", "0107"}, {Valor(xml, "//Servico/CodigoCnae"), Valor(xml, "//Servico/CodigoTributacaoMunicipio")})
+    End Sub
+
 End Class

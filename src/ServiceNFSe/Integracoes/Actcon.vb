@@ -67,8 +67,8 @@ Public Class Actcon
 
                     ' Expects a four-digit code, e.g. "0107" is written as "01.07".
                     .WriteElementString("ItemListaServico", Left(notaDados.ItemListaServico, 2) & "." & Right(notaDados.ItemListaServico, 2))
-                    If notaDados.CodigoTributacaoMunicipio <> String.Empty Then _
-                        .WriteElementString("CodigoCnae", notaDados.CodigoTributacaoMunicipio)
+                    If notaDados.CodigoCnae <> String.Empty Then _
+                        .WriteElementString("CodigoCnae", notaDados.CodigoCnae)
                     If notaDados.CodigoTributacaoMunicipio <> String.Empty Then _
                         .WriteElementString("CodigoTributacaoMunicipio", notaDados.CodigoTributacaoMunicipio)
 

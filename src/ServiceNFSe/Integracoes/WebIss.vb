@@ -301,9 +301,7 @@ Public Class WebIss
                                 Dim itemOS As New Models.ItemOS
                                 For iCount As Int32 = 0 To Nota.ListaItensOS.Count - 1
                                     itemOS = Nota.ListaItensOS(iCount)
-                                    ' Lines are joined with the four-character marker "&#10"
-                                    ' rather than vbCrLf.
-                                    Nota.DiscriminacaoServico &= itemOS.Descricao + " - R$: " + Format(itemOS.ValorTotal, "0.00") + "&#10"
+                                    Nota.DiscriminacaoServico &= itemOS.Descricao + " - R$: " + Format(itemOS.ValorTotal, "0.00") + vbCrLf
                                 Next
                             ElseIf Nota.Operacao.Contains("FatLote") Or Nota.Operacao.Contains("FatAvulso") Then
                                 Nota.DiscriminacaoServico = ""
@@ -312,9 +310,9 @@ Public Class WebIss
                                     itemSA = Nota.ListaItensServicosAdicionais(ICount)
                                     ' The first item is always written without an amount.
                                     If ICount = 0 Then
-                                        Nota.DiscriminacaoServico &= itemSA.Descricao & "&#10"
+                                        Nota.DiscriminacaoServico &= itemSA.Descricao & vbCrLf
                                     Else
-                                        Nota.DiscriminacaoServico &= itemSA.Descricao + " - R$: " + Format(itemSA.ValorUnitario, "0.00") + "&#10"
+                                        Nota.DiscriminacaoServico &= itemSA.Descricao + " - R$: " + Format(itemSA.ValorUnitario, "0.00") + vbCrLf
                                     End If
                                 Next
                             End If
@@ -324,12 +322,12 @@ Public Class WebIss
                             If dadosConfigurador.SeparaServicos = True Then
                                 Nota.DiscriminacaoServico &= "Vencimento: " & Nota.DataVencimento
                             Else
-                                Nota.DiscriminacaoServico &= "&#10Vencimento: " & Nota.DataVencimento
+                                Nota.DiscriminacaoServico &= vbCrLf & "Vencimento: " & Nota.DataVencimento
                             End If
 
                         End If
-                        ' Removes one trailing four-character "&#10" marker.
-                        Nota.DiscriminacaoServico = If(Nota.DiscriminacaoServico.EndsWith("&#10"), Mid(Nota.DiscriminacaoServico, 1, Nota.DiscriminacaoServico.Length - 4), Nota.DiscriminacaoServico)
+                        ' Removes one trailing line break.
+                        Nota.DiscriminacaoServico = If(Nota.DiscriminacaoServico.EndsWith(vbCrLf), Mid(Nota.DiscriminacaoServico, 1, Nota.DiscriminacaoServico.Length - 2), Nota.DiscriminacaoServico)
 
                         If Nota.usaTransparenciaImpostos = "1" Then
                             If Nota.tipoIndiceUtilizado = "0" Then

@@ -961,6 +961,7 @@ partial class Servicos
                     db.Sessoes.Add(A(0) + "|" + token);
                     return Ret(token);
                 case "finalizarSessao":
+                    db.Sessoes.RemoveAll(sessao => sessao.EndsWith("|" + A(0)));
                     return null;
                 case "ValidarLoteRps":
                 case "EnviarLoteRpsEnvio":

@@ -55,7 +55,6 @@ Partial Public Class ElIssOnline
                 transacao = elissonline.autenticarContribuinte(usuario, senha)
 
 
-                elissonline.finalizarSessao(transacao)
 
                 ' Outside production, Colatina ignores servico altogether. Every call only
                 ' validates the signed batch with ValidarLoteRps. Nothing is sent, no protocol is
@@ -610,6 +609,7 @@ Partial Public Class ElIssOnline
                             End If
                     End Select
                 End If
+                elissonline.finalizarSessao(transacao)
             ElseIf Util.Funcoes.dadosEmpresa.Cidade = "VALENCA" Then
 
                 ' Valença has the same send, status, lookup and cancel services as Colatina's
@@ -629,9 +629,8 @@ Partial Public Class ElIssOnline
                 transacao = elissonline.autenticarContribuinte(usuario, senha)
 
 
-                ' For Valença, as for Colatina, finalizarSessao is called with the token right
-                ' after authentication. The same token is still what EnviarLoteRpsEnvio receives.
-                elissonline.finalizarSessao(transacao)
+                ' For Valença, as for Colatina, the session stays open until the service call
+                ' below has used its token, and finalizarSessao closes it afterwards.
                 ' Valença has no Case Else. A servico not listed makes no call, leaves cabecalho
                 ' empty and ends in the "no reply" message.
                 Select Case servico
@@ -1068,6 +1067,7 @@ Partial Public Class ElIssOnline
                             tabelaRetorno.Rows.Add(linha)
                         End If
                 End Select
+                elissonline.finalizarSessao(transacao)
 
             ElseIf Util.Funcoes.dadosEmpresa.Cidade = "SIMOES FILHO" Then
 
@@ -1087,7 +1087,6 @@ Partial Public Class ElIssOnline
                 transacao = elissonline.autenticarContribuinte(usuario, senha)
 
 
-                elissonline.finalizarSessao(transacao)
                 ' No Case Else here either. A servico not listed leaves cabecalho empty and gives
                 ' the "no reply" message.
                 Select Case servico
@@ -1503,6 +1502,7 @@ Partial Public Class ElIssOnline
                             tabelaRetorno.Rows.Add(linha)
                         End If
                 End Select
+                elissonline.finalizarSessao(transacao)
             ElseIf Util.Funcoes.dadosEmpresa.Cidade = "ARACRUZ" Then
 
                 ' Aracruz follows the same flow as Simões Filho, with its own generated client.
@@ -1520,7 +1520,6 @@ Partial Public Class ElIssOnline
                 transacao = elissonline.autenticarContribuinte(usuario, senha)
 
 
-                elissonline.finalizarSessao(transacao)
                 Select Case servico
                     Case Enumeradores.Servicos.EnviarLoteRpsEnvio
                         xmlRetorno.Load(pathArquivoAssinado)
@@ -1936,6 +1935,7 @@ Partial Public Class ElIssOnline
                             tabelaRetorno.Rows.Add(linha)
                         End If
                 End Select
+                elissonline.finalizarSessao(transacao)
             ElseIf Util.Funcoes.dadosEmpresa.Cidade = "CASTELO" Then
 
                 ' Castelo builds URLs like Valença and formats its RPS keys like Colatina.
@@ -1952,7 +1952,6 @@ Partial Public Class ElIssOnline
 
                 transacao = elissonline.autenticarContribuinte(usuario, senha)
 
-                elissonline.finalizarSessao(transacao)
                 Select Case servico
                     Case Enumeradores.Servicos.EnviarLoteRpsEnvio
                         xmlRetorno.Load(pathArquivoAssinado)
@@ -2382,6 +2381,7 @@ Partial Public Class ElIssOnline
                             tabelaRetorno.Rows.Add(linha)
                         End If
                 End Select
+                elissonline.finalizarSessao(transacao)
             End If
 
             ' cabecalho is set only when one of the city and service branches received a reply. If

@@ -85,6 +85,17 @@ Public Class IntegracoesFamiliasTests
         Assert.True(IsDBNull(IntegracaoTeste.Rps(numeroRps)("NumeroNFSe")))
     End Sub
 
+    ''' <summary>The national DPS file: a client with no phone stored gets a DPS without fone.</summary>
+    <Fact>
+    Public Sub NacionalGeraDpsSemTelefoneECadaDpsFechado()
+        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL, "/SefinNacional")
+        Dim nota = IntegracaoTeste.Nota(numeroRps)
+        nota.ClienteTelefone = Nothing
+        Dim xml As New XmlDocument
+        xml.Load(IntegracaoTeste.Rodar(Function() PadraoNFSeNacional.GerarXml(New List(Of NotaDados) From {nota}, CertificadoTeste)))
+        Assert.Null(xml.SelectSingleNode("//*[local-name()='toma']/*[local-name()='fone']"))
+    End Sub
+
     ''' <summary>Tecnos: ABRASF 2.01 in its own envelope (mEnvioLoteRPSSincrono) at its own .asmx.</summary>
     <Fact>
     Public Sub TecnosEnviaLoteAoSeuAsmxEGravaNfse()

@@ -118,7 +118,7 @@ Public Class PadraoNFSeNacional
                         .WriteElementString("IM", dadosEmpresa.IM)
                     End If
 
-                    If Not String.IsNullOrWhiteSpace(item.ClienteTelefone) And Not item.ClienteTelefone.Equals("0000000000") Then
+                    If Not String.IsNullOrWhiteSpace(item.ClienteTelefone) AndAlso Not item.ClienteTelefone.Equals("0000000000") Then
                         .WriteElementString("fone", item.ClienteTelefone)
                     End If
 
@@ -177,7 +177,7 @@ Public Class PadraoNFSeNacional
                     .WriteElementString("xBairro", item.Bairro)
                     .WriteEndElement()
 
-                    If Not String.IsNullOrWhiteSpace(item.ClienteTelefone) And Not item.ClienteTelefone.Equals("0000000000") Then
+                    If Not String.IsNullOrWhiteSpace(item.ClienteTelefone) AndAlso Not item.ClienteTelefone.Equals("0000000000") Then
                         .WriteElementString("fone", item.ClienteTelefone)
                     End If
 

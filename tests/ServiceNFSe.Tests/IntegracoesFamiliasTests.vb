@@ -85,7 +85,7 @@ Public Class IntegracoesFamiliasTests
         Assert.True(IsDBNull(IntegracaoTeste.Rps(numeroRps)("NumeroNFSe")))
     End Sub
 
-    ''' <summary>The national DPS file: a client with no phone stored gets a DPS without fone.</summary>
+    ''' <summary>The national DPS file: a client with no phone stored gets a DPS without fone, and a note's DPS is closed before another begins.</summary>
     <Fact>
     Public Sub NacionalGeraDpsSemTelefoneECadaDpsFechado()
         Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL, "/SefinNacional")
@@ -94,6 +94,11 @@ Public Class IntegracoesFamiliasTests
         Dim xml As New XmlDocument
         xml.Load(IntegracaoTeste.Rodar(Function() PadraoNFSeNacional.GerarXml(New List(Of NotaDados) From {nota}, CertificadoTeste)))
         Assert.Null(xml.SelectSingleNode("//*[local-name()='toma']/*[local-name()='fone']"))
+        ' The national lot is one DPS (its size is fixed at 1 in the settings): a second note
+        ' finds the first DPS closed, and no DPS is written inside another.
+        Janelas.Executar(Sub() PadraoNFSeNacional.GerarXml(New List(Of NotaDados) From {IntegracaoTeste.Nota(numeroRps), IntegracaoTeste.Nota(numeroRps & "1")}, CertificadoTeste))
+        xml.Load(RetornaPathPorServico(Enumeradores.Servicos.EnviarLoteRps, False, vNUMEROLOTE, vNOTAi, vNOTAf, vSERIE, vCODEMPRESA))
+        Assert.Empty(xml.SelectNodes("//*[local-name()='DPS']//*[local-name()='DPS']").Cast(Of XmlNode))
     End Sub
 
     ''' <summary>Tecnos: ABRASF 2.01 in its own envelope (mEnvioLoteRPSSincrono) at its own .asmx.</summary>

@@ -330,6 +330,8 @@ Public Class PadraoNFSeNacional
 
                     .WriteEndElement()
 
+                    .WriteEndElement()
+
                 Next
 
             End With

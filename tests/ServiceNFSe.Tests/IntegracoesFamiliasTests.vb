@@ -61,8 +61,8 @@ Public Class IntegracoesFamiliasTests
         End Using
         Dim dps = nfse.SelectSingleNode("//*[local-name()='infDPS']")
         Assert.Equal($"DPS355030821122233300018100001{numeroRps.PadLeft(15, "0"c)}", dps.Attributes("Id").Value)
-        Assert.Equal({numeroRps, "11222333000181", "11444777000161", "1000.00", "2"},
-                     {RespostaNfse.Campo(dps, "nDPS"), RespostaNfse.Campo(dps.SelectSingleNode("*[local-name()='prest']"), "CNPJ"),
+        Assert.Equal({numeroRps, "11222333000181", "1133334444", "11444777000161", "1000.00", "2"},
+                     {RespostaNfse.Campo(dps, "nDPS"), RespostaNfse.Campo(dps.SelectSingleNode("*[local-name()='prest']"), "CNPJ"), RespostaNfse.Campo(dps.SelectSingleNode("*[local-name()='prest']"), "fone"),
                       RespostaNfse.Campo(dps.SelectSingleNode("*[local-name()='toma']"), "CNPJ"), RespostaNfse.Campo(dps, "vServ"), RespostaNfse.Campo(dps, "tpAmb")})
 
         Dim tabela = IntegracaoTeste.Rodar(Function() PadraoNFSeNacional.ProcessarRespostas(Enumeradores.Servicos.GerarNfse, resposta))

@@ -118,12 +118,12 @@ Public Class PadraoNFSeNacional
                         .WriteElementString("IM", dadosEmpresa.IM)
                     End If
 
-                    If Not String.IsNullOrWhiteSpace(item.ClienteTelefone) AndAlso Not item.ClienteTelefone.Equals("0000000000") Then
-                        .WriteElementString("fone", item.ClienteTelefone)
+                    If Not String.IsNullOrWhiteSpace(dadosEmpresa.Telefone) AndAlso Not dadosEmpresa.Telefone.Equals("0000000000") Then
+                        .WriteElementString("fone", dadosEmpresa.Telefone)
                     End If
 
-                    If Not String.IsNullOrWhiteSpace(item.ClienteEmailNotaDigital) Then
-                        .WriteElementString("email", item.ClienteEmailNotaDigital)
+                    If Not String.IsNullOrWhiteSpace(dadosEmpresa.Email) Then
+                        .WriteElementString("email", dadosEmpresa.Email)
                     End If
 
                     .WriteStartElement("regTrib")

@@ -277,18 +277,21 @@ Public Class IntegracoesAbrasfTests
         Assert.Equal({"6201501", "0107"}, {Valor(xml, "//Servico/CodigoCnae"), Valor(xml, "//Servico/CodigoTributacaoMunicipio")})
     End Sub
 
-    ''' <summary>WEBISS's older layout with separated services: the items stand on their own lines in Discriminacao.</summary>
+    ''' <summary>WEBISS's older layout and Erechim's with separated services: the items stand on their own lines in Discriminacao.</summary>
     <Fact>
     Public Sub WebIssSeparaItensEmLinhas()
-        Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.WEBISS)
-        dadosConfigurador.SeparaServicos = True
-        Dim nota = IntegracaoTeste.Nota(numeroRps)
-        nota.ListaItensServicosAdicionais = New List(Of ItemServicosAdicionais) From {
-            New ItemServicosAdicionais With {.Descricao = "MONITORAMENTO", .Quantidade = 1, .ValorUnitario = 800, .ValorTotal = 800},
-            New ItemServicosAdicionais With {.Descricao = "RONDA", .Quantidade = 1, .ValorUnitario = 100, .ValorTotal = 100}}
-        Dim xml As New XmlDocument
-        xml.Load(IntegracaoTeste.Rodar(Function() WebIss.GerarXml(New List(Of NotaDados) From {nota})))
-        Assert.Equal("MONITORAMENTO" & vbCrLf & "RONDA - R$: " & Format(100D, "0.00"), Valor(xml, "//Servico/Discriminacao"))
+        For Each prestadora In {Enumeradores.Prestadora.WEBISS, Enumeradores.Prestadora.ERECHIM}
+            Dim numeroRps = IntegracaoTeste.Preparar(prestadora)
+            dadosConfigurador.SeparaServicos = True
+            Dim nota = IntegracaoTeste.Nota(numeroRps)
+            nota.ListaItensServicosAdicionais = New List(Of ItemServicosAdicionais) From {
+                New ItemServicosAdicionais With {.Descricao = "MONITORAMENTO", .Quantidade = 1, .ValorUnitario = 800, .ValorTotal = 800},
+                New ItemServicosAdicionais With {.Descricao = "RONDA", .Quantidade = 1, .ValorUnitario = 100, .ValorTotal = 100}}
+            Dim notas As New List(Of NotaDados) From {nota}
+            Dim xml As New XmlDocument
+            xml.Load(IntegracaoTeste.Rodar(Function() If(prestadora = Enumeradores.Prestadora.WEBISS, WebIss.GerarXml(notas), Erechim.GerarXml(notas))))
+            Assert.Equal("MONITORAMENTO" & vbCrLf & "RONDA - R$: " & Format(100D, "0.00"), Valor(xml, "//Servico/Discriminacao"))
+        Next
     End Sub
 
 End Class

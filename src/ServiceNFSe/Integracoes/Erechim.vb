@@ -85,7 +85,7 @@ Namespace Integracoes
 
                                 For i As Integer = 0 To nota.ListaItensOS.Count - 1
                                     itemOS = nota.ListaItensOS(i)
-                                    nota.DiscriminacaoServico &= itemOS.Descricao & " - R$: " & Microsoft.VisualBasic.Format(itemOS.ValorTotal, "0.00") & "&#10"
+                                    nota.DiscriminacaoServico &= itemOS.Descricao & " - R$: " & Microsoft.VisualBasic.Format(itemOS.ValorTotal, "0.00") & vbCrLf
                                 Next
 
                             ElseIf nota.Operacao.Contains("FatLote") Or nota.Operacao.Contains("FatAvulso") Then
@@ -99,27 +99,27 @@ Namespace Integracoes
                                     ' The first additional-service entry is written with its
                                     ' description only, and later entries carry their unit value.
                                     If a = 0 Then
-                                        nota.DiscriminacaoServico &= itemServicoAdicional.Descricao & "&#10"
+                                        nota.DiscriminacaoServico &= itemServicoAdicional.Descricao & vbCrLf
                                     Else
-                                        nota.DiscriminacaoServico &= itemServicoAdicional.Descricao & " - R$: " & Microsoft.VisualBasic.Format(itemServicoAdicional.ValorUnitario, "0.00") & "&#10"
+                                        nota.DiscriminacaoServico &= itemServicoAdicional.Descricao & " - R$: " & Microsoft.VisualBasic.Format(itemServicoAdicional.ValorUnitario, "0.00") & vbCrLf
                                     End If
                                 Next
 
                             End If
                         End If
 
-                        ' With separated services the item text already ends in "&#10", so the due
+                        ' With separated services the item text already ends in a line break, so the due
                         ' date is appended directly. Otherwise the separator is added first.
                         If Util.dadosConfigurador.ExibeVencimentoNota And nota.DataVencimento <> String.Empty AndAlso Not nota.DiscriminacaoServico.EndsWith("Vencimento: " & nota.DataVencimento) Then
                             If Util.dadosConfigurador.SeparaServicos Then
                                 nota.DiscriminacaoServico = nota.DiscriminacaoServico & "Vencimento: " & nota.DataVencimento
                             Else
-                                nota.DiscriminacaoServico = nota.DiscriminacaoServico & "&#10Vencimento: " & nota.DataVencimento
+                                nota.DiscriminacaoServico = nota.DiscriminacaoServico & vbCrLf & "Vencimento: " & nota.DataVencimento
                             End If
                         End If
 
-                        ' Drops the four characters of a trailing "&#10" left by the last item.
-                        nota.DiscriminacaoServico = If(nota.DiscriminacaoServico.EndsWith("&#10"), Mid(nota.DiscriminacaoServico, 1, nota.DiscriminacaoServico.Length - 4), nota.DiscriminacaoServico)
+                        ' Drops a trailing line break left by the last item.
+                        nota.DiscriminacaoServico = If(nota.DiscriminacaoServico.EndsWith(vbCrLf), Mid(nota.DiscriminacaoServico, 1, nota.DiscriminacaoServico.Length - 2), nota.DiscriminacaoServico)
 
                         If nota.usaTransparenciaImpostos = "1" Then
 

@@ -474,7 +474,7 @@ FINALIZAR:
 
             Dim ByteArray As Byte() = Encoding.ASCII.GetBytes(corpo)
 
-            Dim clienteRest = New RestClient(If(String.IsNullOrWhiteSpace(dadosConfigurador.UrlWebService), "http://sync.nfs-e.net/datacenter/include/nfw/importa_nfw/nfw_import_upload.php?eletron=1", dadosConfigurador.UrlWebService))
+            Dim clienteRest = New RestClient(If(String.IsNullOrWhiteSpace(dadosConfigurador.UrlWebService), "https://sync.nfs-e.net/datacenter/include/nfw/importa_nfw/nfw_import_upload.php?eletron=1", dadosConfigurador.UrlWebService))
             Dim requisicaoRest = New RestRequest(Method.POST)
 
             clienteRest.Timeout = dadosConfigurador.Timeout

@@ -404,4 +404,25 @@ Public Class IntegracoesFamiliasTests
         Assert.Equal("10: Primeiro erro; 20: Segundo erro; ", IntegracaoTeste.Lote()("MensagemErro"))
     End Sub
 
+    ''' <summary>
+    ''' Isaneto: an accepted lot is stored "Enviado" with its protocol, and the lot query gives its NFS-e
+    ''' to an RPS whose number holds the year's digits (sent as the year plus the number in 11 digits).
+    ''' </summary>
+    <Fact>
+    Public Sub IsanetoGravaOLoteEnviadoEANfseDoRpsComOsDigitosDoAno()
+        IntegracaoTeste.Preparar(Enumeradores.Prestadora.ISANETO)
+        dadosConfigurador.UrlAutenticidade = "http://autenticidade/{NFSE}/{CV}"
+        Dim resposta = IntegracaoTeste.Resposta("<Envelope><Body><RecepcionarLoteRpsResponse><NumeroLote>1</NumeroLote><Protocolo>PROT-77</Protocolo></RecepcionarLoteRpsResponse></Body></Envelope>")
+        IntegracaoTeste.Rodar(Function() Isaneto.ProcessarRespostas(Enumeradores.Servicos.EnviarLoteRps, resposta))
+        Assert.Equal({"Enviado", "PROT-77"}, {IntegracaoTeste.Lote()("Status").ToString, IntegracaoTeste.Lote()("Protocolo").ToString})
+
+        Dim numeroRps = Now.Year & "1"
+        BancoTeste.Executar("INSERT INTO RPS (NumeroRPS, SerieRPS, NumeroLote, RPSProducao, CodEmpresa) VALUES (@p0, 'A', @p1, 0, 1)", numeroRps, vNUMEROLOTE)
+        resposta = IntegracaoTeste.Resposta("<ConsultarLoteRpsResposta><ListaNfse><CompNfse><Nfse><InfNfse><Numero>77</Numero><CodigoVerificacao>CV77</CodigoVerificacao><DataEmissao>2026-12-15T10:20:30</DataEmissao>" &
+                                            $"<DeclaracaoPrestacaoServico><InfDeclaracaoPrestacaoServico><Rps><IdentificacaoRps><Numero>{Now.Year}{numeroRps.PadLeft(11, "0"c)}</Numero><Serie>99</Serie></IdentificacaoRps></Rps>" &
+                                            "<Servico><ItemListaServico>0107</ItemListaServico><CodigoCnae>6201501</CodigoCnae></Servico></InfDeclaracaoPrestacaoServico></DeclaracaoPrestacaoServico></InfNfse></Nfse></CompNfse></ListaNfse></ConsultarLoteRpsResposta>")
+        IntegracaoTeste.Rodar(Function() Isaneto.ProcessarRespostas(Enumeradores.Servicos.ConsultarLoteRps, resposta))
+        Assert.Equal(77, CInt(IntegracaoTeste.Rps(numeroRps)("NumeroNFSe")))
+    End Sub
+
 End Class

@@ -455,7 +455,7 @@ Namespace Integracoes
                                 vPROTOCOLO = dtRow.Item("Protocolo")
                                 dtRetorno.Rows.Add(dtRow)
 
-                                UPDATE_EnviosLoteRps(vNUMEROLOTE, Now, vPROTOCOLO, "Processado com Erro", "", EConsulta(servico))
+                                UPDATE_EnviosLoteRps(vNUMEROLOTE, Now, vPROTOCOLO, "Enviado", "", EConsulta(servico))
                             Case Servicos.ConsultarLoteRps, Servicos.ConsultarNfsePorRps
 
                                 ' Row y of IdentificacaoRps, InfNfse and Servico is assumed to

@@ -471,7 +471,7 @@ Namespace Integracoes
                                     ' Removes the four-character year prefix text, and CInt drops
                                     ' the padding, so the year plus "00000000057" becomes "57".
                                     ' CInt throws on a non-numeric remainder.
-                                    numeroRpsRetorno = CInt(numeroRpsRetorno.Replace(Left(numeroRpsRetorno, 4), "")).ToString
+                                    numeroRpsRetorno = CInt(Mid(numeroRpsRetorno, 5)).ToString
                                     dtRow.Item("NumeroRPS") = numeroRpsRetorno
 
                                     ' The series comes from vSERIE, not from the reply, because

@@ -117,6 +117,21 @@ Public Class DadosEmpresaTests
         Assert.Equal(2002, Assert.Single(New LogRPS().BuscaLog(2001)).NumeroRPSFinal)
     End Sub
 
+    ''' <summary>The service-order report's settings are the current company's unit's, with other units in the table.</summary>
+    <Fact>
+    Public Sub ConfiguracoesOSSaoDaUnidadeDaEmpresaAtual()
+        BancoTeste.Preparar()
+        BancoTeste.Executar("INSERT INTO Unidades (CodUnidade) VALUES (941), (942)")
+        BancoTeste.Executar("INSERT INTO DadosEntidades (CodEntidade, Unidade, Descreve) VALUES (268, 941, 'True'), (87, 941, 'assinaturas941'), (268, 942, 'False'), (87, 942, 'assinaturas942')")
+        dadosEmpresa = New Empresa With {.Unidade = "941"}
+
+        Dim configuracoes As ConfiguracoesOS = Nothing
+        Assert.Empty(Janelas.Executar(Sub() configuracoes = ConfiguracoesOS.RetornaConfiguracoesOS()))
+
+        Assert.Equal("assinaturas941", configuracoes.PastaAssinaturas)
+        Assert.True(configuracoes.ExibeAssinaturaOS)
+    End Sub
+
     ''' <summary>
     ''' A stored key that does not decrypt to the CNPJ is refused: the message, then the key dialog,
     ''' which refuses a typed key that does not decrypt to the CNPJ either and is then cancelled.

@@ -14,8 +14,7 @@ Public Class ConfiguracoesOS
     Public Property ExibeObservacoesFechamento As Boolean
 
     ''' <summary>
-    ''' Unidades returns one row per unit, but each row overwrites the same object, so only the last
-    ''' unit read counts. Without ORDER BY that unit is not fixed.
+    ''' The settings of the current company's unit (dadosEmpresa.Unidade), read from its Unidades row.
     ''' </summary>
     Public Shared Function RetornaConfiguracoesOS() As ConfiguracoesOS
         Dim result As New ConfiguracoesOS
@@ -35,7 +34,9 @@ Public Class ConfiguracoesOS
                                               (Select Top 1 Descreve From DadosEntidades Where CodEntidade = 324 And Unidade = U.CodUnidade) As ExibeProdutosRetirar,
                                               (Select Top 1 Descreve From DadosEntidades Where CodEntidade = 335 And Unidade = U.CodUnidade) As ExibeObservacoesFechamento
                                        FROM
-                                              Unidades As U"
+                                              Unidades As U
+                                       WHERE U.CodUnidade = @Unidade"
+                comand.Parameters.AddWithValue("@Unidade", Val(Util.Funcoes.dadosEmpresa?.Unidade))
                 Dim dr = comand.ExecuteReader
                 Try
                     If dr.HasRows Then

@@ -139,4 +139,16 @@ Public Class FuncoesTests
         Assert.Empty(mensagens)
     End Sub
 
+    ''' <summary>UpdateLote moves the RPS of the current lot and environment alone to the city's lot number.</summary>
+    <Fact>
+    Public Sub UpdateLoteMudaSoORpsDoLoteEAmbienteAtuais()
+        NovoLoteComRps(620)
+        NovoLoteComRps(621)
+        BancoTeste.Executar("INSERT INTO RPS (NumeroRPS, SerieRPS, NumeroLote, RPSProducao, CodEmpresa) VALUES (11, 'A', 621, 1, 331)")
+        vNUMEROLOTE = "621"
+        Assert.Empty(Janelas.Executar(Sub() UpdateLote("11", "A", 331, "9621")))
+        Dim lotes = retornarResultadoSELECT("SELECT NumeroLote, RPSProducao FROM RPS WHERE CodEmpresa = 331 AND NumeroRPS = 11 AND NumeroLote IN (620, 621, 9621) ORDER BY NumeroLote, RPSProducao", New Dictionary(Of String, Object))
+        Assert.Equal({"620 0", "621 1", "9621 0"}, lotes.Cast(Of DataRow).Select(Function(r) $"{r("NumeroLote")} {Math.Abs(CInt(r("RPSProducao")))}"))
+    End Sub
+
 End Class

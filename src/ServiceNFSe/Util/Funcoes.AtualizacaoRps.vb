@@ -324,10 +324,12 @@ Partial Module Funcoes
                           ByVal codEmpresa As Integer,
                           ByVal numeroLotePrefeitura As String)
         Try
-            ' There is no lot filter, so every row of this company with this RPS number and series
-            ' receives the new lot number.
-            Using command As New SqlCommand("UPDATE RPS SET NumeroLote=@NumeroLotePrefeitura WHERE NumeroRPS=@NumeroRPS AND SerieRPS=@SerieRPS AND CodEmpresa=@CodEmpresa",
+            ' Only the row of the current lot (vNUMEROLOTE) and environment receives the new lot
+            ' number.
+            Using command As New SqlCommand("UPDATE RPS SET NumeroLote=@NumeroLotePrefeitura WHERE NumeroRPS=@NumeroRPS AND SerieRPS=@SerieRPS AND CodEmpresa=@CodEmpresa AND NumeroLote=@NumeroLote AND RPSProducao=@Ambiente",
                                             strConn1)
+                command.Parameters.AddWithValue("@NumeroLote", Val(vNUMEROLOTE))
+                command.Parameters.AddWithValue("@Ambiente", dadosConfigurador.AmbienteProducao)
                 command.Parameters.AddWithValue("@NumeroRPS", numeroRps)
                 command.Parameters.AddWithValue("@SerieRPS", serie)
                 command.Parameters.AddWithValue("@CodEmpresa", codEmpresa)

@@ -188,6 +188,26 @@ Public Class FluxoNFSeTests
         Assert.Equal("C", Rps("1002", "StatusRps"))
     End Sub
 
+    ''' <summary>
+    ''' RioBranco's substitution sends as access key the verification code of the company's own RPS of
+    ''' its series, with another company and another series holding an RPS of the same number.
+    ''' </summary>
+    <Fact>
+    Public Sub AbrasfRioBrancoSubstituiComAChaveDoProprioRps()
+        EscolherEmpresa(16, Prestadora.RIO_BRANCO, NovoCnpj(), "RIO BRANCO", "AC", "1200401", $"http://127.0.0.1:{PortaPrefeitura}/abrasf")
+        InserirNota(16, "1102", 42)
+        BancoTeste.Executar("INSERT INTO RPS (NumeroRPS, SerieRPS, NumeroLote, RPSProducao, CodEmpresa, CodigoVerificacao) VALUES (1102, '1', 1, 0, 17, 'OUTRA-EMPRESA'), (1102, 'B', 1, 0, 16, 'OUTRA-SERIE'), (1102, '1', 1, 0, 16, 'PROPRIA')")
+        InserirNota(16, "1103", 43, 42)
+        Dim envio As String = Nothing
+        SemMensagens(
+            Sub()
+                Dim notas = NotaDados.listarNotas(Funcoes.vCODEMPRESA, "1", "1103", "1103", New List(Of CodigosTributacaoNFSe), "", False, True, False, False)
+                envio = RioBranco.SubstituirNfse(notas, "1102", "55", "1103", "1")
+                Funcoes.confirmarSqlTransaction()
+            End Sub)
+        Assert.Contains("<ChaveAcesso>PROPRIA</ChaveAcesso>", File.ReadAllText(envio))
+    End Sub
+
     ''' <summary>A throwaway self-signed certificate (openssl; a PFX Mono reads): the national client puts one in every request.</summary>
     Private Shared Function CertificadoDescartavel() As X509Certificate2
         Dim pasta = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "cert" & Guid.NewGuid().ToString("N"))).FullName

@@ -674,9 +674,9 @@ Namespace Integracoes
         End Sub
 
         ''' <summary>
-        ''' Returns the verification code of the RPS matching the note number within the current
-        ''' company. It returns the first row when several match and an empty string when none do. A
-        ''' NULL code also comes back as an empty string.
+        ''' Returns the verification code of the current company's RPS of the note number in the
+        ''' series vSERIE. It returns the first row when several match and an empty string when none
+        ''' do. A NULL code also comes back as an empty string.
         ''' </summary>
         Private Shared Function ConsultaCodiVerificacao(numeronota As String) As String
             Using sqlCmd As New SqlClient.SqlCommand
@@ -684,9 +684,11 @@ Namespace Integracoes
                                                 FROM NotasFiscaisSaída NFS INNER JOIN 
                                                     RPS ON NFS.NúmeroNota = RPS.NumeroRPS
                                                 WHERE NFS.NúmeroNota = @numeroNota
-                                                And NFS.Empresa = @empresa"
+                                                And NFS.Empresa = @empresa
+                                                And RPS.CodEmpresa = @empresa And RPS.SerieRPS = @serie"
                 sqlCmd.Parameters.AddWithValue("@numeroNota", If(numeronota, String.Empty))
                 sqlCmd.Parameters.AddWithValue("@empresa", If(CStr(dadosEmpresa.CodEmpresa), String.Empty))
+                sqlCmd.Parameters.AddWithValue("@serie", If(vSERIE, String.Empty))
                 ' ExecuteReader needs strConn1 already open; this method never opens it.
                 sqlCmd.Connection = strConn1
                 Dim reader As SqlClient.SqlDataReader = Nothing

@@ -37,4 +37,27 @@ Partial Public Class FrmPrincipalTests
         Assert.Contains(esperado, resposta)
     End Sub
 
+    ''' <summary>IIBRASIL: after its lot is sent through the window, Consultar Lote Rps shows the lot's NFS-e.</summary>
+    <Fact>
+    Public Sub IIBrasilConsultaOLotePelaJanela()
+        Dim cod = NovaEmpresa(Prestadora.IIBRASIL)
+        InserirNota(cod, 911)
+        Dim resposta As String = Nothing
+        Dim mensagens = Janelas.Executar(
+            Sub()
+                Dim janela = Abrir(cod)
+                Pesquisar(janela, "Enviar Lote Rps", 911, 911)
+                janela.btnGerarLote.PerformClick()
+                Dim lote = CInt(Rps(cod, 911, "NumeroLote"))
+                Pesquisar(janela, "Consultar Lote Rps", lote, lote, porLote:=True)
+                Selecionar(janela)
+                janela.btnTransmitir.PerformClick()
+                resposta = Grade(janela)
+                janela.Close()
+            End Sub, DialogResult.Yes)
+        Assert.True(mensagens.All(Function(m) m.Contains("Confirma")), String.Join(vbLf, mensagens))
+        Assert.NotEqual("", Rps(cod, 911, "NumeroNfse"))
+        Assert.Contains(Rps(cod, 911, "NumeroNfse"), resposta)
+    End Sub
+
 End Class

@@ -176,6 +176,7 @@ Namespace Forms
                     Case Enumeradores.Prestadora.SIAPNET_WS : xmlConsultar = SiapNetWS.ConsultarLoteRps(vCODEMPRESA, vPROTOCOLO, vNUMEROLOTE)
                     Case Enumeradores.Prestadora.INFISC_NEW : xmlConsultar = InfiscNew.ConsultarLoteRps(vNUMEROLOTE, vPROTOCOLO, vCODEMPRESA)
                     Case Enumeradores.Prestadora.DIGIFRED : xmlConsultar = Digifred.ConsultarLoteRps(vCODEMPRESA, vPROTOCOLO, vNUMEROLOTE)
+                    Case Enumeradores.Prestadora.IIBRASIL : xmlConsultar = IIBrasil.ConsultarLoteRps(vCODEMPRESA, vPROTOCOLO, vNUMEROLOTE)
                     Case Enumeradores.Prestadora.SIGCORP_ABRASF : xmlConsultar = SigCorpAbrasf.ConsultarLoteRps(vNUMEROLOTE, vPROTOCOLO, vCODEMPRESA)
                     Case Enumeradores.Prestadora.ETHERIUMTECH : xmlConsultar = Etheriumtech.ConsultarLoteRps(vNUMEROLOTE, vPROTOCOLO, vCODEMPRESA)
                     Case Enumeradores.Prestadora.MGA : xmlConsultar = Mga.ConsultarLoteRps(vNUMEROLOTE, vCODEMPRESA)

@@ -325,7 +325,7 @@ Public Class IntegracoesFamiliasTests
     End Sub
 
     ''' <summary>
-    ''' DEISS's pipe file: an accented name keeps its letters, the street type is cut from the start
+    ''' DEISS's pipe file: an accented name goes without its accents (not as "?"), the street type is cut from the start
     ''' of the address only, and a square (PRACA, as listarNotas gives it without the accent) gets PC.
     ''' </summary>
     <Fact>

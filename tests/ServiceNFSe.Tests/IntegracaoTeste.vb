@@ -43,7 +43,7 @@ Public Module IntegracaoTeste
             .IbgeNotaFiscal = "3550308", .IbgeClienteDadosGerais = "3550308", .IbgePrestacaoServico = "3550308", .ClienteNaturezaOperacao = "1",
             .ItemListaServico = "0107", .CodigoTributacaoMunicipio = "0107", .DiscriminacaoServico = "Suporte tecnico mensal", .ValorServicos = 1000,
             .AliquotaISS = 0.05, .ValorISS = 50, .ValorLiquido = 1000, .ClienteInscricaoEstadual = "ISENTO", .ClienteEmailNotaDigital = "cliente@teste.com",
-            .Cidade = "SAO PAULO", .ClienteCidade = "SAO PAULO", .ClienteCodigoSIAFI = "7107", .ClienteTelefone = "1144445555", .Status = "A", .Operacao = "FatAvulso", .CFOP = ""}
+            .Cidade = "SAO PAULO", .ClienteCidade = "SAO PAULO", .ClienteCodigoSIAFI = "7107", .ClienteTelefone = "1144445555", .Status = "A", .Operacao = "FatAvulso", .CFOP = "", .ObservacoesServico = ""}
     End Function
 
     ''' <summary>Runs a job of the program, answering its message boxes; fails when it shows one.</summary>

@@ -326,7 +326,8 @@ Public Class IntegracoesFamiliasTests
 
     ''' <summary>
     ''' DEISS's pipe file: an accented name goes without its accents (not as "?"), the street type is cut from the start
-    ''' of the address only, and a square (PRACA, as listarNotas gives it without the accent) gets PC.
+    ''' of the address only, a square (PRACA, as listarNotas gives it without the accent) gets PC, and observations
+    ''' on two lines keep the record on one line.
     ''' </summary>
     <Fact>
     Public Sub DeIssGravaNomeSemAcentoETipoDeLogradouro()
@@ -335,10 +336,13 @@ Public Class IntegracoesFamiliasTests
         rua.ClienteInscricaoMunicipal = "98765"
         rua.ClienteRazao = "JOSÉ DA CONCEIÇÃO"
         rua.Endereco = "R SENADOR FEIJO"
+        rua.ObservacoesServico = "LINHA 1" & vbCrLf & "LINHA 2"
         praca.ClienteInscricaoMunicipal = "98765"
         praca.Endereco = "PRACA DA SE"
         Dim linhas = File.ReadAllLines(IntegracaoTeste.Rodar(Function() DeIss.GerarArquivo(New List(Of NotaDados) From {rua, praca})))
-        ' Customer name, street type and street name are fields 31 to 33.
+        ' Observations are field 28; customer name, street type and street name are fields 31 to 33.
+        Assert.Equal(2, linhas.Length)
+        Assert.Equal("LINHA 1  LINHA 2", linhas(0).Split("|"c)(28))
         Assert.Equal({"JOSE DA CONCEICAO", "R", "SENADOR FEIJO"}, linhas(0).Split("|"c).Skip(31).Take(3).ToArray())
         Assert.Equal({"PC", "DA SE"}, linhas(1).Split("|"c).Skip(32).Take(2).ToArray())
     End Sub

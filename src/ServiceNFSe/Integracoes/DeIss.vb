@@ -98,9 +98,10 @@ Public Class DeIss
                 conteudoArquivo += FormataValor((nota.AliquotaISS * 100).ToString("F10", CultureInfo.InvariantCulture)) & "|"
                 conteudoArquivo += "|" 'NOTA 25/06 Valor das deduções
                 ' A line break inside the text would end the record, so each CR and each LF
-                ' becomes a pipe. The 2000-character cut applies after that.
+                ' becomes a pipe. The 2000-character cut applies after that. In the observations
+                ' each becomes a space, so the record keeps its fields.
                 conteudoArquivo += Left(nota.DiscriminacaoServico.Trim().Replace(Chr(13), "|").Replace(Chr(10), "|"), 2000) & "|"
-                conteudoArquivo += Left(nota.ObservacoesServico, 254) & "|"
+                conteudoArquivo += Left(nota.ObservacoesServico.Replace(Chr(13), " ").Replace(Chr(10), " "), 254) & "|"
                 conteudoArquivo += nota.CnpjCpf.Replace("Cpf", "").Replace("Cnpj", "") & "|"
                 conteudoArquivo += nota.ClienteInscricaoMunicipal.Replace("ISENTO", "") & "|"
                 conteudoArquivo += nota.ClienteRazao & "|"

@@ -85,10 +85,15 @@ Public Class IntegracoesFamiliasTests
         Assert.True(IsDBNull(IntegracaoTeste.Rps(numeroRps)("NumeroNFSe")))
     End Sub
 
-    ''' <summary>The national DPS file: a client with no phone stored gets a DPS without fone, and a note's DPS is closed before another begins.</summary>
+    ''' <summary>
+    ''' The national DPS file: a client with no phone stored gets a DPS without fone, a CNPJ lookup reply without
+    ''' simples (here the error for a CNPJ it refuses) counts as not MEI, and a note's DPS is closed before another begins.
+    ''' </summary>
     <Fact>
     Public Sub NacionalGeraDpsSemTelefoneECadaDpsFechado()
         Dim numeroRps = IntegracaoTeste.Preparar(Enumeradores.Prestadora.PADRAO_NFSE_NACIONAL, "/SefinNacional")
+        dadosEmpresa.CNPJ = "11222333000100"
+        PadraoNFSeNacional._utilizouConsultaMei = False
         Dim nota = IntegracaoTeste.Nota(numeroRps)
         nota.ClienteTelefone = Nothing
         Dim xml As New XmlDocument

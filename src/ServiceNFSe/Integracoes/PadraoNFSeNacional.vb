@@ -449,7 +449,8 @@ Public Class PadraoNFSeNacional
 
     ''' <summary>
     ''' Queries a public CNPJ service and returns True when the mei field under simples does not
-    ''' contain "Não". Errors are not caught here and reach the caller.
+    ''' contain "Não"; a reply without simples (a company outside Simples, or an error reply)
+    ''' gives False. Errors are not caught here and reach the caller.
     ''' </summary>
     Public Shared Function ValidaMei(Cnpj As String) As Boolean
         Dim optanteSimples As Boolean = False
@@ -465,9 +466,9 @@ Public Class PadraoNFSeNacional
 
         Using leitorJson = New System.IO.StringReader(jsonMei)
             Dim resultadoDeserialized As Models.PadraoNFSeNacional.Base = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Models.PadraoNFSeNacional.Base)(leitorJson.ReadToEnd)
-            Dim mei As String = resultadoDeserialized.simples.mei
+            Dim mei As String = resultadoDeserialized.simples?.mei
 
-            optanteSimples = Not mei.Contains("Não")
+            optanteSimples = mei IsNot Nothing AndAlso Not mei.Contains("Não")
         End Using
 
         Return optanteSimples

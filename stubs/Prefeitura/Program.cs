@@ -783,7 +783,7 @@ partial class Servicos
         var subst = D(inf, "subst");
         if (subst != null)
         {
-            var ch = subst.Attribute("chSubstda")?.Value ?? V(subst, "chSubstda");
+            var ch = V(subst, "chSubstda");
             antiga = db.Notas.FirstOrDefault(x => x.Familia == "nacional" && x.Codigo == ch);
             if (antiga == null) Err("E0020", "NFS-e a substituir não encontrada.", ch);
             else if (antiga.Cancelamento != null) Err("E0021", "NFS-e a substituir já está cancelada ou substituída.", ch);

@@ -105,7 +105,7 @@ Public Class PadraoNFSeNacional
                     If Not String.IsNullOrEmpty(item.rpsSubstituido) Then
 
                         .WriteStartElement("subst")
-                        .WriteAttributeString("chSubstda", chaveAcessoDpsSubstituido)
+                        .WriteElementString("chSubstda", chaveAcessoDpsSubstituido)
                         .WriteElementString("cMotivo", "99")
                         .WriteElementString("xMotivo", motivoCancelamento)
                         .WriteEndElement()
